@@ -1,0 +1,9 @@
+using Zenvitor.ScreenRecorderPro3.Helpers;
+
+namespace Zenvitor.ScreenRecorderPro3.ViewModels
+{
+    class ExpiringVipTipDialogViewMode : DialogViewModel
+    {
+        public int VIPDaysLeft => Account.IsLogged ? Account.VIPDaysLeft : default(int);
+    }
+}

@@ -1,0 +1,848 @@
+using Zenvitor.CustomTypes;
+using Zenvitor.Utils.VideoConverter.Controls.Forms.Base;
+using Zenvitor.Utils.VideoConverter.Controls.Layouts;
+using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
+namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms
+{
+    partial class FormEditor
+    {
+        #region Windows Form Set-Generated Code
+        private void InitializeComponentPart5()
+        {
+            System.ComponentModel.ComponentResourceManager resources = new System.ComponentModel.ComponentResourceManager(typeof(FormEditor));
+            Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack colorPackPositionDown = new Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack();
+            Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack colorPackPositionHover = new Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack();
+            Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack colorPackPositionUp = new Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack();
+            Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorLinearGradient sliderGradientHigh = new Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorLinearGradient();
+            Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorLinearGradient sliderGradientLow = new Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorLinearGradient();
+            Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack colorPackTransparencyDown = new Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack();
+            Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack colorPackTransparencyHover = new Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack();
+            Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack colorPackTransparencyUp = new Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.ColorPack();
+            this.tableLayoutPanelEx17.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle());
+            this.tableLayoutPanelEx17.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle());
+            this.tableLayoutPanelEx17.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle());
+            this.tableLayoutPanelEx17.Controls.Add(this.rpbtnWatermarkMoveDown, 5, 0);
+            this.tableLayoutPanelEx17.Controls.Add(this.rpbtnWatermarkMoveUp, 4, 0);
+            this.tableLayoutPanelEx17.Controls.Add(this.btnWatermarkAddText, 2, 0);
+            this.tableLayoutPanelEx17.Controls.Add(this.btnWatermarkAddImage, 1, 0);
+            this.tableLayoutPanelEx17.Controls.Add(this.btnWatermarkRemove, 3, 0);
+            this.tableLayoutPanelEx17.CursorDefault = null;
+            this.tableLayoutPanelEx17.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.tableLayoutPanelEx17.ExStyleTransparent = false;
+            this.tableLayoutPanelEx17.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.tableLayoutPanelEx17.ForeColor = System.Drawing.Color.Transparent;
+            this.tableLayoutPanelEx17.Location = new System.Drawing.Point(2, 0);
+            this.tableLayoutPanelEx17.Margin = new System.Windows.Forms.Padding(2, 0, 2, 0);
+            this.tableLayoutPanelEx17.Name = "tableLayoutPanelEx17";
+            this.tableLayoutPanelEx17.RowCount = 1;
+            this.tableLayoutPanelEx17.RowStyles.Add(new System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100F));
+            this.tableLayoutPanelEx17.Size = new System.Drawing.Size(584, 58);
+            this.tableLayoutPanelEx17.TabIndex = 0;
+            // 
+            // rpbtnWatermarkMoveDown
+            // 
+            this.rpbtnWatermarkMoveDown.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rpbtnWatermarkMoveDown.BorderColor = System.Drawing.Color.Empty;
+            this.rpbtnWatermarkMoveDown.CornerRadius = new ArcRadiusF(0F, 6F, 0F, 6F);
+            this.rpbtnWatermarkMoveDown.DisableBackgroundImage = null;
+            this.rpbtnWatermarkMoveDown.DisableImage = null;
+            this.rpbtnWatermarkMoveDown.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rpbtnWatermarkMoveDown.DownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.rpbtnWatermarkMoveDown.DownBackgroundImage = null;
+            this.rpbtnWatermarkMoveDown.DownImage = null;
+            this.rpbtnWatermarkMoveDown.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.rpbtnWatermarkMoveDown.FlatAppearance.BorderSize = 0;
+            this.rpbtnWatermarkMoveDown.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.rpbtnWatermarkMoveDown.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.rpbtnWatermarkMoveDown.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.rpbtnWatermarkMoveDown.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.rpbtnWatermarkMoveDown.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.rpbtnWatermarkMoveDown.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(62)))), ((int)(((byte)(72)))), ((int)(((byte)(85)))));
+            this.rpbtnWatermarkMoveDown.HoverBackgroundImage = null;
+            this.rpbtnWatermarkMoveDown.HoverImage = null;
+            this.rpbtnWatermarkMoveDown.Location = new System.Drawing.Point(526, 0);
+            this.rpbtnWatermarkMoveDown.Margin = new System.Windows.Forms.Padding(0);
+            this.rpbtnWatermarkMoveDown.Name = "rpbtnWatermarkMoveDown";
+            this.rpbtnWatermarkMoveDown.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rpbtnWatermarkMoveDown.NormalBackgroundImage = null;
+            this.rpbtnWatermarkMoveDown.NormalImage = null;
+            this.rpbtnWatermarkMoveDown.PaddingExtra = new System.Windows.Forms.Padding(0, 1, 0, 1);
+            this.rpbtnWatermarkMoveDown.Size = new System.Drawing.Size(58, 58);
+            this.rpbtnWatermarkMoveDown.TabIndex = 4;
+            this.rpbtnWatermarkMoveDown.TooltipText = null;
+            this.rpbtnWatermarkMoveDown.UseVisualStyleBackColor = false;
+            this.rpbtnWatermarkMoveDown.Click += new System.EventHandler(this.rpbtnWatermarkMoveDown_Click);
+            // 
+            // rpbtnWatermarkMoveUp
+            // 
+            this.rpbtnWatermarkMoveUp.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rpbtnWatermarkMoveUp.BorderColor = System.Drawing.Color.Empty;
+            this.rpbtnWatermarkMoveUp.CornerRadius = new ArcRadiusF(6F, 0F, 6F, 0F);
+            this.rpbtnWatermarkMoveUp.DisableBackgroundImage = null;
+            this.rpbtnWatermarkMoveUp.DisableImage = null;
+            this.rpbtnWatermarkMoveUp.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rpbtnWatermarkMoveUp.DownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.rpbtnWatermarkMoveUp.DownBackgroundImage = null;
+            this.rpbtnWatermarkMoveUp.DownImage = null;
+            this.rpbtnWatermarkMoveUp.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.rpbtnWatermarkMoveUp.FlatAppearance.BorderSize = 0;
+            this.rpbtnWatermarkMoveUp.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.rpbtnWatermarkMoveUp.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.rpbtnWatermarkMoveUp.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.rpbtnWatermarkMoveUp.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.rpbtnWatermarkMoveUp.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.rpbtnWatermarkMoveUp.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(62)))), ((int)(((byte)(72)))), ((int)(((byte)(85)))));
+            this.rpbtnWatermarkMoveUp.HoverBackgroundImage = null;
+            this.rpbtnWatermarkMoveUp.HoverImage = null;
+            this.rpbtnWatermarkMoveUp.Location = new System.Drawing.Point(466, 0);
+            this.rpbtnWatermarkMoveUp.Margin = new System.Windows.Forms.Padding(0, 0, 2, 0);
+            this.rpbtnWatermarkMoveUp.Name = "rpbtnWatermarkMoveUp";
+            this.rpbtnWatermarkMoveUp.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rpbtnWatermarkMoveUp.NormalBackgroundImage = null;
+            this.rpbtnWatermarkMoveUp.NormalImage = null;
+            this.rpbtnWatermarkMoveUp.PaddingExtra = new System.Windows.Forms.Padding(0, 1, 0, 1);
+            this.rpbtnWatermarkMoveUp.Size = new System.Drawing.Size(58, 58);
+            this.rpbtnWatermarkMoveUp.TabIndex = 3;
+            this.rpbtnWatermarkMoveUp.TooltipText = null;
+            this.rpbtnWatermarkMoveUp.UseVisualStyleBackColor = false;
+            this.rpbtnWatermarkMoveUp.Click += new System.EventHandler(this.rpbtnWatermarkMoveUp_Click);
+            // 
+            // btnWatermarkAddText
+            // 
+            this.btnWatermarkAddText.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.btnWatermarkAddText.BorderColor = System.Drawing.Color.Empty;
+            this.btnWatermarkAddText.CornerRadius = new ArcRadiusF(0F, 6F, 0F, 6F);
+            this.btnWatermarkAddText.DisableBackgroundImage = null;
+            this.btnWatermarkAddText.DisableImage = null;
+            this.btnWatermarkAddText.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.btnWatermarkAddText.DownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.btnWatermarkAddText.DownBackgroundImage = null;
+            this.btnWatermarkAddText.DownForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(209)))), ((int)(((byte)(231)))), ((int)(((byte)(242)))));
+            this.btnWatermarkAddText.DownImage = null;
+            this.btnWatermarkAddText.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.btnWatermarkAddText.FlatAppearance.BorderSize = 0;
+            this.btnWatermarkAddText.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.btnWatermarkAddText.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.btnWatermarkAddText.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.btnWatermarkAddText.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.btnWatermarkAddText.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.btnWatermarkAddText.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.btnWatermarkAddText.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(62)))), ((int)(((byte)(72)))), ((int)(((byte)(85)))));
+            this.btnWatermarkAddText.HoverBackgroundImage = null;
+            this.btnWatermarkAddText.HoverForeColor = System.Drawing.Color.White;
+            this.btnWatermarkAddText.HoverImage = null;
+            this.btnWatermarkAddText.Location = new System.Drawing.Point(334, 0);
+            this.btnWatermarkAddText.Margin = new System.Windows.Forms.Padding(0);
+            this.btnWatermarkAddText.Name = "btnWatermarkAddText";
+            this.btnWatermarkAddText.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.btnWatermarkAddText.NormalBackgroundImage = null;
+            this.btnWatermarkAddText.NormalForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.btnWatermarkAddText.NormalImage = null;
+            this.btnWatermarkAddText.PaddingExtra = new System.Windows.Forms.Padding(0, 1, 0, 1);
+            this.btnWatermarkAddText.Size = new System.Drawing.Size(58, 58);
+            this.btnWatermarkAddText.TabIndex = 1;
+            this.btnWatermarkAddText.TooltipText = null;
+            this.btnWatermarkAddText.UseVisualStyleBackColor = false;
+            this.btnWatermarkAddText.Click += new System.EventHandler(this.btnWatermarkAddText_Click);
+            // 
+            // btnWatermarkAddImage
+            // 
+            this.btnWatermarkAddImage.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.btnWatermarkAddImage.BorderColor = System.Drawing.Color.Empty;
+            this.btnWatermarkAddImage.CornerRadius = new ArcRadiusF(6F, 0F, 6F, 0F);
+            this.btnWatermarkAddImage.DisableBackgroundImage = null;
+            this.btnWatermarkAddImage.DisableImage = null;
+            this.btnWatermarkAddImage.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.btnWatermarkAddImage.DownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.btnWatermarkAddImage.DownBackgroundImage = null;
+            this.btnWatermarkAddImage.DownForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(209)))), ((int)(((byte)(231)))), ((int)(((byte)(242)))));
+            this.btnWatermarkAddImage.DownImage = null;
+            this.btnWatermarkAddImage.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.btnWatermarkAddImage.FlatAppearance.BorderSize = 0;
+            this.btnWatermarkAddImage.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.btnWatermarkAddImage.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.btnWatermarkAddImage.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.btnWatermarkAddImage.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.btnWatermarkAddImage.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.btnWatermarkAddImage.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.btnWatermarkAddImage.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(62)))), ((int)(((byte)(72)))), ((int)(((byte)(85)))));
+            this.btnWatermarkAddImage.HoverBackgroundImage = null;
+            this.btnWatermarkAddImage.HoverForeColor = System.Drawing.Color.White;
+            this.btnWatermarkAddImage.HoverImage = null;
+            this.btnWatermarkAddImage.Location = new System.Drawing.Point(274, 0);
+            this.btnWatermarkAddImage.Margin = new System.Windows.Forms.Padding(0, 0, 2, 0);
+            this.btnWatermarkAddImage.Name = "btnWatermarkAddImage";
+            this.btnWatermarkAddImage.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.btnWatermarkAddImage.NormalBackgroundImage = null;
+            this.btnWatermarkAddImage.NormalForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.btnWatermarkAddImage.NormalImage = null;
+            this.btnWatermarkAddImage.PaddingExtra = new System.Windows.Forms.Padding(0, 1, 0, 1);
+            this.btnWatermarkAddImage.Size = new System.Drawing.Size(58, 58);
+            this.btnWatermarkAddImage.TabIndex = 0;
+            this.btnWatermarkAddImage.TextAlign = System.Drawing.ContentAlignment.TopCenter;
+            this.btnWatermarkAddImage.TooltipText = null;
+            this.btnWatermarkAddImage.UseVisualStyleBackColor = false;
+            this.btnWatermarkAddImage.Click += new System.EventHandler(this.btnWatermarkAddImage_Click);
+            // 
+            // btnWatermarkRemove
+            // 
+            this.btnWatermarkRemove.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.btnWatermarkRemove.BorderColor = System.Drawing.Color.Empty;
+            this.btnWatermarkRemove.CornerRadius = new ArcRadiusF(6F);
+            this.btnWatermarkRemove.DisableBackgroundImage = null;
+            this.btnWatermarkRemove.DisableImage = null;
+            this.btnWatermarkRemove.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.btnWatermarkRemove.DownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.btnWatermarkRemove.DownBackgroundImage = null;
+            this.btnWatermarkRemove.DownForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(209)))), ((int)(((byte)(231)))), ((int)(((byte)(242)))));
+            this.btnWatermarkRemove.DownImage = null;
+            this.btnWatermarkRemove.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.btnWatermarkRemove.FlatAppearance.BorderSize = 0;
+            this.btnWatermarkRemove.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.btnWatermarkRemove.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.btnWatermarkRemove.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.btnWatermarkRemove.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.btnWatermarkRemove.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.btnWatermarkRemove.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.btnWatermarkRemove.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(62)))), ((int)(((byte)(72)))), ((int)(((byte)(85)))));
+            this.btnWatermarkRemove.HoverBackgroundImage = null;
+            this.btnWatermarkRemove.HoverForeColor = System.Drawing.Color.White;
+            this.btnWatermarkRemove.HoverImage = null;
+            this.btnWatermarkRemove.Location = new System.Drawing.Point(400, 0);
+            this.btnWatermarkRemove.Margin = new System.Windows.Forms.Padding(8, 0, 8, 0);
+            this.btnWatermarkRemove.Name = "btnWatermarkRemove";
+            this.btnWatermarkRemove.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.btnWatermarkRemove.NormalBackgroundImage = null;
+            this.btnWatermarkRemove.NormalForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.btnWatermarkRemove.NormalImage = null;
+            this.btnWatermarkRemove.PaddingExtra = new System.Windows.Forms.Padding(0, 1, 0, 1);
+            this.btnWatermarkRemove.Size = new System.Drawing.Size(58, 58);
+            this.btnWatermarkRemove.TabIndex = 2;
+            this.btnWatermarkRemove.TooltipText = null;
+            this.btnWatermarkRemove.UseVisualStyleBackColor = false;
+            this.btnWatermarkRemove.Click += new System.EventHandler(this.btnWatermarkRemove_Click);
+            // 
+            // panelListWatermark
+            // 
+            this.panelListWatermark.AllowDrop = true;
+            this.panelListWatermark.AutoScroll = true;
+            this.panelListWatermark.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(72)))), ((int)(((byte)(84)))), ((int)(((byte)(100)))));
+            this.panelListWatermark.BackColorWhenEmpty = System.Drawing.Color.Empty;
+            this.panelListWatermark.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.panelListWatermark.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(63)))), ((int)(((byte)(73)))), ((int)(((byte)(87)))));
+            this.panelListWatermark.BorderSides = ((System.Windows.Forms.AnchorStyles)((((System.Windows.Forms.AnchorStyles.Top | System.Windows.Forms.AnchorStyles.Bottom)
+            | System.Windows.Forms.AnchorStyles.Left)
+            | System.Windows.Forms.AnchorStyles.Right)));
+            this.tableLayoutPanelEx11.SetColumnSpan(this.panelListWatermark, 3);
+            this.panelListWatermark.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.panelListWatermark.FlowDirection = System.Windows.Forms.FlowDirection.TopDown;
+            this.panelListWatermark.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.panelListWatermark.ForeColor = System.Drawing.Color.Transparent;
+            this.panelListWatermark.Location = new System.Drawing.Point(2, 70);
+            this.panelListWatermark.Margin = new System.Windows.Forms.Padding(2, 12, 2, 32);
+            this.panelListWatermark.Name = "panelListWatermark";
+            this.panelListWatermark.Size = new System.Drawing.Size(584, 360);
+            this.panelListWatermark.TabIndex = 1;
+            this.panelListWatermark.WrapContents = false;
+            // 
+            // tpSubtitle
+            // 
+            this.tpSubtitle.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(48)))), ((int)(((byte)(56)))), ((int)(((byte)(66)))));
+            this.tpSubtitle.Controls.Add(this.tableLayoutPanelEx12);
+            this.tpSubtitle.Location = new System.Drawing.Point(8, 45);
+            this.tpSubtitle.Margin = new System.Windows.Forms.Padding(0);
+            this.tpSubtitle.Name = "tpSubtitle";
+            this.tpSubtitle.Padding = new System.Windows.Forms.Padding(48, 56, 48, 48);
+            this.tpSubtitle.Size = new System.Drawing.Size(684, 1027);
+            this.tpSubtitle.TabIndex = 4;
+            this.tpSubtitle.Text = "Subtitle";
+            // 
+            // tableLayoutPanelEx12
+            // 
+            this.tableLayoutPanelEx12.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.tableLayoutPanelEx12.BorderSides = System.Windows.Forms.AnchorStyles.None;
+            this.tableLayoutPanelEx12.CellBorderPen = null;
+            this.tableLayoutPanelEx12.ColumnCount = 3;
+            this.tableLayoutPanelEx12.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle());
+            this.tableLayoutPanelEx12.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 100F));
+            this.tableLayoutPanelEx12.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle());
+            this.tableLayoutPanelEx12.Controls.Add(this.cmbSubtitleStyle, 0, 5);
+            this.tableLayoutPanelEx12.Controls.Add(this.trackSubtitlePosition, 1, 9);
+            this.tableLayoutPanelEx12.Controls.Add(this.trackSubtitleTransparency, 1, 7);
+            this.tableLayoutPanelEx12.Controls.Add(this.labelEx23, 2, 9);
+            this.tableLayoutPanelEx12.Controls.Add(this.labelEx24, 0, 9);
+            this.tableLayoutPanelEx12.Controls.Add(this.labelEx22, 2, 7);
+            this.tableLayoutPanelEx12.Controls.Add(this.labelEx21, 0, 7);
+            this.tableLayoutPanelEx12.Controls.Add(this.pnlHostSubtitlePosition, 0, 10);
+            this.tableLayoutPanelEx12.Controls.Add(this.btnSubtitleSearch, 0, 3);
+            this.tableLayoutPanelEx12.Controls.Add(this.lblSubtitle, 0, 0);
+            this.tableLayoutPanelEx12.Controls.Add(this.lblSubtitleSearch, 0, 2);
+            this.tableLayoutPanelEx12.Controls.Add(this.lblSubtitleStyle, 0, 4);
+            this.tableLayoutPanelEx12.Controls.Add(this.lblSubtitleTransparency, 0, 6);
+            this.tableLayoutPanelEx12.Controls.Add(this.lblSubtitlePosition, 0, 8);
+            this.tableLayoutPanelEx12.Controls.Add(this.btnSubtitleReset, 0, 12);
+            this.tableLayoutPanelEx12.Controls.Add(this.tableLayoutPanelEx13, 0, 1);
+            this.tableLayoutPanelEx12.CursorDefault = null;
+            this.tableLayoutPanelEx12.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.tableLayoutPanelEx12.ExStyleTransparent = false;
+            this.tableLayoutPanelEx12.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.tableLayoutPanelEx12.ForeColor = System.Drawing.Color.Transparent;
+            this.tableLayoutPanelEx12.Location = new System.Drawing.Point(48, 56);
+            this.tableLayoutPanelEx12.Margin = new System.Windows.Forms.Padding(0);
+            this.tableLayoutPanelEx12.Name = "tableLayoutPanelEx12";
+            this.tableLayoutPanelEx12.RowCount = 13;
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100F));
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle());
+            this.tableLayoutPanelEx12.RowStyles.Add(new System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Absolute, 20F));
+            this.tableLayoutPanelEx12.Size = new System.Drawing.Size(588, 923);
+            this.tableLayoutPanelEx12.TabIndex = 0;
+            // 
+            // cmbSubtitleStyle
+            // 
+            this.cmbSubtitleStyle.AutoEllipsis = false;
+            this.cmbSubtitleStyle.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.cmbSubtitleStyle.BorderColor = System.Drawing.Color.Empty;
+            this.tableLayoutPanelEx12.SetColumnSpan(this.cmbSubtitleStyle, 3);
+            this.cmbSubtitleStyle.CornerRadius = new ArcRadiusF(6F);
+            this.cmbSubtitleStyle.DisableBackgroundImage = null;
+            this.cmbSubtitleStyle.DisableBackgroundImageChecked = null;
+            this.cmbSubtitleStyle.DisableDropDownButtonImage = null;
+            this.cmbSubtitleStyle.DisableDropDownButtonImageChecked = null;
+            this.cmbSubtitleStyle.DisableForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(128)))), ((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.cmbSubtitleStyle.DisableImage = null;
+            this.cmbSubtitleStyle.DisableImageChecked = null;
+            this.cmbSubtitleStyle.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.cmbSubtitleStyle.DownBackgroundImage = null;
+            this.cmbSubtitleStyle.DownBackgroundImageChecked = null;
+            this.cmbSubtitleStyle.DownDropDownButtonImage = null;
+            this.cmbSubtitleStyle.DownImage = null;
+            this.cmbSubtitleStyle.DownImageChecked = null;
+            this.cmbSubtitleStyle.DropDownButtonWidth = 32F;
+            this.cmbSubtitleStyle.DropDownForm = null;
+            this.cmbSubtitleStyle.DropDownMenu = null;
+            this.cmbSubtitleStyle.DropDownPosition = new System.Drawing.Point(0, 0);
+            this.cmbSubtitleStyle.DropDownSource = null;
+            this.cmbSubtitleStyle.DropDownTriangleHeight = 6F;
+            this.cmbSubtitleStyle.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.cmbSubtitleStyle.FlatAppearance.BorderSize = 0;
+            this.cmbSubtitleStyle.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.cmbSubtitleStyle.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.cmbSubtitleStyle.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.cmbSubtitleStyle.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.cmbSubtitleStyle.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.cmbSubtitleStyle.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.cmbSubtitleStyle.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(62)))), ((int)(((byte)(72)))), ((int)(((byte)(85)))));
+            this.cmbSubtitleStyle.HoverBackgroundImage = null;
+            this.cmbSubtitleStyle.HoverBackgroundImageChecked = null;
+            this.cmbSubtitleStyle.HoverDropDownButtonImage = null;
+            this.cmbSubtitleStyle.HoverForeColor = System.Drawing.Color.White;
+            this.cmbSubtitleStyle.HoverImage = null;
+            this.cmbSubtitleStyle.HoverImageChecked = null;
+            this.cmbSubtitleStyle.Items = null;
+            this.cmbSubtitleStyle.Location = new System.Drawing.Point(0, 289);
+            this.cmbSubtitleStyle.Margin = new System.Windows.Forms.Padding(0);
+            this.cmbSubtitleStyle.Name = "cmbSubtitleStyle";
+            this.cmbSubtitleStyle.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.cmbSubtitleStyle.NormalBackgroundImage = null;
+            this.cmbSubtitleStyle.NormalBackgroundImageChecked = null;
+            this.cmbSubtitleStyle.NormalDropDownButtonImage = null;
+            this.cmbSubtitleStyle.NormalDropDownButtonImageChecked = null;
+            this.cmbSubtitleStyle.NormalForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.cmbSubtitleStyle.NormalImage = null;
+            this.cmbSubtitleStyle.NormalImageChecked = null;
+            this.cmbSubtitleStyle.Padding = new System.Windows.Forms.Padding(12, 0, 0, 0);
+            this.cmbSubtitleStyle.PaddingExtra = new System.Windows.Forms.Padding(2);
+            this.cmbSubtitleStyle.SampleTextColor = System.Drawing.Color.Empty;
+            this.cmbSubtitleStyle.SampleTextFont = null;
+            this.cmbSubtitleStyle.SelectedIndex = -1;
+            this.cmbSubtitleStyle.SelectedItem = null;
+            this.cmbSubtitleStyle.SeparatorLineColor = System.Drawing.SystemColors.ControlDarkDark;
+            this.cmbSubtitleStyle.Size = new System.Drawing.Size(588, 64);
+            this.cmbSubtitleStyle.TabIndex = 5;
+            this.cmbSubtitleStyle.Text = "imageComboBox3";
+            this.cmbSubtitleStyle.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
+            this.cmbSubtitleStyle.TextChecked = null;
+            this.cmbSubtitleStyle.TooltipText = null;
+            this.cmbSubtitleStyle.TooltipTextChecked = null;
+            this.cmbSubtitleStyle.UseVisualStyleBackColor = false;
+            this.cmbSubtitleStyle.SelectedItemChanged += new System.EventHandler<DataChangedEventArgs<Zenvitor.Utils.VideoConverter.Model.SubtitleStyleColors>>(this.cmbSubtitleStyle_SelectedItemChanged);
+            // 
+            // trackSubtitlePosition
+            // 
+            this.trackSubtitlePosition.BackColor = System.Drawing.Color.Transparent;
+            this.trackSubtitlePosition.ClipRangeHigh = 0L;
+            this.trackSubtitlePosition.ClipRangeImageHigh = ((System.Drawing.Image)(resources.GetObject("trackSubtitlePosition.ClipRangeImageHigh")));
+            this.trackSubtitlePosition.ClipRangeImageLow = ((System.Drawing.Image)(resources.GetObject("trackSubtitlePosition.ClipRangeImageLow")));
+            this.trackSubtitlePosition.ClipRangeLow = 0L;
+            colorPackPositionDown.Border = System.Drawing.Color.Transparent;
+            colorPackPositionDown.Face = System.Drawing.Color.FromArgb(((int)(((byte)(128)))), ((int)(((byte)(51)))), ((int)(((byte)(153)))), ((int)(((byte)(255)))));
+            colorPackPositionDown.Highlight = System.Drawing.Color.White;
+            this.trackSubtitlePosition.ColorDown = colorPackPositionDown;
+            colorPackPositionHover.Border = System.Drawing.Color.Transparent;
+            colorPackPositionHover.Face = System.Drawing.Color.FromArgb(((int)(((byte)(192)))), ((int)(((byte)(51)))), ((int)(((byte)(153)))), ((int)(((byte)(255)))));
+            colorPackPositionHover.Highlight = System.Drawing.Color.White;
+            this.trackSubtitlePosition.ColorHover = colorPackPositionHover;
+            colorPackPositionUp.Border = System.Drawing.Color.Transparent;
+            colorPackPositionUp.Face = System.Drawing.Color.FromArgb(((int)(((byte)(224)))), ((int)(((byte)(51)))), ((int)(((byte)(153)))), ((int)(((byte)(255)))));
+            colorPackPositionUp.Highlight = System.Drawing.Color.White;
+            this.trackSubtitlePosition.ColorUp = colorPackPositionUp;
+            this.trackSubtitlePosition.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.trackSubtitlePosition.EnableClipRanges = false;
+            this.trackSubtitlePosition.FloatValue = false;
+            this.trackSubtitlePosition.FloatValueFont = new System.Drawing.Font("Microsoft YaHei UI", 8F, System.Drawing.FontStyle.Bold);
+            this.trackSubtitlePosition.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.trackSubtitlePosition.IsKeepSections = true;
+            this.trackSubtitlePosition.JumpToMouse = true;
+            this.trackSubtitlePosition.Label = null;
+            this.trackSubtitlePosition.LabelFont = new System.Drawing.Font("Microsoft YaHei UI", 12F, System.Drawing.FontStyle.Bold);
+            this.trackSubtitlePosition.Location = new System.Drawing.Point(32, 546);
+            this.trackSubtitlePosition.Margin = new System.Windows.Forms.Padding(1);
+            this.trackSubtitlePosition.Name = "trackSubtitlePosition";
+            this.trackSubtitlePosition.ShowFocus = false;
+            this.trackSubtitlePosition.Size = new System.Drawing.Size(495, 48);
+            sliderGradientHigh.ColorA = System.Drawing.Color.FromArgb(((int)(((byte)(39)))), ((int)(((byte)(41)))), ((int)(((byte)(46)))));
+            sliderGradientHigh.ColorB = System.Drawing.Color.FromArgb(((int)(((byte)(39)))), ((int)(((byte)(41)))), ((int)(((byte)(46)))));
+            this.trackSubtitlePosition.SliderColorHigh = sliderGradientHigh;
+            sliderGradientLow.ColorA = System.Drawing.Color.FromArgb(((int)(((byte)(109)))), ((int)(((byte)(126)))), ((int)(((byte)(151)))));
+            sliderGradientLow.ColorB = System.Drawing.Color.FromArgb(((int)(((byte)(109)))), ((int)(((byte)(126)))), ((int)(((byte)(151)))));
+            this.trackSubtitlePosition.SliderColorLow = sliderGradientLow;
+            this.trackSubtitlePosition.SliderHighlightPt = ((System.Drawing.PointF)(resources.GetObject("trackSubtitlePosition.SliderHighlightPt")));
+            this.trackSubtitlePosition.SliderIndentAdjust = -4;
+            this.trackSubtitlePosition.SliderSize = new System.Drawing.Size(20, 20);
+            this.trackSubtitlePosition.SliderWidthHigh = 1F;
+            this.trackSubtitlePosition.SliderWidthLow = 1F;
+            this.trackSubtitlePosition.TabIndex = 12;
+            this.trackSubtitlePosition.ThumbImage = null;
+            this.trackSubtitlePosition.TickThickness = 1F;
+            this.trackSubtitlePosition.TrackImageHigh = null;
+            this.trackSubtitlePosition.TrackImageLow = null;
+            this.trackSubtitlePosition.TrackScaleRectangle = new System.Drawing.Rectangle(0, 0, 0, 0);
+            this.trackSubtitlePosition.UpDownShow = false;
+            this.trackSubtitlePosition.Value = 50;
+            this.trackSubtitlePosition.ValueAdjusted = 50F;
+            this.trackSubtitlePosition.ValueBoxFont = new System.Drawing.Font("Microsoft YaHei UI", 8.25F);
+            this.trackSubtitlePosition.ValueDivisor = Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.gTrackBar.eValueDivisor.e1;
+            this.trackSubtitlePosition.ValueStrFormat = null;
+            this.trackSubtitlePosition.ValueChanged += new System.EventHandler(this.trackSubtitlePosition_ValueChanged);
+            // 
+            // trackSubtitleTransparency
+            // 
+            this.trackSubtitleTransparency.BackColor = System.Drawing.Color.Transparent;
+            this.trackSubtitleTransparency.ClipRangeHigh = 0L;
+            this.trackSubtitleTransparency.ClipRangeImageHigh = ((System.Drawing.Image)(resources.GetObject("trackSubtitleTransparency.ClipRangeImageHigh")));
+            this.trackSubtitleTransparency.ClipRangeImageLow = ((System.Drawing.Image)(resources.GetObject("trackSubtitleTransparency.ClipRangeImageLow")));
+            this.trackSubtitleTransparency.ClipRangeLow = 0L;
+            colorPackTransparencyDown.Border = System.Drawing.Color.Transparent;
+            colorPackTransparencyDown.Face = System.Drawing.Color.FromArgb(((int)(((byte)(128)))), ((int)(((byte)(51)))), ((int)(((byte)(153)))), ((int)(((byte)(255)))));
+            colorPackTransparencyDown.Highlight = System.Drawing.Color.White;
+            this.trackSubtitleTransparency.ColorDown = colorPackTransparencyDown;
+            colorPackTransparencyHover.Border = System.Drawing.Color.Transparent;
+            colorPackTransparencyHover.Face = System.Drawing.Color.FromArgb(((int)(((byte)(192)))), ((int)(((byte)(51)))), ((int)(((byte)(153)))), ((int)(((byte)(255)))));
+            colorPackTransparencyHover.Highlight = System.Drawing.Color.White;
+            this.trackSubtitleTransparency.ColorHover = colorPackTransparencyHover;
+            colorPackTransparencyUp.Border = System.Drawing.Color.Transparent;
+            colorPackTransparencyUp.Face = System.Drawing.Color.FromArgb(((int)(((byte)(224)))), ((int)(((byte)(51)))), ((int)(((byte)(153)))), ((int)(((byte)(255)))));
+            colorPackTransparencyUp.Highlight = System.Drawing.Color.White;
+            this.trackSubtitleTransparency.ColorUp = colorPackTransparencyUp;
+            this.trackSubtitleTransparency.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.trackSubtitleTransparency.EnableClipRanges = false;
+            this.trackSubtitleTransparency.FloatValue = false;
+            this.trackSubtitleTransparency.FloatValueFont = new System.Drawing.Font("Microsoft YaHei UI", 8F, System.Drawing.FontStyle.Bold);
+            this.trackSubtitleTransparency.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.trackSubtitleTransparency.IsKeepSections = true;
+            this.trackSubtitleTransparency.JumpToMouse = true;
+            this.trackSubtitleTransparency.Label = null;
+            this.trackSubtitleTransparency.LabelFont = new System.Drawing.Font("Microsoft YaHei UI", 12F, System.Drawing.FontStyle.Bold);
+            this.trackSubtitleTransparency.Location = new System.Drawing.Point(32, 425);
+            this.trackSubtitleTransparency.Margin = new System.Windows.Forms.Padding(1);
+            this.trackSubtitleTransparency.Name = "trackSubtitleTransparency";
+            this.trackSubtitleTransparency.ShowFocus = false;
+            this.trackSubtitleTransparency.Size = new System.Drawing.Size(495, 48);
+            this.trackSubtitleTransparency.SliderColorHigh = sliderGradientHigh;
+            this.trackSubtitleTransparency.SliderColorLow = sliderGradientLow;
+            this.trackSubtitleTransparency.SliderHighlightPt = ((System.Drawing.PointF)(resources.GetObject("trackSubtitleTransparency.SliderHighlightPt")));
+            this.trackSubtitleTransparency.SliderIndentAdjust = -4;
+            this.trackSubtitleTransparency.SliderSize = new System.Drawing.Size(20, 20);
+            this.trackSubtitleTransparency.SliderWidthHigh = 1F;
+            this.trackSubtitleTransparency.SliderWidthLow = 1F;
+            this.trackSubtitleTransparency.TabIndex = 8;
+            this.trackSubtitleTransparency.ThumbImage = null;
+            this.trackSubtitleTransparency.TickThickness = 1F;
+            this.trackSubtitleTransparency.TrackImageHigh = null;
+            this.trackSubtitleTransparency.TrackImageLow = null;
+            this.trackSubtitleTransparency.TrackScaleRectangle = new System.Drawing.Rectangle(0, 0, 0, 0);
+            this.trackSubtitleTransparency.UpDownShow = false;
+            this.trackSubtitleTransparency.Value = 50;
+            this.trackSubtitleTransparency.ValueAdjusted = 50F;
+            this.trackSubtitleTransparency.ValueBoxFont = new System.Drawing.Font("Microsoft YaHei UI", 8.25F);
+            this.trackSubtitleTransparency.ValueDivisor = Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar.gTrackBar.eValueDivisor.e1;
+            this.trackSubtitleTransparency.ValueStrFormat = null;
+            this.trackSubtitleTransparency.ValueChanged += new System.EventHandler(this.trackSubtitleTransparency_ValueChanged);
+            // 
+            // labelEx23
+            // 
+            this.labelEx23.AutoSize = true;
+            this.labelEx23.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.labelEx23.BorderSides = System.Windows.Forms.AnchorStyles.None;
+            this.labelEx23.CursorDefault = null;
+            this.labelEx23.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.labelEx23.ExStyleTransparent = false;
+            this.labelEx23.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.labelEx23.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.labelEx23.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(126)))), ((int)(((byte)(130)))), ((int)(((byte)(135)))));
+            this.labelEx23.Location = new System.Drawing.Point(530, 547);
+            this.labelEx23.Margin = new System.Windows.Forms.Padding(2);
+            this.labelEx23.Name = "labelEx23";
+            this.labelEx23.Padding = new System.Windows.Forms.Padding(4, 0, 0, 0);
+            this.labelEx23.Size = new System.Drawing.Size(56, 46);
+            this.labelEx23.TabIndex = 13;
+            this.labelEx23.Text = "100";
+            this.labelEx23.TextAlign = System.Drawing.ContentAlignment.MiddleRight;
+            // 
+            // labelEx24
+            // 
+            this.labelEx24.AutoSize = true;
+            this.labelEx24.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.labelEx24.BorderSides = System.Windows.Forms.AnchorStyles.None;
+            this.labelEx24.CursorDefault = null;
+            this.labelEx24.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.labelEx24.ExStyleTransparent = false;
+            this.labelEx24.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.labelEx24.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.labelEx24.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(126)))), ((int)(((byte)(130)))), ((int)(((byte)(135)))));
+            this.labelEx24.Location = new System.Drawing.Point(2, 547);
+            this.labelEx24.Margin = new System.Windows.Forms.Padding(2);
+            this.labelEx24.Name = "labelEx24";
+            this.labelEx24.Padding = new System.Windows.Forms.Padding(0, 0, 4, 0);
+            this.labelEx24.Size = new System.Drawing.Size(27, 46);
+            this.labelEx24.TabIndex = 11;
+            this.labelEx24.Text = "0";
+            this.labelEx24.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
+            // 
+            // labelEx22
+            // 
+            this.labelEx22.AutoSize = true;
+            this.labelEx22.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.labelEx22.BorderSides = System.Windows.Forms.AnchorStyles.None;
+            this.labelEx22.CursorDefault = null;
+            this.labelEx22.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.labelEx22.ExStyleTransparent = false;
+            this.labelEx22.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.labelEx22.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.labelEx22.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(126)))), ((int)(((byte)(130)))), ((int)(((byte)(135)))));
+            this.labelEx22.Location = new System.Drawing.Point(530, 426);
+            this.labelEx22.Margin = new System.Windows.Forms.Padding(2);
+            this.labelEx22.Name = "labelEx22";
+            this.labelEx22.Padding = new System.Windows.Forms.Padding(4, 0, 0, 0);
+            this.labelEx22.Size = new System.Drawing.Size(56, 46);
+            this.labelEx22.TabIndex = 9;
+            this.labelEx22.Text = "100";
+            this.labelEx22.TextAlign = System.Drawing.ContentAlignment.MiddleRight;
+            // 
+            // labelEx21
+            // 
+            this.labelEx21.AutoSize = true;
+            this.labelEx21.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.labelEx21.BorderSides = System.Windows.Forms.AnchorStyles.None;
+            this.labelEx21.CursorDefault = null;
+            this.labelEx21.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.labelEx21.ExStyleTransparent = false;
+            this.labelEx21.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.labelEx21.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.labelEx21.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(126)))), ((int)(((byte)(130)))), ((int)(((byte)(135)))));
+            this.labelEx21.Location = new System.Drawing.Point(2, 426);
+            this.labelEx21.Margin = new System.Windows.Forms.Padding(2);
+            this.labelEx21.Name = "labelEx21";
+            this.labelEx21.Padding = new System.Windows.Forms.Padding(0, 0, 4, 0);
+            this.labelEx21.Size = new System.Drawing.Size(27, 46);
+            this.labelEx21.TabIndex = 7;
+            this.labelEx21.Text = "0";
+            this.labelEx21.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
+            // 
+            // pnlHostSubtitlePosition
+            // 
+            this.pnlHostSubtitlePosition.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.pnlHostSubtitlePosition.BorderSides = System.Windows.Forms.AnchorStyles.None;
+            this.pnlHostSubtitlePosition.CellBorderPen = null;
+            this.pnlHostSubtitlePosition.ColumnCount = 3;
+            this.tableLayoutPanelEx12.SetColumnSpan(this.pnlHostSubtitlePosition, 3);
+            this.pnlHostSubtitlePosition.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 25F));
+            this.pnlHostSubtitlePosition.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 25F));
+            this.pnlHostSubtitlePosition.ColumnStyles.Add(new System.Windows.Forms.ColumnStyle(System.Windows.Forms.SizeType.Percent, 25F));
+            this.pnlHostSubtitlePosition.Controls.Add(this.rdbtnSubtitlePositionBottom, 0, 0);
+            this.pnlHostSubtitlePosition.Controls.Add(this.rdbtnSubtitlePositionMiddle, 0, 0);
+            this.pnlHostSubtitlePosition.Controls.Add(this.rdbtnSubtitlePositionTop, 0, 0);
+            this.pnlHostSubtitlePosition.CursorDefault = null;
+            this.pnlHostSubtitlePosition.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.pnlHostSubtitlePosition.ExStyleTransparent = false;
+            this.pnlHostSubtitlePosition.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.pnlHostSubtitlePosition.ForeColor = System.Drawing.Color.Transparent;
+            this.pnlHostSubtitlePosition.Location = new System.Drawing.Point(0, 611);
+            this.pnlHostSubtitlePosition.Margin = new System.Windows.Forms.Padding(0, 16, 0, 0);
+            this.pnlHostSubtitlePosition.Name = "pnlHostSubtitlePosition";
+            this.pnlHostSubtitlePosition.RowCount = 1;
+            this.pnlHostSubtitlePosition.RowStyles.Add(new System.Windows.Forms.RowStyle(System.Windows.Forms.SizeType.Percent, 100F));
+            this.pnlHostSubtitlePosition.Size = new System.Drawing.Size(588, 58);
+            this.pnlHostSubtitlePosition.TabIndex = 14;
+            // 
+            // rdbtnSubtitlePositionBottom
+            // 
+            this.rdbtnSubtitlePositionBottom.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rdbtnSubtitlePositionBottom.BorderColor = System.Drawing.Color.Empty;
+            this.rdbtnSubtitlePositionBottom.CornerRadius = new ArcRadiusF(0F, 6F, 0F, 6F);
+            this.rdbtnSubtitlePositionBottom.DisableBackgroundImage = null;
+            this.rdbtnSubtitlePositionBottom.DisableBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionBottom.DisableForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(110)))), ((int)(((byte)(119)))), ((int)(((byte)(132)))));
+            this.rdbtnSubtitlePositionBottom.DisableImage = null;
+            this.rdbtnSubtitlePositionBottom.DisableImageChecked = null;
+            this.rdbtnSubtitlePositionBottom.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rdbtnSubtitlePositionBottom.DownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.rdbtnSubtitlePositionBottom.DownBackgroundImage = null;
+            this.rdbtnSubtitlePositionBottom.DownBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionBottom.DownImage = null;
+            this.rdbtnSubtitlePositionBottom.DownImageChecked = null;
+            this.rdbtnSubtitlePositionBottom.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.rdbtnSubtitlePositionBottom.FlatAppearance.BorderSize = 0;
+            this.rdbtnSubtitlePositionBottom.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.rdbtnSubtitlePositionBottom.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.rdbtnSubtitlePositionBottom.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.rdbtnSubtitlePositionBottom.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.rdbtnSubtitlePositionBottom.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.rdbtnSubtitlePositionBottom.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.rdbtnSubtitlePositionBottom.GroupID = this.pnlHostSubtitlePosition;
+            this.rdbtnSubtitlePositionBottom.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(62)))), ((int)(((byte)(72)))), ((int)(((byte)(85)))));
+            this.rdbtnSubtitlePositionBottom.HoverBackgroundImage = null;
+            this.rdbtnSubtitlePositionBottom.HoverBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionBottom.HoverForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(126)))), ((int)(((byte)(130)))), ((int)(((byte)(135)))));
+            this.rdbtnSubtitlePositionBottom.HoverImage = null;
+            this.rdbtnSubtitlePositionBottom.HoverImageChecked = null;
+            this.rdbtnSubtitlePositionBottom.Location = new System.Drawing.Point(392, 0);
+            this.rdbtnSubtitlePositionBottom.Margin = new System.Windows.Forms.Padding(0);
+            this.rdbtnSubtitlePositionBottom.Name = "rdbtnSubtitlePositionBottom";
+            this.rdbtnSubtitlePositionBottom.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rdbtnSubtitlePositionBottom.NormalBackColorChecked = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.rdbtnSubtitlePositionBottom.NormalBackgroundImage = null;
+            this.rdbtnSubtitlePositionBottom.NormalBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionBottom.NormalForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.rdbtnSubtitlePositionBottom.NormalImage = null;
+            this.rdbtnSubtitlePositionBottom.NormalImageChecked = null;
+            this.rdbtnSubtitlePositionBottom.PaddingExtra = new System.Windows.Forms.Padding(0, 2, 2, 2);
+            this.rdbtnSubtitlePositionBottom.Size = new System.Drawing.Size(196, 58);
+            this.rdbtnSubtitlePositionBottom.TabIndex = 2;
+            this.rdbtnSubtitlePositionBottom.Tag = "bottom";
+            this.rdbtnSubtitlePositionBottom.TextChecked = null;
+            this.rdbtnSubtitlePositionBottom.TooltipText = null;
+            this.rdbtnSubtitlePositionBottom.TooltipTextChecked = null;
+            this.rdbtnSubtitlePositionBottom.UseVisualStyleBackColor = false;
+            this.rdbtnSubtitlePositionBottom.CheckedChanged += new System.EventHandler(this.rdbtnSubtitlePositions_CheckedChanged);
+            // 
+            // rdbtnSubtitlePositionMiddle
+            // 
+            this.rdbtnSubtitlePositionMiddle.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rdbtnSubtitlePositionMiddle.BorderColor = System.Drawing.Color.Empty;
+            this.rdbtnSubtitlePositionMiddle.DisableBackgroundImage = null;
+            this.rdbtnSubtitlePositionMiddle.DisableBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionMiddle.DisableForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(110)))), ((int)(((byte)(119)))), ((int)(((byte)(132)))));
+            this.rdbtnSubtitlePositionMiddle.DisableImage = null;
+            this.rdbtnSubtitlePositionMiddle.DisableImageChecked = null;
+            this.rdbtnSubtitlePositionMiddle.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rdbtnSubtitlePositionMiddle.DownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.rdbtnSubtitlePositionMiddle.DownBackgroundImage = null;
+            this.rdbtnSubtitlePositionMiddle.DownBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionMiddle.DownImage = null;
+            this.rdbtnSubtitlePositionMiddle.DownImageChecked = null;
+            this.rdbtnSubtitlePositionMiddle.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.rdbtnSubtitlePositionMiddle.FlatAppearance.BorderSize = 0;
+            this.rdbtnSubtitlePositionMiddle.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.rdbtnSubtitlePositionMiddle.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.rdbtnSubtitlePositionMiddle.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.rdbtnSubtitlePositionMiddle.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.rdbtnSubtitlePositionMiddle.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.rdbtnSubtitlePositionMiddle.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.rdbtnSubtitlePositionMiddle.GroupID = this.pnlHostSubtitlePosition;
+            this.rdbtnSubtitlePositionMiddle.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(62)))), ((int)(((byte)(72)))), ((int)(((byte)(85)))));
+            this.rdbtnSubtitlePositionMiddle.HoverBackgroundImage = null;
+            this.rdbtnSubtitlePositionMiddle.HoverBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionMiddle.HoverForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(126)))), ((int)(((byte)(130)))), ((int)(((byte)(135)))));
+            this.rdbtnSubtitlePositionMiddle.HoverImage = null;
+            this.rdbtnSubtitlePositionMiddle.HoverImageChecked = null;
+            this.rdbtnSubtitlePositionMiddle.Location = new System.Drawing.Point(196, 0);
+            this.rdbtnSubtitlePositionMiddle.Margin = new System.Windows.Forms.Padding(0);
+            this.rdbtnSubtitlePositionMiddle.Name = "rdbtnSubtitlePositionMiddle";
+            this.rdbtnSubtitlePositionMiddle.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rdbtnSubtitlePositionMiddle.NormalBackColorChecked = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.rdbtnSubtitlePositionMiddle.NormalBackgroundImage = null;
+            this.rdbtnSubtitlePositionMiddle.NormalBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionMiddle.NormalForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.rdbtnSubtitlePositionMiddle.NormalImage = null;
+            this.rdbtnSubtitlePositionMiddle.NormalImageChecked = null;
+            this.rdbtnSubtitlePositionMiddle.PaddingExtra = new System.Windows.Forms.Padding(1, 2, 1, 2);
+            this.rdbtnSubtitlePositionMiddle.Size = new System.Drawing.Size(196, 58);
+            this.rdbtnSubtitlePositionMiddle.TabIndex = 1;
+            this.rdbtnSubtitlePositionMiddle.Tag = "middle";
+            this.rdbtnSubtitlePositionMiddle.TextChecked = null;
+            this.rdbtnSubtitlePositionMiddle.TooltipText = null;
+            this.rdbtnSubtitlePositionMiddle.TooltipTextChecked = null;
+            this.rdbtnSubtitlePositionMiddle.UseVisualStyleBackColor = false;
+            this.rdbtnSubtitlePositionMiddle.CheckedChanged += new System.EventHandler(this.rdbtnSubtitlePositions_CheckedChanged);
+            // 
+            // rdbtnSubtitlePositionTop
+            // 
+            this.rdbtnSubtitlePositionTop.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rdbtnSubtitlePositionTop.BorderColor = System.Drawing.Color.Empty;
+            this.rdbtnSubtitlePositionTop.CornerRadius = new ArcRadiusF(6F, 0F, 6F, 0F);
+            this.rdbtnSubtitlePositionTop.DisableBackgroundImage = null;
+            this.rdbtnSubtitlePositionTop.DisableBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionTop.DisableForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(128)))), ((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.rdbtnSubtitlePositionTop.DisableImage = null;
+            this.rdbtnSubtitlePositionTop.DisableImageChecked = null;
+            this.rdbtnSubtitlePositionTop.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.rdbtnSubtitlePositionTop.DownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.rdbtnSubtitlePositionTop.DownBackgroundImage = null;
+            this.rdbtnSubtitlePositionTop.DownBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionTop.DownImage = null;
+            this.rdbtnSubtitlePositionTop.DownImageChecked = null;
+            this.rdbtnSubtitlePositionTop.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.rdbtnSubtitlePositionTop.FlatAppearance.BorderSize = 0;
+            this.rdbtnSubtitlePositionTop.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.rdbtnSubtitlePositionTop.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.rdbtnSubtitlePositionTop.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.rdbtnSubtitlePositionTop.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.rdbtnSubtitlePositionTop.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.rdbtnSubtitlePositionTop.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.rdbtnSubtitlePositionTop.GroupID = this.pnlHostSubtitlePosition;
+            this.rdbtnSubtitlePositionTop.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(62)))), ((int)(((byte)(72)))), ((int)(((byte)(85)))));
+            this.rdbtnSubtitlePositionTop.HoverBackgroundImage = null;
+            this.rdbtnSubtitlePositionTop.HoverBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionTop.HoverForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(126)))), ((int)(((byte)(130)))), ((int)(((byte)(135)))));
+            this.rdbtnSubtitlePositionTop.HoverImage = null;
+            this.rdbtnSubtitlePositionTop.HoverImageChecked = null;
+            this.rdbtnSubtitlePositionTop.Location = new System.Drawing.Point(0, 0);
+            this.rdbtnSubtitlePositionTop.Margin = new System.Windows.Forms.Padding(0);
+            this.rdbtnSubtitlePositionTop.Name = "rdbtnSubtitlePositionTop";
+            this.rdbtnSubtitlePositionTop.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.rdbtnSubtitlePositionTop.NormalBackColorChecked = System.Drawing.Color.FromArgb(((int)(((byte)(57)))), ((int)(((byte)(66)))), ((int)(((byte)(78)))));
+            this.rdbtnSubtitlePositionTop.NormalBackgroundImage = null;
+            this.rdbtnSubtitlePositionTop.NormalBackgroundImageChecked = null;
+            this.rdbtnSubtitlePositionTop.NormalForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.rdbtnSubtitlePositionTop.NormalImage = null;
+            this.rdbtnSubtitlePositionTop.NormalImageChecked = null;
+            this.rdbtnSubtitlePositionTop.PaddingExtra = new System.Windows.Forms.Padding(2, 2, 0, 2);
+            this.rdbtnSubtitlePositionTop.Size = new System.Drawing.Size(196, 58);
+            this.rdbtnSubtitlePositionTop.TabIndex = 0;
+            this.rdbtnSubtitlePositionTop.Tag = "top";
+            this.rdbtnSubtitlePositionTop.TextChecked = null;
+            this.rdbtnSubtitlePositionTop.TooltipText = null;
+            this.rdbtnSubtitlePositionTop.TooltipTextChecked = null;
+            this.rdbtnSubtitlePositionTop.UseVisualStyleBackColor = false;
+            this.rdbtnSubtitlePositionTop.CheckedChanged += new System.EventHandler(this.rdbtnSubtitlePositions_CheckedChanged);
+            // 
+            // btnSubtitleSearch
+            // 
+            this.btnSubtitleSearch.BackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.btnSubtitleSearch.BorderColor = System.Drawing.Color.Empty;
+            this.tableLayoutPanelEx12.SetColumnSpan(this.btnSubtitleSearch, 3);
+            this.btnSubtitleSearch.CornerRadius = new ArcRadiusF(6F);
+            this.btnSubtitleSearch.DisableBackgroundImage = null;
+            this.btnSubtitleSearch.DisableImage = null;
+            this.btnSubtitleSearch.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.btnSubtitleSearch.DownBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(23)))), ((int)(((byte)(134)))), ((int)(((byte)(191)))));
+            this.btnSubtitleSearch.DownBackgroundImage = null;
+            this.btnSubtitleSearch.DownForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(209)))), ((int)(((byte)(231)))), ((int)(((byte)(242)))));
+            this.btnSubtitleSearch.DownImage = null;
+            this.btnSubtitleSearch.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))), ((int)(((byte)(0)))));
+            this.btnSubtitleSearch.FlatAppearance.BorderSize = 0;
+            this.btnSubtitleSearch.FlatAppearance.CheckedBackColor = System.Drawing.Color.Transparent;
+            this.btnSubtitleSearch.FlatAppearance.MouseDownBackColor = System.Drawing.Color.Transparent;
+            this.btnSubtitleSearch.FlatAppearance.MouseOverBackColor = System.Drawing.Color.Transparent;
+            this.btnSubtitleSearch.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.btnSubtitleSearch.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.btnSubtitleSearch.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.btnSubtitleSearch.HoverBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(28)))), ((int)(((byte)(163)))), ((int)(((byte)(233)))));
+            this.btnSubtitleSearch.HoverBackgroundImage = null;
+            this.btnSubtitleSearch.HoverForeColor = System.Drawing.Color.White;
+            this.btnSubtitleSearch.HoverImage = null;
+            this.btnSubtitleSearch.Location = new System.Drawing.Point(0, 158);
+            this.btnSubtitleSearch.Margin = new System.Windows.Forms.Padding(0);
+            this.btnSubtitleSearch.Name = "btnSubtitleSearch";
+            this.btnSubtitleSearch.NormalBackColor = System.Drawing.Color.FromArgb(((int)(((byte)(78)))), ((int)(((byte)(90)))), ((int)(((byte)(108)))));
+            this.btnSubtitleSearch.NormalBackgroundImage = null;
+            this.btnSubtitleSearch.NormalForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(205)))), ((int)(((byte)(207)))), ((int)(((byte)(210)))));
+            this.btnSubtitleSearch.NormalImage = null;
+            this.btnSubtitleSearch.PaddingExtra = new System.Windows.Forms.Padding(2);
+            this.btnSubtitleSearch.Size = new System.Drawing.Size(588, 72);
+            this.btnSubtitleSearch.TabIndex = 3;
+            this.btnSubtitleSearch.Text = "Search";
+            this.btnSubtitleSearch.TooltipText = null;
+            this.btnSubtitleSearch.UseVisualStyleBackColor = false;
+            this.btnSubtitleSearch.Click += new System.EventHandler(this.btnSubtitleSearch_Click);
+            // 
+            // lblSubtitle
+            // 
+            this.lblSubtitle.AutoSize = true;
+            this.lblSubtitle.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.lblSubtitle.BorderSides = System.Windows.Forms.AnchorStyles.None;
+            this.tableLayoutPanelEx12.SetColumnSpan(this.lblSubtitle, 3);
+            this.lblSubtitle.CursorDefault = null;
+            this.lblSubtitle.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.lblSubtitle.ExStyleTransparent = false;
+            this.lblSubtitle.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.lblSubtitle.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.lblSubtitle.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(126)))), ((int)(((byte)(130)))), ((int)(((byte)(135)))));
+            this.lblSubtitle.Location = new System.Drawing.Point(2, 2);
+            this.lblSubtitle.Margin = new System.Windows.Forms.Padding(2);
+            this.lblSubtitle.Name = "lblSubtitle";
+            this.lblSubtitle.Padding = new System.Windows.Forms.Padding(0, 0, 16, 0);
+            this.lblSubtitle.Size = new System.Drawing.Size(584, 37);
+            this.lblSubtitle.TabIndex = 0;
+            this.lblSubtitle.Text = "Subtitle:";
+            this.lblSubtitle.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
+            // 
+            // lblSubtitleSearch
+            // 
+            this.lblSubtitleSearch.AutoSize = true;
+            this.lblSubtitleSearch.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.lblSubtitleSearch.BorderSides = System.Windows.Forms.AnchorStyles.None;
+            this.tableLayoutPanelEx12.SetColumnSpan(this.lblSubtitleSearch, 3);
+            this.lblSubtitleSearch.CursorDefault = null;
+            this.lblSubtitleSearch.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.lblSubtitleSearch.ExStyleTransparent = false;
+            this.lblSubtitleSearch.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.lblSubtitleSearch.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+            this.lblSubtitleSearch.ForeColor = System.Drawing.Color.FromArgb(((int)(((byte)(126)))), ((int)(((byte)(130)))), ((int)(((byte)(135)))));
+            this.lblSubtitleSearch.Location = new System.Drawing.Point(2, 119);
+            this.lblSubtitleSearch.Margin = new System.Windows.Forms.Padding(2, 20, 2, 2);
+            this.lblSubtitleSearch.Name = "lblSubtitleSearch";
+            this.lblSubtitleSearch.Padding = new System.Windows.Forms.Padding(0, 0, 16, 0);
+            this.lblSubtitleSearch.Size = new System.Drawing.Size(584, 37);
+            this.lblSubtitleSearch.TabIndex = 2;
+            this.lblSubtitleSearch.Text = "Search:";
+            this.lblSubtitleSearch.TextAlign = System.Drawing.ContentAlignment.MiddleLeft;
+            // 
+            // lblSubtitleStyle
+            // 
+            this.lblSubtitleStyle.AutoSize = true;
+            this.lblSubtitleStyle.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Center;
+            this.lblSubtitleStyle.BorderSides = System.Windows.Forms.AnchorStyles.None;
+            this.tableLayoutPanelEx12.SetColumnSpan(this.lblSubtitleStyle, 3);
+            this.lblSubtitleStyle.CursorDefault = null;
+            this.lblSubtitleStyle.Dock = System.Windows.Forms.DockStyle.Fill;
+            this.lblSubtitleStyle.ExStyleTransparent = false;
+            this.lblSubtitleStyle.FlatStyle = System.Windows.Forms.FlatStyle.Flat;
+            this.lblSubtitleStyle.Font = new System.Drawing.Font("Microsoft YaHei UI", 9F);
+        }
+        #endregion
+
+    }
+}

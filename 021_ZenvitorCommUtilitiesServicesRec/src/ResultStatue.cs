@@ -1,0 +1,46 @@
+namespace Zenvitor.CommUtilities.Services.RecCloud
+{
+    /// <summary>
+    /// Upload result codes: 0 and 1 are non-errors and the rest are negative; -116, -117 and -181
+    /// fall outside the -10 to -18 run.
+    /// </summary>
+    public enum ResultStatue
+    {
+        Success = 0,
+        Repeat = 1,
+        UploadFaild = -10,
+        Inadequate = -11,
+        /// <summary>
+        /// 转写路数达到上限
+        /// </summary>
+        QuantityLimited = -116,
+        /// <summary>
+        /// 超出存储容量上限
+        /// </summary>
+        StorageLimited = -117,
+        NetworkError = -12,
+        InvalidToken = -13,
+        Faild = -14,
+        NeedLogin = -15,
+        FileTooLarge = -16,
+        ExtensionLimited = -17,
+        MutiUploadFaild = -18,
+        MutiUploadAddFaild = -181,
+    }
+
+    /// <summary>
+    /// Shares numbers with ResultStatue for the same names, so casts between them keep meaning only
+    /// up to -15.
+    /// </summary>
+    public enum EditResultStatue
+    {
+        Success = 0,
+        Repeat = 1,
+        UploadFaild = -10,
+        Inadequate = -11,
+        NetworkError = -12,
+        InvalidToken = -13,
+        Faild = -14,
+        NeedLogin = -15,
+    }
+}

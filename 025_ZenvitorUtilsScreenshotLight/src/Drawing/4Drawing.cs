@@ -1,0 +1,2 @@
+namespace Zenvitor.Utils.ScreenshotLight.Drawing {
+}
