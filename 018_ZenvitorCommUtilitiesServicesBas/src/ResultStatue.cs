@@ -10,6 +10,7 @@ namespace Zenvitor.CommUtilities.Services.Base
         Failed = 1,
         ParamError = 2,
         TaskFiled = 3,
-        InternetError = 4
+        InternetError = 4,
+        Exception = 5
     }
 }

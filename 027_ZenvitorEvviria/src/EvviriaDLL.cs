@@ -329,6 +329,35 @@ namespace Zenvitor.Evviria
         }
 
         /// <summary>
+        /// Win32 MSG layout, handed to the library's message filter.
+        /// </summary>
+        [StructLayout(LayoutKind.Sequential)]
+        public struct MSG
+        {
+            public IntPtr hwnd;
+            public uint message;
+            public IntPtr wParam;
+            public IntPtr lParam;
+            public uint time;
+            public POINT pt;
+        }
+
+        [StructLayout(LayoutKind.Sequential)]
+        public struct POINT
+        {
+            public int x;
+            public int y;
+        }
+
+        /// <summary>
+        /// Lets the library's dialogs see a window message (pMsg points to a MSG).
+        /// </summary>
+        public static void PreTranslateMessage(IntPtr pMsg)
+        {
+            UserSystem.PreTranslateMessage(pMsg);
+        }
+
+        /// <summary>
         /// This opens the library's user-info popup at pt. The permission ids shown depend on the
         /// current account's type.
         /// </summary>
@@ -657,6 +686,12 @@ namespace Zenvitor.Evviria
         /// </summary>
         [DllImport(library, CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.Unicode)]
         public static extern void OpenUrl(string url);
+
+        /// <summary>
+        /// 消息预处理
+        /// </summary>
+        [DllImport(library, CallingConvention = CallingConvention.Cdecl, CharSet = CharSet.Unicode)]
+        public static extern bool PreTranslateMessage(IntPtr pMsg);
 
         /// <summary>
         /// 注册登录相关回调

@@ -21,7 +21,13 @@ namespace Zenvitor.UI.Prompts.Localization
         public static void SetLangTable(Hashtable hashtable)
         {
             Instance.langHashTable = hashtable;
+            Instance.RaisePropertyChanged(nameof(CurLangInfo));
         }
+
+        /// <summary>
+        /// The current table; LangTextExtension binds to it so texts refresh when it changes.
+        /// </summary>
+        public Hashtable CurLangInfo => langHashTable;
 
         internal static string Get(string key)
         {

@@ -164,7 +164,9 @@ namespace Zenvitor.UI.Prompts.Views
             imgVip.Visibility = TrialReminder.ShowVIPIcon ? Visibility.Visible : Visibility.Collapsed;
 
             txtFoot.Foreground = new SolidColorBrush(TrialReminder.FootForeground);
+            txtFoot.Text = Localization.L10N.Get("TrialLoginTip");
             txtLogin.Foreground = new SolidColorBrush(TrialReminder.FootHighlightForeground);
+            txtLogin.Text = Localization.L10N.Get("TrialLogin");
         }
 
         private void SetDefaultTips()
