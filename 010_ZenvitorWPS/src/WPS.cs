@@ -161,7 +161,15 @@ namespace Zenvitor.WPS
             UT_VipDocer = 4,
             UT_SVipDocer = 5,
             UT_VipSVip = 6,
-            UT_VipSVipDocer = 7
+            UT_VipSVipDocer = 7,
+            // Names of another SDK version that 012 tests against: a logged-out user keeps None,
+            // UserSVip is the SVIP type, and TBG01-TBG04 match no type this version reports.
+            UnLogined = None,
+            UserSVip = UT_SVIP,
+            TBG01 = 8,
+            TBG02 = 9,
+            TBG03 = 10,
+            TBG04 = 11
         }
      
         public enum WPS_AccountType

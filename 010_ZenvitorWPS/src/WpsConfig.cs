@@ -1,4 +1,7 @@
+using System;
+using System.IO;
 using log4net;
+using Newtonsoft.Json;
 using Zenvitor.CommUtilities;
 using System.Runtime.Serialization;
 using System.Runtime.Serialization.Json;
@@ -10,6 +13,27 @@ namespace Zenvitor.WPS
        
         public static string WpsConfigPath;
         private static ILog log=LogManager.GetLogger(typeof(WPS));
+
+        /// <summary>
+        /// Reads the "skushow" section of the JSON file at WpsConfigPath. An empty path, a missing
+        /// file or unreadable JSON gives null, and the built-in Default is used instead.
+        /// </summary>
+        public static SkuConfig GetWpsConfig()
+        {
+            if (string.IsNullOrEmpty(WpsConfigPath) || !File.Exists(WpsConfigPath))
+            {
+                return null;
+            }
+            try
+            {
+                return JsonConvert.DeserializeObject<DataConfig>(File.ReadAllText(WpsConfigPath))?.SkuShow;
+            }
+            catch (Exception e)
+            {
+                log.Error("GetWpsConfig:" + e);
+                return null;
+            }
+        }
 
         /// <summary>
         /// Built-in fallback used when no configured SKU matches and the config has no default; a
