@@ -263,7 +263,7 @@ namespace Zenvitor.Media.Editing
 
             if (task != null)
             {
-                PlayerService.SetTask(1, task, play, forcePlay: true, initSecond: initSecond);
+                PlayerService.SetTask(1, task, play, useOutSizeAndParams: true, initPos: initSecond);
             }
         }
 

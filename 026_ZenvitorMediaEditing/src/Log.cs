@@ -5,7 +5,7 @@ namespace Zenvitor.Media.Editing
 
     /// <summary>
     /// Messages only reach subscribers and are dropped when none are attached. Debug goes to
-    /// LogInfoEvent.
+    /// LogInfoEvent, Error to LogErrorEvent.
     /// </summary>
     public class Log
     {
@@ -27,7 +27,7 @@ namespace Zenvitor.Media.Editing
 
         public static void Error(String message)
         {
-            LogInfoEvent?.Invoke(message);
+            LogErrorEvent?.Invoke(message);
         }
     }
 }

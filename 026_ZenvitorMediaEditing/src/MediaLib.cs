@@ -158,7 +158,7 @@ namespace Zenvitor.Media.Editing
 		}
 
 		[DllImport("MediaLib.dll", CallingConvention = CallingConvention.Cdecl)]
-		public static extern void SetChromaParamenter(ChromeKeyContext context);
+		public static extern void SetChromaParamenter(ChromaKeyContext context);
 
 		[DllImport("MediaLib.dll", CallingConvention = CallingConvention.Cdecl)]
 		public static extern void ResetFilterParamenter();
@@ -463,6 +463,14 @@ namespace Zenvitor.Media.Editing
 
             this.RaisePropertyChanged<T>(propertyName, oldValue, field);//通知绑定属性
             return true;
+        }
+
+        /// <summary>
+        /// The same, naming the property by a lambda: Set(() => Name, ref name, value).
+        /// </summary>
+        protected bool Set<T>(System.Linq.Expressions.Expression<Func<T>> propertyExpression, ref T field, T newValue = default(T))
+        {
+            return Set(((System.Linq.Expressions.MemberExpression)propertyExpression.Body).Member.Name, ref field, newValue);
         }
         #endregion
     }

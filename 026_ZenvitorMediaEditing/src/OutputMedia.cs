@@ -7,10 +7,8 @@ using System.Windows;
 using System.Windows.Threading;
 using System.Runtime.CompilerServices;
 using System.Drawing;
-using Zenvitor.Infrastructure.Logger;
 using Zenvitor.Media.Editing.Model;
 using Zenvitor.Media.Editing.Profiles;
-using Zenvitor.Infrastructure.Extensions;
 using System.Drawing.Imaging;
 using System.Xml.Serialization;
 

@@ -1,6 +1,5 @@
 using System;
 using System.IO;
-using Zenvitor.WindowsClient.Framework;
 using System.Collections.Generic;
 
 namespace Zenvitor.Media.Editing.Extension

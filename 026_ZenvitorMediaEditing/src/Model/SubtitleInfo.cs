@@ -1,6 +1,5 @@
 using System;
 using System.Windows;
-using Zenvitor.Media.Editing.ViewModel;
 using System.Linq;
 using System.Runtime.CompilerServices;
 

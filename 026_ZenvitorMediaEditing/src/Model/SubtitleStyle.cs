@@ -1,8 +1,6 @@
 namespace Zenvitor.Media.Editing.Model
 {
     using System.Windows.Media;
-    using Zenvitor.Infrastructure.Common;
-    using Zenvitor.Infrastructure.Common.EX;
 
     /// <summary>
     /// A text style for subtitles. The background, shadow and stroke parts may be null, which

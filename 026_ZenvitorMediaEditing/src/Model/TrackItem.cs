@@ -1,6 +1,6 @@
 using Newtonsoft.Json;
 using System;
-using Log = Zenvitor.Log;
+using Log = Zenvitor.Media.Editing.Log;
 using System.Windows;
 using System.IO;
 

@@ -1,4 +1,3 @@
-using Zenvitor.Common.Xml.Description;
 using Newtonsoft.Json;
 
 namespace Zenvitor.Media.Editing.Model
