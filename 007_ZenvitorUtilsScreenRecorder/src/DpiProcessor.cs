@@ -1,4 +1,4 @@
-using Zenvitor.WinAPI;
+using Zenvitor.Utils.WinAPI;
 using System;
 using System.Drawing;
 using System.Windows.Forms;
@@ -25,28 +25,35 @@ namespace Zenvitor.Utils.ScreenRecorder
         /// </summary>
         static DpiProcessor()
         {   
-            // Ensure we have our DpiAware attribute set                       
-            SetDpiAware();
-            // Ascertain the system dpi
-            GetSystemDpi();
+            try
+            {
+                // Ensure we have our DpiAware attribute set                       
+                SetDpiAware();
+                // Ascertain the system dpi
+                GetSystemDpi();
+            }
+            catch (Exception)
+            {
+                // Without user32 (not Windows) the system DPI cannot be read: 96 and no scaling.
+            }
         }
 
         /// <summary>
         /// Getter for the current Scale Factor used in the X axis
         /// </summary>
-		private static float DpiScaleFactorX
+		public static float DpiScaleFactorX
 		{
 			get {return dpiScaleFactorX;}
-			set {dpiScaleFactorX = value;}
+			private set {dpiScaleFactorX = value;}
 		}
 
         /// <summary>
         /// Getter for the current Scale Factor used in the Y axis
         /// </summary>
-		private static float DpiScaleFactorY
+		public static float DpiScaleFactorY
 		{
 			get {return dpiScaleFactorY;}
-			set {dpiScaleFactorY = value;}
+			private set {dpiScaleFactorY = value;}
 		}
 
         /// <summary>
@@ -81,7 +88,7 @@ namespace Zenvitor.Utils.ScreenRecorder
         /// <summary>
         /// Gets an int value scaled by the relevant DPI scaling factor
         /// </summary>
-		public static int GetScaledValue(int val, ScaleXY scaleXY)
+		public static int GetScaledValue(int val, ScaleXY scaleXY = ScaleXY.X)
 		{
 			// Values pass through unchanged unless the system DPI on X is above 96.
 			if (!Scaled)

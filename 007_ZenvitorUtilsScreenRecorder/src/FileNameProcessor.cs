@@ -45,7 +45,7 @@ namespace Zenvitor.Utils.ScreenRecorder
         /// Any exception falls back to the fixed name "screenshot", so callers always get a
         /// non-null name.
         /// </summary>
-        public static string GenerateFileName(FileNameRule fileNameRule)
+        public static string GenerateFileName(FileNameRule fileNameRule = FileNameRule.Simple)
         {
             string fileName;
             try

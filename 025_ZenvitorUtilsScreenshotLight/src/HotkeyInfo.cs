@@ -1,3 +1,4 @@
+using Zenvitor.Utils.WinAPI;
 namespace Zenvitor.Utils.ScreenshotLight
 {
 	/// <summary>

@@ -2,6 +2,7 @@ using System;
 using System.Data;
 using System.Drawing;
 using System.Windows.Forms;
+using Zenvitor.Utils.WinAPI;
 
 using Zenvitor.Utils.ScreenshotLight.BaseForms;
 using Zenvitor.Utils.ScreenshotLight.Controls;

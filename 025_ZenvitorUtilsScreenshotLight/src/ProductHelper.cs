@@ -10,13 +10,13 @@ namespace Zenvitor.Utils.ScreenshotLight
         /// <summary>
         /// 获取产品名字。
         /// </summary>
-        public static string GetProductName(Common.enumProductID poductID)
+        public static string GetProductName(Zenvitor.CommUtilities.Native.Common.enumProductID poductID)
         {
             try
             {
                 // Any exception, including one from reading Name off a null result, is logged and
                 // turned into an empty string rather than thrown.
-                return Zenvitor.CommUtilities.Native.Common.ProductService.GetProductInfo((int)poductID, Zenvitor.CommUtilities.Native.AppConfig.AppLanguage, "", "").Name;
+                return Zenvitor.CommUtilities.Native.Common.ProductService.GetProductInfo((int)poductID, AppConfig.AppLanguage, "", "").Name;
             }
             catch (System.Exception ex)
             {
@@ -29,13 +29,13 @@ namespace Zenvitor.Utils.ScreenshotLight
         /// <summary>
         /// 获取产品网址。
         /// </summary>
-        public static string GetProductUrl(Common.enumProductID poductID)
+        public static string GetProductUrl(Zenvitor.CommUtilities.Native.Common.enumProductID poductID)
         {
             try
             {
                 // Same failure handling as GetProductName: it is logged, and an empty string is
                 // returned.
-                return Zenvitor.CommUtilities.Native.Common.ProductService.GetProductInfo((int)poductID, Zenvitor.CommUtilities.Native.AppConfig.AppLanguage, "", "").ProductUrl;
+                return Zenvitor.CommUtilities.Native.Common.ProductService.GetProductInfo((int)poductID, AppConfig.AppLanguage, "", "").ProductUrl;
             }
             catch (System.Exception ex)
             {

@@ -1,7 +1,6 @@
 using System;
 using System.Drawing;
 using Zenvitor.Utils.ScreenshotLight.Properties;
-using Zenvitor.Utils.ScreenshotLight.SettingsOptions;
 using Zenvitor.Utils.Imaging;
 using System.IO;
 

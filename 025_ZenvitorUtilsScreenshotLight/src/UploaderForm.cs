@@ -1,5 +1,4 @@
 using Zenvitor.CommUtilities.Native;
-using Zenvitor.Utils.ImageCore;
 using System;
 using System.Drawing;
 using System.Windows.Forms;

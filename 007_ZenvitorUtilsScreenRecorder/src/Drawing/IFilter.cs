@@ -7,7 +7,7 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
 	/// <summary>
 	/// The IFilter interface describes a custom filter (like pixelate, blur etc)
 	/// </summary>
-	public interface IFilter : INotifyPropertyChanged, IFieldHolder
+	interface IFilter : INotifyPropertyChanged, IFieldHolder
 	{
 		bool Invert { get; set; }
 		DrawableContainer Parent { get; set; }
@@ -15,6 +15,6 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
 		/// <summary>
 		/// Applies the filter to bmp within rect, drawing through the given graphics object.
 		/// </summary>
-		void Apply(Graphics graphics, Bitmap bmp, Rectangle rect, Zenvitor.Utils.ScreenRecorder.Imaging.RenderMode renderMode);
+		void Apply(Graphics graphics, Bitmap bmp, Rectangle rect, Zenvitor.Utils.Imaging.RenderMode renderMode);
 	}
 }

@@ -5,8 +5,8 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
 {
     public class SizeIndicator
     {
-        public readonly int WIDTH = DpiProcessor.GetScaledValue(80, ScaleXY.X);
-        public readonly int HEIGHT = DpiProcessor.GetScaledValue(20, ScaleXY.Y);
+        public static readonly int WIDTH = DpiProcessor.GetScaledValue(80, ScaleXY.X);
+        public static readonly int HEIGHT = DpiProcessor.GetScaledValue(20, ScaleXY.Y);
         Brush bkgBrush = new SolidBrush(Color.FromArgb(192, 51, 51, 51));
         StringFormat sizeTextFormat = new StringFormat(StringFormatFlags.NoWrap | StringFormatFlags.NoClip);
         public SizeIndicator()

@@ -3,7 +3,7 @@ using System.Linq;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Windows.Forms;
-using Zenvitor.Utils.ScreenRecorder.Imaging;
+using Zenvitor.Utils.Imaging;
 
 namespace Zenvitor.Utils.ScreenRecorder.Drawing
 {
@@ -26,7 +26,7 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
         private readonly int DIAMETER = DpiProcessor.GetScaledValue(126, ScaleXY.X);
 
         // resource
-        private System.Drawing.Brush backgroundBrush = new TextureBrush(ResMgr.Table.CrossBackground, WrapMode.Tile);
+        private System.Drawing.Brush backgroundBrush = new TextureBrush(ResMgr.Table.ZoomerBackground, WrapMode.Tile);
         private System.Drawing.Image crossImgUp = ResMgr.Table.ZoomerCrossUp;
         private System.Drawing.Image crossImgDown = ResMgr.Table.ZoomerCrossDown;
         private System.Drawing.Brush sizeTextBrush = new SolidBrush(Color.White);
@@ -110,6 +110,14 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
         /// </summary>
         public void Draw(Graphics graphics, Point sourcePosition, Rectangle dstRectangle, Size sizeToShow)
         {
+            Draw(graphics, sourcePosition, dstRectangle, sizeToShow.Width.ToString() + " x " + sizeToShow.Height.ToString(), "");
+        }
+
+        /// <summary>
+        /// The same with the readout given as text; a non-empty second text follows the first.
+        /// </summary>
+        public void Draw(Graphics graphics, Point sourcePosition, Rectangle dstRectangle, string sizeText, string extraText)
+        {
             if (SourceImage == null || dstRectangle.Width < ZOOMER_SIZE)
                 return;
 
@@ -119,7 +127,7 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
 
             DrawZoomedImage(graphics, dstRectangle, srcRectangle);
             // When the magnifier sits below the cursor, the upward cross image is used.
-            DrawDecroration(graphics, dstRectangle.Y > sourcePosition.Y, dstRectangle, sizeToShow);
+            DrawDecroration(graphics, dstRectangle.Y > sourcePosition.Y, dstRectangle, string.IsNullOrEmpty(extraText) ? sizeText : sizeText + " " + extraText);
         }
 
         private void DrawZoomedImage(Graphics graphics, Rectangle dstRectangle, Rectangle srcRectangle)
@@ -151,7 +159,7 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
             graphics.Restore(graphicState);
         }
 
-        private void DrawDecroration(Graphics graphics, bool useImageUp, Rectangle dstRectangle, Size sizeToShow)
+        private void DrawDecroration(Graphics graphics, bool useImageUp, Rectangle dstRectangle, string sizeToShow)
         {
             graphics.SmoothingMode = SmoothingMode.HighQuality;
             var yOffset = DpiProcessor.GetScaledValue(16, ScaleXY.Y);
@@ -182,11 +190,11 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
             }
         }
 
-        private void DrawRectSize(Graphics graphics, Size sizeToShow, RectangleF textRect)
+        private void DrawRectSize(Graphics graphics, string sizeToShow, RectangleF textRect)
         {
             if (ShowSize)
             {
-                var text = sizeToShow.Width.ToString() + " x " + sizeToShow.Height.ToString(); 
+                var text = sizeToShow;
                 graphics.DrawString(text, Fonts.Font11, sizeTextBrush, textRect, sizeTextFormat);
             }
         }

@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Runtime.Serialization;
 
-using Zenvitor.Utils.ScreenshotLight.Drawing.Fields;
 
 namespace Zenvitor.Utils.ScreenshotLight.Drawing
 {

@@ -41,7 +41,16 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
 			}
 		}
         [NonSerialized]
-        private Zenvitor.Utils.ScreenshotLight.WPF.TextInputWindow txtBox = new Zenvitor.Utils.ScreenshotLight.WPF.TextInputWindow();
+        private object txtBoxWindow = new Zenvitor.Utils.ScreenshotLight.WPF.TextInputWindow();
+
+        /// <summary>
+        /// The WPF edit window. The field is typed object so this class loads without WPF (Mono):
+        /// the other tools' code tests elements against it.
+        /// </summary>
+        private Zenvitor.Utils.ScreenshotLight.WPF.TextInputWindow txtBox
+        {
+            get { return (Zenvitor.Utils.ScreenshotLight.WPF.TextInputWindow)txtBoxWindow; }
+        }
 
         public bool MouseHover
 		{

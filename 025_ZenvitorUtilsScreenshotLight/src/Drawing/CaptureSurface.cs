@@ -3,10 +3,8 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Windows.Forms;
-using Zenvitor.CommUtilities.Controls;
 using Zenvitor.Utils.Imaging;
 using Zenvitor.Utils.WinAPI;
-using Zenvitor.Utils.Drawing.RoundedCorners;
 
 namespace Zenvitor.Utils.ScreenshotLight.Drawing
 {

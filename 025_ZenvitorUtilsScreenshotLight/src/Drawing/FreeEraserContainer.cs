@@ -1,7 +1,6 @@
 using System;
 using Zenvitor.Utils.Imaging;
 using System.Drawing;
-using Zenvitor.Utils.ScreenshotLight.Configuration;
 using System.Drawing.Drawing2D;
 
 namespace Zenvitor.Utils.ScreenshotLight.Drawing

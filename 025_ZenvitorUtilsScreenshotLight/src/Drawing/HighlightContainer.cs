@@ -1,7 +1,5 @@
 using System;
-using Zenvitor.Utils.ScreenshotLight.Configuration;
 using System.Drawing;
-using Zenvitor.Utils.ScreenshotLight.Drawing.Fields;
 using System.Runtime.Serialization;
 
 namespace Zenvitor.Utils.ScreenshotLight.Drawing

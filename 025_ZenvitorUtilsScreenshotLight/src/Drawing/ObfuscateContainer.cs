@@ -1,5 +1,4 @@
 using System;
-using Zenvitor.Utils.ScreenshotLight.Configuration;
 using System.Runtime.Serialization;
 
 namespace Zenvitor.Utils.ScreenshotLight.Drawing

@@ -3,11 +3,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Security.Permissions;
 using System.Windows.Forms;
-using Zenvitor.Utils.ImageEditor;
-using Zenvitor.Utils.ImageEditor.Interfaces;
-using Zenvitor.Utils.ImageEditor.ScreenGrabber;
 using Zenvitor.Utils.Imaging;
-using Zenvitor.Utils.WinAPI.Standard;
 
 namespace Zenvitor.Utils.ScreenshotLight.Drawing
 {
@@ -371,9 +367,9 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
             
             this.mouseStartPos = e.Location;
             this.isSurfaceMoveMadeUndoable = false;
-            // Only TextContainer elements can be picked up for dragging here. Any other element
+            // Only text elements (AutosizeTextContainer) can be picked up for dragging here. Any other element
             // under the cursor falls through to the drawing branch.
-            this.mouseDownElement = this.elements.ClickableElementAt(this.mouseStartPos.X, this.mouseStartPos.Y) as TextContainer;
+            this.mouseDownElement = this.elements.ClickableElementAt(this.mouseStartPos.X, this.mouseStartPos.Y) as AutosizeTextContainer;
             if (this.mouseDownElement != null)
             {
                 // an element is pressed - clear everything that is selected and select the pressed element instead

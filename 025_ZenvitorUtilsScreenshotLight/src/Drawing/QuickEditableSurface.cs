@@ -1,8 +1,6 @@
 using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
-using Zenvitor.Utils.ImageEditor;
-using Zenvitor.Utils.ImageEditor.Interfaces;
 using Zenvitor.Utils.Imaging;
 
 namespace Zenvitor.Utils.ScreenshotLight.Drawing

@@ -12,6 +12,7 @@ using System.Runtime.CompilerServices;
 using System.Security;
 using System.Timers;
 using System.Windows.Forms;
+using Zenvitor.Utils.WinAPI;
 namespace Zenvitor.Utils.ScreenshotLight.ResourceMgr
 {
     /// <summary>
@@ -537,7 +538,7 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
         {
             this.InitializeComponent();
             if (!DesignMode)
-                this.Text = App.Name;
+                this.Text = Initialization.AppName;
         }
 
         protected override void OnLoad(EventArgs e)
@@ -1133,9 +1134,9 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
                 if (roundStyle != value) {
                     roundStyle = value;
                     SetReion();
-                    // None gets the Gray shadow and any rounded style gets Round; OnShown uses the
+                    // None gets the RectGray shadow and any rounded style gets RoundGray; OnShown uses the
                     // same mapping.
-                    if (shadow != null) shadow.ShadowStyle = this.RoundStyle == RoundStyle.None ? FormShadowStyle.Gray : FormShadowStyle.Round;
+                    if (shadow != null) shadow.ShadowStyle = this.RoundStyle == RoundStyle.None ? FormShadowStyle.RectGray : FormShadowStyle.RoundGray;
                 }
             }
         }
@@ -1167,7 +1168,7 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
             if ((!DesignMode) && (shadow == null)) {
                 shadow = new ShadowEffectForm(this);
                 shadow.DisableUserClose = DisableUserClose;
-                shadow.ShadowStyle = this.RoundStyle == RoundStyle.None ? FormShadowStyle.Gray : FormShadowStyle.Round;
+                shadow.ShadowStyle = this.RoundStyle == RoundStyle.None ? FormShadowStyle.RectGray : FormShadowStyle.RoundGray;
                 // This keeps the shadow's close blocking in step with later changes on this form.
                 this.EnableSafeCloseChanged += delegate { shadow.DisableUserClose = DisableUserClose; };
             }
