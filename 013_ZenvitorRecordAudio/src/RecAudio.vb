@@ -632,6 +632,26 @@ Public Class RecAudio
         Return devName
     End Function
 
+    ''' <summary>
+    ''' 默认设备变化: the device list is read again (the defaults come from it) and listeners are
+    ''' told. Windows raises one event per role, so events in the same second as the last are ignored.
+    ''' </summary>
+    Private Shared Sub CoreAudioDeviceDefaultChange(ByVal sender As Object, ByVal e As AudioSoundRecorder.CoreAudioDeviceDefaultChangeEventArgs)
+        Dim currentMethod As String = System.Reflection.MethodBase.GetCurrentMethod().Name
+
+        If Date.Now.ToString("yyyyMMddHHmmss") = CoreAudioDeviceDefaultChange_EventSession Then
+            Exit Sub
+        End If
+        CoreAudioDeviceDefaultChange_EventSession = Date.Now.ToString("yyyyMMddHHmmss")
+
+        Try
+            InitWASAPIDevices()
+            RaiseEvent onDeviceChanged()
+        Catch ex As Exception
+            Logger.Log.e(className, currentMethod, ex.ToString())
+        End Try
+    End Sub
+
     Private Shared Sub CoreAudioDeviceStateChange(ByVal sender As Object, ByVal e As AudioSoundRecorder.CoreAudioDeviceStateChangeEventArgs)
         Dim currentMethod As String = System.Reflection.MethodBase.GetCurrentMethod().Name
 

@@ -54,7 +54,7 @@ Friend Class UpdateNoticeForm
             btnOK.Top = Me.ClientSize.Height - btnOK.Height - 10
         End If
 
-        Dim content As String = Lang.GetComm("upgrade_error") + vbCrLf + String.Format("hint_form_display", CommInfo.AppInfo.LocalizedName, CommInfo.AppInfo.Website())
+        Dim content As String = Lang.GetComm("upgrade_error") + vbCrLf + String.Format(Lang.GetComm("hint_form_display"), CommInfo.AppInfo.LocalizedName, CommInfo.AppInfo.Website())
         lblContent.Text = content
         ' Centres the label on the image, e.g. 30 + (64 - 13) / 2 = 55.5, rounded to 56.
         lblContent.Top = picImage.Top + (picImage.Height - lblContent.Height) / 2

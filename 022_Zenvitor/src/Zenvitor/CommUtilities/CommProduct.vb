@@ -5,12 +5,10 @@ Partial Public Class CommProduct
     Private Shared m_product_detail_info As Dictionary(Of String, Dictionary(Of String, CommProductInfo))
     Private Shared m_product_id_identify_map As Dictionary(Of Integer, String)
     Private Shared m_product_id_items_map As Dictionary(Of Integer, Object)
-    Private Shared m_syncLock_InitProductInfo As Object
+    Private Shared m_syncLock_InitProductInfo As New Object
 
     Private Shared Sub InitProductInfo()
         Try
-            ' m_syncLock_InitProductInfo must be set before this runs; SyncLock on Nothing throws,
-            ' and the Catch below only logs it.
             SyncLock m_syncLock_InitProductInfo
                 If m_product_detail_info Is Nothing Then
                     m_product_detail_info = New Dictionary(Of String, Dictionary(Of String, CommProductInfo))

@@ -68,15 +68,22 @@ Class ScreenCapture
                 If Not scr.Bounds.IntersectsWith(Source) Then
                     Continue For
                 End If
-                scr.Bounds.Intersect(Source)
+                Dim bounds As Rectangle = Rectangle.Intersect(scr.Bounds, Source)
                 ' copy the screen (SRCCOPY)
-                WinAPI.BitBlt(hdcDest, scr.Bounds.Left - Source.Left, scr.Bounds.Top - Source.Top, scr.Bounds.Width, scr.Bounds.Height, hdcSrc, scr.Bounds.Left, scr.Bounds.Top, &HCC0020)
+                WinAPI.BitBlt(hdcDest, bounds.Left - Source.Left, bounds.Top - Source.Top, bounds.Width, bounds.Height, hdcSrc, bounds.Left, bounds.Top, &HCC0020)
             Next
             Dim img As Bitmap = Bitmap.FromHbitmap(hBitmap)
             WinAPI.DeleteDC(hdcSrc)
             WinAPI.DeleteDC(hdcDest)
             WinAPI.DeleteObject(hBitmap)
 
+            Return img
+        Catch ex As Exception When TypeOf ex Is DllNotFoundException OrElse TypeOf ex Is EntryPointNotFoundException
+            ' No GDI display device (Mono on X11): the screen is copied through System.Drawing.
+            Dim img As New Bitmap(Source.Width, Source.Height)
+            Using g As Graphics = Graphics.FromImage(img)
+                g.CopyFromScreen(Source.Location, Point.Empty, Source.Size)
+            End Using
             Return img
         Catch ex As Exception
             Logger.Log.e(ex)

@@ -41,7 +41,7 @@ Class ScreenshotCaptureStream
     End Sub
 
     'Start
-    Public Sub Start()
+    Public Sub Start() Implements IScreenshotStream.Start
         m_fpsStopwatch.Start()
         If m_backgrounder Is Nothing Then
             m_backgrounder = New BackgroundWorker
@@ -81,7 +81,7 @@ Class ScreenshotCaptureStream
     End Sub
 
     'Stop
-    Public Sub [Stop]()
+    Public Sub [Stop]() Implements IScreenshotStream.Stop
         Try
             Logger.Log.i("Stopping...")
             m_backgrounder.CancelAsync()

@@ -60,7 +60,7 @@ Namespace Zenvitor.CommUtilities.Passport
                                    End Function)
                 End If
             Catch ex As Exception
-                Log.e(ex)
+                Logger.e(ex)
             End Try
             Return String.Empty
         End Function
@@ -77,7 +77,7 @@ Namespace Zenvitor.CommUtilities.Passport
                 InvokeApp = Callback(action, jobject)
                 Exit Function
             Catch ex As Exception
-                Log.e(ex)
+                Logger.e(ex)
             End Try
             InvokeApp = String.Empty
         End Function
@@ -118,7 +118,7 @@ Namespace Zenvitor.CommUtilities.Passport
         Public Event NavigateError As WebBrowserNavigateErrorEventHandler
 
         Protected Overridable Sub OnNavigateError(ByVal e As WebBrowserNavigateErrorEventArgs)
-            Log.e(String.Format("OnNavigateError {0}:{1}", e.StatusCode, CType(e.StatusCode, ErrorStatusCodes).ToString))
+            Logger.e(String.Format("OnNavigateError {0}:{1}", e.StatusCode, CType(e.StatusCode, ErrorStatusCodes).ToString))
             RaiseEvent NavigateError(Me, e)
         End Sub
 

@@ -79,7 +79,6 @@ Partial Class frmChecking
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
-        ldr.bb.load_resources(Me)
 
     End Sub
 

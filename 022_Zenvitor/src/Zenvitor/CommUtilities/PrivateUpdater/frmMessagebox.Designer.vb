@@ -81,7 +81,6 @@ Partial Class frmMessagebox
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
-        ldr.bb.load_resources(Me)
 
 
     End Sub

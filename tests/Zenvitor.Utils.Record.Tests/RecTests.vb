@@ -1,0 +1,173 @@
+Imports System.IO
+Imports System.Linq
+Imports System.Threading
+Imports System.Windows.Forms
+Imports Zenvitor.Utils.Record
+
+''' <summary>
+''' Records the Xvfb screen through Rec as the program does: set Rec.Options, Start, then
+''' Pause/Resume/Stop, and wait for onCompleted.
+''' </summary>
+Public Class RecTests
+    Private ReadOnly m_folder As String = Path.Combine(Path.GetTempPath(), "RecTests")
+
+    Public Sub New()
+        Directory.CreateDirectory(m_folder)
+        Rec.Options.AudioInput = enumAudioInput.None
+        Rec.Options.StopType = enumRecStopType.StopByUser
+        Rec.Options.VideoFramerate = 10
+    End Sub
+
+    ''' <summary>
+    ''' Runs action while recording and returns the MediaInfo of onCompleted and the stop type of
+    ''' onStopped.
+    ''' </summary>
+    Private Function Record(ByVal file As String, ByVal action As Action, ByRef stopType As enumRecStopType) As MediaInfo
+        Dim result As MediaInfo = Nothing
+        Dim stopped As enumRecStopType = enumRecStopType.Cancel
+        Dim done As New ManualResetEvent(False)
+        Dim onStopped As Rec.onStoppedEventHandler = Sub(id, t, f) stopped = t
+        Dim onCompleted As Rec.onCompletedEventHandler = Sub(id, mi)
+                                                             result = mi
+                                                             done.Set()
+                                                         End Sub
+        AddHandler Rec.onStopped, onStopped
+        AddHandler Rec.onCompleted, onCompleted
+        Try
+            Rec.Options.OutputFile = Path.Combine(m_folder, file)
+            Assert.Equal(enumErrorCode.NoError, Rec.Start())
+            Assert.Equal(enumRecStatus.Recording, Rec.Status)
+            action()
+            Assert.True(done.WaitOne(30000), "onCompleted")
+        Finally
+            RemoveHandler Rec.onStopped, onStopped
+            RemoveHandler Rec.onCompleted, onCompleted
+        End Try
+        stopType = stopped
+        Assert.Equal(Rec.Options.OutputFile, result.FileName)
+        Assert.True(result.SizeBytes > 0 AndAlso result.SizeBytes = New FileInfo(result.FileName).Length)
+        Return result
+    End Function
+
+    Private Shared Function Probe(ByVal file As String, ByVal entries As String) As String
+        Dim p = Process.Start(New ProcessStartInfo("ffprobe", "-v error " & entries & " -of csv=p=0 """ & file & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim size = p.StandardOutput.ReadToEnd().Trim()
+        p.WaitForExit()
+        Return size
+    End Function
+
+    <Fact>
+    Public Sub RecordsFullScreenAndRegionToVideoFile()
+        Dim stopType As enumRecStopType
+        Rec.Options.RecordType = enumRecType.FullScreen
+        Dim mi = Record("full.mp4", Sub()
+                                        Thread.Sleep(2000)
+                                        Rec.Stop(1)
+                                    End Sub, stopType)
+        Assert.Equal(enumRecStopType.StopByUser, stopType)
+        Assert.Equal(2L, mi.Duration)
+        Dim screen = System.Windows.Forms.Screen.PrimaryScreen.Bounds
+        Assert.Equal(String.Format("{0},{1}", screen.Width, screen.Height), Probe(mi.FileName, "-select_streams v -show_entries stream=width,height"))
+
+        Rec.Options.RecordType = enumRecType.Region
+        Rec.Options.RecordRect = New Rectangle(10, 20, 320, 240)
+        mi = Record("region.avi", Sub()
+                                      Thread.Sleep(2000)
+                                      Rec.Stop(1)
+                                  End Sub, stopType)
+        Assert.Equal(2L, mi.Duration)
+        Assert.Equal("320,240", Probe(mi.FileName, "-select_streams v -show_entries stream=width,height"))
+    End Sub
+
+    <Fact>
+    Public Sub MergesTheRecordedSoundIntoTheVideo()
+        Dim stopType As enumRecStopType
+        Rec.Options.RecordType = enumRecType.Region
+        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
+        Rec.Options.AudioInput = enumAudioInput.Both
+        Dim mi = Record("sound.mp4", Sub()
+                                         Thread.Sleep(2000)
+                                         Rec.Stop(1)
+                                     End Sub, stopType)
+        Assert.Equal("video" & vbLf & "audio", Probe(mi.FileName, "-show_entries stream=codec_type").Replace(vbCr, ""))
+        Assert.Equal({"sound.mp4"}, Directory.GetFiles(m_folder, "sound*").Select(AddressOf Path.GetFileName))
+    End Sub
+
+    <Fact>
+    Public Sub PausedTimeIsLeftOutOfTheVideo()
+        Dim stopType As enumRecStopType
+        Dim events As New List(Of String)
+        Dim onPaused As Rec.onPausedEventHandler = Sub(id, ms) events.Add("paused")
+        Dim onResume As Rec.onResumeEventHandler = Sub(id) events.Add("resumed")
+        AddHandler Rec.onPaused, onPaused
+        AddHandler Rec.onResume, onResume
+        Rec.Options.RecordType = enumRecType.Region
+        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
+        Dim mi = Record("paused.mp4", Sub()
+                                          Thread.Sleep(1000)
+                                          Rec.Pause()
+                                          Assert.Equal(enumRecStatus.Paused, Rec.Status)
+                                          Thread.Sleep(2500)
+                                          Rec.Resume()
+                                          Thread.Sleep(1000)
+                                          Rec.Stop(1)
+                                      End Sub, stopType)
+        RemoveHandler Rec.onPaused, onPaused
+        RemoveHandler Rec.onResume, onResume
+        Assert.Equal({"paused", "resumed"}, events)
+        Assert.Equal(2L, mi.Duration)
+    End Sub
+
+    <Fact>
+    Public Sub StopsItselfAfterStopForDuration()
+        Dim stopType As enumRecStopType
+        Rec.Options.RecordType = enumRecType.Region
+        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
+        Rec.Options.StopType = enumRecStopType.Duration
+        Rec.Options.StopForDuration = 1500
+        Dim mi = Record("duration.mp4", Sub()
+                                            Thread.Sleep(4000)
+                                        End Sub, stopType)
+        Assert.Equal(enumRecStopType.Duration, stopType)
+        Assert.Equal(2L, mi.Duration)
+    End Sub
+
+    <Fact>
+    Public Sub ReportsErrorsThroughErrorCode()
+        Rec.Options.RecordType = enumRecType.Region
+        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
+        Dim blocker = Path.Combine(m_folder, "not-a-folder")
+        File.WriteAllText(blocker, "")
+        Rec.Options.OutputFile = Path.Combine(blocker, "out.mp4")
+        Assert.Equal(enumErrorCode.eFolderNotWritable, Rec.Start())
+
+        Rec.Options.OutputFile = Path.Combine(m_folder, "webcam.mp4")
+        Rec.Options.RecordType = enumRecType.Webcam
+        Rec.Options.WebcamDevice = Nothing
+        Assert.Equal(enumErrorCode.eNoDevice, Rec.Start())
+        Rec.Options.RecordType = enumRecType.Game
+        Assert.Equal(enumErrorCode.eNoDevice, Rec.Start())
+        Assert.Equal(enumRecStatus.Stopped, Rec.Status)
+    End Sub
+
+    <Fact>
+    Public Sub CancelDeletesTheRecording()
+        Dim stopped As New ManualResetEvent(False)
+        Dim stopType As enumRecStopType = enumRecStopType.StopByUser
+        Dim onStopped As Rec.onStoppedEventHandler = Sub(id, t, f)
+                                                         stopType = t
+                                                         stopped.Set()
+                                                     End Sub
+        AddHandler Rec.onStopped, onStopped
+        Rec.Options.RecordType = enumRecType.Region
+        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
+        Rec.Options.OutputFile = Path.Combine(m_folder, "cancelled.mp4")
+        Assert.Equal(enumErrorCode.NoError, Rec.Start())
+        Thread.Sleep(1000)
+        Rec.Cancel()
+        Assert.True(stopped.WaitOne(30000))
+        RemoveHandler Rec.onStopped, onStopped
+        Assert.Equal(enumRecStopType.Cancel, stopType)
+        Assert.False(File.Exists(Rec.Options.OutputFile))
+    End Sub
+End Class
