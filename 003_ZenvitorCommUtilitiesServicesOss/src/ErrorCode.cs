@@ -38,7 +38,30 @@ namespace Zenvitor.CommUtilities.Services.Oss
         /// <summary>
         /// 获取Token异常
         /// </summary>
-        GetTokenFaild = -50
+        GetTokenFaild = -50,
 
+        /// <summary>
+        /// 请求失败
+        /// </summary>
+        Faild = -60,
+
+        /// <summary>
+        /// 网络错误
+        /// </summary>
+        NetworkError = -70,
+
+        /// <summary>
+        /// 拒绝访问
+        /// </summary>
+        AccessDenied = -80
+
+    }
+
+    /// <summary>
+    /// ErrorCode values under the names the callers compare with.
+    /// </summary>
+    public static class OssServicesErrorCode
+    {
+        public const ErrorCode AccessDenied = ErrorCode.AccessDenied;
     }
 }

@@ -28,7 +28,18 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
             QuantityLimited = -2,
 
             Error = -100,
-            FaildGetAccount = -101
+            FaildGetAccount = -101,
+
+            // The names the recorder's upload views use.
+            Ok = OK,
+            Enough = OK,
+            ExceedStorageLimit = StorageLimited,
+            StorageNotEnough = StorageLimited,
+            ExceedQtyLimit = QuantityLimited,
+            QuantityNotEnough = QuantityLimited,
+            ExceedLimitDefault = -3,
+            ExceedFileSize = -4,
+            NetworkError = -102,
         }
 
         #region Methods

@@ -19,7 +19,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
 
 		public EditType EditType { get; set; }
 
-		protected async override Task<OssToken> GetOssToken(string fileName, string apiToken)
+		protected async override Task<OssToken> GetOssToken(List<string> formatFileNames, string apiToken)
 		{
 			var task_type = GetEditTypeCode(EditType);
             // Zero means the EditType has no mapped task code, so no token request is sent.
@@ -30,7 +30,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
 
 			var request = new GartarenOssAuthorizationsRequest
 			{
-				filenames = new List<string> { fileName },
+				filenames = formatFileNames,
 				task_type = task_type.ToString()
 			};
 

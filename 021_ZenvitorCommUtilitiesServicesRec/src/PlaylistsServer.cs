@@ -8,6 +8,7 @@ using Zenvitor.CommUtilities.Services.Base;
 using Zenvitor.CommUtilities.Services.RecCloud.Models;
 using Zenvitor.CommUtilities.Services.Helper;
 using Zenvitor.CommUtilities.Services.RecCloud.Helpers;
+using LogHelper = Zenvitor.CommUtilities.Services.Base.LogHelper;
 
 namespace Zenvitor.CommUtilities.Services.RecCloud
 {

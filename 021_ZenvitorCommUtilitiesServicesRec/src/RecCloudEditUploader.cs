@@ -1,11 +1,9 @@
 using Zenvitor.CommUtilities.Services.Base;
-using Zenvitor.CommUtilities.Services.Base.Security;
 using Zenvitor.CommUtilities.Services.Helper;
 using Zenvitor.CommUtilities.Services.Oss;
 using Zenvitor.CommUtilities.Services.Oss.Models;
 using Zenvitor.CommUtilities.Services.RecCloud;
 using Zenvitor.CommUtilities.Services.RecCloud.Models;
-using Zenvitor.CommUtilities.Services.RecCloud.Models.AccountService;
 using System;
 using System.Collections.Generic;
 using System.IO;

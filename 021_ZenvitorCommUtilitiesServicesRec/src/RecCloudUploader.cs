@@ -9,6 +9,7 @@ using System.Collections.Generic;
 using System.IO;
 using System.Net;
 using System.Threading.Tasks;
+using LogHelper = Zenvitor.CommUtilities.Services.Base.LogHelper;
 
 namespace Zenvitor.CommUtilities.Services.RecCloud
 {

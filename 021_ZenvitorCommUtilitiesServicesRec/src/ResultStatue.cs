@@ -26,6 +26,30 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
         ExtensionLimited = -17,
         MutiUploadFaild = -18,
         MutiUploadAddFaild = -181,
+
+        // The names the recorder's upload views use for the same outcomes.
+        NoError = Success,
+        Success_FileAlreadyExist = Repeat,
+        RecCloudRepeatFile = Repeat,
+        NetworkFailure = NetworkError,
+        ErrorUploadFailed = UploadFaild,
+        SdkUploadFail = UploadFaild,
+        Error_FileSizeLimited = FileTooLarge,
+        RecCloudNotSupportedFileSize = FileTooLarge,
+        RecCloudNotSupportedFileType = ExtensionLimited,
+        RecCloudQuateNotEnoughQuantity = QuantityLimited,
+        UploadQuateQuantityLimited = QuantityLimited,
+        Error_FileSizeAndQuantityLimited = QuantityLimited,
+        RecCloudQuateNotEnoughStorage = StorageLimited,
+        UploadQuateStorageLimited = StorageLimited,
+        Error_FileSizeAndStorageLimited = StorageLimited,
+        ErrorUnknown = Faild,
+        WpsFileCheckFailed = Faild,
+        /// <summary>
+        /// 额度检查失败
+        /// </summary>
+        UploadQuateCommonLimited = -118,
+        RecCloudQuateCheckFailed = UploadQuateCommonLimited,
     }
 
     /// <summary>

@@ -1,7 +1,5 @@
 using Zenvitor.CommUtilities.Services.Base;
-using Zenvitor.CommUtilities.Services.Base.Security;
 using Zenvitor.CommUtilities.Services.Helper;
-using Zenvitor.CommUtilities.Services.Helper.Serializer;
 using Zenvitor.CommUtilities.Services.Http;
 using Zenvitor.CommUtilities.Services.Oss;
 using Zenvitor.CommUtilities.Services.Oss.Models;

@@ -6,6 +6,7 @@ using Zenvitor.CommUtilities.Services.RecCloud.Models;
 using Newtonsoft.Json;
 using System;
 using System.Threading.Tasks;
+using LogHelper = Zenvitor.CommUtilities.Services.Base.LogHelper;
 
 namespace Zenvitor.CommUtilities.Services.RecCloud
 {

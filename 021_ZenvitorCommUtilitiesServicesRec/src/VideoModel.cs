@@ -33,5 +33,23 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
         SpeechToText = 4,
         AiSubtitle = 5,
         ChatVideo = 6,
+
+        // The names the recorder's editing buttons use.
+        Recording = None,
+        oss_obj = None,
+        VideoCompress = None,
+        oss_clip = Trim,
+        TrimVideo = Trim,
+        VideoTrim = Trim,
+        oss_crop = Crop,
+        VideoCrop = Crop,
+        oss_merge = Merge,
+        VideoMerge = Merge,
+        oss_asr = SpeechToText,
+        SpeetchToText = SpeechToText,
+        oss_brief = AiSubtitle,
+        AISubtitles = AiSubtitle,
+        oss_content = ChatVideo,
+        AIChat = ChatVideo,
     }
 }

@@ -1,14 +1,22 @@
 // Stand-in for the cloud API servers (tech gateway, portal gateway, OSS, file hosts) that the
-// services call. Not the real service: an HttpListener on 127.0.0.1 that does the work on each
-// request itself. HttpHelper sends every request here when the environment variable
+// services call. Not the real service: an HttpListener on 127.0.0.1 (any free port) that does the
+// work on each request itself. HttpHelper sends every request here when the environment variable
 // ZENVITOR_SERVER holds BaseAddress; the request's host is dropped, its path and query kept.
+// Tests and examples start it in-process (CloudApiServer.Shared also sets ZENVITOR_SERVER); as an
+// exe it takes an optional port: mono CloudApiServer.exe [port].
 //
 // Adding routes: put a class implementing ICloudRoutes in a file of this project; every server
 // calls its Register at start. A route is a method and a regular expression that must match the
-// end of the path (repeated slashes collapsed), e.g. "/tasks/audio/speech/(?<id>[^/]+)".
+// end of the path (repeated slashes collapsed), e.g. "/tasks/audio/speech/(?<id>[^/]+)"; the
+// first registered route that matches answers, so a file registers its specific paths first.
+// Replies: CloudReply.Data (the {status, message, data} envelope), Envelope, Fail, Bytes, Text.
+// Server helpers: Store (keep bytes, get their URL), StartTask/TaskReply (background tasks),
+// Handle (answer a request in-process). Sign-in, account, purchase and licence routes answer
+// "not logged in / not paid / refused".
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
+using System.Collections.Specialized;
 using System.IO;
 using System.Linq;
 using System.Net;
@@ -18,6 +26,7 @@ using System.Net.Sockets;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading.Tasks;
+using System.Web;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 
@@ -76,6 +85,7 @@ namespace CloudApiServer
                     {
                         shared = new CloudApiServer();
                         Environment.SetEnvironmentVariable("ZENVITOR_SERVER", shared.BaseAddress);
+                        AppDomain.CurrentDomain.ProcessExit += (s, e) => shared.Dispose();
                     }
                     return shared;
                 }
@@ -167,29 +177,36 @@ namespace CloudApiServer
             }
         }
 
-        private void Answer(HttpListenerContext context)
+        /// <summary>Answers a request with the first route that matches it.</summary>
+        public CloudReply Handle(CloudRequest request)
         {
-            CloudReply reply;
             try
             {
-                var path = Regex.Replace(context.Request.Url.AbsolutePath, "/{2,}", "/");
+                var path = Regex.Replace(request.Url.AbsolutePath, "/{2,}", "/");
                 Tuple<string, Regex, Func<CloudRequest, CloudReply>>[] table;
                 lock (routes)
                     table = routes.ToArray();
-                reply = CloudReply.Fail(404, "no route for " + context.Request.HttpMethod + " " + path);
                 foreach (var route in table)
                 {
-                    var match = route.Item2.Match(path);
-                    if (route.Item1 == context.Request.HttpMethod && match.Success)
-                    {
-                        reply = route.Item3(new CloudRequest(context.Request, match));
-                        break;
-                    }
+                    request.Match = route.Item2.Match(path);
+                    if (route.Item1 == request.Method && request.Match.Success)
+                        return route.Item3(request);
                 }
+                return CloudReply.Fail(404, "no route for " + request.Method + " " + path);
             }
             catch (Exception e)
             {
-                reply = CloudReply.Fail(500, e.Message);
+                return CloudReply.Fail(500, e.Message);
+            }
+        }
+
+        private void Answer(HttpListenerContext context)
+        {
+            CloudReply reply;
+            using (var body = new MemoryStream())
+            {
+                context.Request.InputStream.CopyTo(body);
+                reply = Handle(new CloudRequest(context.Request.HttpMethod, context.Request.Url, context.Request.Headers, body.ToArray()));
             }
             var response = context.Response;
             try
@@ -232,39 +249,42 @@ namespace CloudApiServer
     /// <summary>A request as the routes see it.</summary>
     public class CloudRequest
     {
-        private readonly Match match;
-
-        public CloudRequest(HttpListenerRequest request, Match match)
+        public CloudRequest(string method, Uri url, NameValueCollection headers, byte[] body)
         {
-            Raw = request;
-            this.match = match;
-            using (var body = new MemoryStream())
-            {
-                request.InputStream.CopyTo(body);
-                Body = body.ToArray();
-            }
+            Method = method;
+            Url = url;
+            Headers = headers;
+            Body = body;
         }
 
-        public HttpListenerRequest Raw { get; }
+        public string Method { get; }
+
+        public Uri Url { get; }
+
+        public NameValueCollection Headers { get; }
 
         public byte[] Body { get; }
+
+        public string ContentType => Headers["Content-Type"];
+
+        internal Match Match { get; set; }
 
         public string Text => Encoding.UTF8.GetString(Body);
 
         public JObject Json => JObject.Parse(Text);
 
         /// <summary>A named group of the route's pattern.</summary>
-        public string this[string group] => Uri.UnescapeDataString(match.Groups[group].Value);
+        public string this[string group] => Uri.UnescapeDataString(Match.Groups[group].Value);
 
-        public string Query(string name) => Raw.QueryString[name];
+        public string Query(string name) => HttpUtility.ParseQueryString(Url.Query)[name];
 
-        public string Header(string name) => Raw.Headers[name];
+        public string Header(string name) => Headers[name];
 
         /// <summary>The multipart/form-data parts by field name: (file name or null, content).</summary>
         public Dictionary<string, Tuple<string, byte[]>> Form()
         {
             var content = new ByteArrayContent(Body);
-            content.Headers.ContentType = MediaTypeHeaderValue.Parse(Raw.ContentType);
+            content.Headers.ContentType = MediaTypeHeaderValue.Parse(ContentType);
             var parts = new Dictionary<string, Tuple<string, byte[]>>();
             foreach (var part in content.ReadAsMultipartAsync().Result.Contents)
                 parts[part.Headers.ContentDisposition.Name.Trim('"')] =

@@ -1,14 +1,15 @@
 // Stand-in for the Aliyun OSS object storage, as stubs/Aliyun.OSS speaks to it: path-style
 // /{bucket}/{key}, requests signed with STS credentials that Token issued (checked, as is the
 // request time), multipart upload (initiate, parts, complete, abort) and, on complete, the
-// upload callback posted to the URL the token named, whose reply is the complete's answer.
+// upload callback to the URL the token named (a route of this server, answered in-process),
+// whose reply is the complete's answer.
 // Objects are served back by GET.
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
+using System.Collections.Specialized;
 using System.IO;
 using System.Linq;
-using System.Net;
 using System.Security.Cryptography;
 using System.Text;
 using System.Text.RegularExpressions;
@@ -89,7 +90,7 @@ namespace CloudApiServer
                 var id = Guid.NewGuid().ToString("N");
                 uploads[id] = Path.Combine(server.StoreFolder, "parts", id);
                 Directory.CreateDirectory(uploads[id]);
-                File.WriteAllText(Path.Combine(uploads[id], "type"), request.Raw.ContentType ?? "application/octet-stream");
+                File.WriteAllText(Path.Combine(uploads[id], "type"), request.ContentType ?? "application/octet-stream");
                 return CloudReply.Text(id);
             }
         }
@@ -118,19 +119,10 @@ namespace CloudApiServer
             var body = ((string)spec["callbackBody"])
                 .Replace("${bucket}", request["bucket"]).Replace("${object}", request["key"]).Replace("${mimeType}", type)
                 .Replace("${size}", new FileInfo(target).Length.ToString()).Replace("${etag}", Md5(File.ReadAllBytes(target)));
-            using (var client = new WebClient())
-            {
-                client.Headers[HttpRequestHeader.ContentType] = "application/x-www-form-urlencoded";
-                try
-                {
-                    var url = server.BaseAddress.TrimEnd('/') + new Uri((string)spec["callbackUrl"]).PathAndQuery;
-                    return CloudReply.Text(client.UploadString(url, body), "application/json; charset=utf-8");
-                }
-                catch (WebException e)
-                {
-                    return CloudReply.Fail(203, "CallbackFailed: " + e.Message);
-                }
-            }
+            // The callback URLs are this server's own, so it answers them itself.
+            var headers = new NameValueCollection { { "Content-Type", "application/x-www-form-urlencoded" } };
+            var reply = server.Handle(new CloudRequest("POST", new Uri((string)spec["callbackUrl"]), headers, Encoding.UTF8.GetBytes(body)));
+            return reply.Code == 200 ? reply : CloudReply.Fail(203, "CallbackFailed: " + Encoding.UTF8.GetString(reply.Body));
         }
 
         /// <summary>Null when the request carries valid, unexpired credentials, a good signature and the right time.</summary>
@@ -144,7 +136,7 @@ namespace CloudApiServer
             if (!DateTime.TryParse(request.Header("Date"), out var date) || Math.Abs((date.ToUniversalTime() - DateTime.UtcNow).TotalMinutes) > 15)
                 return CloudReply.Fail(403, "RequestTimeTooSkewed");
             using (var hmac = new HMACSHA1(Encoding.UTF8.GetBytes(credential.Item1)))
-                if (Convert.ToBase64String(hmac.ComputeHash(Encoding.UTF8.GetBytes(request.Raw.HttpMethod + "\n" + request.Raw.ContentType + "\n" +
+                if (Convert.ToBase64String(hmac.ComputeHash(Encoding.UTF8.GetBytes(request.Method + "\n" + request.ContentType + "\n" +
                         request.Header("Date") + "\n/" + request["bucket"] + "/" + request["key"]))) != auth.Groups[2].Value)
                     return CloudReply.Fail(403, "SignatureDoesNotMatch");
             return null;

@@ -94,7 +94,7 @@ namespace CloudApiServer
                         ((JArray)playlist["videos"]).Add(video["uniqid"]);
                 return CloudReply.Data(new
                 {
-                    uniq_id = video["uniqid"], title = video["title"], description = video["description"], size = video["size"],
+                    category = new { id = "0", title = "uncategorized" }, uniq_id = video["uniqid"], title = video["title"], description = video["description"], size = video["size"],
                     created_at = video["created_at"], status = 1, permission = video["permission"] ?? 2, duration = video["duration"],
                     cover = video["cover_url"], video_open_url = video["url"],
                 });

@@ -1,0 +1,75 @@
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Net;
+using System.Threading.Tasks;
+using Xunit;
+using Zenvitor.CommUtilities.Services.Oss.Models;
+
+namespace Zenvitor.CommUtilities.Services.Oss.Tests
+{
+    /// <summary>The OSS upload (token, multipart upload, callback) against the local stand-in server.</summary>
+    public class OssServiceBaseTests
+    {
+        public class Resource : OssResourceDataBase
+        {
+            public string url { get; set; }
+            public long size { get; set; }
+        }
+
+        /// <summary>A service of the portal's kind, uploading in 100 KB parts.</summary>
+        private class PortalOssService : OssServiceBase<Resource>
+        {
+            public string TokenUrl = "https://gw.apigateway.example/app/portal/v2/authorizations/oss";
+
+            protected override string GetOssTokenServerUrl() => TokenUrl;
+
+            protected override OssConfig CreateOssConfig(OssToken token, string fileName, string uid, Dictionary<string, string> keyValues)
+            {
+                var config = base.CreateOssConfig(token, fileName, uid, keyValues);
+                config.UploadPartSize = 100 * 1024;
+                return config;
+            }
+        }
+
+        static OssServiceBaseTests()
+        {
+            var server = CloudApiServer.CloudApiServer.Shared;
+        }
+
+        [Fact]
+        public async Task UploadsInPartsAndReturnsTheCallbacksResource()
+        {
+            var file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + " clip.mp4");
+            var data = new byte[250 * 1024];
+            new Random(1).NextBytes(data);
+            File.WriteAllBytes(file, data);
+            var service = new PortalOssService();
+            var progress = new List<int>();
+            service.ProgressChanged += (s, e) => progress.Add(e.ProgressPercentage);
+
+            var resource = await service.UploadFile(file, "", "42", "", new Dictionary<string, string> { { "file_md5", "abc" } });
+
+            Assert.Equal(200, resource.Status);
+            Assert.False(string.IsNullOrEmpty(resource.ResourceId));
+            Assert.Equal(data.Length, resource.size);
+            Assert.Equal(data, new WebClient().DownloadData(resource.url));
+            Assert.Equal(100, progress[progress.Count - 1]);
+            Assert.Equal(progress.Count, new HashSet<int>(progress).Count);
+        }
+
+        [Fact]
+        public async Task ARefusedTokenIsReported()
+        {
+            var file = Path.GetTempFileName();
+            File.WriteAllText(file, "video");
+            // The tech gateway refuses a token request without an API key.
+            var service = new PortalOssService { TokenUrl = "https://gw.service.example/tech//authorizations/oss" };
+
+            var error = await Assert.ThrowsAsync<OssServicesException>(() => service.UploadFile(file, "", "42"));
+
+            Assert.Equal(ErrorCode.GetTokenFaild, error.ErrorCode);
+            Assert.Contains("invalid api key", error.Message);
+        }
+    }
+}
