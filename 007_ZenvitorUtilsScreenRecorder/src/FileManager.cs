@@ -8,7 +8,7 @@ using Microsoft.Win32;
 
 namespace Zenvitor.Utils.ScreenRecorder
 {
-    static class FileManager
+    public static class FileManager
     {
         [Flags]
         private enum OpenFolderAndSelectItems : uint

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using Zenvitor.Utils.ScreenRecorder.BaseForms;
 using Zenvitor.Utils.ScreenRecorder.Recording.Edit;
-using Zenvitor.Utils.ScreenRecorder.Utilities;
 using WindowsMouseHook;
 using log4net;
 

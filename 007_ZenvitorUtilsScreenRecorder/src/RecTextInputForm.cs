@@ -4,7 +4,6 @@ using System.Windows.Forms;
 using Zenvitor.Utils.ScreenRecorder;
 using Zenvitor.Utils.ScreenRecorder.BaseForms;
 using Zenvitor.Utils.ScreenRecorder.Controls;
-using Zenvitor.Utils.ScreenRecorder.Utilities;
 
 namespace Zenvitor.Utils.ScreenRecorder
 {

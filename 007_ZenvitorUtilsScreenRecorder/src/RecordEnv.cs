@@ -4,7 +4,6 @@ using log4net;
 using System.Windows.Forms;
 using System;
 using System.Drawing;
-using ZenvitorWinApi;
 using System.Text.RegularExpressions;
 
 namespace Zenvitor.Utils.ScreenRecorder

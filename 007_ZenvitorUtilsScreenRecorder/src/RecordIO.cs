@@ -1,5 +1,5 @@
 using Zenvitor.Utils.Record;
-using Zenvitor.WinAPI;
+using Zenvitor.Utils.WinAPI;
 using log4net;
 using System;
 using System.Collections.Generic;

@@ -2,7 +2,7 @@ using System;
 using System.Text;
 using System.Collections.Generic;
 
-using Zenvitor.WinAPI;
+using Zenvitor.Utils.WinAPI;
 using log4net;
 
 namespace Zenvitor.Utils.ScreenRecorder
