@@ -6,9 +6,8 @@ using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Xml.Serialization;
 using Zenvitor.CommUtilities.Services.Http;
-using Zenvitor.CommUtilities.Utils;
+using static Zenvitor.CommUtilities.Utils;
 using Zenvitor.LightEditorPro;
-using Zenvitor.LightEditorPro.BLL;
 using Zenvitor.LightEditorPro.Controls;
 
 namespace Zenvitor.LightEditorPro

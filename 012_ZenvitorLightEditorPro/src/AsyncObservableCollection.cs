@@ -8,7 +8,7 @@ namespace Zenvitor.LightEditorPro
     /// Asynchronous observable collection class
     /// </summary>
     /// <typeparam name="T"></typeparam>
-    class AsyncObservableCollection<T> : ObservableCollection<T>
+    public class AsyncObservableCollection<T> : ObservableCollection<T>
     {
         /// <summary>
         /// Captured at construction, so create the collection on the thread whose context should

@@ -14,7 +14,7 @@ namespace Zenvitor.LightEditorPro
     /// <summary>
     /// 窗体扩展方法
     /// </summary>
-    static class WindowExt
+    public static class WindowExt
     {
         /// <summary>
         /// Win32 values: the two indices select the style and extended style words for

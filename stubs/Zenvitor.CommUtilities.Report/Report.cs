@@ -14,5 +14,11 @@ namespace Zenvitor.CommUtilities
             Trace.WriteLine(string.Format("Report.TrackEvent {0} app={1} {2} {3}/{4} {5}", eventName, appId, appName, endpoint, logStore,
                 string.Join("&", data.Select(p => p.Key + "=" + p.Value))));
         }
+
+        /// <summary>A usage record (JSON) of the product appId, written to the trace as one line.</summary>
+        public static void SubmitUserBehaviorData(string json, int appId)
+        {
+            Trace.WriteLine(string.Format("Report.SubmitUserBehaviorData app={0} {1}", appId, json));
+        }
     }
 }

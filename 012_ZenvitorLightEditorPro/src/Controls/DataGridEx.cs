@@ -13,6 +13,7 @@ using Zenvitor.Utils.WinAPI;
 using GalaSoft.MvvmLight.Command;
 using System.ComponentModel;
 using Zenvitor.CommUtilities;
+using User32 = Zenvitor.Utils.WinAPI.User32;
 using System.Threading.Tasks;
 using System.Threading;
 

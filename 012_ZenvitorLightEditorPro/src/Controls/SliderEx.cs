@@ -4,7 +4,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using Zenvitor.WPS;
-using Zenvitor.WPS.Controls;
 using System.Reflection;
 using System.ComponentModel;
 using System.Windows.Controls.Primitives;

@@ -97,7 +97,7 @@ namespace Zenvitor.LightEditorPro.Converters
                 {
                     // The cast to int overflows for durations beyond int range; the formatted
                     // result then comes from the wrapped value.
-                    return Utils.FormatTimeFromSecond2String((int)duration, false);
+                    return CommUtilities.Utils.FormatTimeFromSecond2String((int)duration, false);
                 }
                 else
                 {
@@ -141,7 +141,7 @@ namespace Zenvitor.LightEditorPro.Converters
 
                 if (duration >= 0)
                 {
-                    return Utils.FormatTimeFromSecond2String((int)duration, false);
+                    return CommUtilities.Utils.FormatTimeFromSecond2String((int)duration, false);
                 }
                 else
                 {
@@ -203,7 +203,7 @@ namespace Zenvitor.LightEditorPro.Converters
                 var size= (long)value;
                 if (size >= 0)
                 {
-                    return Utilities.FileSizeFormatter.FormatSizeFromByte(size, 1);
+                    return CommUtilities.Utils.FormatSizeFromByte(size, 1);
                 }
                 else
                 {

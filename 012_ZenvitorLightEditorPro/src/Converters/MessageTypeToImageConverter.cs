@@ -2,7 +2,6 @@ using Zenvitor.LightEditorPro.Helpers;
 using System;
 using System.Globalization;
 using System.Windows.Data;
-using static Zenvitor.LightEditorPro.Controls.MessageTipBox;
 
 namespace Zenvitor.LightEditorPro.Converters
 {

@@ -6,7 +6,6 @@ using System.Windows.Data;
 using System.Windows.Media;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
-using Zenvitor.LightEditorPro.Enums;
 
 namespace Zenvitor.LightEditorPro.Converters
 {

@@ -1,5 +1,5 @@
 using System;
-using Zenvitor.CommUtilities.EasyHttp;
+using static Zenvitor.CommUtilities.EasyHttp;
 using Zenvitor.LightEditorPro.Localization;
 using System.Windows.Forms;
 using Zenvitor.CommUtilities.Native.Helpers;

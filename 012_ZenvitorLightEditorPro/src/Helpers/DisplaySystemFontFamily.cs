@@ -1,4 +1,3 @@
-using MvvmDialogs.FrameworkDialogs.FolderBrowser;
 using Newtonsoft.Json.Linq;
 using System;
 using System.Collections.Generic;

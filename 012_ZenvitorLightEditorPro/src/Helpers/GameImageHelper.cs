@@ -6,8 +6,6 @@ using System.Drawing.Text;
 using System.IO;
 using System.Security.Cryptography;
 using Zenvitor.CommUtilities.Native;
-using Zenvitor.LightEditorPro.Drawing;
-using Zenvitor.LightEditorPro.IO;
 using MColor = System.Drawing.Color;
 
 namespace Zenvitor.LightEditorPro.Helpers

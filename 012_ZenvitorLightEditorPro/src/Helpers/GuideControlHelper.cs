@@ -5,8 +5,6 @@ using System.Windows.Controls;
 using System.Windows.Forms;
 using System.Windows.Markup;
 using System.Windows.Threading;
-using Zenvitor.LightEditorPro.Views.Dialogs;
-using Zenvitor.LightEditorPro.Views.Labs;
 using Screen = System.Windows.Forms.Screen;
 
 namespace Zenvitor.LightEditorPro.Helpers

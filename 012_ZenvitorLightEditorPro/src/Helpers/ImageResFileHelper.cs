@@ -2,8 +2,6 @@ using log4net;
 using Microsoft.Win32;
 using SharpVectors.Converters;
 using SharpVectors.Renderers.Wpf;
-using Zenvitor.LightEditorPro.BaseObject.Common;
-using Zenvitor.LightEditorPro.Business;
 using System;
 using System.Collections.Generic;
 using System.IO;

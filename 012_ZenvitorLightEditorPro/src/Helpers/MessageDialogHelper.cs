@@ -160,7 +160,7 @@ namespace Zenvitor.LightEditorPro.Helpers
             // DialogResult still throws at Value.
             return dialogVM?.DialogResult.Value ?? false;
         }
-        public static bool ShowCancel(string pTitle, string pMessage, string okButtonName,string cancleName ,Func<bool> pOKFunc ,Func<bool> pCancelFunc)
+        public static bool ShowCancel(string pTitle, string pMessage, string okButtonName,string cancleName ,Func<bool> pOKFunc = null,Func<bool> pCancelFunc = null)
         {
             DialogType dialogType = DialogType.Cancel;
             var dialogVM = new MessageDialogViewModel(dialogType, pTitle, pMessage, okButtonName, cancleName,pOKFunc,pCancelFunc);

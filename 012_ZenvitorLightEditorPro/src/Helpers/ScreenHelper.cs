@@ -32,7 +32,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                 log.InfoFormat("Screen {0}, {1}, {2}-{3}-{4}-{5}", scn.DeviceName, scn.Primary, scn.Bounds.Left, scn.Bounds.Top, scn.Bounds.Width, scn.Bounds.Height);
 
                 // Sends each monitor's resolution as "width-height", e.g. "1920-1080".
-                Zenvitor.Infrastructure.BehaviorStatistics.RealTimeSetDataNew("screen_resolution", string.Format("{0}-{1}", scn.Bounds.Width, scn.Bounds.Height));
+                BehaviorStatistics.RealTimeSetDataNew("screen_resolution", string.Format("{0}-{1}", scn.Bounds.Width, scn.Bounds.Height));
             }
         }
 

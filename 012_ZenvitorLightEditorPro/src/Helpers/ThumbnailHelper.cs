@@ -1,4 +1,3 @@
-using Zenvitor.LightEditorPro.Business;
 using System;
 using System.Diagnostics;
 using System.Threading.Tasks;

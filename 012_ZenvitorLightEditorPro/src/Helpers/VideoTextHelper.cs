@@ -7,7 +7,6 @@ using Zenvitor.Media.Editing.Extension;
 using Zenvitor.Media.Editing.Model;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.UI;
 using Zenvitor.LightEditorPro.ViewModels;
 using System;
 using System.Collections.Generic;

@@ -46,7 +46,7 @@ namespace Zenvitor.LightEditorPro.Models
                     return WebVideoFormats.ToList();
                 }
                 if (ViewModelLocator.Instance.Main.CurrentFunction != null &&
-                 ViewModelLocator.Instance.Main.CurrentFunction is OldAiTextToVoiceViewModel)
+                 ViewModelLocator.Instance.Main.CurrentFunction is ViewModels.Operate.TextToAudioViewModel.TextToAudioManagerViewModel)
                 {
                     return textFormats.ToList();
                 }

@@ -1,5 +1,4 @@
 using Zenvitor.LightEditorPro.Helpers;
-using Zenvitor.Media.Editing.Utils;
 using GalaSoft.MvvmLight;
 using Zenvitor.Media.Editing.Model;
 using RecCloud.WebServer.Model.AITextToVoice;
@@ -28,14 +27,14 @@ namespace Zenvitor.LightEditorPro.Models
         public bool HasSpeaker
         {
             get { return hasSpeaker; }
-            set { Set(ref hasSpeaker, value); }
+            set { Set(nameof(HasSpeaker), ref hasSpeaker, value); }
         }
 
         private VoicesItem voicesItem;
         public VoicesItem VoicesItem
         {
             get { return voicesItem; }
-            set { Set(ref voicesItem, value); }
+            set { Set(nameof(VoicesItem), ref voicesItem, value); }
         }
 
         private string speakerTitle;
@@ -44,7 +43,7 @@ namespace Zenvitor.LightEditorPro.Models
             get { return speakerTitle; }
             set
             {
-                Set(ref speakerTitle, value);
+                Set(nameof(SpeakerTitle), ref speakerTitle, value);
             }
         }
 
@@ -52,14 +51,14 @@ namespace Zenvitor.LightEditorPro.Models
         public bool IsLight
         {
             get { return isLight; }
-            set { Set(ref isLight, value); }
+            set { Set(nameof(IsLight), ref isLight, value); }
         }
 
         private int maxInputLength = 500;
         public int MaxInputLength
         {
             get { return maxInputLength; }
-            set { Set(ref maxInputLength, value); }
+            set { Set(nameof(MaxInputLength), ref maxInputLength, value); }
         }
         /// <summary>
         /// Plain field with the same starting value as MaxInputLength; changing one does not change
@@ -73,7 +72,7 @@ namespace Zenvitor.LightEditorPro.Models
             get { return inputingLength; }
             set
             {
-                Set(ref inputingLength, value);
+                Set(nameof(InputingLength), ref inputingLength, value);
             }
         }
 
@@ -86,7 +85,7 @@ namespace Zenvitor.LightEditorPro.Models
             }
             set
             {
-                Set(ref inputTip, value);
+                Set(nameof(InputTip), ref inputTip, value);
             }
         }
 

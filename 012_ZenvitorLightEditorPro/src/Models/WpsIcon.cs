@@ -1,5 +1,4 @@
 using Zenvitor.LightEditorPro.Helpers;
-using Zenvitor.LightEditorPro.Resource;
 using System.Windows.Media;
 
 namespace Zenvitor.LightEditorPro.Models

@@ -1,9 +1,6 @@
 using Zenvitor.CommUtilities.Native.Passport;
-using Zenvitor.CommUtilities.Native.Passport.Res;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
-using Zenvitor.LightEditorPro.Resource;
-using Zenvitor.LightEditorPro.U2Base;
 using Zenvitor;
 using log4net;
 using System;
@@ -15,10 +12,7 @@ using System.Media;
 using System.Windows;
 using Zenvitor.LightEditorPro.ViewModels;
 using Zenvitor.LightEditorPro.Views;
-using Zenvitor.LightEditorPro.Views.Home;
-using Zenvitor.LightEditorPro.U2;
 using Window = System.Windows.Window;
-using MessageBox = Zenvitor.UI.Prompts.MessageBox;
 
 namespace Zenvitor.LightEditorPro.Models
 {
@@ -26,7 +20,7 @@ namespace Zenvitor.LightEditorPro.Models
     /// Partner-platform account state; login, purchase and similar calls here do nothing, and the
     /// state changes only through the two handlers at the bottom.
     /// </summary>
-    static class WpsModel
+    public static class WpsModel
     {
         private static Zenvitor.WPS.WPS.WPSUserInfo userInfo;
 

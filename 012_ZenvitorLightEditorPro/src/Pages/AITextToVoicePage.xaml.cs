@@ -1,17 +1,10 @@
 using Zenvitor.LightEditorPro.Controls;
-using Zenvitor.LightEditorPro.DataContexts;
 using Zenvitor.LightEditorPro.Extensions;
-using Zenvitor.LightEditorPro.Helper;
-using Zenvitor.LightEditorPro.JsonModels;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.ViewModels.Operate;
 using Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel;
-using Zenvitor.LightEditorPro.ViewModels.RecCloudHttpAPI;
-using Zenvitor.LightEditorPro.ViewModels.Results;
-using Zenvitor.MLog;
-using Zenvitor.CommUtilities.Http.RecCloud.RequireRestaurantResult;
 using RecCloud.CustomControl.Controls;
-using RecCloud.CustomControl.ValidationRules;
+using ImageButton = Zenvitor.LightEditorPro.Controls.ImageButton;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -29,13 +22,9 @@ using System.Windows.Media.Effects;
 using System.Windows.Shapes;
 using Xceed.Wpf.Toolkit;
 using RecCloud.WebServer.Model.AITextToVoice;
-using Zenvitor.CommUtilities.Http.RecCloud.RequireParam;
-using RecCloud.WebServer.Model.Http;
 using static Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel.MultiTextToAudioViewModel;
-using Zenvitor.LightEditorPro.ViewModels.Help;
 using Xceed.Wpf.Toolkit.Core.Utilities;
 using Zenvitor.LightEditorPro.Converters;
-using Zenvitor.CommUtilities.Models;
 
 namespace Zenvitor.LightEditorPro.Pages
 {

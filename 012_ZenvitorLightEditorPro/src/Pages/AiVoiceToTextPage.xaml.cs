@@ -13,9 +13,6 @@ using System.ComponentModel;
 using System.Collections.Generic;
 using Zenvitor.LightEditorPro.Models;
 using RecCloud.CustomControl.Controls;
-using Zenvitor.CommUtilities.Model.ToText;
-using Zenvitor.CommUtilities.Services.Dto.RecCloud;
-using Zenvitor.CommUtilities.Model.AIVoiceToText;
 using static Zenvitor.WPS.WPSInfoCollection;
 
 namespace Zenvitor.LightEditorPro.Pages

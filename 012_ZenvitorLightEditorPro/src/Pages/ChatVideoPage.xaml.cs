@@ -6,9 +6,7 @@ using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Media;
 using Zenvitor.CommUtilities.Native;
-using Zenvitor.CommUtilities.Native.UI;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Utils;
 using Zenvitor.LightEditorPro.ViewModels.Operate.ChatVideoViewModels;
 
 namespace Zenvitor.LightEditorPro.Pages
@@ -125,7 +123,7 @@ namespace Zenvitor.LightEditorPro.Pages
         private void Grid_MouseLeftButtonDown(object sender, MouseButtonEventArgs e)
         {
             var item = sender as Grid;
-            if (item?.DataContext is ChatVideoModel.JsonParsingData chatItem)
+            if (item?.DataContext is Models.ChatVideoModel.JsonParsingData chatItem)
             {
                 // 通过视频播放控件进行跳转
                 video.Seek(chatItem.start);

@@ -17,7 +17,6 @@ using Zenvitor.LightEditorPro.Helpers;
 using System.IO;
 using Zenvitor.WPS;
 using System.Windows;
-using Zenvitor.LightEditorPro.Services;
 using log4net;
 using log4net.Util;
 using RecCloud.CustomControl.Dialogs;

@@ -2,7 +2,6 @@ using Zenvitor.CommUtilities.Native.Passport;
 using Zenvitor.LightEditorPro.Extensions;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
-using Zenvitor.LightEditorPro.Media;
 using Zenvitor.LightEditorPro.Models;
 using Zenvitor.LightEditorPro.ViewModels;
 using Zenvitor.UI.Prompts;

@@ -9,7 +9,6 @@ using System.Windows.Data;
 using System.Collections.ObjectModel;
 using Zenvitor.CommUtilities.Native.Passport;
 using Zenvitor.CommUtilities.Services.RecCloud;
-using Zenvitor.CommUtilities.Web.Services;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
 using log4net;

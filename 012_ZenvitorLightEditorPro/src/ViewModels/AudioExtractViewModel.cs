@@ -3,21 +3,16 @@ using System;
 using System.IO;
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.Model;
-using Zenvitor.Media.Editing.Process;
 using Zenvitor.LightEditorPro.Views;
 using Zenvitor.LightEditorPro.Localization;
-using Zenvitor.LightEditorPro.Utils;
 using System.Linq;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Ioc;
-using Zenvitor.LightEditorPro.Services;
 using GalaSoft.MvvmLight.Command;
-using Zenvitor.CommUtilities.Services.Media.Models;
 using Zenvitor.LightEditorPro;
 using System.Collections.Generic;
 using System.Threading.Tasks;
 using log4net;
-using Zenvitor.LightEditorPro.Helper;
 
 namespace Zenvitor.LightEditorPro.ViewModels
 {

@@ -1,5 +1,4 @@
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Utils;
 using Zenvitor.LightEditorPro.Windows;
 using GalaSoft.MvvmLight;
 using MvvmDialogs;

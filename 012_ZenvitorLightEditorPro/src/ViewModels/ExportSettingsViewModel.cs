@@ -3,7 +3,6 @@ using System.Windows;
 using log4net;
 using cb = GalaSoft.MvvmLight.Command.RelayCommand<string>;
 using DialogViewModel = Zenvitor.LightEditorPro.ViewModels.DialogViewModel;
-using Zenvitor.CommUtilities.Native.Utils;
 using Zenvitor.CommUtilities.Services.Media;
 using GalaSoft.MvvmLight;
 using Zenvitor.CommUtilities.Native.Passport;

@@ -2,7 +2,6 @@
 
 using GalaSoft.MvvmLight.Command;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Utilities;
 using System.Windows.Input;
 using System.Linq;
 using Zenvitor.Media.Editing.Model;

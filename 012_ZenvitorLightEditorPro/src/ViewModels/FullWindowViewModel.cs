@@ -1,5 +1,4 @@
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Utils;
 using log4net;
 using Zenvitor.LightEditorPro.Windows;
 using GalaSoft.MvvmLight.Command;

@@ -1,18 +1,12 @@
 using Zenvitor.CommUtilities;
-using Zenvitor.CommUtilities.Extensions;
 using Zenvitor.CommUtilities.Native;
 using Zenvitor.CommUtilities.Services;
 using Zenvitor.Infrastructure;
-using Zenvitor.LightEditorPro.Controllers;
 using Zenvitor.LightEditorPro.Helpers;
-using Zenvitor.LightEditorPro.ISubtitle;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
 using Zenvitor.LightEditorPro.Models.Home;
-using Zenvitor.LightEditorPro.ViewModels.Operate.HuaZhong;
 using Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel;
-using Zenvitor.LightEditorPro.Views.Operate.ChatVideoViews;
-using Zenvitor.LightEditorPro.ViewModels.Main;
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.SubtitleEdit;
 using Zenvitor.UI.Prompts;
@@ -35,7 +29,6 @@ using System.Windows.Interop;
 using System.Windows.Media;
 using System.Collections.ObjectModel;
 using System.ComponentModel;
-using Zenvitor.LightEditorPro.Helpers.AppAction;
 using Zenvitor.LightEditorPro.ViewModels.Operate.ChatVideoViewModels;
 
 namespace Zenvitor.LightEditorPro.ViewModels
@@ -516,9 +509,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void InitFunction(EditorFuncionID action)
         {
            
-            string id = action.ToString();
-            // The enum name must equal a tool Id. A name with no match leaves CurrentFunction
-            // null.
+            // Several host names map to one tool Id, e.g. VideoTrim to "videoSplit".
+            string id = action.ToFunctionId();
             CurrentFunction = MainFunctions.FirstOrDefault(o => o.Id == id);
 
             // In DLL mode the host may pass a file ahead of the tool. It is imported once the tool
@@ -533,6 +525,19 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
         void initEditing()
         {
+            // The media engine and the tools' player (server 1) are set up once per process.
+            if (PlayerService.GetInstance(1) == null)
+            {
+                try
+                {
+                    PlayerService.InitializeMediaLib(App.ProductInfo.Brand, App.Name);
+                    PlayerService.Initialize();
+                }
+                catch (Exception ex)
+                {
+                    log.Error("Error in initializing the media engine.", ex);
+                }
+            }
             EditeOperate.Instance.TempDir = App.TempDir;
             EditeOperate.Instance.AudioSource = ImageResFileHelper.GetSvgImage("audioPlayImage2");
             // Any AppType containing "360" hides the chat tool from the UI. The tool is still
@@ -734,7 +739,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
         void ServiceCommandImpl()
         {
-            Utils.OpenPurcheUrl(Urls.OnlineService);
+            CommUtilities.Native.Utils.OpenPurcheUrl(Urls.OnlineService);
         }
 
         void ShowMainWindowCommandImpl(object obj)

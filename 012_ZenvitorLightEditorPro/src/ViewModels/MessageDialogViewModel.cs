@@ -13,6 +13,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
     using GalaSoft.MvvmLight.Messaging;
     using log4net;
     using System.Windows;
+    using Localization = Zenvitor.LightEditorPro.Localization.Localization;
 
     /// <summary>
     /// General message dialog; the kind (success, fail, info, progress) decides which buttons and

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Threading.Tasks;
 using System.Windows;
 using System.Windows.Media;
-using Zenvitor.LightEditorPro.Common;
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.Model;
 using GalaSoft.MvvmLight;

@@ -1,7 +1,5 @@
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Tools;
-using Zenvitor.LightEditorPro.Utils;
 using Zenvitor.LightEditorPro.Views;
 using GalaSoft.MvvmLight.Command;
 using RecCloud.WebServer.Model.AITextToVoice;

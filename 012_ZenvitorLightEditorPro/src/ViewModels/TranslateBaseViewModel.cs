@@ -1,16 +1,9 @@
-using Zenvitor.CommUtilities.Services.Base.Exceptions;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Models.Args;
-using Zenvitor.LightEditorPro.Resources;
 using Zenvitor.Media.Editing.Model;
-using Zenvitor.Media.Editing.Model.FlowEditor;
-using Zenvitor.Media.Editing.Model.FlowEditor.TrackItem;
-using Zenvitor.Utils.WPS;
 using MvvmDialogs;
 using RecCloud.WebServer;
 using RecCloud.WebServer.Exceptions;
 using RecCloud.WebServer.Model;
-using RecCloud.WebServer.Query;
 using System;
 using System.Threading.Tasks;
 using System.Windows;

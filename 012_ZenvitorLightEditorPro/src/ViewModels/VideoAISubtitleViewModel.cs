@@ -2,13 +2,11 @@ using Zenvitor.LightEditorPro.Extensions;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Services;
 using Zenvitor.LightEditorPro.Views;
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.Extension;
 using Zenvitor.Media.Editing.Model;
 using Zenvitor.Media.Editing.SubtitleEdit;
-using Zenvitor.UI.Prompts.Dialogs.Message;
 using GalaSoft.MvvmLight.Command;
 using Microsoft.Win32;
 using Newtonsoft.Json;
@@ -61,6 +59,12 @@ namespace Zenvitor.LightEditorPro.ViewModels
             set => Set(() => TranslateInfos, ref translateInfos, value);
         }
         public ICollectionView SubtitleView { get; set; }
+
+        /// <summary>The subtitles on the track (raised when they change so the view redraws the track).</summary>
+        public ICollectionView TrackList => SubtitleView;
+
+        /// <summary>The find text a new source starts with.</summary>
+        public string SearchDefault => string.Empty;
 
         public ObservableCollection<SubtitleRecord> SubtitleRecords { get; set; } = new ObservableCollection<SubtitleRecord>();
         public ICollectionView SubtitleRecordsView { get; set; }

@@ -1,7 +1,6 @@
 using Zenvitor.Infrastructure.Extension;
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.Model;
-using Zenvitor.WPS.Attributes;
 using Microsoft.WindowsAPICodePack.Dialogs;
 using System;
 using System.Collections.Generic;

@@ -6,7 +6,6 @@ using Zenvitor.LightEditorPro.Models;
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.Extension;
 using Zenvitor.Media.Editing.Model;
-using Zenvitor.WPS.Attributes;
 using GalaSoft.MvvmLight.Command;
 using Microsoft.WindowsAPICodePack.Dialogs;
 using Newtonsoft.Json;

@@ -6,7 +6,6 @@ using Zenvitor.Media.Editing.Profiles;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Services;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using System;
@@ -128,7 +127,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             // rate, so the dialog is primed with the matching pair.
             if (IsVideo)
             {
-                ViewModelLocator.Instance.FormatSetingDialogVM.SetSelect(CurrentFormatResolution.Format, CurrentFormatResolution.Width, CurrentFormatResolution.Hight);
+                ViewModelLocator.Instance.FormatSetingDialogVM.SetSelect(CurrentFormatResolution.Format, CurrentFormatResolution.Width, CurrentFormatResolution.Hight, (int)SourceItem.DescriptionBase.Width, (int)SourceItem.DescriptionBase.Height);
             }
             else
             {

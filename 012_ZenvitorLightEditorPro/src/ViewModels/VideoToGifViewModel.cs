@@ -442,7 +442,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 ptss[i] = (long)((i * DefultTimeTick + offset) * 1000 * speed);
             }
 
-            string md5 = Utils.MD5(fileName, 32);
+            string md5 = CommUtilities.Native.Utils.MD5(fileName, 32);
             // Thumbnails are grouped in one folder per file, named by the MD5 of the file name.
             // ImportFile clears these folders.
             string thumbnailFolder = Path.Combine(thumbNailPath, md5 ?? "");

@@ -1,11 +1,8 @@
 using Zenvitor.CommUtilities;
 using Zenvitor.CommUtilities.Services.RecCloud;
-using Zenvitor.LightEditorPro.Configurations;
-using Zenvitor.LightEditorPro.Data;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Views;
 using Zenvitor.Media.Editing;
-using Zenvitor.Media.Editing.Configurations;
 using Zenvitor.Media.Editing.Model;
 using GalaSoft.MvvmLight.Command;
 using System;

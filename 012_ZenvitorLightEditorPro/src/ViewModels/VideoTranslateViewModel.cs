@@ -6,7 +6,6 @@ using Zenvitor.LightEditorPro.Extensions;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Settings;
 using Zenvitor.LightEditorPro.Views;
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.Model;
@@ -14,7 +13,6 @@ using Zenvitor.Media.Editing.SubtitleEdit;
 using Zenvitor.Utils;
 using RecCloud.CustomControl.BaseDialogs;
 using RecCloud.CustomControl.Dialogs;
-using RecCloud.CustomControl.Prompts;
 using Zenvitor.CommUtilities.Native;
 using Zenvitor.CommUtilities.Native.Passport;
 using GalaSoft.MvvmLight.Command;
@@ -24,7 +22,6 @@ using MvvmDialogs;
 using RecCloud.WebServer;
 using RecCloud.WebServer.Exceptions;
 using Newtonsoft.Json;
-using Qarth;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -2898,7 +2895,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                         {
                             MessageDialogHelper.ShowExportSuccess(tipTitle??"", () =>
                             {
-                                Utils.OpenFile(CommProductInfo.GetUrlWithLoginInfo(VideoUrl, VipInfo.Uid, VipInfo.ApiToken));
+                                CommUtilities.Native.Utils.OpenFile(CommProductInfo.GetUrlWithLoginInfo(VideoUrl, VipInfo.Uid, VipInfo.ApiToken));
                                 return true;
                             }, "");
                         }

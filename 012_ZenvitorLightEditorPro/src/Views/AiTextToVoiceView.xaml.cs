@@ -1,9 +1,7 @@
 using Zenvitor.LightEditorPro.Controls;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
-using Zenvitor.LightEditorPro.Utils;
 using Zenvitor.LightEditorPro.ViewModels;
-using Zenvitor.LightEditorPro.Views.Dialog;
 using System;
 using System.Threading.Tasks;
 using System.Windows;

@@ -1,7 +1,6 @@
 using System.Windows;
 using System.Windows.Input;
 using Zenvitor.LightEditorPro.Controls;
-using Zenvitor.LightEditorPro.Utils;
 using Zenvitor.LightEditorPro.ViewModels;
 using GalaSoft.MvvmLight.Command;
 using RecCloud.CustomControl.BaseDialogs;

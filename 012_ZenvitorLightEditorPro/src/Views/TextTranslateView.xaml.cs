@@ -1,12 +1,9 @@
 using Zenvitor.LightEditorPro.Controls;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Modules.Analytics.GoogleAnalytics;
-using Zenvitor.LightEditorPro.Utils;
 using Zenvitor.LightEditorPro.ViewModels;
 using Zenvitor.Media.Editing.Model;
 using Zenvitor.Utils.WinAPI;
-using RecCloud.WebServer.Constant;
 using RecCloud.WebServer.Model;
 using System;
 using System.Collections.Generic;
@@ -18,7 +15,6 @@ using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 using System.Windows.Documents;
 using System.Windows.Input;
-using System.Reactive;
 
 namespace Zenvitor.LightEditorPro.Views
 {

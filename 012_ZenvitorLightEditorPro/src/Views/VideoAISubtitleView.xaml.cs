@@ -2,7 +2,6 @@ using Zenvitor.Infrastructure.Extension;
 using Zenvitor.LightEditorPro.Controls;
 using Zenvitor.LightEditorPro.Models;
 using Zenvitor.LightEditorPro.ViewModels;
-using Zenvitor.Media.Editing.Controls;
 using Zenvitor.Media.Editing.Model;
 using GalaSoft.MvvmLight;
 using System;

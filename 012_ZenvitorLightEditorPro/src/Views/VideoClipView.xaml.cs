@@ -10,7 +10,6 @@ using System.Windows.Media.Animation;
 using System.Windows.Shapes;
 using Zenvitor.LightEditorPro.Models;
 using Zenvitor.LightEditorPro.Controls;
-using Zenvitor.LightEditorPro.Common.Language;
 using System.IO;
 
 namespace Zenvitor.LightEditorPro.Views

@@ -11,7 +11,6 @@ using Newtonsoft.Json;
 using Microsoft.WindowsAPICodePack.Dialogs;
 using System.Windows.Interactivity;
 using Microsoft.Win32;
-using Zenvitor.LightEditorPro.Common.Language;
 
 namespace Zenvitor.LightEditorPro.Views
 {

@@ -10,8 +10,6 @@ using Zenvitor.LightEditorPro.Controls;
 using Microsoft.WindowsAPICodePack.Dialogs;
 using System.Windows.Interactivity;
 using Microsoft.Win32;
-using Zenvitor.Media.Editing.Core;
-using Zenvitor.LightEditorPro.Common.Language;
 
 namespace Zenvitor.LightEditorPro.Views
 {

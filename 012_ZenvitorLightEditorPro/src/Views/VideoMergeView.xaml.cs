@@ -314,7 +314,7 @@ namespace Zenvitor.LightEditorPro.Views
 
         private async void btnExport_Click(object sender, RoutedEventArgs e)
         {
-            WpsBehaviorHelper.VideotoolsPageButton("click", module: "main", option: "export");
+            WpsBehaviorHelper.VideotoolsPageButton("click", page: "main", button: "export");
 
             // Playback is paused before export or the export file choice starts.
             if (vm.PlayerVM?.PlayerServer?.Playing == true)

@@ -3,7 +3,6 @@ using Zenvitor.LightEditorPro.Controls;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Models;
 using Zenvitor.LightEditorPro.ViewModels;
-using Zenvitor.LightEditorPro.ViewModels.Item;
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.Model;
 using GalaSoft.MvvmLight;
@@ -217,7 +216,7 @@ namespace Zenvitor.LightEditorPro.Views
         private async void btnExport_Click(object sender, RoutedEventArgs e)
         {
             
-            WpsBehaviorHelper.VideotoolsPageButton("click", module: "main", option: "export");
+            WpsBehaviorHelper.VideotoolsPageButton("click", page: "main", button: "export");
             if (vm.PlayerVM?.PlayerServer?.Playing == true)
             {
                 vm.PlayerVM?.Pause();
@@ -265,7 +264,7 @@ namespace Zenvitor.LightEditorPro.Views
 
         private void btnTutorial_Click(object sender, RoutedEventArgs e)
         {
-            Utils.OpenFile(Urls.TutorialUrl);
+            CommUtilities.Native.Utils.OpenFile(Urls.TutorialUrl);
         }
 
         private void tbStartTime_CreaseButtonClick(object sender, RoutedEventArgs e)

@@ -1,10 +1,8 @@
 using Zenvitor.LightEditorPro.Controls;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.PlayerModel;
 using Zenvitor.LightEditorPro.ViewModels;
 using Zenvitor.Media.Editing.Model;
-using Zenvitor.Media.Editing.ViewModel;
 using GalaSoft.MvvmLight;
 using RecCloud.WebServer.Model;
 using RecCloud.WebServer.Model.AITextToVoice;
@@ -20,7 +18,6 @@ using System.Windows.Controls.Primitives;
 using System.Windows.Input;
 using Xceed.Wpf.Toolkit;
 using static Zenvitor.LightEditorPro.Models.OperateHelper;
-using Zenvitor.Media.Editing.View.Player;
 
 namespace Zenvitor.LightEditorPro.Views
 {
@@ -236,20 +233,19 @@ namespace Zenvitor.LightEditorPro.Views
                         && temSubtitleInfo.OtherSubtitleInfo != temp
                         && temSubtitleInfo != temp.OtherSubtitleInfo))
                     {
-                        vm?.SetEditState();
-                        vm?.SetPreviewEditState();
+                        vm?.SetEditState(null);
+                        vm?.SetPreviewEditState(null);
 
                         if (hasSourceChanged)
                         {
                             hasSourceChanged = false;
-                            vm?.UpdateSubtitleToServer();
+                            vm?.UpdateSubtitleToServer(0);
                         }
 
                         if (hasTargetChanged)
                         {
                             hasTargetChanged = false;
-                            // The argument 1 marks the translated side. The call without an
-                            // argument covers the source side.
+                            // The argument 1 marks the translated side, 0 the source side.
                             vm?.UpdateSubtitleToServer(1);
                         }
                     }

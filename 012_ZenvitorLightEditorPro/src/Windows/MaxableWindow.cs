@@ -1,8 +1,6 @@
 using Zenvitor.LightEditorPro.Controls;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.ViewModels;
-using Zenvitor.UI.Extensions;
-using MvvmDialogs.FrameworkDialogs;
 using RecCloud.CustomControl;
 using System;
 using System.Windows;

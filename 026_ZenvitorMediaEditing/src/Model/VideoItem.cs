@@ -28,6 +28,13 @@ namespace Zenvitor.Media.Editing.Model
 
         public bool IsRightMark { get => this.isRightMark; set => this.Set("IsRightMark", ref this.isRightMark, value); }
 
+        private Rect cropRect = Rect.Empty;
+
+        /// <summary>
+        /// The part of the frame kept, set by the crop and watermark-removal tools.
+        /// </summary>
+        public Rect CropRect { get => this.cropRect; set => this.Set("CropRect", ref this.cropRect, value); }
+
         /// <summary>
         /// Frames captured along the source, keyed by the times asked for.
         /// </summary>

@@ -24,7 +24,7 @@ using SharpVectors.Renderers.Wpf;
 
 namespace Zenvitor.LightEditorPro.Converters.Types
 {
-    class SvgImageSourceConverter : ImageSourceConverter
+    class SvgImageSourceConverter : System.Windows.Media.ImageSourceConverter
     {
         private const long MaxSvgFileSize = 20 * 1024 * 1024;
         private static readonly ConcurrentDictionary<object, ImageSource> SvgCache = new ConcurrentDictionary<object, ImageSource>();

@@ -560,7 +560,7 @@ namespace Zenvitor.LightEditorPro.Models.ChatVideoModel
             // Once the user ticks "not any more", the non-VIP confirmation is skipped and the send
             // is treated as confirmed.
             if (!AppSettings.NotVipChatTip) return true;
-            var result = MessageDialogHelper.ShowCancelWithCheck(LangEx.Get("Tips"), LangEx.Get("AIChatNotVIPTip"), LangEx.Get("NotAnyMore"), width: 550, isRtl: false, hint2: string.Format(LangEx.Get("Remaining2Points"), reccloudPoints));
+            var result = MessageDialogHelper.ShowCancelWithCheck(LangEx.Get("Tips"), LangEx.Get("AIChatNotVIPTip"), LangEx.Get("NotAnyMore"), null, null, pDialogWidth: 550, pMessage2: string.Format(LangEx.Get("Remaining2Points"), reccloudPoints));
             // Item2 is the checkbox state and Item1 is the confirm button.
             AppSettings.NotVipChatTip = !result.Item2;
             return result.Item1;

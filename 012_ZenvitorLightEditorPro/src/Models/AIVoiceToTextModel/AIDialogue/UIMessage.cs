@@ -1,5 +1,4 @@
 using GalaSoft.MvvmLight;
-using RecCloud.WebServer.Model.Api.V5.ChatGPTTask;
 
 namespace Zenvitor.LightEditorPro.Models.AIVoiceToTextModel.AIDialogue
 {

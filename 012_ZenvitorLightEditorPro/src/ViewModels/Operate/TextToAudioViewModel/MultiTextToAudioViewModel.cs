@@ -5,11 +5,7 @@ using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
 using Zenvitor.LightEditorPro.Models.AITextToVoiceModel;
-using Zenvitor.LightEditorPro.Models.Guide;
-using Zenvitor.LightEditorPro.Models.SSO;
 using Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel;
-using Zenvitor.LightEditorPro.Common;
-using Zenvitor.LightEditorPro.Common.Operate;
 using GalaSoft.MvvmLight.Command;
 using log4net;
 using Microsoft.Win32;
@@ -17,14 +13,10 @@ using Newtonsoft.Json;
 using RecCloud.CustomControl.Controls;
 using RecCloud.CustomControl.Dialogs;
 using RecCloud.CustomControl.GuideDialog;
-using RecCloud.CustomControl.MessageDialogs;
-using RecCloud.WebServer.Enums;
 using RecCloud.WebServer.Exceptions;
 using RecCloud.WebServer.Helper;
 using RecCloud.WebServer.Model;
 using RecCloud.WebServer.Model.AITextToVoice;
-using RecCloud.WebServer.Process;
-using RecCloud.WebServer.Process.AITextToVoice;
 using System;
 using System.IO;
 using System.Collections.Generic;
@@ -40,7 +32,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Documents;
 using System.Windows.Input;
-using static Zenvitor.LightEditorPro.Localization.LanguageSelector;
 
 namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
 {

@@ -1,7 +1,6 @@
 using Zenvitor.CommUtilities.Native.Passport;
 using Zenvitor.LightEditorPro.Controls;
 using Zenvitor.LightEditorPro.Models;
-using Zenvitor.LightEditorPro.Services.Editor;
 using RecCloud.WebServer.Model.AITextToVoice;
 using System;
 using System.Collections.Generic;

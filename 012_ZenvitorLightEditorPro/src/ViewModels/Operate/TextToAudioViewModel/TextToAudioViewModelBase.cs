@@ -21,8 +21,6 @@ using Zenvitor.CommUtilities.Native.Passport;
 using Zenvitor.WPS;
 using RecCloud.WebServer;
 using RecCloud.WebServer.Helper;
-using Zenvitor.LightEditorPro.Operation;
-using RecCloud.CustomControl.ImageEditor;
 using System.Windows.Threading;
 using RecCloud.WebServer.Exceptions;
 using System.Threading;
@@ -33,7 +31,6 @@ using Microsoft.WindowsAPICodePack.Dialogs;
 using Zenvitor.Media.Editing.Model;
 using Zenvitor.Media.Editing.SubtitleEdit;
 using Zenvitor.CommUtilities.Services.RecCloud;
-using Zenvitor.Infrastructure.IoC;
 
 namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
 {
