@@ -246,7 +246,7 @@ namespace Zenvitor.Media.Editing
                     // An explicit bitrate overrides the format's VideoBitRate, and unlike that one
                     // it is passed through without the *1000 scaling. Audio outputs keep their
                     // zeroed video bitrate.
-                    arg.out_vbitrate = OutVbitrate;
+                    arg.out_vbitrate = (int)OutVbitrate;
                 }
             }
 

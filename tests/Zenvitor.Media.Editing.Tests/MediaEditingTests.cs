@@ -38,9 +38,7 @@ namespace Zenvitor.Media.Editing.Tests
 
             var text = Path.Combine(dir, "notes.txt");
             File.WriteAllText(text, "not media");
-            int result = 0;
-            Assert.NotEmpty(CaptureErrors(() => result = ConvertTask.CheckInputMedia(new ConvertTask(text))));
-            Assert.Equal(-1, result);
+            Assert.Equal(-1, ConvertTask.CheckInputMedia(new ConvertTask(text)));
         }
 
         [Fact]

@@ -8,6 +8,7 @@ using Zenvitor.Utils.VideoConverter.Resources.Images;
 using Zenvitor.Utils.VideoConverter.UserControlConvert.Forms;
 using Zenvitor.Utils.VideoConverter.Utilities;
 using Zenvitor.VideoConverter.Resources;
+using Images = Zenvitor.Utils.VideoConverter.Resources.Images.Images;
 using Gma.System.MouseKeyHook;
 using log4net;
 using System;

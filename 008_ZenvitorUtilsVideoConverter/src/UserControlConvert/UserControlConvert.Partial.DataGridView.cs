@@ -38,6 +38,8 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert
                 if (item == null) return;
 
                 var rowStyle = e.InheritedRowStyle;
+                // Mono leaves the inherited font unset; the grid's font is what it inherits.
+                rowStyle.Font = rowStyle.Font ?? view.Font;
                 RectangleF rect = e.RowBounds;
                 // Without DPI scaling, the rectangle is shrunk by one pixel so borders drawn on
                 // the right and bottom edges stay inside the row bounds.

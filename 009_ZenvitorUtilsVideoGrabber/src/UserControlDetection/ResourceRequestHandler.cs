@@ -1,6 +1,5 @@
 using Zenvitor.Utils.VideoGrabber.Global;
 using Zenvitor.Utils.VideoGrabber.Infrastructure.Extension;
-using Zenvitor.Utils.VideoGrabber.Infrastructure.Helper;
 using Zenvitor.Utils.VideoGrabber.Utilities;
 using CefSharp;
 using System;

@@ -1,6 +1,5 @@
 using System.Drawing;
 using System.Windows.Forms;
-using Zenvitor.Utils.VideoGrabber.Controls.Common;
 
 namespace Zenvitor.Utils.VideoGrabber.UserControlDetection
 {

@@ -16,10 +16,9 @@ using CefSharp.Internals;
 using CefSharp.WinForms;
 using Newtonsoft.Json.Linq;
 using Zenvitor.CommUtilities.Native;
-using Zenvitor.Utils.VideoGrabber.Controls.Common;
 using Zenvitor.Utils.VideoGrabber.Infrastructure.Extension;
-using Zenvitor.Utils.VideoGrabber.Infrastructure.Helper;
 using Zenvitor.Utils.VideoGrabber.Utilities;
+using MenuHandler = Zenvitor.Utils.VideoGrabber.UserControlLibrary.MenuHandler;
 // ReSharper disable EmptyGeneralCatchClause
 
 namespace Zenvitor.Utils.VideoGrabber.UserControlDetection

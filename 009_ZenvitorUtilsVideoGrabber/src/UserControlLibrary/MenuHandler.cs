@@ -19,11 +19,12 @@ namespace Zenvitor.Utils.VideoGrabber.UserControlLibrary
 			model.Remove(CefMenuCommand.Forward);
 			model.Remove(CefMenuCommand.Print);
 			model.Remove(CefMenuCommand.ViewSource);
-			// Strips separators left at the top after the removals above. RemoveAt runs as the
-			// range is walked, so an index can shift or pass the shrunk count.
+			// Strips separators left at the top after the removals above. They are counted first
+			// and then taken off the top one by one, so no removal shifts an index still to check.
 			Enumerable.Range(0, model.Count)
 				.TakeWhile(i => model.GetCommandIdAt(i) == CefMenuCommand.NotFound)
-				.ForEach(i => model.RemoveAt(i));
+				.ToArray()
+				.ForEach(i => model.RemoveAt(0));
 			// Strips trailing separators from the end backwards, so removing one never shifts the
 			// indices still to be checked.
 			Enumerable.Range(0, model.Count)

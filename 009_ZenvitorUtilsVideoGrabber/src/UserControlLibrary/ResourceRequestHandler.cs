@@ -8,7 +8,6 @@ using System.Windows.Forms;
 
 using Zenvitor.Utils.VideoGrabber.Global;
 using Zenvitor.Utils.VideoGrabber.Infrastructure.Extension;
-using Zenvitor.Utils.VideoGrabber.Infrastructure.Helper;
 using Zenvitor.Utils.VideoGrabber.Utilities;
 
 namespace Zenvitor.Utils.VideoGrabber.UserControlLibrary

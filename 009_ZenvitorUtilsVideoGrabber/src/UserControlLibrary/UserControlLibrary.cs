@@ -3,7 +3,6 @@ using CefSharp.WinForms;
 
 using Zenvitor.CommUtilities.Native;
 using Zenvitor.Utils.VideoGrabber.Infrastructure.Extension;
-using Zenvitor.Utils.VideoGrabber.Infrastructure.Helper;
 using Zenvitor.Utils.VideoGrabber.Utilities;
 
 using System;

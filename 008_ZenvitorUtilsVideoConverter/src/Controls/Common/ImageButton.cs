@@ -84,11 +84,11 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
         /// Pressed, down and hover state live in non-public ButtonBase members and are read by name
         /// through reflection. A non-bool value reads as false.
         /// </summary>
-        protected bool IsPressed => (InfoMouseIsPressed.GetValue(this) as bool?).GetValueOrDefault();
+        protected bool IsPressed => (InfoMouseIsPressed?.GetValue(this) as bool?).GetValueOrDefault();
 
-        public bool IsDown => (InfoMouseIsDown.GetValue(this) as bool?).GetValueOrDefault();
+        public bool IsDown => (InfoMouseIsDown?.GetValue(this) as bool?).GetValueOrDefault();
 
-        public bool IsHover => (InfoMouseIsOver.GetValue(this) as bool?).GetValueOrDefault();
+        public bool IsHover => (InfoMouseIsOver?.GetValue(this) as bool?).GetValueOrDefault();
 
         public bool IsNormal => !IsDown && !IsHover;
 
@@ -650,11 +650,11 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
                 var prefSz = PreferredSize;
                 // Tells ButtonBase to show the full text as a tooltip only when the client area is
                 // smaller than the preferred size, that is, when ellipsis may cut the text.
-                InfoShowToolTip.SetValue(this, clientRectangle.Width < prefSz.Width || clientRectangle.Height < prefSz.Height);
+                InfoShowToolTip?.SetValue(this, clientRectangle.Width < prefSz.Width || clientRectangle.Height < prefSz.Height);
             }
             else
             {
-                InfoShowToolTip.SetValue(this, false);
+                InfoShowToolTip?.SetValue(this, false);
             }
 
             if (GetStyle(ControlStyles.UserPaint))

@@ -7,7 +7,6 @@ using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 using Zenvitor.Utils.VideoConverter.Controls.Utils;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;
-using Zenvitor.Utils.VideoConverter.Infrastructure.Proxy.Resources;
 
 namespace Zenvitor.Utils.VideoConverter.Controls.Common
 {

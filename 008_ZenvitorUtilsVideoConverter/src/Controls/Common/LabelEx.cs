@@ -5,7 +5,6 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
     using Zenvitor.Utils.VideoConverter.Global;
     using System.Drawing;
     using CustomTypes;
-    using ComponentModel;
     using System.Reflection;
     using System.ComponentModel;
     using System.ComponentModel.Design;
@@ -200,11 +199,11 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
                 Size preferredSize = this.GetPreferredSize(new Size(rectClient.Width, rectClient.Height));
                 // The tooltip flag is set only when AutoEllipsis is on and the text needs more
                 // room than the client area, so the full text shows only when it is cut off.
-                InfoShowToolTip.SetValue(this, (rectClient.Width < preferredSize.Width) || (rectClient.Height < preferredSize.Height));
+                InfoShowToolTip?.SetValue(this, (rectClient.Width < preferredSize.Width) || (rectClient.Height < preferredSize.Height));
             }
             else
             {
-                InfoShowToolTip.SetValue(this, false);
+                InfoShowToolTip?.SetValue(this, false);
             }
             var rect = rectClient;
             Graphics g = e.Graphics;

@@ -7,8 +7,6 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
 
     using Zenvitor.Media.FFMpeg;
     using Zenvitor.Utils.VideoConverter.Controls.Utils;
-    using Zenvitor.Utils.VideoConverter.Controls.ComponentModel;
-    using Zenvitor.Utils.VideoConverter.Properties;
     using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;
 
     using Padding = System.Windows.Forms.Padding;

@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using Zenvitor.CustomTypes;
 using Zenvitor.Utils.VideoConverter.Controls.Forms.Base;
 using Zenvitor.VideoConverter.Resources;
+using Images = Zenvitor.Utils.VideoConverter.Resources.Images.Images;
 using Zenvitor.Utils.VideoConverter.Controls.Common;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Api;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;

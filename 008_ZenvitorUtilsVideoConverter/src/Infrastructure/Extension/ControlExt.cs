@@ -28,9 +28,10 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
             where TTarget : Control
         {
             // Both property names are read from the lambda expressions, e.g. c => c.Text, instead
-            // of being passed as strings.
+            // of being passed as strings. Formatting is on so that a value pushed before the
+            // caller attaches its Format handler (Mono pushes at once) cannot throw.
             return control.DataBindings.Add(controlProperty.ExtractPropertyName(), @object,
-                                     objectProperty.ExtractPropertyName());
+                                     objectProperty.ExtractPropertyName(), true);
         }
 
         public static Binding AddDataBinding<TTarget, TTargetProperty, TSource, TSourceProperty>(this TTarget control,
@@ -40,15 +41,15 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
                                                                                                  Expression<Func<TSource,
                                                                                                      TSourceProperty>>
                                                                                                      objectProperty,
-                                                                                                 bool formattingEnabled,
+                                                                                                 bool formattingEnabled = false,
                                                                                                  DataSourceUpdateMode
-                                                                                                     updateMode)
+                                                                                                     dataSourceUpdateMode = DataSourceUpdateMode.OnValidation)
             where TTarget : Control
         {
             // Same as above, with formatting and update mode forwarded to
             // ControlBindingsCollection.Add.
             return control.DataBindings.Add(controlProperty.ExtractPropertyName(), @object,
-                                     objectProperty.ExtractPropertyName(), formattingEnabled, updateMode);
+                                     objectProperty.ExtractPropertyName(), formattingEnabled, dataSourceUpdateMode);
         }
 
         public static Binding AddDataBinding<TTarget, TTargetProperty, TSource, TSourceProperty>(this TTarget control,
@@ -329,8 +330,11 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
                 if(control != null)
                 {
                     var oldFont = control.Font;
-                    control.Font = new Font(oldFont.FontFamily, control.AdjustFontSize(initEmSize, reservedWidth), oldFont.Style,
+                    var newFont = new Font(oldFont.FontFamily, control.AdjustFontSize(initEmSize, reservedWidth), oldFont.Style,
                                             oldFont.Unit, oldFont.GdiCharSet, oldFont.GdiVerticalFont);
+                    // An equal font changes nothing; Mono raises FontChanged for it all the same,
+                    // which would bring this back through SizeChanged.
+                    if (!newFont.Equals(oldFont)) control.Font = newFont;
                 }
             }
             catch(Exception)

@@ -148,7 +148,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
 
         public static void RefreshDpi()
         {
-            RefreshDpi(IntPtr.Zero, out var dpi, out var scale);
+            RefreshDpi(IntPtr.Zero, out PointF dpi, out PointF scale);
 
             DpiX = dpi.X;
             DpiY = dpi.Y;
@@ -158,7 +158,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
 
         public static void RefreshDpi(Control control, out float scaleX, out float scaleY)
         {
-            RefreshDpi(control, out var dpi, out var scale);
+            RefreshDpi(control, out PointF dpi, out PointF scale);
 
             scaleX = scale.X;
             scaleY = scale.Y;
@@ -166,7 +166,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
 
         public static void RefreshDpi(this IntPtr handle, out float scaleX, out float scaleY)
         {
-            RefreshDpi(handle, out var dpi, out var scale);
+            RefreshDpi(handle, out PointF dpi, out PointF scale);
 
             scaleX = scale.X;
             scaleY = scale.Y;
@@ -184,7 +184,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
             // it decides which monitor the window is on. A null result falls back to 96 DPI and a
             // scale of 1.
             dynamic result = control.InvokeIfRequired(new Func<Control, object>(c => {
-                RefreshDpi((c.FindForm() ?? c).Handle, out var d, out var s);
+                RefreshDpi((c.FindForm() ?? c).Handle, out PointF d, out PointF s);
 
                 return new {Dpi = d, Scale = s};
             }), new object[] {control});
@@ -286,26 +286,26 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
 
         public enum ScaleXY { X, Y }
 
-        public static int GetScaledValue(int val, ScaleXY scaleXY = ScaleXY.X)
+        public static int GetScaledValue(this int val, ScaleXY scaleXY = ScaleXY.X)
         {
             // Convert.ToInt32 rounds to even at midpoints. For example, 5 * 1.5 = 7.5 becomes 8,
             // and 3 * 1.5 = 4.5 becomes 4.
             return Convert.ToInt32(GetScaledValue((float) val, scaleXY));
         }
 
-        public static float GetScaledValue(float val, ScaleXY scaleXY = ScaleXY.X)
+        public static float GetScaledValue(this float val, ScaleXY scaleXY = ScaleXY.X)
         {
             if (!Scaled) return val;
 
             return val * (scaleXY == ScaleXY.X ? ScaleX : ScaleY);
         }
 
-        public static Point GetScaledPoint(Point pt)
+        public static Point GetScaledPoint(this Point pt)
         {
             return GetScaledPoint(pt.X, pt.Y);
         }
 
-        public static Point GetScaledPoint(int x, int y)
+        public static Point GetScaledPoint(this int x, int y)
         {
             if (!Scaled) return new Point(x, y);
 
@@ -324,12 +324,12 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
             return new PointF(x * ScaleX, y * ScaleY);
         }
 
-        public static Size GetScaledSize(Size size)
+        public static Size GetScaledSize(this Size size)
         {
             return GetScaledSize(size.Width, size.Height);
         }
 
-        public static Size GetScaledSize(int width, int height)
+        public static Size GetScaledSize(this int width, int height)
         {
             if (!Scaled) return new Size(width, height);
 
@@ -341,14 +341,14 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
             return GetScaledSize(size.Width, size.Height);
         }
 
-        public static SizeF GetScaledSize(float width, float height)
+        public static SizeF GetScaledSize(this float width, float height)
         {
             if (!Scaled) return new SizeF(width, height);
 
             return new SizeF(width * ScaleX, height * ScaleY);
         }
 
-        public static Padding GetScaledPadding(Padding padding)
+        public static Padding GetScaledPadding(this Padding padding)
         {
             if (!Scaled) return padding;
 
@@ -364,7 +364,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
                 Convert.ToInt32(bottom));
         }
 
-        public static Padding GetScaledPadding(int left, int top, int right, int bottom)
+        public static Padding GetScaledPadding(this int left, int top, int right, int bottom)
         {
             return GetScaledPadding(new Padding(left, top, right, bottom));
         }
@@ -400,6 +400,30 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
             // process. The method lock makes callers wait for one another, but GetOrAdd alone
             // could still run the factory twice.
             return AlphaImageCache.GetOrAdd(new Tuple<Image, byte>(image, alpha), tuple => tuple.Item1.AlphaImage(tuple.Item2));
+        }
+
+        /// <summary>
+        /// Returns pixels per unit on each axis from the current DPI, for example Millimeter at 96
+        /// DPI gives 96 / 25.4, about 3.78 pixels per millimetre. Pixel, World and any other unit
+        /// fall through to 1 by 1.
+        /// </summary>
+        public static PointF UnitToPixelFactors(this GraphicsUnit graphicsUnit)
+        {
+            switch (graphicsUnit)
+            {
+                case GraphicsUnit.Display:
+                    return new PointF(DpiEx.DpiX / 75F, DpiEx.DpiY / 75F);
+                case GraphicsUnit.Document:
+                    return new PointF(DpiEx.DpiX / 300F, DpiEx.DpiY / 300F);
+                case GraphicsUnit.Inch:
+                    return new PointF(DpiEx.DpiX / 01, DpiEx.DpiY / 01F);
+                case GraphicsUnit.Millimeter:
+                    return new PointF(DpiEx.DpiX / 25.4F, DpiEx.DpiY / 25.4F);
+                case GraphicsUnit.Point:
+                    return new PointF(DpiEx.DpiX / 72F, DpiEx.DpiY / 72F);
+                default:
+                    return new PointF(1F, 1F);
+            }
         }
     }
 }

@@ -8,7 +8,6 @@ using System.IO;
 using System.Linq;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
-using Zenvitor.CommUtilities.Extension;
 using Zenvitor.CustomTypes;
 
 #endregion

@@ -142,7 +142,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
         /// The value indicates the specified key mapping, otherwise <c>null</c>.
         /// </returns>
         [MethodImpl(MethodImplOptions.Synchronized)]
-        public static TValue AcquireMapping<TKey, TValue>(this TKey key, out bool isNew, IEqualityComparer<TKey> keyParameters = null, object[] valueParameters = null)
+        public static TValue AcquireMapping<TKey, TValue>(this TKey key, out bool isNew, IEqualityComparer<TKey> keyParameters = null, params object[] valueParameters)
             where TValue : class
         {
             isNew = false;
@@ -204,7 +204,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
         /// The value indicates the specified key mapping, otherwise <c>null</c>.
         /// </returns>
         [MethodImpl(MethodImplOptions.Synchronized)]
-        public static TValue ReleaseMapping<TKey, TValue>(this TKey key, IEqualityComparer<TKey> keyParameters = null, object[] valueParameters = null)
+        public static TValue ReleaseMapping<TKey, TValue>(this TKey key, IEqualityComparer<TKey> keyParameters = null, params object[] valueParameters)
             where TValue : class
         {
             TValue value = default(TValue);

@@ -10,8 +10,9 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
     {
         /// <summary>
         /// These wrappers add optional and params forms to the reflection calls and throw whatever
-        /// those calls throw. Inside each wrapper, the framework's instance method is chosen over
-        /// this extension method, so the wrapper does not call itself.
+        /// those calls throw; a member this runtime lacks (null info) reads as null and invokes
+        /// nothing. Inside each wrapper, the framework's instance method is chosen over this
+        /// extension method, so the wrapper does not call itself.
         /// </summary>
         public static object Invoke(this ConstructorInfo info, params object[] parameters)
         {
@@ -20,12 +21,12 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
 
         public static object Invoke(this MethodInfo info, object instance = null, params object[] parameters)
         {
-            return info.Invoke(instance, parameters);
+            return info?.Invoke(instance, parameters);
         }
 
         public static object GetValue(this FieldInfo info, object instance = null)
         {
-            return info.GetValue(instance);
+            return info?.GetValue(instance);
         }
 
         public static void SetValue(this FieldInfo info, object instance, object value)

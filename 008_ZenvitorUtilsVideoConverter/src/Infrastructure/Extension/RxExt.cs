@@ -49,14 +49,14 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension {
             })));
         }
 
-        public static IObservable<string> GetFolderPath(string initialDirectory = null, string description = null) {
+        public static IObservable<string> GetFolderPath(this string initialDirectory, string description = null) {
             return Observable.Defer(() => Observable.FromAsync(() => Task.Factory.StartNew(() => {
                 var dialog = new FolderBrowserDialog {SelectedPath = initialDirectory, Description = description};
                 return dialog.ShowDialog() != DialogResult.OK ? string.Empty : dialog.SelectedPath;
             }, CancellationToken.None, TaskCreationOptions.None, TaskScheduler.FromCurrentSynchronizationContext()))).SubscribeOn(Application.OpenForms.OfType<Control>().First());
         }
 
-        public static IObservable<string[]> GetOpenFilePaths(string filter = null, bool multiSelect = true) {
+        public static IObservable<string[]> GetOpenFilePaths(this string filter, bool multiSelect = true) {
             return Observable.Defer(() => Observable.FromAsync(() => Task.Factory.StartNew(() => {
                 var dialog = new OpenFileDialog
                 {

@@ -1,6 +1,5 @@
 using Zenvitor.CustomTypes;
 using Zenvitor.Utils.VideoConverter.Controls.Forms.Base;
-using Zenvitor.Utils.VideoConverter.Controls.Layouts;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
 namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms
 {

@@ -16,7 +16,6 @@ using Zenvitor.Utils.VideoConverter.Infrastructure.Containers;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
 using Zenvitor.Utils.VideoConverter.Model;
-using Zenvitor.Utils.VideoConverter.Properties;
 using Zenvitor.Utils.VideoConverter.Utilities;
 
 namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms

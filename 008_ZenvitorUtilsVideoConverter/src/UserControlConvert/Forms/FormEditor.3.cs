@@ -188,7 +188,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms
         {
             var trackBar = trackPlayerProgress;
 
-            var curBegin = trackBar.Value;
+            long curBegin = trackBar.Value;
             var maxValue = trackBar.MaxValue;
             var barLengthTimeSpan = trackBar.MaxValue - trackBar.MinValue;
 

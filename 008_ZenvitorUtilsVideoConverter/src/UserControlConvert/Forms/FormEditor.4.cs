@@ -7,13 +7,12 @@ using System.Linq;
 using System.Reactive.Linq;
 using System.Windows.Forms;
 using Zenvitor.Media.FFMpeg;
+using SubtitleInfo = Zenvitor.Media.FFMpeg.SubtitleInfo;
 using Zenvitor.Utils.VideoConverter.Controls.Custom;
 using Zenvitor.Utils.VideoConverter.Controls.Forms.Base;
 using Zenvitor.Utils.VideoConverter.Global;
-using Zenvitor.Utils.VideoConverter.Global.ComponentModel;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
-using Zenvitor.Utils.VideoConverter.Infrastructure.Media;
 using Zenvitor.Utils.VideoConverter.Model;
 using Zenvitor.Utils.VideoConverter.UserControlConvert.Forms.NoActive;
 using Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls.OldStyle;
@@ -608,7 +607,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms
                                                                 pFontname = currentFont?.FontFamily.GetName(1033),
                                                                 pFontSize = currentFont == null || currentFont.Size <= 1
                                                                                 ? null
-                                                                                : (currentFont.Size * MathExt.UnitToPixelFactors(currentFont.Unit).X).ToString(
+                                                                                : (currentFont.Size * DpiEx.UnitToPixelFactors(currentFont.Unit).X).ToString(
                                                                                     "F8", CultureInfo.InvariantCulture),
                                                                 pBold = currentFont == null ? null : currentFont.Bold ? "-1" : "0",
                                                                 pItalic = currentFont == null ? null : currentFont.Italic ? "-1" : "0",

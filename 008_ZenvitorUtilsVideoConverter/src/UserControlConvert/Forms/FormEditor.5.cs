@@ -1,7 +1,4 @@
 using Zenvitor.CustomTypes;
-using Zenvitor.CustomTypes.CollectionEx;
-using Zenvitor.CustomTypes.Utils;
-using Zenvitor.CustomTypes.Win32API;
 using Zenvitor.Media.FFMpeg;
 using Zenvitor.VideoConverter.Resources;
 using System;
@@ -21,7 +18,6 @@ using Zenvitor.Utils.VideoConverter.Global;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
 using Zenvitor.Utils.VideoConverter.Model;
-using Zenvitor.Utils.VideoConverter.UserControlConvert.Entity;
 
 namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms {
   internal partial class FormEditor : FormBase {
@@ -329,12 +325,5 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms {
       }
     }
 
-    protected override void Dispose(bool disposing) {
-      if (disposing && this.components != null) {
-        this.components.Dispose();
-      }
-
-      base.Dispose(disposing);
-    }
   }
 }

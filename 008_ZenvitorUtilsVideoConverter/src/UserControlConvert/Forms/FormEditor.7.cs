@@ -8,18 +8,12 @@ using System.Reactive.Disposables;
 using System.Reactive.Linq;
 using System.Timers;
 using System.Windows.Forms;
-using Zenvitor.CommUtilities.Native;
 using Zenvitor.CustomTypes;
 using Zenvitor.Media.FFMpeg;
 using Zenvitor.Utils.VideoConverter.Controls;
-using Zenvitor.Utils.VideoConverter.Controls.Controls.Editors;
 using Zenvitor.Utils.VideoConverter.Controls.Forms.Base;
-using Zenvitor.Utils.VideoConverter.Controls.UserControls;
-using Zenvitor.Utils.VideoConverter.Infrastructure.Enums;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
 using Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar;
-using Zenvitor.Utils.VideoConverter.Infrastructure.Util;
-using Zenvitor.Utils.VideoConverter.UserControlConvert.Forms.VideoConvert;
 using Zenvitor.VideoConverter.Resources;
 
 namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms

@@ -4,19 +4,14 @@ using System.ComponentModel;
 using System.Windows.Forms;
 
 using Zenvitor.CustomTypes;
-using Zenvitor.Media.FFMpeg.Common;
-using Zenvitor.Utils.VideoConverter.Common;
-using Zenvitor.Utils.VideoConverter.Common.Custom;
 using Zenvitor.VideoConverter.Resources;
 using Zenvitor.Utils.VideoConverter.Component;
 using Zenvitor.Utils.VideoConverter.Controls.Common;
 using Zenvitor.Utils.VideoConverter.Controls.Custom;
 using Zenvitor.Utils.VideoConverter.Controls.Forms.Base;
-using Zenvitor.Utils.VideoConverter.Models;
 using Zenvitor.Utils.VideoConverter.Infrastructure;
 using Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.gTrackBar;
 using Zenvitor.Utils.VideoConverter.Resources;
-using Zenvitor.Utils.VideoConverter.Structure;
 using Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls.OldStyle;
 
 using TrackBar = Zenvitor.Utils.VideoConverter.Controls.Custom.TrackBar;

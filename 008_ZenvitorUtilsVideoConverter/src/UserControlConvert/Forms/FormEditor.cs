@@ -1,18 +1,10 @@
-using Zenvitor.CommUtilities.Infrastructure.Extensions;
 using Zenvitor.Media.FFMpeg;
 using Zenvitor.Utils.VideoConverter.Component;
-using Zenvitor.Utils.VideoConverter.Component.ApiService;
-using Zenvitor.Utils.VideoConverter.Component.Event;
-using Zenvitor.Utils.VideoConverter.Component.Event.Delegate;
-using Zenvitor.Utils.VideoConverter.Config;
 using Zenvitor.Utils.VideoConverter.Controls.Common;
 using Zenvitor.Utils.VideoConverter.Controls.Custom;
 using Zenvitor.Utils.VideoConverter.Controls.Forms.Base;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;
-using Zenvitor.Utils.VideoConverter.Infrastructure.Localization;
-using Zenvitor.Utils.VideoConverter.Infrastructure.Tools;
 using Zenvitor.Utils.VideoConverter.Model;
-using Zenvitor.Utils.VideoConverter.Strings;
 using Zenvitor.VideoConverter.Resources;
 using log4net;
 using Microsoft.Win32;
@@ -62,7 +54,6 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms
 
         #region Controls
 
-        private IContainer components;
         private TableLayoutPanelEx pnlBackground;
         private TableLayoutPanelEx pnlTitleBar;
         private LabelEx lblCaption;

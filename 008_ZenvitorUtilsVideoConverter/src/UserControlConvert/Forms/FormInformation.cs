@@ -11,6 +11,7 @@ using System.Windows.Forms;
 using Zenvitor.Media.FFMpeg;
 using Zenvitor.Utils.VideoConverter.Controls.Common;
 using Zenvitor.VideoConverter.Resources;
+using Images = Zenvitor.Utils.VideoConverter.Resources.Images.Images;
 
 namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms
 {

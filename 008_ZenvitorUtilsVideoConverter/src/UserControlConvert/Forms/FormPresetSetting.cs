@@ -6,6 +6,7 @@ using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
 using Zenvitor.Utils.VideoConverter.Infrastructure.ThirdParty.IconPack;
 using Zenvitor.Utils.VideoConverter.Resources.Images;
 using Zenvitor.VideoConverter.Resources;
+using Images = Zenvitor.Utils.VideoConverter.Resources.Images.Images;
 using System;
 using System.Collections.Generic;
 using System.Drawing;

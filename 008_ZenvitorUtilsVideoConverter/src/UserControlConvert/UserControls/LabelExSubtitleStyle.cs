@@ -68,7 +68,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls
                 textRect.Inflate(DpiEx.GetScaledValue(-8, DpiEx.ScaleXY.X), DpiEx.GetScaledValue(-4, DpiEx.ScaleXY.Y));
                 // GraphicsPath.AddString takes the em size in world units rather than the font's
                 // unit, so the size is converted to pixels first.
-                float emSize = Font.Size * MathExt.UnitToPixelFactors(Font.Unit).X;
+                float emSize = Font.Size * DpiEx.UnitToPixelFactors(Font.Unit).X;
                 textPath.AddString(Text, Font.FontFamily, (int)Font.Style, emSize, textRect, StringFormat);
 
                 // An empty colour means the style has no such layer, so it is skipped.

@@ -359,7 +359,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.Base
         /// handlers; other controls are only searched for children. Calling this twice on the same
         /// tree attaches each handler twice.
         /// </summary>
-        protected virtual void SetMouseHandler(Control control, Control[] excludedControls = null, Type[] excludedTypes = null)
+        protected virtual void SetMouseHandler(Control control, Control[] excludedControls = null, params Type[] excludedTypes)
         {
             if (control == null)
             {
@@ -567,8 +567,16 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.Base
                         var region = new Region(path);
                         using (var pen = new Pen(Color.White, 1f.GetScaledValue(DpiEx.ScaleXY.X)))
                         {
-                            path.Widen(pen);
-                            region.Union(path);
+                            try
+                            {
+                                path.Widen(pen);
+                                region.Union(path);
+                            }
+                            catch (OutOfMemoryException)
+                            {
+                                // Mono's GDI+ cannot widen a path; the region then lacks the
+                                // outline band.
+                            }
                         }
                         Region = region;
                     }

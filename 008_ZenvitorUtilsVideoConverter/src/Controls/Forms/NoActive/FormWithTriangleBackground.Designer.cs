@@ -5,7 +5,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.NoActive
     using Base;
     using CustomTypes;
 
-    partial class FormWithTriangleBackground : FormBase
+    public partial class FormWithTriangleBackground : FormBase
     {
         protected readonly TriangleBackground BackgroundForm;
 

@@ -10,6 +10,7 @@ using System.Reactive.Linq;
 using System.Reactive.Subjects;
 using System.Threading;
 using System.Windows.Forms;
+using Zenvitor.CustomTypes;
 using Zenvitor.Utils.VideoConverter.Component;
 using Zenvitor.Utils.VideoConverter.Controls.Forms.NoActive;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Api;

@@ -5,7 +5,6 @@ using Zenvitor.Utils.VideoConverter.Controls.Common;
 using Zenvitor.Utils.VideoConverter.Global;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
-using ThemeKey = Zenvitor.Utils.VideoConverter.Global.Theme.ControlKey;
 using Image = System.Drawing.Image;
 using Point = System.Drawing.Point;
 

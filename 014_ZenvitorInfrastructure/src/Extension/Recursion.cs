@@ -1,6 +1,6 @@
 using System;
 
-namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
+namespace Zenvitor.Infrastructure.Extension
 {
     /// <summary>
     /// The extension for recursion.

@@ -1,0 +1,291 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Reactive.Linq;
+using System.Reflection;
+using System.Threading;
+using System.Windows.Forms;
+using Xunit;
+using Zenvitor.Utils.VideoConverter;
+using Zenvitor.Utils.VideoConverter.Controls.Common;
+using Zenvitor.Utils.VideoConverter.Controls.Custom;
+using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
+using Zenvitor.Utils.VideoConverter.Model;
+using Zenvitor.Utils.VideoConverter.UserControlConvert;
+using Zenvitor.Utils.VideoConverter.UserControlConvert.Forms;
+using Zenvitor.VideoConverter.Resources;
+using TrackBar = Zenvitor.Utils.VideoConverter.Controls.Custom.TrackBar;
+
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
+namespace Zenvitor.Utils.VideoConverter.Tests
+{
+    /// <summary>
+    /// Small videos made with ffmpeg, and the host's part: settings, licence state and output
+    /// folder.
+    /// </summary>
+    public class Media : IDisposable
+    {
+        public readonly string Dir = Path.Combine(Path.GetTempPath(), "vc_tests_" + Guid.NewGuid().ToString("N"));
+        public readonly Dictionary<string, object> Settings = new Dictionary<string, object>();
+        public bool Registered = true;
+        public string A, B, Long, Bad;
+
+        public Media()
+        {
+            // The host's first call, as in its Main: it opens this process's X connection before
+            // GDI+ starts. GDI+ opens and closes a connection of its own at start; were that the
+            // X server's only client, the server would reset and could drop the WinForms
+            // connection that follows it ("Could not open display").
+            Application.EnableVisualStyles();
+            Directory.CreateDirectory(Dir);
+            A = Make("a.mp4", "testsrc=size=160x120:rate=10:duration=3", 3);
+            B = Make("b.mp4", "testsrc2=size=160x120:rate=10:duration=2", 2);
+            Long = Make("long.mp4", "testsrc=size=160x120:rate=10:duration=60", 60);
+            Bad = Path.Combine(Dir, "bad.mp4");
+            File.WriteAllText(Bad, "not a video");
+            Initialization.Initialize();
+            Initialization.SetCallbacks(() => Registered, name => null, name => Settings.TryGetValue(name, out var value) ? value : null, (name, value) => Settings[name] = value);
+        }
+
+        public string OutputDir()
+        {
+            var dir = Path.Combine(Dir, Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(dir);
+            Settings["ConvertOutputDir"] = dir;
+            return dir;
+        }
+
+        private string Make(string name, string video, int seconds)
+        {
+            var file = Path.Combine(Dir, name);
+            Run("ffmpeg", $"-v error -f lavfi -i {video} -f lavfi -i sine=duration={seconds} -c:v mpeg4 -c:a aac -shortest -y \"{file}\"");
+            return file;
+        }
+
+        public static string Run(string program, string arguments)
+        {
+            using (var process = Process.Start(new ProcessStartInfo(program, arguments) { UseShellExecute = false, RedirectStandardOutput = true }))
+            {
+                var output = process.StandardOutput.ReadToEnd();
+                process.WaitForExit();
+                return output.Trim();
+            }
+        }
+
+        /// <summary>
+        /// Video codec, size and duration in seconds, read by ffprobe.
+        /// </summary>
+        public static (string codec, string size, double seconds) Probe(string file)
+        {
+            var stream = Run("ffprobe", $"-v error -select_streams v:0 -show_entries stream=codec_name,width,height -of csv=p=0 \"{file}\"").Split(',');
+            var seconds = double.Parse(Run("ffprobe", $"-v error -show_entries format=duration -of csv=p=0 \"{file}\""), CultureInfo.InvariantCulture);
+            return (stream[0], stream.Length > 2 ? stream[1] + "x" + stream[2] : null, seconds);
+        }
+
+        public void Dispose()
+        {
+            try { Directory.Delete(Dir, true); } catch { }
+        }
+    }
+
+    public class ConverterTests : IClassFixture<Media>
+    {
+        private readonly Media _media;
+
+        public ConverterTests(Media media)
+        {
+            _media = media;
+            UseProfile("AVI", new ProfileVideo { Codec = "MPEG-4", Width = "96", Height = "64" }, new ProfileAudio { Codec = "MP3" });
+            Parameters.CurrentIsMerge = false;
+            _media.Registered = true;
+        }
+
+        private static ConversionParameters Parameters => Singleton<ConversionParameters>.Instance;
+
+        private static void UseProfile(string name, ProfileVideo video, ProfileAudio audio)
+        {
+            var profile = Parameters.Profiles.First(item => item.Name == name);
+            Parameters.CurrentProfile = new Profile(profile) { Presets = new[] { new ProfilePreset { Name = "test", Video = video, Audio = audio } } };
+        }
+
+        private static Tuple<Tuple<string, string>[], Tuple<bool?, string>> Convert(params ConversionTask[] tasks)
+        {
+            return Parameters.StartConvertAll(tasks).Timeout(TimeSpan.FromMinutes(2)).Wait();
+        }
+
+        private static T Field<T>(object owner, string name) => (T)owner.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(owner);
+
+        private static void Pump(Func<bool> done, int seconds = 30)
+        {
+            var until = DateTime.Now.AddSeconds(seconds);
+            while (!done() && DateTime.Now < until)
+            {
+                Application.DoEvents();
+                Thread.Sleep(20);
+            }
+        }
+
+        [Fact]
+        public void AddFiles_ListsMediaWithTheirInfoAndDropsTheRest()
+        {
+            using (var form = new Form())
+            {
+                var control = new UserControlConvert.UserControlConvert { Dock = DockStyle.Fill };
+                form.Controls.Add(control);
+                form.Show();
+                var count = 0;
+                control.JobsCountChanged += (sender, args) => count = args.NewData;
+                control.AddFiles(new[] { _media.A, _media.B, _media.Bad });
+                Pump(() => count == 2);
+
+                Assert.Equal(2, count);
+                var tasks = Field<BindingSource>(control, "conversionTaskBindingSource").OfType<ConversionTask>().ToList();
+                var a = tasks.Single(task => task.FileInfo.FullName == _media.A);
+                Assert.Equal("MP4", a.InFormat);
+                Assert.Equal("160x120", a.InResolution);
+                Assert.Equal(3, a.InDuration.TotalSeconds, 0);
+                Assert.Equal(2, tasks.Single(task => task.FileInfo.FullName == _media.B).InDuration.TotalSeconds, 0);
+                Assert.DoesNotContain(tasks, task => task.FileInfo.FullName == _media.Bad);
+                tasks.ForEach(task => task.Dispose());
+            }
+        }
+
+        [Fact]
+        public void UnsupportedInput_IsNotValidMedia()
+        {
+            var task = ConversionTask.Create(_media.Bad, false);
+            Assert.False(task.IsValidMedia());
+            Assert.Null(task.Task);
+        }
+
+        [Fact]
+        public void Convert_WritesTheProfilesFormatAndSizeIntoTheOutputFolder()
+        {
+            var dir = _media.OutputDir();
+            var task = ConversionTask.Create(_media.A, false);
+            var result = Convert(task);
+
+            var output = result.Item1.Single().Item2;
+            Assert.Equal(dir, Path.GetDirectoryName(output));
+            Assert.Equal(".avi", Path.GetExtension(output));
+            var probe = Media.Probe(output);
+            Assert.Equal("mpeg4", probe.codec);
+            Assert.Equal("96x64", probe.size);
+            Assert.Equal(3, probe.seconds, 0);
+        }
+
+        [Fact]
+        public void Convert_Unregistered_KeepsTheTrialPartOnly()
+        {
+            _media.OutputDir();
+            _media.Registered = false;
+            var result = Convert(ConversionTask.Create(_media.A, false));
+
+            Assert.InRange(Media.Probe(result.Item1.Single().Item2).seconds, 0.8, 1.1);
+        }
+
+        [Fact]
+        public void Merge_JoinsTheConvertedFilesIntoOne()
+        {
+            var dir = _media.OutputDir();
+            Parameters.CurrentIsMerge = true;
+            var result = Convert(ConversionTask.Create(_media.A, false), ConversionTask.Create(_media.B, false));
+
+            Assert.True(result.Item2.Item1);
+            Assert.Equal(Path.Combine(dir, "a_Merged.avi"), result.Item2.Item2);
+            Assert.Equal(5, Media.Probe(result.Item2.Item2).seconds, 0);
+        }
+
+        [Fact]
+        public void Stop_EndsARunningConversionWithoutOutput()
+        {
+            var dir = _media.OutputDir();
+            UseProfile("MP4", new ProfileVideo { Codec = "H.264", Width = "640", Height = "480" }, new ProfileAudio { Codec = "AAC" });
+            var task = ConversionTask.Create(_media.Long, false);
+            var results = Parameters.StartConvertAll(new[] { task }).Replay();
+            results.Connect();
+            SpinWait.SpinUntil(() => task.Progress > 0, TimeSpan.FromSeconds(30));
+            Parameters.StopConvertAll();
+            var result = results.Timeout(TimeSpan.FromSeconds(30)).Wait();
+
+            Assert.True(Parameters.IsLastCanceled);
+            Assert.Null(result.Item1.Single().Item2);
+            Assert.Empty(Directory.GetFiles(dir, "*", SearchOption.AllDirectories));
+        }
+
+        [Fact]
+        public void Editor_TrimAndCrop_AreConverted()
+        {
+            _media.OutputDir();
+            UseProfile("AVI", new ProfileVideo { Codec = "MPEG-4" }, new ProfileAudio { Codec = "MP3" });
+            var task = ConversionTask.Create(_media.A, false);
+            using (var owner = new Form())
+            using (var editor = new FormEditor(task))
+            {
+                owner.Show();
+                editor.Show(owner);
+                Pump(() => editor.Visible, 5);
+                Field<TrackBar>(editor, "trackPlayerProgress").ClipRanges.Add(new ClipRange { Left = 1000, Right = 2500, Selected = true });
+                Field<ImageComboBox>(editor, "cmbAdjustAspectRatio").SelectedItem = Languages.Get("croparea_size", false);
+                Field<ImageCheckBox>(editor, "chkAdjustCrop").Checked = true;
+                Field<UpDownBoxLong>(editor, "udAdjustTargetW").Value = 120;
+                Field<UpDownBoxLong>(editor, "udAdjustTargetH").Value = 40;
+                Field<ImageCheckBox>(editor, "chkAdjustCrop").Checked = false;
+                Field<ImageButton>(editor, "btnOK").PerformClick();
+                Pump(() => !editor.Visible, 5);
+            }
+
+            Assert.Equal(new System.Drawing.Rectangle(0, 0, 120, 40), task.Task.crop_rect);
+            var probe = Media.Probe(Convert(task).Item1.Single().Item2);
+            Assert.Equal("160x52", probe.size);
+            Assert.InRange(probe.seconds, 1.3, 1.8);
+        }
+
+        [Fact]
+        public void Convert_DrawsTheWatermarksIntoTheVideo()
+        {
+            _media.OutputDir();
+            var task = ConversionTask.Create(_media.A, false);
+            var plain = FirstFrame(Convert(task).Item1.Single().Item2);
+            task.WatermarksSource.Add(new Watermark { Type = Watermark.WatermarkType.Text, Text = "Zenvitor", Rectangle = new System.Drawing.RectangleF(0, 0, 1, 1) });
+            var marked = FirstFrame(Convert(task).Item1.Single().Item2);
+
+            Assert.NotEqual(plain, marked);
+        }
+
+        private byte[] FirstFrame(string video)
+        {
+            var frame = Path.Combine(_media.Dir, Guid.NewGuid().ToString("N") + ".bmp");
+            Media.Run("ffmpeg", $"-v error -i \"{video}\" -frames:v 1 -y \"{frame}\"");
+            return File.ReadAllBytes(frame);
+        }
+    }
+
+    public class RuleTests
+    {
+        [Theory]
+        [InlineData(640, 480, 16 / 9d, 0, 60, 640, 360)]
+        [InlineData(160, 120, 3d, 0, 34, 160, 52)]
+        [InlineData(100, 100, 0.5, 25, 0, 50, 100)]
+        public void GetCropRect_FitsTheRatioCentredWithEvenSides(int width, int height, double ratio, int x, int y, int w, int h)
+        {
+            var rect = new System.Drawing.Rectangle();
+            Zenvitor.Media.FFMpeg.CommonClass.GetCropRect(ref rect, width, height, ratio);
+            Assert.Equal(new System.Drawing.Rectangle(x, y, w, h), rect);
+        }
+
+        [Fact]
+        public void OutputSize_SetsTheVideoBitrateThatFillsIt()
+        {
+            var info = new OutputMediaFileInfo { Width = 640, Height = 480, Framerate = 25, Duration = 60, Audio_bitrate = 128 };
+            info.OutputSize = 10;
+
+            Assert.Equal(1237, info.Video_bitrate);
+            Assert.Equal(10, info.OutputSize, 1);
+        }
+    }
+}
