@@ -74,7 +74,7 @@ namespace Zenvitor.ScreenRecorderPro3
                     // language feed startup.
                     App.UserInfo = userInfo;
                     App.InitLanguage = language;
-                    Config.RefreshRegion(isCnRegion);
+                    CommUtilities.Native.Config.RefreshRegion(isCnRegion);
                     app = new App(); //for create mutex.
                     app.InitializeComponent();
                     app.Run();

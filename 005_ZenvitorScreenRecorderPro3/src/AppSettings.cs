@@ -1,5 +1,5 @@
 using Zenvitor.CommUtilities.Native;
-using Zenvitor.CommUtilities.Utils;
+using static Zenvitor.CommUtilities.Utils;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Utilities;
 using System;
@@ -32,6 +32,21 @@ namespace Zenvitor.ScreenRecorderPro3
         /// without a null check.
         /// </summary>
         public static event PropertyChangedEventHandler PropertyChanged = (s, e) => { };
+
+        /// <summary>
+        /// Raised at the start of SaveConfig, so that settings kept elsewhere are put back first.
+        /// </summary>
+        public static event Action BeforeSaving = () => { };
+
+        /// <summary>The values of AutoCutRecord.</summary>
+        public enum AutoCutRecordOption
+        {
+            None,
+            StopByTimer,
+            StopBySize,
+        }
+
+        public static bool SysLangIsChinese => System.Globalization.CultureInfo.InstalledUICulture.TwoLetterISOLanguageName == "zh";
 
         public static readonly bool IsCallSystemPlayer = true;
 
@@ -1118,6 +1133,12 @@ namespace Zenvitor.ScreenRecorderPro3
             set { isRecordGame = value; }
         }
 
+        /// <summary>The screens left out of a multi-screen recording, separated by ';'.</summary>
+        public static string NotSelectedDeviceNames { get; set; } = "";
+
+        /// <summary>The multi-screen tip is shown once.</summary>
+        public static bool FirstShowAllSelect { get; set; } = true;
+
         private static bool isModeSelectPage = false;
         public static bool IsModeSelectPage
         {
@@ -1682,6 +1703,8 @@ namespace Zenvitor.ScreenRecorderPro3
             // The fallback comes from App, so a fresh file gets a build-dependent default.
             IsRecordGame = ini.Get("Recording", "IsRecordGame", App.IsGameVersion);
             RecordingType = ini.Get("Recording", "RecordingType", 0);
+            NotSelectedDeviceNames = ini.Get("Recording", "NotSelectedDeviceNames", "");
+            FirstShowAllSelect = ini.Get("Recording", "FirstShowAllSelect", true);
             // Copies the loaded mode into App so App.IsGame matches the setting. The default is
             // App.IsGameVersion when the file has no entry.
             App.IsGame = IsRecordGame;
@@ -1757,6 +1780,7 @@ namespace Zenvitor.ScreenRecorderPro3
         /// </summary>
         public static void SaveConfig()
         {
+            BeforeSaving();
             Ini ini = new Ini(FileConfig);
 
             // Section and key names here must mirror LoadConfig one for one; a renamed key loads
@@ -1920,6 +1944,8 @@ namespace Zenvitor.ScreenRecorderPro3
             ini.Write("Recording", "IsModeSelectPage", IsModeSelectPage);
 
             ini.Write("Recording", "RecordingType", RecordingType);
+            ini.Write("Recording", "NotSelectedDeviceNames", NotSelectedDeviceNames);
+            ini.Write("Recording", "FirstShowAllSelect", FirstShowAllSelect);
             // Persisted so the next LoadConfig restores the mode and pushes it into App.IsGame.
             ini.Write("Recording", "IsRecordGame", IsRecordGame);
 

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Zenvitor.CommUtilities.Utils;
+using static Zenvitor.CommUtilities.Utils;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using log4net;
 using Newtonsoft.Json.Linq;
@@ -31,6 +31,49 @@ namespace Zenvitor.ScreenRecorderPro3
             };
             fixedArgNames.AddRange(fixedargs);
         }
+
+        /// <summary>The argument the program restarts itself with (App.OnExit).</summary>
+        public const string RestartArgument = "/restart";
+
+        /// <summary>
+        /// The program's start arguments: "StartPage,&lt;pid&gt;" from the start page, "/autoStart"
+        /// from Windows, "/restart" after a restart, and "parent=..&amp;lang=..&amp;args=&lt;base64
+        /// json&gt;" from a host program (whose args are applied through GetArgsFromStr).
+        /// </summary>
+        public static StartArguments ParseStartArguments(string[] args)
+        {
+            var result = new StartArguments();
+            foreach (var arg in args ?? new string[0])
+            {
+                if (string.IsNullOrEmpty(arg))
+                    continue;
+                if (arg.StartsWith("StartPage,"))
+                {
+                    int pid;
+                    if (int.TryParse(arg.Substring("StartPage,".Length), out pid))
+                        result.StartPageProcessID = pid;
+                }
+                else if (string.Equals(arg, "/autoStart", StringComparison.OrdinalIgnoreCase))
+                {
+                    result.StartedWithWindows = true;
+                }
+                else if (arg == RestartArgument)
+                {
+                    result.IsRestart = true;
+                }
+                else if (arg.Contains("="))
+                {
+                    GetArgsFromStr(arg, out string parent, out string lang, out string channel, out string handle);
+                    if (string.IsNullOrEmpty(result.Language))
+                        result.Language = lang;
+                    result.Parent = parent;
+                    result.Channel = channel;
+                    result.Handle = handle;
+                }
+            }
+            return result;
+        }
+
 
         public static bool IsFixArg(string arg)
         {
@@ -261,7 +304,7 @@ namespace Zenvitor.ScreenRecorderPro3
                         int autoinput;
                         // Only 1 turns auto recording on; any other integer turns it off.
                         if (int.TryParse(val, out autoinput))
-                            AppSettings.RecAutoRecord = autoinput == 1;
+                            AppSettings.RecRecordOnStart = autoinput == 1;
                         break;
                     case "recmouseclick":
                         int mousclick;
@@ -275,5 +318,18 @@ namespace Zenvitor.ScreenRecorderPro3
                         break;
             }
         }
+    }
+
+    /// <summary>What ArgumentHelper.ParseStartArguments found in the start arguments.</summary>
+    public class StartArguments
+    {
+        /// <summary>The start page's process, which the main window closes once it shows; 0 for none.</summary>
+        public int StartPageProcessID { get; set; }
+        public bool StartedWithWindows { get; set; }
+        public bool IsRestart { get; set; }
+        public string Language { get; set; } = "";
+        public string Parent { get; set; } = "";
+        public string Channel { get; set; } = "";
+        public string Handle { get; set; } = "";
     }
 }

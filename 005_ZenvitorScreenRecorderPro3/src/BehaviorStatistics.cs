@@ -1,9 +1,7 @@
 using Zenvitor.CommUtilities.Native;
 using Zenvitor.CommUtilities.Native.Common;
 using Zenvitor.CommUtilities.Native.Passport;
-using Zenvitor.CommUtilities.Native.Supports;
-using Zenvitor.CommUtilities.Utils;
-using Zenvitor.ScreenRecorderPro3.Consts;
+using static Zenvitor.CommUtilities.Utils;
 using log4net;
 using Microsoft.Win32;
 using Newtonsoft.Json;
@@ -21,6 +19,7 @@ using System.Windows;
 using System.Windows.Interop;
 using Zenvitor.CommUtilities;
 using static Zenvitor.CommUtilities.Report;
+using Zenvitor.ScreenRecorderPro3.Models;
 
 namespace Zenvitor.ScreenRecorderPro3
 {
@@ -657,7 +656,7 @@ namespace Zenvitor.ScreenRecorderPro3
         /// Empty id or key is ignored, and unknown keys create the record but change nothing. Calls
         /// are serialised on mutex, so they may come from any thread.
         /// </summary>
-        public static void AddNewCount(string id, string key, int value)
+        public static void AddNewCount(string id, string key, int value = 1)
         {
             if (string.IsNullOrEmpty(id) || string.IsNullOrEmpty(key))
             {

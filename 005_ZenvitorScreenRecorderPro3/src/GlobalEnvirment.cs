@@ -1,6 +1,5 @@
 using Zenvitor.CommUtilities;
 using Zenvitor.CommUtilities.Native;
-using Zenvitor.CommUtilities.Native.Device;
 using Zenvitor.ScreenRecorderPro3.Models;
 using Zenvitor.ScreenRecorderPro3.Wrapper;
 using log4net;
@@ -333,7 +332,7 @@ namespace Zenvitor.ScreenRecorderPro3
             IniFilePath = iniFilePath;
         }
 
-        public string Get(string section, string keyName, string defaultValue)
+        public string Get(string section, string keyName, string defaultValue = "")
         {
             // Whitespace-only or empty values, such as "Key=", are treated as missing and give
             // defaultValue.
@@ -380,6 +379,23 @@ namespace Zenvitor.ScreenRecorderPro3
                     return System.Drawing.Color.FromArgb(argb);
                 else return defaultValue;
             }
+        }
+
+        /// <summary>
+        /// The typed Get for a bool, int, float, Color or string default.
+        /// </summary>
+        public T Get<T>(string section, string keyName, T defaultValue)
+        {
+            object value;
+            switch (defaultValue)
+            {
+                case bool b: value = Get(section, keyName, b); break;
+                case int i: value = Get(section, keyName, i); break;
+                case float f: value = Get(section, keyName, f); break;
+                case System.Drawing.Color c: value = Get(section, keyName, c); break;
+                default: value = Get(section, keyName, defaultValue as string); break;
+            }
+            return (T)value;
         }
 
         public void Write(string section, string keyName, string strValue)
@@ -527,6 +543,16 @@ namespace Zenvitor.ScreenRecorderPro3
                 return true;
             }
             return false;
+        }
+
+        protected bool Set<T>(ref T field, T value, [System.Runtime.CompilerServices.CallerMemberName] string propertyName = null)
+        {
+            return Set(propertyName, ref field, value);
+        }
+
+        protected bool Set<T>(System.Linq.Expressions.Expression<Func<T>> propertyExpression, ref T field, T value)
+        {
+            return Set(((System.Linq.Expressions.MemberExpression)propertyExpression.Body).Member.Name, ref field, value);
         }
 
         protected virtual void OnPropertyChanged(string propertyName) { }

@@ -16,7 +16,7 @@ using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
-using Zenvitor.ScreenRecorderPro3.Windows;
+using Zenvitor.LightEditorPro.Windows;
 using Zenvitor.Utils.Record;
 using Zenvitor.Utils.WinAPI;
 using Microsoft.Win32;
@@ -257,7 +257,7 @@ namespace Zenvitor.ScreenRecorderPro3
             });
 
             // The keyboard grab helper starts only when some controller type is configured.
-            if (KeyboardGrabProcessHelper.GetKeyControllerType() != Enums.ControllerType.No)
+            if (KeyboardGrabProcessHelper.GetKeyControllerType() != KeyboardGrabProcessHelper.ControllerType.None)
             {
                 KeyboardGrabProcessHelper.OpenKeyboardGrab();
             }
@@ -323,7 +323,7 @@ namespace Zenvitor.ScreenRecorderPro3
             notifyIcon.Visibility = !App.IsWPS && !App.IsEvviria ? Visibility.Visible : Visibility.Collapsed;
 
             App.CheckUpdate(true);
-            if (RecordManager.RecordingType == default(RecordingTypeRec))
+            if (RecordManager.RecordingType == default(RecordType))
             {
                 MainVM?.RefreshState(ViewModelState.SelectedRegion); 
                 MainVM?.RefreshState(ViewModelState.RegionMode);

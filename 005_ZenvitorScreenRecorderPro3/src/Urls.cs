@@ -2,6 +2,8 @@ using Zenvitor.CommUtilities.Native;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using System.Collections.Generic;
 using System.Linq;
+using Zenvitor.ScreenRecorderPro3.Models;
+using Common = Zenvitor.CommUtilities.Native.Common;
 
 
 namespace Zenvitor.ScreenRecorderPro3

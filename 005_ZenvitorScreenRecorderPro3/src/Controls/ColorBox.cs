@@ -1,5 +1,3 @@
-using Zenvitor.ScreenRecorderPro3.Driver;
-using Zenvitor.ScreenRecorderPro3.Util;
 using Zenvitor.Utils.Imaging;
 using System;
 using System.Collections.Generic;

@@ -1,4 +1,3 @@
-using Zenvitor.ScreenRecorderPro3.ViewModel;
 using System.Windows;
 using System.Windows.Controls;
 

@@ -1,7 +1,7 @@
 using System;
 using System.Linq;
 using System.Windows.Data;
-using Zenvitor.ScreenRecorderPro3.Models.RecordModel;
+using static Zenvitor.ScreenRecorderPro3.Models.RecordModel;
 
 namespace Zenvitor.ScreenRecorderPro3.Converters
 {

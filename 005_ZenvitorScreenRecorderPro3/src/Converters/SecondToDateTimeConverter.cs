@@ -12,7 +12,7 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
             DateTime now = DateTime.Now;
             try
             {
-                int seconds = (int)value;
+                int seconds = System.Convert.ToInt32(value);
                 int hour = (int)(seconds / 3600);
                 seconds -= hour * 3600;
                 int minute = (int)(seconds / 60);

@@ -1,15 +1,10 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using Zenvitor.CommUtilities.Services.Config;
-using Zenvitor.CommUtilities.Statistics;
-using Zenvitor.ScreenRecorderPro3.Common;
 using Zenvitor.ScreenRecorderPro3.Drawing;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models;
-using Zenvitor.ScreenRecorderPro3.Models.Settings;
-using Zenvitor.ScreenRecorderPro3.Models.Settings.Helpers;
 using Zenvitor.ScreenRecorderPro3.Recording;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
 using Zenvitor.Utils.Record;

@@ -138,7 +138,7 @@ namespace Zenvitor.ScreenRecorderPro3.Globals
                     installdir = Application.StartupPath;
                 if (!Directory.Exists(installdir))
                 {
-                    Utils.CreateDirectory(installdir);
+                    CommUtilities.Native.Utils.CreateDirectory(installdir);
                 }
                 InstallDir = installdir;
                 string fileExt = Path.GetExtension(file).Trim().ToLower();
@@ -165,7 +165,7 @@ namespace Zenvitor.ScreenRecorderPro3.Globals
                         this.OnError?.Invoke(this, ex);
                     }
                 }
-                Utils.DeleteFile(file);
+                CommUtilities.Native.Utils.DeleteFile(file);
             }
             catch (Exception ex)
             {

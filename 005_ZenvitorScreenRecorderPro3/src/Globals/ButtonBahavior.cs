@@ -2,6 +2,7 @@ using System.Windows.Interactivity;
 using System.Windows.Controls;
 using System.Windows;
 using Zenvitor.ScreenRecorderPro3.Controls;
+using Zenvitor.ScreenRecorderPro3.Models;
 
 namespace Zenvitor.ScreenRecorderPro3.Globals
 {

@@ -30,9 +30,9 @@ namespace Zenvitor.ScreenRecorderPro3.Globals
             pluginExecFile = Path.Combine(execDir, "Video Editor Pro\\Video Editor Pro.exe");
             string realAppType = "apowerrec";
             if (AppSettings.Language != "Slovenian")
-                return new AppPlugin(Common.enumProductID.VIDEO_EDITOR_PRO, realAppType, pluginExecFile,
+                return new AppPlugin(CommUtilities.Native.Common.enumProductID.VIDEO_EDITOR_PRO, realAppType, pluginExecFile,
                     AppSettings.Language, "1.7.1.17"); ;
-            return new AppPlugin(Common.enumProductID.VIDEO_EDITOR_PRO, realAppType, pluginExecFile,
+            return new AppPlugin(CommUtilities.Native.Common.enumProductID.VIDEO_EDITOR_PRO, realAppType, pluginExecFile,
                 "English", "1.7.1.17");
         }
 

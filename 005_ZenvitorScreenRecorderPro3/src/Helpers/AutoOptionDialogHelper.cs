@@ -1,4 +1,4 @@
-using Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
+using static Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
 using Zenvitor.ScreenRecorderPro3.Views;
 using System;

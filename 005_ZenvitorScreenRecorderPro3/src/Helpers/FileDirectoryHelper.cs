@@ -284,7 +284,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                 FileInfo fInfo = new FileInfo(path);
                 string size = fInfo.Length.ToString();
                 string lastEditTime = fInfo.LastWriteTime.ToString();
-                return Utils.MD5(path + "+" + size + "+" + lastEditTime, 32);
+                return CommUtilities.Native.Utils.MD5(path + "+" + size + "+" + lastEditTime, 32);
             }
             return "";
         }

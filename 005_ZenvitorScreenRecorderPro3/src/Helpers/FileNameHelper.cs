@@ -35,7 +35,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             }
         }
 
-        public static string GenerateFileName(FileNameRule fileNameRule)
+        public static string GenerateFileName(FileNameRule fileNameRule = FileNameRule.Datetime)
         {
             try
             {

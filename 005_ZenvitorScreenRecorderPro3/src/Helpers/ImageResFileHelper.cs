@@ -199,7 +199,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// </summary>
         /// <param name="bitmap">Bitmap</param>
         /// <returns>ImageSource</returns>
-        public static BitmapImage BitmapToImageSource(Bitmap bitmap)
+        public static BitmapImage BitmapToImageSource(Bitmap bitmap, int decodePixelWidth = 0)
         {
             using (MemoryStream memory = new MemoryStream())
             {
@@ -210,6 +210,9 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                 BitmapImage bitmapimage = new BitmapImage();
                 bitmapimage.BeginInit();
                 bitmapimage.StreamSource = memory;
+                // A width above 0 decodes a smaller picture, e.g. a screen thumbnail.
+                if (decodePixelWidth > 0)
+                    bitmapimage.DecodePixelWidth = decodePixelWidth;
                 // OnLoad decodes during EndInit, which is required because the memory stream is
                 // disposed when the using block ends.
                 bitmapimage.CacheOption = BitmapCacheOption.OnLoad;

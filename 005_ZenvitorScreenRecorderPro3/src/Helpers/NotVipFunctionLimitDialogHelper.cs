@@ -4,6 +4,7 @@ using MvvmDialogs;
 
 using Zenvitor.ScreenRecorderPro3.Views;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
+using Zenvitor.ScreenRecorderPro3.Models;
 
 namespace Zenvitor.ScreenRecorderPro3.Helpers
 {

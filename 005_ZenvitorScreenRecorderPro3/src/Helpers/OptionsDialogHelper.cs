@@ -1,5 +1,6 @@
 using Zenvitor.ScreenRecorderPro3.ViewModels;
 using Zenvitor.ScreenRecorderPro3.Views;
+using Zenvitor.ScreenRecorderPro3.Views.Options;
 using MvvmDialogs;
 using System.ComponentModel;
 

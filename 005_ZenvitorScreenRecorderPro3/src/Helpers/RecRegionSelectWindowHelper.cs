@@ -1,6 +1,7 @@
 using System.ComponentModel;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
 using Zenvitor.ScreenRecorderPro3.Views;
+using Zenvitor.ScreenRecorderPro3.Views.Recording;
 
 namespace Zenvitor.ScreenRecorderPro3.Helpers
 {

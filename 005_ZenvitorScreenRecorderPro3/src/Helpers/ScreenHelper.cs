@@ -259,7 +259,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// <param name="handle"></param>
         /// <param name="client">是否把窗体所在显示器的边框位置转换为客户端坐标系</param>
         /// <returns></returns>
-        public static Rectangle GetHandleInsideScreenBounds(IntPtr handle, bool client)
+        public static Rectangle GetHandleInsideScreenBounds(this IntPtr handle, bool client)
         {
             Rectangle rect = handle == IntPtr.Zero ? Screen.PrimaryScreen.Bounds : Screen.FromHandle(handle).Bounds;
             if (client)

@@ -15,7 +15,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// Returns the dialog result unchanged, so callers must handle null as well as true and
         /// false.
         /// </summary>
-        public static bool? Show(INotifyPropertyChanged ownerViewModal, bool disableTrial)
+        public static bool? Show(INotifyPropertyChanged ownerViewModal, bool disableTrial = false)
         {
             return ViewModelLocator.DefaultDialogService.ShowDialog<TrialCountdownDialog>(ownerViewModal, new TrialCountdownDialogViewModel { ShowTrial = !disableTrial });
         }

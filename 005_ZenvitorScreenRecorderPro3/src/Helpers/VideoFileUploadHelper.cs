@@ -6,7 +6,6 @@ using Zenvitor.ScreenRecorderPro3.ViewModels;
 using System.ComponentModel;
 using Zenvitor.CommUtilities.Native;
 using Zenvitor.CommUtilities.Services.RecCloud;
-using Zenvitor.ScreenRecorderPro3.Services;
 
 namespace Zenvitor.ScreenRecorderPro3.Helpers
 {
@@ -147,7 +146,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             // never runs from here.
             if (!Account.UseNativeCommon)
             {
-                Utils.OpenPurcheUrl(Urls.ShowMoreUpload);
+                CommUtilities.Native.Utils.OpenPurcheUrl(Urls.ShowMoreUpload);
             }
             else
             {

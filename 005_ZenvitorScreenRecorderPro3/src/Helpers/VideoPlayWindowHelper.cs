@@ -12,7 +12,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// </summary>
         private static VideoPlayWindowViewModel instance = null;
         public static VideoPlayWindowViewModel Show(INotifyPropertyChanged ownerViewModel, string filePath, long bitrate, float fps,
-            bool needRestoreMainUI,
+            bool needRestoreMainUI = false,
             VideoEditWindowViewModel videoEditWindowViewModel = null)
         {
             // An empty or null path opens nothing and returns null.

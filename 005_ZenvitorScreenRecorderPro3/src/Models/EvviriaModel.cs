@@ -1,6 +1,6 @@
 using System;
 using System.Windows;
-using Zenvitor.CommUtilities.Utils;
+using static Zenvitor.CommUtilities.Utils;
 using Zenvitor.Evviria;
 using log4net;
 

@@ -4,6 +4,7 @@ using System.Drawing;
 using System.IO;
 using System.Web;
 using System.Xml.Linq;
+using Zenvitor.Utils.Record;
 
 namespace Zenvitor.ScreenRecorderPro3.Models
 {

@@ -106,7 +106,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             if (UIRecOptions.HistoryRegionList != null)
             {
                 HistoryArea = "";
-                for (int i = 0; i < UIRecOptions.HistoryRegionList.Count; i++)
+                for (int i = 0; i < UIRecOptions.HistoryRegionList.Length; i++)
                 {
                     Rectangle reg = UIRecOptions.HistoryRegionList[i];
                     if (reg.Left != 0 || reg.Top != 0 || reg.Width != 0 || reg.Height != 0)

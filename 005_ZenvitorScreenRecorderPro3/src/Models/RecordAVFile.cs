@@ -1,7 +1,6 @@
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG;
-using Zenvitor.ScreenRecorderPro3.UI;
 using Zenvitor.Utils.Record;
 using GalaSoft.MvvmLight.Messaging;
 using log4net;

@@ -12,6 +12,7 @@ using System.Windows.Threading;
 using System.Threading.Tasks;
 using System.Xml.Linq;
 using GalaSoft.MvvmLight.Messaging;
+using Zenvitor.LightEditorPro;
 
 namespace Zenvitor.ScreenRecorderPro3.Models
 {
@@ -59,7 +60,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
     /// <summary>
     /// When reverse is true the file is inserted at fIndex instead of appended.
     /// </summary>
-    public static void Add(RecordAVFile file, bool reverse, int fIndex = 0)
+    public static void Add(RecordAVFile file, bool reverse = true, int fIndex = 0)
     {
       if (file == null)
         return;
@@ -141,11 +142,29 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
     public static void Sort(SortOrDescByEnum order = SortOrDescByEnum.SortOrdeerByDesc)
     {
+      RecordAVFileList.SortBy(SortByEnum.SortByDate, order);
     }
 
+    /// <summary>
+    /// Orders the list by creation time, newest first for SortOrdeerByDesc. The items are moved
+    /// in place, so bound views keep their items.
+    /// </summary>
     public static void SortBy(SortByEnum sortby, SortOrDescByEnum order = SortOrDescByEnum.SortOrdeerByDesc)
     {
+      lock (RecordAVFileList._recFileListMutex)
+      {
+        var sorted = order == SortOrDescByEnum.SortOrdeerByDesc
+          ? RecordAVFileList._recFileList.OrderByDescending(f => f.CreateTime).ToList()
+          : RecordAVFileList._recFileList.OrderBy(f => f.CreateTime).ToList();
+        for (int i = 0; i < sorted.Count; i++)
+        {
+          int from = RecordAVFileList._recFileList.IndexOf(sorted[i]);
+          if (from != i)
+            RecordAVFileList._recFileList.Move(from, i);
+        }
+      }
     }
+
 
     /// <summary>
     /// This handler is attached only after loading finishes, so items added while loading do not

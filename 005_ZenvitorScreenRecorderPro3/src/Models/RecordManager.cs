@@ -7,7 +7,7 @@ using Zenvitor.ScreenRecorderPro3.Properties;
 using Zenvitor.ScreenRecorderPro3.Recording;
 using Zenvitor.ScreenRecorderPro3.Utilities;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
-using Zenvitor.ScreenRecorderPro3.Windows;
+using Zenvitor.LightEditorPro.Windows;
 using Zenvitor.Utils.Record;
 using log4net;
 using System;
@@ -28,6 +28,7 @@ using System.Windows;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
 using static Zenvitor.Utils.Record.Rec;
+using Zenvitor.LightEditorPro;
 
 namespace Zenvitor.ScreenRecorderPro3.Models
 {
@@ -597,7 +598,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                                 // whole seconds. For example, 59800 ms becomes "59".
                                 avf.Duration = (duration / 1000).ToString();
                                 avf.CanOperate = true;
-                                if (avf.FileProperties == FilePropertys.Normal && !file.IsAudio)
+                                if (avf.FileProperties == enumFilePropertity.AVFiles && !file.IsAudio)
                                 {
                                     IntPtr srcInfo = WXMediaInfoLib.WXMediaInfoCreateFast(file.FullPath, ref error);
                                     if (srcInfo != IntPtr.Zero)
@@ -668,7 +669,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                     file.Duration = mi.Duration.ToString();
                     file.CanOperate = true;
                     double sizeM = Math.Round((mi.SizeBytes * 1.0 / 1024.0 / 1024.0), 4);
-                    if (file.FileProperties == FilePropertys.Normal && !file.IsAudio)
+                    if (file.FileProperties == enumFilePropertity.AVFiles && !file.IsAudio)
                     {
                         IntPtr ptr;
                         BehaviorStatistics.RealTimeSetDataNew(new Dictionary<string, string>()
@@ -1128,7 +1129,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                             {
                                 Rec.Stop(1);
                             }
-                            else if (nowSecond >= AppSettings.AutoCutTime * 60)
+                            else if (AutoStop.AutoStopModel.ReachedAutoCut(AppSettings.AutoCutRecord, AppSettings.AutoCutTime, AppSettings.AutoCutFileSize, nowSecond, dataSize))
                             {
                                 log.InfoFormat("AutoCut By Time {0}.", AppSettings.AutoCutTime);
                                 Rec.Stop(1);
@@ -1158,7 +1159,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                             {
                                 Rec.Stop(1);
                             }
-                            else if (Utilities.FileSizeFormatter.FormatMByteFromByte(dataSize) >= AppSettings.AutoCutFileSize)
+                            else if (AutoStop.AutoStopModel.ReachedAutoCut(AppSettings.AutoCutRecord, AppSettings.AutoCutTime, AppSettings.AutoCutFileSize, nowSecond, dataSize))
                             {
                                 log.InfoFormat("AutoCut By Size {0}.", AppSettings.AutoCutFileSize);
                                 Rec.Stop(1);
@@ -1881,24 +1882,12 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 return;
             }
 
-            if (RegisterMgr.IsRegistered)
+            // The trial logo is placed in the recording region (CalcWatermarkImageBounds); the
+            // limits themselves are TrialLimit's.
+            System.Drawing.Image logoImage = null;
+            Rectangle logoBounds = Rectangle.Empty;
+            if (!RegisterMgr.IsRegistered && !App.IsWPS)
             {
-                // For registered users a leftover watermark and stop duration are cleared only
-                // when watermark text is set. With empty text, StopForDuration is left unchanged.
-                if (record.RecOptions.WatermarkText != "")
-                {
-                    record.RecOptions.WatermarkText = "";
-                    record.RecOptions.WatermarkImage = null;
-                    record.RecOptions.StopForDuration = 0;
-                }
-
-                return;
-            }
-
-            // Trial limits are not applied to the WPS edition here.
-            if(!App.IsWPS)
-            {
-                System.Drawing.Image logoImage;
                 if (AppSettings.Language == "ChineseSimplified")
                 {
                     logoImage = Resources.ZHlogoPrint;
@@ -1907,22 +1896,13 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 {
                     logoImage = Resources.logoPrint;
                 }
-
-                // The trial limit is converted from minutes to milliseconds. For example, 3
-                // minutes gives 3 * 60 * 1000 = 180000 ms. A requested stop duration longer than
-                // this, or a different stop type, is replaced by it.
-                long trialDurition = RegisterMgr.TrialRecMinutes * 60 * 1000;
-
-                // Durations equal to the limit are kept as they are. Only longer or non-duration
-                // stops are replaced.
-                if (record.RecOptions.StopType != enumRecStopType.Duration || record.RecOptions.StopForDuration > trialDurition)
-                {
-                    record.RecOptions.StopType = enumRecStopType.Duration;
-                    record.RecOptions.StopForDuration = trialDurition;
-                    record.IsTrialLimited = true;
-                }
+                logoBounds = CalcWatermarkImageBounds(record, logoImage);
             }
 
+            if (TrialLimit.Apply(record.RecOptions, RegisterMgr.IsRegistered, App.IsWPS, RegisterMgr.TrialRecMinutes, logoImage, logoBounds))
+            {
+                record.IsTrialLimited = true;
+            }
         }
 
         private static Image GetWaterMark(IRecord record)

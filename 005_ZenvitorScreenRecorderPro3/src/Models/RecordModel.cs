@@ -264,7 +264,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             AroundMouse,
             FixedSize,
             Game,
-            Window
+            Window,
+            // No desktop region: only sound and/or the webcam are recorded.
+            OnlySound = None,
+            RecordOnDevice = None,
+            Hide = None,
         }
 
         /// <summary>

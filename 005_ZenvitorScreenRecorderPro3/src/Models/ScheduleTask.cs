@@ -16,7 +16,6 @@ using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
 using System.Windows.Threading;
 using System.Threading;
-using Zenvitor.ScreenRecorderPro3.BugTrace;
 
 namespace Zenvitor.ScreenRecorderPro3.Models
 {
@@ -47,7 +46,9 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         public enum TaskStopTimeType
         {
             Duration = 0,
-            StopTime
+            StopTime,
+            Manually = StopTime,
+            AutoEnding = Duration,
         }
 
         public enum TaskCompletedAction
@@ -55,7 +56,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             None = 0,
             ExitPriveVel,
             Sleep,
-            Shutdown
+            Shutdown,
+            ExitDormemexREC = ExitPriveVel,
         }
 
         private string name = "";

@@ -6,6 +6,7 @@ using System.ComponentModel;
 using System.Linq;
 using System.Windows;
 using System.Timers;
+using Zenvitor.LightEditorPro;
 
 namespace Zenvitor.ScreenRecorderPro3.Models
 {

@@ -1,7 +1,5 @@
-using Zenvitor.ScreenRecorderPro3.Common;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Localization;
-using Zenvitor.ScreenRecorderPro3.Models.Configuration;
 using Zenvitor.ScreenRecorderPro3.Models.Upload;
 using Zenvitor.ScreenRecorderPro3.Properties;
 using Zenvitor.ScreenRecorderPro3.ViewModels;

@@ -1,11 +1,6 @@
 using Zenvitor.CommUtilities;
-using Zenvitor.CommUtilities.Behavior;
-using Zenvitor.CommUtilities.CloudServices.Oss;
-using Zenvitor.CommUtilities.CloudServices.RecCloud;
 using Zenvitor.CommUtilities.Native;
 using Zenvitor.CommUtilities.Services;
-using Zenvitor.CommUtilities.ViewModels;
-using Zenvitor.CommUtilities.Web;
 using Zenvitor.Evviria;
 using Zenvitor.ScreenRecorderPro3.Controls;
 using Zenvitor.ScreenRecorderPro3.Forms;
@@ -22,7 +17,6 @@ using Zenvitor.UI.Prompts;
 using Zenvitor.Utils.Record;
 using GalaSoft.MvvmLight.Command;
 using log4net;
-using Microsoft.WindowsAPICodePack.Shell;
 using Newtonsoft.Json;
 using System;
 using System.Collections.Generic;
@@ -1470,7 +1464,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 {
                     res = MessageBoxDialogHelper.Show(ViewModelLocator.Instance.Main, Localization.Localization.Get("NotEnoughSpaceTip").Replace("[#SPACE#]", space),
                      "", Localization.Localization.Get("NotEnoughSpaceContinueRec"), Localization.Localization.Get("NotEnoughSpaceChooseOut"), MessageBoxImage.Asterisk,
-                     out noPrompt, Localization.Localization.Get("NoLongerPrompt"));
+                     ref noPrompt, Localization.Localization.Get("NoLongerPrompt"));
                 });
 
                 // Only turns the prompt off. Leaving the checkbox empty never turns it back on.
@@ -1932,7 +1926,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             if (!AppSettings.GameModeNomoreWaring)
             {
                 bool forever = false;
-                if (MessageBoxDialogHelper.Show(ViewModelLocator.Instance.Main, Localization.Localization.Get("ScreenRecordMode"), "", MessageBoxButton.YesNo, MessageBoxImage.Question, out forever, Localization.Localization.Get("DontShowAgain")) == MessageBoxResult.Yes)
+                if (MessageBoxDialogHelper.Show(ViewModelLocator.Instance.Main, Localization.Localization.Get("ScreenRecordMode"), "", MessageBoxButton.YesNo, MessageBoxImage.Question, ref forever, Localization.Localization.Get("DontShowAgain")) == MessageBoxResult.Yes)
                 {
                     AppSettings.GameModeNomoreWaring = forever;
                     GameModeOn = false;
@@ -1958,7 +1952,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         {
             bool forever = false;
             if (MessageBoxDialogHelper.Show(ViewModelLocator.Instance.Main, Localization.Localization.Get("NeedAdminForGame") + "\n" + Localization.Localization.Get("IfRunAsAdmin"), "",
-                MessageBoxButton.YesNo, MessageBoxImage.Question, out forever, Localization.Localization.Get("AlwaysRunAsAdmin")) == MessageBoxResult.Yes)
+                MessageBoxButton.YesNo, MessageBoxImage.Question, ref forever, Localization.Localization.Get("AlwaysRunAsAdmin")) == MessageBoxResult.Yes)
             {
                 AppSettings.RunAsAdminAlways = forever;
                 App.RunAsAdmin = true;
@@ -2424,11 +2418,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             // Hidden-region schedule tasks leave the audio and webcam options as they are.
             // Otherwise the task's audio and webcam choices are applied, and a webcam name that is
             // not found turns the webcam off.
-            if (task.TaskRegionMode != ScheduleTask.RegionMode.Hide)
+            if (task.TaskRegionMode != RecordModel.SupportedRegionMode.Hide)
             {
                 UIInvoke(() =>
                 {
-                    RecordAudioEnabled = task.TaskAudioInput != Zenvitor.ScreenRecorderPro3.ScheduleTaskAudioInput.None;
+                    RecordAudioEnabled = task.TaskAudioInput != enumAudioInput.None;
                     int webcamIndex = WebcamModel.Instance.GetWebcamIndexByName(task.TaskWebcam);
                     if (webcamIndex >= 0)
                     {
@@ -2451,7 +2445,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 {
                     // On stop, the webcam is turned off only for hidden-region tasks whose camera
                     // is the one still selected.
-                    if (task.TaskRegionMode == ScheduleTask.RegionMode.Hide &&
+                    if (task.TaskRegionMode == RecordModel.SupportedRegionMode.Hide &&
                         this.SelectedWebcamIndex == WebcamModel.Instance.GetWebcamIndexByName(task.TaskWebcam))
                     {
                         RecordWebcamEnabled = false;
@@ -2469,7 +2463,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
             UIInvoke(() =>
             {
-                RecordAudioEnabled = follow.AudioInput != FollowRecordAudioInput.None;
+                RecordAudioEnabled = follow.AudioInput != enumAudioInput.None;
                 int webcamIndex = WebcamModel.Instance.GetWebcamIndexByName(follow.Webcam);
                 if (webcamIndex >= 0)
                 {
@@ -2489,7 +2483,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             {
                 UIInvoke(() =>
                 {
-                    if (follow.RegionMode == FollowRecordRegionMode.Hide && this.SelectedWebcamIndex == WebcamModel.Instance.GetWebcamIndexByName(follow.Webcam))
+                    if (follow.RegionMode == RecordModel.SupportedRegionMode.Hide && this.SelectedWebcamIndex == WebcamModel.Instance.GetWebcamIndexByName(follow.Webcam))
                     {
                         RecordWebcamEnabled = false;
                     }
@@ -2680,40 +2674,12 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 // (IsAutoStopRecording) takes priority over the AutoStopRecord setting.
                 if (RecordManager.CurRecord != null && RecordManager.CurRecord.CreateType != RecordCreateType.Task && RecordManager.CurRecord.CreateType != RecordCreateType.Follow)
                 {
-                    if (AppSettings.IsAutoStopRecording)
+                    if (AutoStop.AutoStopModel.ReachedAutoStop(AppSettings.IsAutoStopRecording, AppSettings.RecorderTime, AppSettings.AutoStopRecord,
+                        AppSettings.AutoStopTime, AppSettings.AutoStopFileSize, RecTime, RecDataSize))
                     {
-                        if (RecTime >= AppSettings.RecorderTime)
-                        {
-                            RecordManager.IsOnStopTime = true;
-                            log.InfoFormat("Stop By RecordingStop Time {0}.", AppSettings.RecorderTime.ToString());
-                        }
-                    }
-                    else
-                    {
-                        switch (AppSettings.AutoStopRecord)
-                        {
-                            case 0:
-                                break;
-                            case 1:
-                                if (RecTime >= AppSettings.AutoStopTime)
-                                {
-                                    RecordManager.IsOnStopTime = true;
-                                    log.InfoFormat("Stop By AutoStop Time {0}.", AppSettings.AutoStopTime.ToString());
-                                }
-
-                                break;
-                            case 2:
-                                // Size auto-stop compares megabytes against AutoStopFileSize.
-                                if (FileSizeFormatter.FormatMByteFromByte(RecDataSize) >= AppSettings.AutoStopFileSize)
-                                {
-                                    RecordManager.IsOnStopTime = true;
-                                    log.InfoFormat("Stop By AutoStop Size {0}.", AppSettings.AutoStopFileSize.ToString());
-                                }
-
-                                break;
-                            default:
-                                break;
-                        }
+                        RecordManager.IsOnStopTime = true;
+                        log.InfoFormat("Stop by auto stop: {0} s, {1} bytes (timer {2} s; setting {3}: {4} s, {5} MB).", RecTime, RecDataSize,
+                            AppSettings.IsAutoStopRecording ? AppSettings.RecorderTime : 0, AppSettings.AutoStopRecord, AppSettings.AutoStopTime, AppSettings.AutoStopFileSize);
                     }
                 }
 

@@ -35,7 +35,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
         public bool StartUploading()
         {
-            Utilities.FileManager.OpenWebUrl("https://www.dropbox.com/home");
+            FileManager.OpenWebUrl("https://www.dropbox.com/home");
             return true;
         }
 
@@ -265,7 +265,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
         public bool StartUploading()
         {
-            Utilities.FileManager.OpenWebUrl("https://drive.google.com/drive/my-drive");
+            FileManager.OpenWebUrl("https://drive.google.com/drive/my-drive");
             return true;
         }
 
@@ -294,7 +294,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
         public bool StartUploading()
         {
-            Utilities.FileManager.OpenWebUrl("https://vimeo.com/upload");
+            FileManager.OpenWebUrl("https://vimeo.com/upload");
             return true;
         }
 
@@ -412,7 +412,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                     // 打开网页
                     if (AppSettings.UploadOpenWeb)
                     {
-                        Utilities.FileManager.OpenWebUrl(_file.YoutubeUrl);
+                        FileManager.OpenWebUrl(_file.YoutubeUrl);
                     }
                 }
                 else

@@ -1,4 +1,4 @@
-using Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
+using static Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {

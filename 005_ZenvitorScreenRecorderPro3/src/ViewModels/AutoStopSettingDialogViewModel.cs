@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
+using static Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
 using System.Windows;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 

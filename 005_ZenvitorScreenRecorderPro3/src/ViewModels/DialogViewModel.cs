@@ -2,6 +2,7 @@ using Zenvitor.ScreenRecorderPro3.Helpers;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using MvvmDialogs;
+using Zenvitor.LightEditorPro.Windows;
 using System.Windows;
 using System.Windows.Input;
 using System.Windows.Media;

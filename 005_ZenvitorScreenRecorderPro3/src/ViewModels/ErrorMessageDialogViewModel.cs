@@ -62,7 +62,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         private void ServiceCommandImp()
         {
             BehaviorStatistics.AddNewCount(RecordManager.EmptySecession, "clicks_of_service_at_error", 1);
-            Utils.OpenPurcheUrl(Urls.OnlineService);
+            CommUtilities.Native.Utils.OpenPurcheUrl(Urls.OnlineService);
             // Called with a null parameter, so param becomes null and the dialog closes.
             CloseCommand.Execute(null);
         }
@@ -70,7 +70,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         private void HelpCommandImp()
         {
             BehaviorStatistics.AddNewCount(RecordManager.EmptySecession, "clicks_of_help_at_error", 1);
-            Utils.OpenPurcheUrl(Urls.ErrorHelpPage);
+            CommUtilities.Native.Utils.OpenPurcheUrl(Urls.ErrorHelpPage);
             CloseCommand.Execute(null);
         }
         #endregion

@@ -20,7 +20,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             Compression,
             ScheduledTask,
             FinishRecord,
-            NoiseCancel
+            NoiseCancel,
+            NoLogin = NeedLogin,
+            NoviceExp = Record,
+            TimeOver = FinishRecord,
+            VipOver = FinishRecord,
         }
 
         public ContentType Content { get; set; }

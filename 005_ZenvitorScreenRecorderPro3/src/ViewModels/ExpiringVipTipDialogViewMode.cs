@@ -1,4 +1,5 @@
 using Zenvitor.ScreenRecorderPro3.Helpers;
+using Zenvitor.ScreenRecorderPro3.Models;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {

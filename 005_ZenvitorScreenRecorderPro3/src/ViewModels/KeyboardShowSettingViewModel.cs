@@ -1,5 +1,5 @@
 using Zenvitor.ScreenRecorderPro3.Helpers;
-using Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
+using static Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
 using System.Runtime.CompilerServices;
 using System.Windows;
 

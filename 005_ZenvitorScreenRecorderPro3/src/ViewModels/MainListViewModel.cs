@@ -1,4 +1,5 @@
 using GalaSoft.MvvmLight;
+using GalaSoft.MvvmLight.Command;
 using Microsoft.Win32;
 using System;
 using System.Collections;
@@ -15,7 +16,6 @@ using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models;
 using Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG;
 using Zenvitor.ScreenRecorderPro3.Utilities;
-using Zenvitor.ScreenRecorderPro3.ViewModels.Base;
 using Zenvitor.CommUtilities.Native;
 using log4net;
 
@@ -133,6 +133,22 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         public MainListViewModel()
         {
             RecordAVFileList.Load();
+
+            // The list's commands; the list view passes the selected files (an IList) or, for
+            // play and upload, a Tuple of the files and the destination.
+            ViewRecFileCommand = new RelayCommand<object>(ViewRecFileCommandImpl);
+            CompressRecFileCommand = new RelayCommand<object>(CompressRecFileCommandImpl);
+            EditRecFileCommand = new RelayCommand<object>(EditRecFileCommandImpl);
+            ShowUploadRecFileCommand = new RelayCommand(UploadRecFileCommandImpl);
+            UploadRecFileCommand = new RelayCommand<object>(UploadRecFileCommandImpl);
+            DeleteRecFileCommand = new RelayCommand<object>(DeleteRecFileCommandImpl);
+            OpenRecFolderCommand = new RelayCommand<object>(OpenRecFolderCommandImpl);
+            BeginRecEditNameCommand = new RelayCommand<object>(BeginRecEditNameCommandImpl);
+            ManageShowMoreCommand = new RelayCommand<RecordAVFile>(ManageShowMoreCommandImpl);
+            VideoEditingCommand = new RelayCommand<object>(VideoEditingCommandImpl);
+            ImportVideoCommand = new RelayCommand(ImportVideoCommandImpl);
+            RecEditCommand = new RelayCommand(RecEditCommandImpl);
+            MergeVideoCommand = new RelayCommand<object>(MergeVideoCommandImpl);
         }
 
         #region Implements
@@ -238,7 +254,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 // GIF files are not opened in the editor; a web page is opened instead.
                 if (targetFile.FileExt.ToLower() == "gif")
                 {
-                    Utils.OpenPurcheUrl(Urls.BeeCut);
+                    CommUtilities.Native.Utils.OpenPurcheUrl(Urls.BeeCut);
                     return;
                 }
 

@@ -11,10 +11,8 @@ using Zenvitor.Utils.Record;
 using System.ComponentModel;
 using Zenvitor.ScreenRecorderPro3.Converters;
 using System.Windows.Input;
-using Zenvitor.ScreenRecorderPro3.ViewModels.UserDialogs;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Controls;
-using Zenvitor.ScreenRecorderPro3.Utils;
 using Zenvitor.LightEditorPro;
 using log4net;
 
@@ -633,7 +631,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 // true. Otherwise the current grab state is left as it is.
                 if (KeyboardShowSettingDialogHelper.Show(ViewModelLocator.Instance.Main))
                 {
-                    if (KeyboardGrabProcessHelper.GetKeyControllerType() != KeyControllerType.None)
+                    if (KeyboardGrabProcessHelper.GetKeyControllerType() != KeyboardGrabProcessHelper.ControllerType.None)
                         KeyboardGrabProcessHelper.OpenKeyboardGrab();
                     else
                         KeyboardGrabProcessHelper.CheckAndKillKeyboardGrab();

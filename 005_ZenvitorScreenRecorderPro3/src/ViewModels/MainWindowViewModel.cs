@@ -664,7 +664,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             // A full-screen recording positions the window against the recorded rectangle. A
             // webcam recording with the preview on uses the preview dialog. Everything else uses
             // the selected region.
-            if (RecordManager.IsRecording && RecordManager.CurRecord?.RecOptions.RecordType == enumRecType.Fullscreen)
+            if (RecordManager.IsRecording && RecordManager.CurRecord?.RecOptions.RecordType == enumRecType.FullScreen)
             {
                 UpdateMainWindowLocation(RecordManager.CurRecord.RecOptions.RecordRect, false);
                 return;
@@ -951,7 +951,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     bool UnnoticeTip = false;
                     if (AppSettings.HotKeyConflictTip && AppSettings.HotkeyErrorTip)
                     {
-                        if (MessageBoxDialogHelper.Show(this, tipInfo, App.Name, MessageBoxButton.YesNo, MessageBoxImage.Error, out UnnoticeTip, Localization.Localization.Get("DontShowAgain")) == MessageBoxResult.Yes)
+                        if (MessageBoxDialogHelper.Show(this, tipInfo, App.Name, MessageBoxButton.YesNo, MessageBoxImage.Error, ref UnnoticeTip, Localization.Localization.Get("DontShowAgain")) == MessageBoxResult.Yes)
                         {
                             needSetHotkey = true;
                         }
@@ -978,7 +978,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                             bool UnnoticeTip = false;
                             string tipInfo = string.Format("{0}\n{1}\n{2}", Localization.Localization.Get("HotkeyRegisterError"), allkeys[i], Localization.Localization.Get("HotkeyChangeAsk"));
 
-                            if (MessageBoxDialogHelper.Show(this, tipInfo, App.Name, MessageBoxButton.YesNo, MessageBoxImage.Error, out UnnoticeTip, Localization.Localization.Get("DontShowAgain")) != MessageBoxResult.Yes)
+                            if (MessageBoxDialogHelper.Show(this, tipInfo, App.Name, MessageBoxButton.YesNo, MessageBoxImage.Error, ref UnnoticeTip, Localization.Localization.Get("DontShowAgain")) != MessageBoxResult.Yes)
                             {
                                 break;
                             }
@@ -1561,7 +1561,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         Application.Current.Dispatcher.Invoke(() =>
                             {
                                 bool alwaysUse = true;
-                                if (MessageBoxDialogHelper.Show(ViewModelLocator.Instance.Main, Localization.Localization.Get("FileNotCreat") + "\n" + Localization.Localization.Get("IfRunAsAdmin"), "", MessageBoxButton.YesNo, MessageBoxImage.Question, out alwaysUse, Localization.Localization.Get("AlwaysRunAsAdmin")) == MessageBoxResult.Yes)
+                                if (MessageBoxDialogHelper.Show(ViewModelLocator.Instance.Main, Localization.Localization.Get("FileNotCreat") + "\n" + Localization.Localization.Get("IfRunAsAdmin"), "", MessageBoxButton.YesNo, MessageBoxImage.Question, ref alwaysUse, Localization.Localization.Get("AlwaysRunAsAdmin")) == MessageBoxResult.Yes)
                                 {
                                     AppSettings.RunAsAdminAlways = alwaysUse;
                                     App.RunAsAdmin = true;

@@ -1,5 +1,4 @@
 using System.Windows;
-using Zenvitor.ScreenRecorderPro3.Services;
 using Zenvitor.ScreenRecorderPro3.Localization;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
@@ -229,7 +228,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         }
 
         [System.Security.SecurityCritical]
-        public static MessageBoxResult Show(System.ComponentModel.INotifyPropertyChanged ownerViewModel, string messageBoxText, string caption, string okButtonText, MessageBoxImage icon, ref bool checkBoxResult, string checkBoxText)
+        public static MessageBoxResult Show(System.ComponentModel.INotifyPropertyChanged ownerViewModel, string messageBoxText, string caption, string okButtonText, MessageBoxImage icon, ref bool checkBoxResult, string checkBoxText = "")
         {
             // The checkbox is shown only when its text is non-empty.
             bool showCheckBox = !string.IsNullOrEmpty(checkBoxText);

@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Windows.Input;
-using Zenvitor.CommUtilities.Api.Models;
 using Zenvitor.Utils.WinAPI;
 using GalaSoft.MvvmLight.Command;
 using Zenvitor.ScreenRecorderPro3.Localization;

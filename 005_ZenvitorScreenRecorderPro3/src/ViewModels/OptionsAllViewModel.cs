@@ -1531,7 +1531,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
             else
             {
-                displayUrl = Urls.PriveVelHotKeys;
+                displayUrl = Urls.DormemexRecHotKeys;
             }
             FileManager.OpenWebUrl(displayUrl);
         }

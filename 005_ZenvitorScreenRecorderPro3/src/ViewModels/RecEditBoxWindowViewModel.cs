@@ -13,6 +13,7 @@ using System.Windows.Input;
 using System.Windows.Media;
 using System.Threading;
 using System.Threading.Tasks;
+using RecordImp = Zenvitor.ScreenRecorderPro3.Models.RecordImp;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {
@@ -454,7 +455,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     });
                 }
             }
-            else if (e.PropertyName == nameof(UIRecOptions.SelectRegion))
+            else if (e.PropertyName == nameof(UIRecOptions.SelectedRegion))
             {
                 UpdatePlacement();
             }

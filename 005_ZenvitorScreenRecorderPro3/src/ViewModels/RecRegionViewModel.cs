@@ -334,7 +334,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
             else if (UIRecOptions.Instance.RecordRegionEnabled == false
                 || RecordManager.IsRecording == true
-                || RecordManager.RecordingType != UIRecordingType.None
+                || RecordManager.RecordingType != RecordType.Vedio
                 || UIRecOptions.GameModeOn == true
                 || (UIRecOptions.Instance.RegionMode != RecordModel.SupportedRegionMode.Custom
                 && UIRecOptions.Instance.RegionMode != RecordModel.SupportedRegionMode.FixedSize

@@ -2,7 +2,7 @@ using System;
 using System.Windows;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Localization;
-using Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
+using static Zenvitor.ScreenRecorderPro3.Models.ScheduleTask;
 using System.Runtime.CompilerServices;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels

@@ -7,7 +7,6 @@ using System.Windows.Media;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models;
-using Zenvitor.ScreenRecorderPro3.Native;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {
@@ -97,7 +96,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     }
                     // Trial users see the licence prompt first; the task is created only if they
                     // choose to continue.
-                    RegisterMgr.WarnTrial(checkRecTime: false);
+                    RegisterMgr.WarnTrial(false);
                     if (RegisterMgr.TrialRecContinue)
                     {
                         ScheduleTaskOperate.CreateTask(Task.WindowTaskName, Task.StartTime, Task.DaysOn);

@@ -699,7 +699,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
             // Other tasks are checked under both the new and the original name; with repeat on and
             // not stopped manually, the check covers RepeatStopCount runs, otherwise one.
-            if (ScheduleTaskOverlapChecker.IsOverlapped(tasks, StartTime, StopByDuration ? TimeSpan.FromSeconds(Duration) : StopTime - StartTime, Repeat && !RepeatStopManually ? RepeatStopCount : 1, Daily, DaysOn.ToArray(), overlappedTaskNames) != ScheduleTaskOverlapChecker.ErrorMessageType.NoError)
+            if (ScheduleTaskOverlapChecker.IsOverlapped(tasks, StartTime, StopByDuration ? TimeSpan.FromSeconds(Duration) : StopTime - StartTime, Repeat && !RepeatStopManually ? RepeatStopCount : 1, Daily, DaysOn.ToArray(), overlappedTaskNames) != 0)
             {
                 return ValidateErrorCode.TimeOverlapped;
             }

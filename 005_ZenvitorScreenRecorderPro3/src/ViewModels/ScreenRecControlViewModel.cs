@@ -325,7 +325,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                             // GIF and region-screenshot recordings hide the in-recording controls.
                             // With no current record, both checks are false and the controls are
                             // shown.
-                            bool isGifRec = RecordManager.CurRecord?.RecOptions.RecordType == enumRecType.GIF;
+                            bool isGifRec = RecordManager.CurRecord?.RecOptions.RecordType == enumRecType.Gif;
                             bool isRegScreenShot = RecordManager.CurRecord?.RecOptions.RecordType == enumRecType.RegionScreenshot;
                             RecordingCtrlsVisibility = isGifRec || isRegScreenShot ? Visibility.Collapsed : Visibility.Visible;
                         }

@@ -7,7 +7,6 @@ using System.Windows;
 using System.Windows.Input;
 using Zenvitor.Utils.ScreenshotLight;
 using System.Windows.Media;
-using Zenvitor.ScreenRecorderPro3.Models.SyncService;
 using ImageInfo = Zenvitor.CommUtilities.Screenshot.ImageInfo;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels

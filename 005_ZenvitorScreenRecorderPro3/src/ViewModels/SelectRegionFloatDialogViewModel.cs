@@ -378,7 +378,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
         void OnRecordingTypeChange()
         {
-            if (RecordManager.RecordingType != UIRecordingType.None)
+            if (RecordManager.RecordingType != RecordType.Vedio)
             {
                 SelectRegionFloatDialogHelper.Hide();
             }

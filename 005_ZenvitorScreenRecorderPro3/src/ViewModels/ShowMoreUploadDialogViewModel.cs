@@ -14,7 +14,6 @@ using System.Timers;
 using System.Windows;
 using System.Windows.Input;
 using System.Windows.Media;
-using static Zenvitor.ScreenRecorderPro3.Models.UploadHistories;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {
@@ -155,7 +154,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
         public ShowMoreUploadDialogViewModel(string filePath)
         {
-
+            // The dialog's file and buttons. The ShowMore upload itself (UploadCommandImp and the
+            // rest) has no body in this checkout, and no part serves a ShowMore service.
+            FilePath = filePath;
+            UploadCommand = new RelayCommand(UploadCommandImp);
+            UpdateCommand = new RelayCommand(UpdateCommandImp);
+            StopCommand = new RelayCommand(StopCommandImp);
         }
 
         void StopCommandImp()

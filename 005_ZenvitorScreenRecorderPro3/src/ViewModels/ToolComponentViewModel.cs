@@ -323,10 +323,10 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     ViewModelLocator.Instance.Main.MainRecControl.KeyboardShowCommand.Execute(null);
                     break;
                 case "moreScreenRecord":
-                    Utils.OpenPurcheUrl(Urls.MoreScreenRecordUrl);
+                    CommUtilities.Native.Utils.OpenPurcheUrl(Urls.MoreScreenRecordUrl);
                     break;
                 case "stayTuned":
-                    Utils.OpenPurcheUrl(Urls.StayTunedUrl);
+                    CommUtilities.Native.Utils.OpenPurcheUrl(Urls.StayTunedUrl);
                     break;
                 default: break;
             }

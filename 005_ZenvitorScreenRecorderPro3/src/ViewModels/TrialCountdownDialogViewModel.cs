@@ -1,6 +1,5 @@
 using System.Windows.Input;
 using Zenvitor.CommUtilities;
-using Zenvitor.CommUtilities.Common;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.WPS;
 using GalaSoft.MvvmLight.Command;

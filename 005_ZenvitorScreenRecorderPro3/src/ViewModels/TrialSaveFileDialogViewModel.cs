@@ -64,7 +64,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             if (App.IsWPS)
             {
                 WpsBehavior.SubmitWpsBehaviorData(WPSSendEvent.apowerrec_mainpanel, WpsSendKey.click, "purchase");
-                Models.WpsModel.Purchase("header");
+                WpsModel.Purchase("header");
             }
             else
             {

@@ -4,7 +4,7 @@ using GalaSoft.MvvmLight.Command;
 using Zenvitor.CommUtilities;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.WPS;
-using Zenvitor.CommUtilities.Common;
+using Zenvitor.ScreenRecorderPro3.Models;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {

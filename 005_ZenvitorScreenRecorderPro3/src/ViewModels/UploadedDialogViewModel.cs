@@ -4,6 +4,7 @@ using GalaSoft.MvvmLight.Command;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Utilities;
 using Zenvitor.CommUtilities.Native;
+using Zenvitor.ScreenRecorderPro3.Models;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {

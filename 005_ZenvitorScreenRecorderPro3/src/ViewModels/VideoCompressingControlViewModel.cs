@@ -13,6 +13,7 @@ using System;
 using System.Linq;
 using System.Windows;
 using System.Windows.Input;
+using WXFFMPEG = Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {
@@ -150,7 +151,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
             // Upload is offered only for recordings that are video and only outside the
             // App.IsDrateVan, App.IsWPS and App.IsEvviria builds.
-            if (file.FileProperties == RecordDataType.Recording && !file.IsAudio && !App.IsDrateVan && !App.IsWPS && !App.IsEvviria)
+            if (file.FileProperties == enumFilePropertity.AVFiles && !file.IsAudio && !App.IsDrateVan && !App.IsWPS && !App.IsEvviria)
             {
                 UploadCommandVisibility = Visibility.Visible;
             }

@@ -1,7 +1,5 @@
-using Zenvitor.CommUtilities.Services.Analyse;
 using Zenvitor.ScreenRecorderPro3.Globals;
 using Zenvitor.ScreenRecorderPro3.Views;
-using Zenvitor.UI.UICommands;
 using log4net;
 using Newtonsoft.Json;
 using System;

@@ -23,6 +23,8 @@ using Zenvitor.Utils.ScreenshotLight;
 using GalaSoft.MvvmLight.Command;
 using log4net;
 using Zenvitor.CommUtilities.Native;
+using Zenvitor.LightEditorPro;
+using WXFFMPEG = Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {
@@ -1200,7 +1202,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
             else
             {
-                VideoInfo = new VideoInfo(FilePath);
+                VideoInfo = new Models.VideoInfo(FilePath);
                 VideoInfo.OnVideoInitialImage += OnVideoPlayerVideoInitialImage;
                 // IsAudioKnown may fire after Initialize returns. The flags are set again there
                 // because the assignments after this block can run before the audio/video split is
@@ -2133,7 +2135,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 lang = "English";
             }
 
-            FileManager.OpenWebUrl(RecCloudUrls.GetUserUrl(Lang.GetLangCode(lang), Account.ApiToken, Account.Uid));
+            FileManager.OpenWebUrl(CommUtilities.Services.RecCloud.RecCloudUrls.GetUserUrl(Lang.GetLangCode(lang), Account.ApiToken, Account.Uid));
         }
 
         private void HDPlayCommandImpl()

@@ -212,7 +212,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
             // Upload is shown only for video recordings that are not audio, and never for the
             // EaseUS, WPS or Evviria builds.
-            if (avFile.FileProperties == RecordType.Video && !avFile.IsAudio)
+            if (avFile.FileProperties == enumFilePropertity.AVFiles && !avFile.IsAudio)
             {
                 if (!App.IsEaseUS && !App.IsWPS && !App.IsEvviria)
                 {
@@ -673,7 +673,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 {"file_size", (Size.ToString()).Replace(",", ".")},
                 {"file_time", (Duration.ToString()).Replace(",", ".")},
                 {"file_format", (Extention)},
-                {"source_from", ((Common.enumProductID)App.ProductInfo.Id).ToString().ToLower()},
+                {"source_from", ((CommUtilities.Native.Common.enumProductID)App.ProductInfo.Id).ToString().ToLower()},
                 {"user_id", Account.Uid},
             };
             BehaviorStatistics.RealTimeSetDataNew(dictionaryData, 293);
@@ -825,12 +825,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             else if (param.ToString() == "Videos")
             {
                 BehaviorStatistics.RealTimeSetDataNew($"reccloud_{LimitedType}_tip", "select_clear_videos");
-                FileManager.OpenWebUrl(RecCloudUrls.GetUserUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid));
+                FileManager.OpenWebUrl(CommUtilities.Services.RecCloud.RecCloudUrls.GetUserUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid));
             }
             else if (param.ToString() == "UpdateVip")
             {
                 BehaviorStatistics.RealTimeSetDataNew($"reccloud_{LimitedType}_tip", "select_update_vip");
-                FileManager.OpenWebUrl(RecCloudUrls.GetPurchaseUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid));
+                FileManager.OpenWebUrl(CommUtilities.Services.RecCloud.RecCloudUrls.GetPurchaseUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid));
             }
         }
     }

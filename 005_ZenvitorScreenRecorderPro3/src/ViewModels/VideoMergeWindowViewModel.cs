@@ -11,6 +11,7 @@ using System;
 using System.Collections.Generic;
 using System.Windows;
 using System.Windows.Input;
+using WXFFMPEG = Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {

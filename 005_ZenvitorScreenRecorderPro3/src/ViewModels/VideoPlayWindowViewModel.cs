@@ -12,10 +12,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
     using System.Windows.Media;
     using Zenvitor.ScreenRecorderPro3.Windows;
     using System.Windows.Media.Imaging;
-    using Zenvitor.Utils.Others;
     using log4net;
     using System.Windows.Threading;
-    using Zenvitor.Utils.FFmpeg;
 
     /// <summary>
     /// View model for the playback window. It wires the player's tick, state, duration and frame

@@ -88,7 +88,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         public async override System.Threading.Tasks.Task UploadStart()
         {
             ShowRetryButton = false;
-            var accountInfo = await accountService.GetAccountInfo(this.Account.ApiToken, this.Account.Uid);
+            var accountInfo = await accountService.GetAccountInfo(Account.ApiToken, Account.Uid);
             AccountService.QuateCheckResult result = accountService.CheckQuateEnough(this.FilePath, accountInfo);
 
             if (result == AccountService.QuateCheckResult.OK)
@@ -356,7 +356,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                  // after a quota failure and empty otherwise.
                  BehaviorStatistics.RealTimeSetDataNew("reccloud_" + LimitedType + "_tip", "select_clear_videos");
 
-                string url = RecCloudUrls.GetUserUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid);
+                string url = CommUtilities.Services.RecCloud.RecCloudUrls.GetUserUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid);
                 try
                 {
                     FileManager.OpenWebUrl(url);
@@ -370,7 +370,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             {
                 BehaviorStatistics.RealTimeSetDataNew("reccloud_" + LimitedType + "_tip", "select_update_vip");
 
-                string url = RecCloudUrls.GetPurchaseUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid);
+                string url = CommUtilities.Services.RecCloud.RecCloudUrls.GetPurchaseUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid);
                 try
                 {
                     FileManager.OpenWebUrl(url);

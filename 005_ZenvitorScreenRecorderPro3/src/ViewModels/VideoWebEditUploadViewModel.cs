@@ -4,7 +4,6 @@ using Zenvitor.CommUtilities.Services.Oss;
 using Zenvitor.CommUtilities.Services.RecCloud;
 using Zenvitor.ScreenRecorderPro3.Models;
 using GalaSoft.MvvmLight.Command;
-using Zenvitor.ScreenRecorderPro3.Configs;
 using Zenvitor.ScreenRecorderPro3.Utilities;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Helpers;
@@ -118,7 +117,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 // Set before the await so StopCommandImp can cancel an upload that is still in
                 // progress.
                 this.IsUploading = true;
-                await recCloudEditUploader.DoUploadAndGetEditUrl(Account.ApiToken, this.Account.Uid, FilePath, recCloudEditType, targetLang, true, uniqId, false);
+                await recCloudEditUploader.DoUploadAndGetEditUrl(Account.ApiToken, Account.Uid, FilePath, recCloudEditType, targetLang, true, uniqId, false);
             }
             else
             {
@@ -362,12 +361,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             if (param.ToString() == "Videos")
             {
                 BehaviorStatistics.RealTimeSetDataNew("reccloud_" + LimitedType + "_tip", "select_clear_videos");
-                FileManager.OpenWebUrl(RecCloudUrls.GetUserUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid));
+                FileManager.OpenWebUrl(CommUtilities.Services.RecCloud.RecCloudUrls.GetUserUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid));
             }
             else if (param.ToString() == "UpdateVip")
             {
                 BehaviorStatistics.RealTimeSetDataNew("reccloud_" + LimitedType + "_tip", "select_update_vip");
-                FileManager.OpenWebUrl(RecCloudUrls.GetPurchaseUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid));
+                FileManager.OpenWebUrl(CommUtilities.Services.RecCloud.RecCloudUrls.GetPurchaseUrl(Lang.GetLangCode(AppSettings.Language), Account.ApiToken, Account.Uid));
             }
         }
 

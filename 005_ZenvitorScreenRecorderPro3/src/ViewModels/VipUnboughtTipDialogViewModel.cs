@@ -1,6 +1,5 @@
 using System.Windows;
 using System.Windows.Input;
-using Zenvitor.CommUtilities.Api.Models;
 using Zenvitor.Utils.WinAPI;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;

@@ -1,6 +1,5 @@
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Localization;
-using Zenvitor.CommUtilities.Extensions;
 using GalaSoft.MvvmLight.Command;
 using System;
 using System.Drawing;

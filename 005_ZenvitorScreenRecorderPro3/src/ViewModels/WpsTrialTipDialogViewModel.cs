@@ -23,6 +23,10 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             ScheduledTask,
             FinishRecord,
             NoiseCancel,
+            NoLogin = NeedLogin,
+            NoviceExp = Record,
+            TimeOver = FinishRecord,
+            VipOver = FinishRecord,
         }
         public ContentType Content { get; set; }
 
@@ -42,13 +46,13 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             // it is not left open behind it.
             OKCommand.Execute(null);
             // Position is passed through to the purchase call unchanged.
-            Models.WpsModel.Purchase(Position);
+            WpsModel.Purchase(Position);
         }
 
         private void LoginCommandImp()
         {
             OKCommand.Execute(null);
-            Models.WpsModel.Login();
+            WpsModel.Login();
         }        
     }
 }

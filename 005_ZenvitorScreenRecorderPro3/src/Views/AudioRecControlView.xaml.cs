@@ -70,7 +70,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             // vm is dereferenced here without a check, so this relies on the DataContext being an
             // AudioRecControlViewModel.
             btnAudio.ToolTip = vm.UIRecOptions.CanRecordAudio ? null : Localization.Localization.Get("NoAudioDeviceAvailable");
-            vm?.RaisePropertyChanged(nameof(AudioRecControlViewModel.SelectedAudioInput));
+            vm?.RaisePropertyChanged(nameof(UIRecOptions.SelectedAudioInput));
         }
         
         /// <summary>
@@ -303,8 +303,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 case nameof(AudioRecControlViewModel.CheckingAudioWaveData):
                     OnCheckingAudioWaveDataChanged();
                     break;
-                case nameof(AudioRecControlViewModel.SelectedAudioInput):
-                case nameof(AudioRecControlViewModel.RecordAudioEnabled):
+                case nameof(UIRecOptions.SelectedAudioInput):
+                case nameof(UIRecOptions.RecordAudioEnabled):
                     UpdateSelectedAudio();
                     break;
                 case nameof(AudioRecControlViewModel.NeedUpdateAudio):

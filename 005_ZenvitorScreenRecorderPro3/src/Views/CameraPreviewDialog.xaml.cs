@@ -2,7 +2,6 @@ using Zenvitor.ScreenRecorderPro3.Components;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Models;
 using Zenvitor.ScreenRecorderPro3.Properties;
-using Zenvitor.ScreenRecorderPro3.Util;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
 using System;
 using System.Drawing;

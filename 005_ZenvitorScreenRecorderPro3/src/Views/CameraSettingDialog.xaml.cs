@@ -22,7 +22,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
     /// <summary>
     /// CameraSettingDialog.xaml 的交互逻辑
     /// </summary>
-    public partial class CameraSettingDialog : Windows.DialogOwnerWindow
+    public partial class CameraSettingDialog : LightEditorPro.Windows.DialogOwnerWindow
     {
         /// <summary>
         /// Preview worker thread; it owns cameraImage, so all access to that image goes through

@@ -1,5 +1,5 @@
 using Zenvitor.ScreenRecorderPro3.ViewModels;
-using Zenvitor.ScreenRecorderPro3.Windows;
+using Zenvitor.LightEditorPro.Windows;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
@@ -23,6 +23,21 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         private void OnLoaded(object sender, RoutedEventArgs e)
         {
             this.DisableMaxmizebox(true);
+            // A PasswordBox does not bind, so the saved password is put in and read back here.
+            var vm = this.DataContext as ViewModels.FTPUploadDialogViewModel;
+            if (vm != null)
+            {
+                txtPassword.Password = vm.Password;
+            }
+        }
+
+        private void txtPassword_PasswordChanged(object sender, RoutedEventArgs e)
+        {
+            var vm = this.DataContext as ViewModels.FTPUploadDialogViewModel;
+            if (vm != null)
+            {
+                vm.Password = txtPassword.Password;
+            }
         }
 
         /// <summary>

@@ -11,8 +11,6 @@ using Zenvitor.ScreenRecorderPro3.Controls;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
-using Zenvitor.ScreenRecorderPro3.Utils;
-using Zenvitor.ScreenRecorderPro3.Utils.WinAPI;
 using Zenvitor.ScreenRecorderPro3.Views;
 
 namespace Zenvitor.ScreenRecorderPro3.Views
@@ -43,6 +41,30 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         private void OnLoaded(object sender, RoutedEventArgs e)
         {
             if (MainListVM == null) return;
+
+            // The view model's calls back into the list (rename, select, focus). Loaded comes
+            // again each time the list is shown, so the events are taken off before being added.
+            MainListVM.RenameFileCallback = OnRenameFileCallback;
+            MainListVM.ListIndex = OnSetListIndex;
+            MainListVM.CheckItems = OnCheckItems;
+            MainListVM.FocusDataGird -= MainListVM_FocusDataGird;
+            MainListVM.FocusDataGird += MainListVM_FocusDataGird;
+            Localization.Localization.LanguageChanged -= OnLanguageChanged;
+            Localization.Localization.LanguageChanged += OnLanguageChanged;
+            OnLanguageChanged();
+        }
+
+        /// <summary>
+        /// An upload destination (the menu item's Tag, e.g. "YouTube") for the selected file.
+        /// </summary>
+        private void miUpload_Click(object sender, RoutedEventArgs e)
+        {
+            var item = sender as FrameworkElement;
+            if (item != null && MainListVM != null)
+            {
+                popRecUpload.IsOpen = false;
+                MainListVM.UploadRecFileCommand.Execute(new Tuple<IList, string>(this.recDataGrid.SelectedItems, item.Tag as string));
+            }
         }
 
         private void OnLanguageChanged()

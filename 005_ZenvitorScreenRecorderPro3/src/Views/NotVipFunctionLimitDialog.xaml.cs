@@ -1,7 +1,5 @@
-using Zenvitor.ScreenRecorderPro3.Configuration;
-using Zenvitor.ScreenRecorderPro3.Events;
 using Zenvitor.ScreenRecorderPro3.Models;
-using Zenvitor.ScreenRecorderPro3.Windows;
+using Zenvitor.LightEditorPro.Windows;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;

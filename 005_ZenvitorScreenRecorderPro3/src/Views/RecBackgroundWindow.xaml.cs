@@ -1,9 +1,7 @@
-using Hardcodet.Wpf.TaskbarNotification;
 using System;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media;
-using Drawing = System.Drawing;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using System.Windows.Input;
 using System.Diagnostics;
@@ -19,6 +17,7 @@ using System.ComponentModel;
 
 namespace Zenvitor.ScreenRecorderPro3.Views
 {
+    using Drawing = System.Drawing;
     public partial class RecBackgroundWindow : Window
     {
         private log4net.ILog log = log4net.LogManager.GetLogger(typeof(RecBackgroundWindow));

@@ -6,7 +6,6 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media;
 using System.Windows.Threading;
-using Zenvitor.ScreenRecorderPro3.Handler;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using log4net;
 using Zenvitor.ScreenRecorderPro3.Models;

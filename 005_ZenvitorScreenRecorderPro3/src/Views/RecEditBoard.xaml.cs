@@ -121,7 +121,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             }
             else
             {
-                this.EditMode = Recording.Edit.EditMode.None;
+                this.EditMode = ScreenRecorderPro3.Recording.Edit.EditMode.None;
             }
         }
 

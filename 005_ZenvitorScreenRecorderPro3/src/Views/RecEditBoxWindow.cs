@@ -7,7 +7,6 @@ using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models;
 using Zenvitor.ScreenRecorderPro3.Recording.Edit;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
-using Zenvitor.Utils.WinAPI.APIs;
 using System;
 using System.Windows;
 using System.Windows.Controls;

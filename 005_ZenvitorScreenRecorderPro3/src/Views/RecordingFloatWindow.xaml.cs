@@ -13,7 +13,6 @@ using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
-using Zenvitor.ScreenRecorderPro3.WpsBehaviors;
 
 namespace Zenvitor.ScreenRecorderPro3.Views
 {

@@ -5,7 +5,7 @@ using System.Windows.Input;
 
 namespace Zenvitor.ScreenRecorderPro3.Views
 {
-    public partial class ScheduleTaskSettingDialog : Windows.DialogOwnerWindow, IHideSelfOnSselectRegion
+    public partial class ScheduleTaskSettingDialog : LightEditorPro.Windows.DialogOwnerWindow, IHideSelfOnSselectRegion
     {
         private double topBeforeHide = 0;
 

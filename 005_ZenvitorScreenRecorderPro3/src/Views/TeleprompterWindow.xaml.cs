@@ -178,9 +178,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
         private void sldSpeed_ValueChanged(object sender, RoutedPropertyChangedEventArgs<double> e)
         {
-            // Only changes made while the view model reports ChangingProgress update the timer
-            // interval.
-            if (vm != null && vm.ChangingProgress)
+            // Every change of the speed slider (bound to ScrollInterval) updates the timer
+            // interval; nothing sets ChangingProgress, so it is not required here.
+            if (vm != null)
                 ChangeInterval();
         }
 

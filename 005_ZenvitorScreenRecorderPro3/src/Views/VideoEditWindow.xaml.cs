@@ -8,6 +8,7 @@ using Zenvitor.ScreenRecorderPro3.Models.EditImp;
 using Zenvitor.ScreenRecorderPro3.Utilities;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
 using Zenvitor.ScreenRecorderPro3.Windows;
+using Zenvitor.LightEditorPro.Windows;
 using log4net;
 using Newtonsoft.Json;
 using System;

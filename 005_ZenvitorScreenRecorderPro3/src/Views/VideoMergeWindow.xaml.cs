@@ -9,7 +9,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
     /// <summary>
     /// VideoMergeWindow.xaml 的交互逻辑
     /// </summary>
-    public partial class VideoMergeWindow : Zenvitor.ScreenRecorderPro3.Windows.DialogOwnerWindow
+    public partial class VideoMergeWindow : Zenvitor.LightEditorPro.Windows.DialogOwnerWindow
     {
         VideoMergeWindowViewModel vm;
         TaskbarManager windowsTaskbar = TaskbarManager.Instance;

@@ -439,6 +439,18 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             }
         }
 
+        // While the progress slider is pressed the play position follows it (sldProgress_ValueChanged)
+        // and the player's own progress does not move it.
+        private void sldProgress_PreviewMouseDown(object sender, MouseButtonEventArgs e)
+        {
+            if (vm != null) vm.ChangingProgress = true;
+        }
+
+        private void sldProgress_PreviewMouseUp(object sender, MouseButtonEventArgs e)
+        {
+            if (vm != null) vm.ChangingProgress = false;
+        }
+
         private void btnPlay_Click(object sender, RoutedEventArgs e)
         {
             // Disabled at once to stop a second click from starting playback twice.

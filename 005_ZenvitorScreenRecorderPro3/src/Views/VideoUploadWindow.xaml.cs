@@ -14,6 +14,7 @@ using System.Media;
 using Brush = System.Windows.Media.Brush;
 using Brushes = System.Windows.Media.Brushes;
 using Color = System.Windows.Media.Color;
+using Zenvitor.ScreenRecorderPro3.Models;
 
 namespace Zenvitor.ScreenRecorderPro3.Views
 {

@@ -61,7 +61,7 @@ public partial class VolumeSettingDialog : Window
             else if (App.IsEvviria)
                 RegisterMgr.WarnWpsTrial(EvviriaTrialTipDialogViewModel.ContentType.NoiseCancel, "noise_cancel", vm);
             else
-                RegisterMgr.WarnTrial(vm: vm);
+                RegisterMgr.WarnTrial(onwerVM: vm);
             // Re-read after the warning so the box stays checked only if registration happened
             // meanwhile; otherwise the option is switched back off.
             chkNoiseReduction.IsChecked = RegisterMgr.IsRegistered;
@@ -82,7 +82,7 @@ public partial class VolumeSettingDialog : Window
             else if (App.IsEvviria)
                 RegisterMgr.WarnWpsTrial(EvviriaTrialTipDialogViewModel.ContentType.AudioAdvanced, "adv_sound", vm);
             else
-                RegisterMgr.WarnTrial(vm: vm);
+                RegisterMgr.WarnTrial(onwerVM: vm);
             // As with noise reduction, the box keeps its check only if registered after the
             // warning.
             chkAudioStronger.IsChecked = RegisterMgr.IsRegistered;

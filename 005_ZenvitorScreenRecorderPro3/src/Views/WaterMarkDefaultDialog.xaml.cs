@@ -11,10 +11,8 @@ using System.Windows.Input;
 using System.IO;
 using Microsoft.Win32;
 using Zenvitor.ScreenRecorderPro3.Helpers;
-using Zenvitor.Utils.WinAPI.PInvoke;
 using Zenvitor.ScreenRecorderPro3.Controls;
-using Zenvitor.ScreenRecorderPro3.Services;
-using Zenvitor.ScreenRecorderPro3.Windows;
+using Zenvitor.LightEditorPro.Windows;
 using log4net;
 
 namespace Zenvitor.ScreenRecorderPro3.Views

@@ -16,7 +16,7 @@ using Color = System.Windows.Media.Color;
 using ColorConverter = System.Windows.Media.ColorConverter;
 using FontFamily = System.Windows.Media.FontFamily;
 using ContextMenu = System.Windows.Controls.ContextMenu;
-using ContextMenuEventArgs = System.Windows.Input.ContextMenuEventArgs;
+using ContextMenuEventArgs = System.Windows.Controls.ContextMenuEventArgs;
 using MenuItem = System.Windows.Controls.MenuItem;
 
 namespace Zenvitor.ScreenRecorderPro3.Views

@@ -67,13 +67,13 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
         private void btnLogin_Click(object sender, RoutedEventArgs e)
         {
-            Models.WpsModel.Login();
+            WpsModel.Login();
         }
 
         private void btnBuy_Click(object sender, RoutedEventArgs e)
         {
             WpsBehavior.SubmitWpsBehaviorData(WPSSendEvent.apowerrec_mainpanel, WpsSendKey.click, "purchase");
-            Models.WpsModel.Purchase("header");
+            WpsModel.Purchase("header");
         }
 
         private void btnUserMore_Click(object sender, RoutedEventArgs e)
@@ -85,7 +85,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         {
             WpsBehavior.SubmitWpsBehaviorData(WPSSendEvent.apowerrec_mainpanel, WpsSendKey.avatar, "logout");
             popUserMore.IsOpen = false;
-            Models.WpsModel.Logout();
+            WpsModel.Logout();
         }
 
         private void UpdateUserInfo()

@@ -1,6 +1,6 @@
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models;
-using Zenvitor.ScreenRecorderPro3.Windows;
+using Zenvitor.LightEditorPro.Windows;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
@@ -118,6 +118,20 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             {
                 descInputed = true;
             }
+        }
+
+        /// <summary>
+        /// Upload: the description and tags typed here (not the hint texts) go to the view
+        /// model's UploadCommand with the video's details.
+        /// </summary>
+        private void btnUpload_Click(object sender, RoutedEventArgs e)
+        {
+            var meta = new Zenvitor.Net.Upload.VideoMeta
+            {
+                Description = descInputed ? txtDesc.Text : "",
+                Tag = tagInputed ? txtTag.Text : ""
+            };
+            (this.DataContext as ViewModels.YouTubeUploadDialogViewModel)?.UploadCommand.Execute(meta);
         }
     }
 }

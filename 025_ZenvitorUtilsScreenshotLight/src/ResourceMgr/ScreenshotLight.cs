@@ -493,7 +493,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Properties
 
 namespace Zenvitor.Utils.ScreenshotLight.BaseForms
 {
-    internal class BaseForm : global::System.Windows.Forms.Form
+    public class BaseForm : global::System.Windows.Forms.Form
     {
         #region DisableUserClose 禁用用户关闭事件
 
@@ -644,7 +644,7 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
     /// <summary>
     /// 可告诉操作系统如何绘制自身
     /// </summary>
-    class DirectDrawForm : LayeredForm
+    public class DirectDrawForm : LayeredForm
     {
         /// <summary>
         /// 用于双缓冲的位图
@@ -674,6 +674,13 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
         /// <summary>
         /// 更新窗体显示
         /// </summary>
+        /// <summary>
+        /// Called after each new frame has been pushed to the layered window.
+        /// </summary>
+        protected virtual void OnWindowShowUpdated()
+        {
+        }
+
         public void UpdateWindowShow()
         {
             // After close the handle is going away, and a hidden form has nothing to show, so
@@ -711,6 +718,7 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
                     // previous frame shows through.
                     DrawOnBitmapBuffer(backImage);
                     UpdateLayeredWindow(backImage);
+                    OnWindowShowUpdated();
                 }
             }
         }
@@ -996,7 +1004,7 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
     /// <summary>
     /// 支持分层弹出窗体
     /// </summary>
-    class LayeredForm : BaseForm
+    public class LayeredForm : BaseForm
     {
         private System.ComponentModel.IContainer components;
 
@@ -1076,6 +1084,15 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
         }
 
         #endregion
+
+        /// <summary>
+        /// Lets mouse input pass through the window (true) or stops it here (false).
+        /// </summary>
+        protected void SetTransparent(bool transparent)
+        {
+            int oldStyle = Win32.GetWindowLong(Handle, Win32.GWL_EXSTYLE);
+            Win32.SetWindowLong(Handle, Win32.GWL_EXSTYLE, transparent ? oldStyle | Win32.WS_EX_TRANSPARENT : oldStyle & ~Win32.WS_EX_TRANSPARENT);
+        }
 
         protected void SetTransparent()
         {

@@ -1,5 +1,4 @@
 using Zenvitor.CommUtilities.Screenshot;
-using Zenvitor.CommUtilities.UserAccount.Oss;
 using Zenvitor.ScreenRecorderPro3.Utilities;
 using log4net;
 
@@ -78,6 +77,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models.Upload
 					}
 				}
 			};
+			screenshotUploader.StartUpload();
 			return true;
 		}
 

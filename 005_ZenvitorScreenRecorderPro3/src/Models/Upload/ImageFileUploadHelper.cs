@@ -1,8 +1,6 @@
 using Zenvitor.CommUtilities.Screenshot;
-using Zenvitor.CommUtilities.UserAccount.Oss;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Models;
-using Zenvitor.ScreenRecorderPro3.UI.Views;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
 
 namespace Zenvitor.ScreenRecorderPro3.Models.Upload

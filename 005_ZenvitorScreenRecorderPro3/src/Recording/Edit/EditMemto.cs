@@ -1,4 +1,3 @@
-using Zenvitor.ScreenRecorderPro3.Recording.Drawing;
 
 namespace Zenvitor.ScreenRecorderPro3.Recording.Edit
 {

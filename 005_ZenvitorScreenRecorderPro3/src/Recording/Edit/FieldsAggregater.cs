@@ -1,4 +1,3 @@
-using Zenvitor.ScreenRecorderPro3.Recording.Drawing;
 using System;
 using System.Collections.Generic;
 

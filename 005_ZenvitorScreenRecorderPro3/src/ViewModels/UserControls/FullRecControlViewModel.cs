@@ -10,7 +10,6 @@ using Zenvitor.ScreenRecorderPro3.Models;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using System.Windows;
 using System.Windows.Controls;
-using Zenvitor.ScreenRecorderPro3.Model;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.Utils.Record;
 using log4net;

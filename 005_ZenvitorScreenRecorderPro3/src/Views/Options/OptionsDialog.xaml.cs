@@ -2,7 +2,7 @@ using System.Windows;
 using System.Windows.Input;
 using Zenvitor.ScreenRecorderPro3.Properties;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
-using Zenvitor.ScreenRecorderPro3.Windows;
+using Zenvitor.LightEditorPro.Windows;
 
 namespace Zenvitor.ScreenRecorderPro3.Views.Options
 {
@@ -20,7 +20,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Options
 
         private void OnLoaded(object sender, RoutedEventArgs e)
         {
-            this.DisableMaxmizebox();
+            this.DisableMaxmizebox(true);
+            // SetLocation names a settings page (e.g. "sviHotkey"), which is then shown.
+            OptionsDialogViewModel.FunctionButtonPositioning -= OnFunctionButtonPositioning;
+            OptionsDialogViewModel.FunctionButtonPositioning += OnFunctionButtonPositioning;
+            this.Closed += (s, a) => OptionsDialogViewModel.FunctionButtonPositioning -= OnFunctionButtonPositioning;
 
             // The flag is static so the caller can set it before the dialog opens. It is cleared
             // afterwards so that only this opening jumps to the hotkey section.
@@ -32,6 +36,14 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Options
                 }
 
                 OptionsDialogViewModel.NeedSetHotkey = false;
+            }
+        }
+
+        private void OnFunctionButtonPositioning(string key)
+        {
+            if (this.FindName(key) is System.Windows.Controls.TabItem page)
+            {
+                page.IsSelected = true;
             }
         }
 

@@ -49,7 +49,16 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
             this.MouseDown += MainWindow_MouseDown;
             this.MouseUp += MainWindow_MouseUp;
             this.Cursor = Cursors.None;
+            this.Loaded += RecRegionSelectWindow_Loaded;
 
+            // The dialog service sets DataContext after construction, so the view model and the
+            // desktop bounds are taken up when it arrives.
+            this.DataContextChanged += (s, e) => BindViewModel();
+            BindViewModel();
+        }
+
+        private void BindViewModel()
+        {
             vm = this.DataContext as RecRegionSelectViewModel;
             vm?.SetBoundedWindowCommand.Execute(this);
             // Falls back to the whole desktop window when the view model has none (or is absent),
@@ -64,8 +73,6 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
             this.Height = desktopRect.Height;
             this.Left = desktopRect.Left;
             this.Top = desktopRect.Top;
-            this.Loaded += RecRegionSelectWindow_Loaded;
-
         }
 
         private void RecRegionSelectWindow_Loaded(object sender, RoutedEventArgs e)
@@ -118,6 +125,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
                 return;
             }
 
+            // The chosen area goes to the view model, relative to the overlay origin as
+            // ConvertRegionRect expects.
+            vm.RegionRect = new Rectangle((int)tempRect.X, (int)tempRect.Y, (int)tempRect.Width, (int)tempRect.Height);
             vm.OKCommand?.Execute(null);
             vm.CloseCommand?.Execute(null);
         }
@@ -181,9 +191,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
                     double y = (location.Y + desktopRect.Y).ToDeviceDependent();
                     foreach (WindowDetails wd in temp)
                     {
-                        if (wd.Contains(x, y))
+                        if (wd.Contains(new System.Drawing.Point((int)x, (int)y)))
                         {
-                            WindowDetails wdd = wd.FindChildUnderPoint(x, y, true);
+                            WindowDetails wdd = wd.FindChildUnderPoint(new System.Drawing.Point((int)x, (int)y));
                             // The first window containing the point is taken. A match whose child
                             // is at least as large in both dimensions as an earlier candidate is
                             // skipped, but tempWin is only set right before the break, so this

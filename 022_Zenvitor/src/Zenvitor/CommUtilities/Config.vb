@@ -50,6 +50,13 @@ Public Class Config
     End Property
 
     ''' <summary>
+    ''' A named folder under the temporary folder, created when missing.
+    ''' </summary>
+    Public Shared Function GetTempDir(name As String) As String
+        Return EnsureDir(Path.Combine(Path.GetTempPath(), "Zenvitor", name))
+    End Function
+
+    ''' <summary>
     ''' [Main] Language of Config.ini in the user folder, the setting the programs share.
     ''' </summary>
     Public Shared Function GetLang() As String

@@ -9,5 +9,11 @@ Public Class Config
             Return IO.Path.Combine(UserAppLogDir, "Zenvitor.Utils.Record.log")
         End Get
     End Property
+
+    Public Shared ReadOnly Property LogFileWXCapture() As String
+        Get
+            Return IO.Path.Combine(UserAppLogDir, "WXCapture.log")
+        End Get
+    End Property
 End Class
 End Namespace

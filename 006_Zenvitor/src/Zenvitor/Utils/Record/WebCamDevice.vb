@@ -8,6 +8,7 @@ Public Class WebCamDevice
     Public Class DeviceProperty
         Public Property Index As Integer = 0
         Public Property FrameSize As Size = Size.Empty
+        Public Property AverageFPS As Integer = 30
     End Class
 
     Public Delegate Sub NewFrameEventHandler(ByVal sender As Object, ByVal buff As IntPtr, ByVal width As Integer, ByVal height As Integer)
