@@ -30,6 +30,17 @@ namespace Zenvitor.ScreenRecorderPro3.Drawing
         }
 
         /// <summary>
+        /// The frame of the region select form: a full-screen region's frame goes just inside it,
+        /// within bounds, where the frame outside would be off the screen.
+        /// </summary>
+        public void DrawBorder(Graphics g, Rectangle rect, bool fullScreen, Rectangle bounds)
+        {
+            if (fullScreen)
+                rect = Rectangle.Intersect(Rectangle.Inflate(rect, -BorderWidth, -BorderWidth), bounds);
+            DrawBorder(g, rect);
+        }
+
+        /// <summary>
         /// The frame, dashed from dashPos when animate is set (solid otherwise), with the grippers
         /// when showGrippers is set.
         /// </summary>

@@ -10,6 +10,19 @@ namespace Zenvitor.ScreenRecorderPro3.Drawing
         public static readonly StringFormat VCenteredHNear = new StringFormat { Alignment = StringAlignment.Near, LineAlignment = StringAlignment.Center };
     }
 
+    /// <summary>
+    /// The sizing gripper's cursors: the system's sizing cursors (no images of their own ship) and
+    /// the screenshot editor's move cursor.
+    /// </summary>
+    static class CustomCursors
+    {
+        public static System.Windows.Forms.Cursor SizeNWSE => System.Windows.Forms.Cursors.SizeNWSE;
+        public static System.Windows.Forms.Cursor SizeNESW => System.Windows.Forms.Cursors.SizeNESW;
+        public static System.Windows.Forms.Cursor SizeNS => System.Windows.Forms.Cursors.SizeNS;
+        public static System.Windows.Forms.Cursor SizeWE => System.Windows.Forms.Cursors.SizeWE;
+        public static System.Windows.Forms.Cursor SizeAll => Zenvitor.Utils.ScreenshotLight.Drawing.CustomCursors.SizeAll;
+    }
+
     /// <summary>The cursor of the on-screen drawing board.</summary>
     static class CustomCursors2
     {

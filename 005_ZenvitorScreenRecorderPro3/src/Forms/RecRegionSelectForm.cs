@@ -265,7 +265,7 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
                     // scaling and only the middle is stretched. A 150 px tip gets 12 + 126 + 12.
                     var sliceBorder = new Padding(24, 0, 24, 0);   //切片边框
                     Padding scaledSliceBorder = DpiHelper.GetScaledPadding(12, 0, 12, 0);
-                    Image back = Resources.lockWindowTipBack;
+                    Image back = Properties.Resources.lockWindowTipBack;
                     graphics.DrawImage(back, new Rectangle(tipRect.Left, tipRect.Top, scaledSliceBorder.Left, tipRect.Height),
                         new Rectangle(0, 0, sliceBorder.Left, back.Height), GraphicsUnit.Pixel);
                     graphics.DrawImage(back, new Rectangle(tipRect.Left + scaledSliceBorder.Left, tipRect.Top, tipRect.Width - scaledSliceBorder.Horizontal, tipRect.Height),
@@ -466,7 +466,7 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
                 {
                     if (!(UIRecOptions.Instance.RecordRegionEnabled &&
                         !RecordManager.IsRecording &&
-                        RecordManager.RecordingType == RecordModel.RecordingTypes.SpecificRegion &&
+                        RecordManager.RecordingType == RecordType.Screen &&
                         !UIRecOptions.GameModeOn &&
                         (UIRecOptions.Instance.RegionMode == RecordModel.SupportedRegionMode.Custom
                          || UIRecOptions.Instance.RegionMode == RecordModel.SupportedRegionMode.FixedSize

@@ -3,6 +3,7 @@ using System.Drawing;
 using System.Windows.Forms;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Drawing;
+using SizingPosition = System.Drawing.ContentAlignment;
 
 namespace Zenvitor.ScreenRecorderPro3.Forms
 {

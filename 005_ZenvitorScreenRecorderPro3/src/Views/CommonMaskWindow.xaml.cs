@@ -1,4 +1,3 @@
-using Zenvitor.ScreenRecorderPro3.Controllers;
 using Zenvitor.Utils.ScreenshotLight;
 using System;
 using System.Windows;

@@ -9,11 +9,9 @@ using System.Windows.Shapes;
 using System.Windows.Threading;
 using Threading = System.Threading;
 using System.Windows.Interop;
-using Drawing = System.Drawing;
 
 using Zenvitor.Utils.WinAPI;
 using Interop = Zenvitor.Utils.WinAPI.Interop;
-using MediaFonts = Zenvitor.ScreenRecorderPro3.Helpers.MediaFonts;
 using DisplayAffinity = Zenvitor.Utils.WinAPI.Interop.User32.DisplayAffinity;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Helpers;
@@ -29,6 +27,8 @@ using System.Windows.Markup;
 
 namespace Zenvitor.ScreenRecorderPro3.Views
 {
+	using Drawing = System.Drawing;
+
 	/// <summary>
 	/// Interaction logic for FloatDialog.xaml
 	/// </summary>

@@ -38,6 +38,19 @@ namespace Zenvitor.ScreenRecorderPro3.Wrapper
             return new Rectangle(rect.left, rect.top, rect.right - rect.left, rect.bottom - rect.top);
         }
 
+        /// <summary>SHAppBarMessage's messages (ABM_NEW, ABM_REMOVE).</summary>
+        public enum AppBarMessages
+        {
+            New = 0,
+            Remove = 1,
+        }
+
+        /// <summary>The notifications an app bar gets through its callback message (ABN_FULLSCREENAPP).</summary>
+        public enum AppBarNotifications
+        {
+            FullScreenApp = 2,
+        }
+
 
     }
 }

@@ -10,7 +10,6 @@ using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using System;
 using System.Linq;
-using Zenvitor.CommUtilities;
 using Zenvitor.LightEditorPro.Controls;
 using System.Threading;
 using Zenvitor.LightEditorPro.Helpers;
@@ -45,7 +44,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
         public AITextToVoiceViewModel()
         {
-            AITextToAudioProcess = new AITextToAudioProcess(Passport.Instance.ApiToken);
+            AITextToAudioProcess = new AITextToAudioProcess("text-to-speech", Passport.Instance.ApiToken);
             // Fire-and-forget call. LoadAndUpdateLanguageAsync catches its own exceptions, so a
             // failed load only leaves the lists empty.
             _ = LoadAndUpdateLanguageAsync(DetectionCurrentLanguage);
@@ -417,7 +416,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         {
             // CurrentIndex is sent and replaced by the returned index, so successive requests move
             // through the service's list. RandomStoryCommand shares the same counter.
-            RandomData dataItem = await AITextToAudioProcess.GetRandomWordsAsync(Lang.GetLangCode(AppSettings.Language), CurrentIndex);
+            RandomData dataItem = await AITextToAudioProcess.GetRandomWordsAsync(Lang.GetLangCode(AppSettings.Language), CurrentIndex, 0);
 
             HelpWriteText = dataItem.keyword;
 
@@ -434,7 +433,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
              // The box is cleared first, which also disables conversion until the story arrives.
              InputText = "";
 
-             RandomStoryData dataItem = await AITextToAudioProcess.GetRandomStoryAsync(Lang.GetLangCode(AppSettings.Language), CurrentIndex);
+             RandomStoryData dataItem = await AITextToAudioProcess.GetRandomStoryAsync(Lang.GetLangCode(AppSettings.Language), CurrentIndex, 0);
 
              InputText = dataItem.story;
 
@@ -452,7 +451,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             IsGifEnabled = true;
 
             // Requires SelectedLanguageItemIndex within LanguageNames; the value -1 would throw.
-            var translateResults = await AITextToAudioProcess.ExecuteTranslationProcess(InputText, LanguageNames[SelectedLanguageItemIndex]);
+            var translateResults = (await AITextToAudioProcess.ExecuteTranslationProcess(InputText, LanguageNames[SelectedLanguageItemIndex])).data?.content;
 
             // An empty translation keeps the original text.
             if (!string.IsNullOrEmpty(translateResults))
@@ -489,7 +488,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     });
                 };
 
-                HelpWriteRequestResult result = await AITextToAudioProcess.HelpWriteRequest(HelpWriteText, DetectionCurrentLanguage);
+                HelpWriteRequestResult result = await AITextToAudioProcess.HelpWriteRequest(HelpWriteText, DetectionCurrentLanguage, 0);
 
                 // A non-empty final answer replaces the streamed text as a whole.
                 if (!string.IsNullOrEmpty(result.Answer?.text))
@@ -519,7 +518,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             // Without Pro, the purchase dialog is shown and nothing is sent.
             if (!Config.IsPro)
             {
-                PublicHelper.ShowPurchaseDialog("time_toVoice");
+                Models.VipInfo.DoPurchase("time_toVoice");
                
                 return;
             }
@@ -540,12 +539,12 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 AITextToAudioProcess.ProgressCallBack += AITextToAudioProcess_ProgressCallBack;
 
                 // Requires a selected voice; a null SelectedVoiceItem throws before the request.
-                var result = await AITextToAudioProcess.ProcessSpeechTask("mp3", 1, 2, InputText, filename, SelectedVoiceItem.voice, 100);
+                var result = await AITextToAudioProcess.ProcessSpeechTask("mp3", 1, 2, InputText, filename, SelectedVoiceItem.voice, 100, Lang.GetLangCode(AppSettings.Language), null, 0);
 
                 AITextToAudioProcess.ProgressCallBack -= AITextToAudioProcess_ProgressCallBack;
 
                 // Only state 1 counts as success. A null result or any other state is only logged.
-                if (!(result?.state == 1))
+                if (!(result?.data?.state == 1))
                 {
                     Console.WriteLine("处理失败或未获取到结果数据。");
                 }
@@ -555,7 +554,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
             catch (FileFormatException fEx)
             {
-                PublicHelper.ShowErrorMsg("fileformat_err", Lang.Get("ObjectsCapture"));
+                MessageDialogHelper.ShowFail("fileformat_err", Lang.Get("ObjectsCapture"));
                 return;
             }
             catch (Exception ex)
@@ -580,7 +579,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 // The list is always fetched in the software language; newLanguage only drives the
                 // style and voice reload.
                 var languageData = await AITextToAudioProcess.GetTranslationLanguagesAsync(Lang.GetLangCode(AppSettings.Language));
-                CacheLanguageList = languageData.language_list;
+                CacheLanguageList = languageData;
 
                 var softwareLangCode = Lang.GetLangCode(AppSettings.Language);
                 // Items whose language_name equals the software language code are left out of the
@@ -642,7 +641,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 SoundTypeItems[SelectedSoundTypeIndex],
                 applang,
                 DetectionCurrentLanguage,
-                trimmedInputText);
+                trimmedInputText, 0);
 
             VoicesItems = new ObservableCollection<VoicesItem>(voicesResult.items);
 

@@ -155,9 +155,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
             ConvertCommand = new RelayCommand<object>(param => ConvertCommandImpl(param));
             ReaddCommand = new RelayCommand<object>(param => ReaddCommandImpl(param));
         }
-        public override void ImportFile(List<TrackItem> trackItems)
+        public override async Task ImportFile(List<TrackItem> trackItems)
         {
-            base.ImportFile(trackItems);
+            await base.ImportFile(trackItems);
             // Only the first item is used; an empty list returns after the base import.
             var source = trackItems.FirstOrDefault();
             if (source == null)
@@ -178,7 +178,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         {
             IsConverting = true;
             var lang = ConvertLang == "origin" ? "" : ConvertLang;
-            var subtitles = await VideoTextHelper.AutoToText(SourceItem, lang);
+            var subtitles = await VideoTextHelper.AutoToText(SourceItem, lang, new OperateProgress());
             // Clear the list before resetting TextSource so the HasSubtitle notification sees the
             // emptied list.
             SubtitleList.Clear();
@@ -201,9 +201,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
             IsConverting = false;
         }
-        protected override async Task<bool> ExportCommandImpl(object obj)
+        protected override async Task<bool> ExportCommandImpl()
         {
-            if (!await base.ExportCommandImpl(obj))
+            if (!await base.ExportCommandImpl())
             {
                 return false;
             }

@@ -520,7 +520,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 string voice = CurrentSource.Voice;
                 // Each preview gets a new timestamped file name, so previews are not cached or
                 // reused between clicks.
-                string dest = System.IO.Path.Combine(this.App.TempDir, "textToVoiceListen", DateTime.Now.ToString("yyyyMMdd_ HHmmssfff") + "_voice.mp3");
+                string dest = System.IO.Path.Combine(App.TempDir, "textToVoiceListen", DateTime.Now.ToString("yyyyMMdd_ HHmmssfff") + "_voice.mp3");
                 string text = ConvertText.Trim();
                 string str = "";
 
@@ -665,7 +665,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             string voice = CurrentSource.Voice;
             // The cached sample is named by month and voice, for example "202401_xyz.mp3", so a
             // sample is reused within the same month and fetched again in the next one.
-            string dest = System.IO.Path.Combine(this.App.TempDir, "textToVoiceListen", DateTime.Now.ToString("yyyyMM") + "_" + voice + ".mp3");
+            string dest = System.IO.Path.Combine(App.TempDir, "textToVoiceListen", DateTime.Now.ToString("yyyyMM") + "_" + voice + ".mp3");
             if (File.Exists(dest) && voice != "")
             {
                 ListeningAudio(dest);
@@ -684,7 +684,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 {
                     VoiceData vData = voiceDatas.FirstOrDefault();
                     string fileUrl = vData.url;
-                    string dirPath = System.IO.Path.Combine(this.App.TempDir, "textToVoiceListen");
+                    string dirPath = System.IO.Path.Combine(App.TempDir, "textToVoiceListen");
                     if (!System.IO.Directory.Exists(dirPath))
                     {
                         System.IO.Directory.CreateDirectory(dirPath);

@@ -17,7 +17,7 @@ namespace Zenvitor.LightEditorPro.Views
     /// </summary>
     public partial class AiTextToVoiceView : UserControl
     {
-        private AiTextToVoiceViewModel vm;
+        private OldAiTextToVoiceViewModel vm;
         public AiTextToVoiceView()
         {
             InitializeComponent();
@@ -27,8 +27,8 @@ namespace Zenvitor.LightEditorPro.Views
         private void AiTextToVoiceView_Loaded(object sender, RoutedEventArgs e)
         {
             // Read on Loaded rather than in the constructor so an inherited or later-set
-            // DataContext is seen; stays null if it is not an AiTextToVoiceViewModel.
-            vm = this.DataContext as AiTextToVoiceViewModel;
+            // DataContext is seen; stays null if it is not an OldAiTextToVoiceViewModel.
+            vm = this.DataContext as OldAiTextToVoiceViewModel;
         }
 
         private void fileListbox2_SelectionChanged(object sender, SelectionChangedEventArgs e)

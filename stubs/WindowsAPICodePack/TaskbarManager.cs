@@ -1,3 +1,5 @@
+// Stand-in for the Windows API Code Pack's taskbar progress (Microsoft.WindowsAPICodePack.Taskbar,
+// not served): the progress on a window's taskbar button, over WPF's TaskbarItemInfo.
 using System;
 using System.Windows;
 using System.Windows.Interop;
