@@ -159,7 +159,7 @@ namespace Zenvitor.Media.Editing
         public int darkColor;
         public float _Threshhold;
         public float _BlurSize;
-    }
+    };
 
     public struct ColorAdjustContext
     {
@@ -169,10 +169,11 @@ namespace Zenvitor.Media.Editing
         public float cont;
         public float highlights;
         public float shadows;
-    }
+    };
 
     /// <summary>
-    /// The path is stored inline in a fixed 260-character buffer that includes the terminator.
+    /// The path is stored inline in a fixed 260-character buffer that includes the terminator,
+    /// so longer paths are cut to fit.
     /// </summary>
     public struct LutContext
     {
@@ -188,7 +189,8 @@ namespace Zenvitor.Media.Editing
     }
 
     /// <summary>
-    /// Nested structs are laid out inline in declaration order.
+    /// Nested structs are laid out inline in declaration order, so this must match the native
+    /// preview struct field for field.
     /// </summary>
     public struct PreviewContext
     {
