@@ -16,6 +16,8 @@ Public Class RecTests
         Rec.Options.AudioInput = enumAudioInput.None
         Rec.Options.StopType = enumRecStopType.StopByUser
         Rec.Options.VideoFramerate = 10
+        Rec.Options.RecordType = enumRecType.Region
+        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
     End Sub
 
     ''' <summary>
@@ -82,8 +84,6 @@ Public Class RecTests
     <Fact>
     Public Sub MergesTheRecordedSoundIntoTheVideo()
         Dim stopType As enumRecStopType
-        Rec.Options.RecordType = enumRecType.Region
-        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
         Rec.Options.AudioInput = enumAudioInput.Both
         Dim mi = Record("sound.mp4", Sub()
                                          Thread.Sleep(2000)
@@ -101,8 +101,6 @@ Public Class RecTests
         Dim onResume As Rec.onResumeEventHandler = Sub(id) events.Add("resumed")
         AddHandler Rec.onPaused, onPaused
         AddHandler Rec.onResume, onResume
-        Rec.Options.RecordType = enumRecType.Region
-        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
         Dim mi = Record("paused.mp4", Sub()
                                           Thread.Sleep(1000)
                                           Rec.Pause()
@@ -121,8 +119,6 @@ Public Class RecTests
     <Fact>
     Public Sub StopsItselfAfterStopForDuration()
         Dim stopType As enumRecStopType
-        Rec.Options.RecordType = enumRecType.Region
-        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
         Rec.Options.StopType = enumRecStopType.Duration
         Rec.Options.StopForDuration = 1500
         Dim mi = Record("duration.mp4", Sub()
@@ -134,8 +130,6 @@ Public Class RecTests
 
     <Fact>
     Public Sub ReportsErrorsThroughErrorCode()
-        Rec.Options.RecordType = enumRecType.Region
-        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
         Dim blocker = Path.Combine(m_folder, "not-a-folder")
         File.WriteAllText(blocker, "")
         Rec.Options.OutputFile = Path.Combine(blocker, "out.mp4")
@@ -159,8 +153,6 @@ Public Class RecTests
                                                          stopped.Set()
                                                      End Sub
         AddHandler Rec.onStopped, onStopped
-        Rec.Options.RecordType = enumRecType.Region
-        Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
         Rec.Options.OutputFile = Path.Combine(m_folder, "cancelled.mp4")
         Assert.Equal(enumErrorCode.NoError, Rec.Start())
         Thread.Sleep(1000)
