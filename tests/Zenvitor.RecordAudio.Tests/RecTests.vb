@@ -9,13 +9,11 @@ Imports System.Threading
 Public Class RecTests
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "RecTests" & Guid.NewGuid().ToString("N"))
     Private Shared ReadOnly Tone As String = WriteTone()
-    Private Shared ReadOnly Started As Boolean = Init()
 
-    Private Shared Function Init() As Boolean
+    Shared Sub New()
         Directory.CreateDirectory(Dir)
         Rec.Init()
-        Return True
-    End Function
+    End Sub
 
     ''' <summary>
     ''' Five seconds of a 440 Hz tone, 44.1 kHz 16-bit stereo.
