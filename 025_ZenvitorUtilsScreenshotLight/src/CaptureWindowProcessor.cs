@@ -8,7 +8,8 @@ namespace Zenvitor.Utils.ScreenshotLight
 {
     internal static class CaptureWindowProcessor
     {
-        public static IntPtr SelectWindow(int delayUnit)
+        /// <summary>Lets the host's windows and menus fade before the screen is taken.</summary>
+        public static void Delay(int delayUnit)
         {
             // A zero or negative delay skips waiting. Otherwise there are ten sleep-and-pump
             // cycles, so 50 gives about 500 ms before the screen is frozen.
@@ -21,6 +22,11 @@ namespace Zenvitor.Utils.ScreenshotLight
                     Application.DoEvents();
                 }
             }
+        }
+
+        public static IntPtr SelectWindow(int delayUnit)
+        {
+            Delay(delayUnit);
             IntPtr? resultWindow = IntPtr.Zero;
             using (CaptureSurface surface = CaptureHandler.CaptureFullScreen(false))
             {

@@ -4,7 +4,6 @@ using System.Drawing;
 using System.IO;
 using System.Runtime.InteropServices;
 using System.Text;
-using System.Threading;
 using System.Windows.Forms;
 using Zenvitor.CommUtilities.Native;
 using Zenvitor.Utils.ScreenshotLight.Drawing;
@@ -93,7 +92,7 @@ namespace Zenvitor.Utils.ScreenshotLight
         /// <summary>Freezes the screen, lets the user select and edit a region and output it.</summary>
         public static void DoScreenshot(int delayUnit)
         {
-            Delay(delayUnit);
+            CaptureWindowProcessor.Delay(delayUnit);
             using (CaptureSurface surface = CaptureHandler.CaptureFullScreen(false))
             {
                 if (surface == null)
@@ -114,7 +113,7 @@ namespace Zenvitor.Utils.ScreenshotLight
         /// </summary>
         public static Rectangle SelectRegion(bool showSettingWindow, bool evenValueOnly, int delayUnit, int minSize)
         {
-            Delay(delayUnit);
+            CaptureWindowProcessor.Delay(delayUnit);
             using (CaptureSurface surface = CaptureHandler.CaptureFullScreen(false))
             {
                 if (surface == null)
@@ -160,16 +159,6 @@ namespace Zenvitor.Utils.ScreenshotLight
             if (!Initialization.IsRegistered)
             {
                 WaterMarkHelper.AddWaterMark(image);
-            }
-        }
-
-        private static void Delay(int delayUnit)
-        {
-            // Ten sleep-and-pump rounds let the host's windows fade before the screen is taken.
-            for (int i = 0; delayUnit > 0 && i < 10; i++)
-            {
-                Thread.Sleep(delayUnit);
-                Application.DoEvents();
             }
         }
     }
