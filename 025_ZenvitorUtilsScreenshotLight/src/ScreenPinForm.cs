@@ -167,8 +167,8 @@ namespace Zenvitor.Utils.ScreenshotLight
     /// </summary>
     internal class CaptureFormWindow : BaseForm
     {
-        private static readonly Pen framePen = new Pen(Color.FromArgb(255, 62, 62), 3f);
         private readonly CaptureSurface surface;
+        private readonly CaptureRectangle hoveredFrame = new CaptureRectangle();
         private readonly List<WindowDetails> windows;
         private WindowDetails hovered;
 
@@ -189,6 +189,7 @@ namespace Zenvitor.Utils.ScreenshotLight
             surface.MouseMove += OnSurfaceMouseMove;
             surface.MouseClick += OnSurfaceMouseClick;
             surface.Paint += OnSurfacePaint;
+            hoveredFrame.SourceImage = surface.OriginalImage;
             Controls.Add(surface);
         }
 
@@ -223,9 +224,7 @@ namespace Zenvitor.Utils.ScreenshotLight
         {
             if (hovered != null)
             {
-                Rectangle rect = surface.RectangleToClient(hovered.WindowRect);
-                e.Graphics.DrawImage(surface.OriginalImage, rect, rect, GraphicsUnit.Pixel);
-                e.Graphics.DrawRectangle(framePen, rect);
+                hoveredFrame.Draw(e.Graphics, surface.RectangleToClient(hovered.WindowRect));
             }
         }
 
