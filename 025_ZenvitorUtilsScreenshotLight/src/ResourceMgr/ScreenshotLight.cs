@@ -672,15 +672,15 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
         }
 
         /// <summary>
-        /// 更新窗体显示
-        /// </summary>
-        /// <summary>
         /// Called after each new frame has been pushed to the layered window.
         /// </summary>
         protected virtual void OnWindowShowUpdated()
         {
         }
 
+        /// <summary>
+        /// 更新窗体显示
+        /// </summary>
         public void UpdateWindowShow()
         {
             // After close the handle is going away, and a hidden form has nothing to show, so
