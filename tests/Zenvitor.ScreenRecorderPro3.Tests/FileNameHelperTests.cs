@@ -1,6 +1,7 @@
 using System;
 using System.Text.RegularExpressions;
 using Xunit;
+using Zenvitor.LightEditorPro;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 
 namespace Zenvitor.ScreenRecorderPro3.Tests
