@@ -34,9 +34,6 @@ namespace Zenvitor.ScreenRecorderPro3
     {
         private static readonly ILog log = LogManager.GetLogger(typeof(App));
 
-        /// <summary>The argument a restarted instance gets from OnExit.</summary>
-        public const string RestartArgument = ArgumentHelper.RestartArgument;
-
         // Build flavours; the default build is DormemexREC.
         public static bool IsWPS { get; set; }
         public static bool IsEvviria { get; set; }
@@ -173,11 +170,11 @@ namespace Zenvitor.ScreenRecorderPro3
             try
             {
                 if (RunAsAdmin)
-                    ProgramRunHelper.RunAsAdmin(RestartArgument);
+                    ProgramRunHelper.RunAsAdmin(ArgumentHelper.RestartArgument);
                 else if (RunAsGeneral)
-                    ProgramRunHelper.RunAsGeneral(RestartArgument);
+                    ProgramRunHelper.RunAsGeneral(ArgumentHelper.RestartArgument);
                 else if (RunSelf)
-                    ProgramRunHelper.RunSelf(RestartArgument);
+                    ProgramRunHelper.RunSelf(ArgumentHelper.RestartArgument);
             }
             catch (Exception ex)
             {
