@@ -178,10 +178,20 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
         private void sldSpeed_ValueChanged(object sender, RoutedPropertyChangedEventArgs<double> e)
         {
-            // Every change of the speed slider (bound to ScrollInterval) updates the timer
-            // interval; nothing sets ChangingProgress, so it is not required here.
-            if (vm != null)
+            // Only changes made while the view model reports ChangingProgress update the timer
+            // interval.
+            if (vm != null && vm.ChangingProgress)
                 ChangeInterval();
+        }
+
+        private void sldSpeed_PreviewMouseDown(object sender, MouseButtonEventArgs e)
+        {
+            if (vm != null) vm.ChangingProgress = true;
+        }
+
+        private void sldSpeed_PreviewMouseUp(object sender, MouseButtonEventArgs e)
+        {
+            if (vm != null) vm.ChangingProgress = false;
         }
 
         private void ToggleScrolling(object sender, RoutedEventArgs e)
