@@ -76,11 +76,17 @@ namespace RecCloud.WebServer.Helper
         }
 
         /// <summary>The reply with its status kept (not thrown) for the callers that read it.</summary>
-        internal static async Task<SpeechResult<T>> Result<T>(string method, string path, object body, string apiToken, CancellationToken token = default)
+        internal static Task<SpeechResult<T>> Result<T>(string method, string path, object body, string apiToken, CancellationToken token = default)
+        {
+            return Result(() => Request<T>(method, path, body, apiToken, token));
+        }
+
+        /// <summary>What work gives, with the status of a failed reply kept (not thrown) for the callers that read it.</summary>
+        internal static async Task<SpeechResult<T>> Result<T>(Func<Task<T>> work)
         {
             try
             {
-                return new SpeechResult<T> { status = 200, message = "success", data = await Request<T>(method, path, body, apiToken, token) };
+                return new SpeechResult<T> { status = 200, message = "success", data = await work() };
             }
             catch (WebServerException e)
             {
@@ -88,11 +94,16 @@ namespace RecCloud.WebServer.Helper
             }
         }
 
+        /// <summary>The id of the task a request created: its data's task_id, or the data itself.</summary>
+        internal static string TaskId(JToken data)
+        {
+            return data?.Type == JTokenType.Object ? data.Value<string>("task_id") : data?.ToString();
+        }
+
         /// <summary>Creates a task and polls it until its state is 1 (done) or below 0 (failed), reporting its progress.</summary>
         internal static async Task<JObject> RunTask(string path, object body, string apiToken, Action<int> progress, CancellationToken token = default)
         {
-            var created = await Request("POST", path, body, apiToken, token);
-            var taskId = created?.Type == JTokenType.Object ? created.Value<string>("task_id") : created?.ToString();
+            var taskId = TaskId(await Request("POST", path, body, apiToken, token));
             return await PollTask(path + "/" + taskId, apiToken, progress, token);
         }
 
@@ -194,35 +205,19 @@ namespace RecCloud.WebServer
         }
 
         /// <summary>Single-speaker synthesis, cut at truncation characters for a trial (0: whole text).</summary>
-        public async Task<SpeechResult<SpeechDataBase>> ProcessSpeechTask(string format, double speechRate, int pitchRate, string text, string filename, string voice, double volume, string appLang, BackgroundMusic backgroundMusic, int truncation, CancellationToken token = default)
+        public Task<SpeechResult<SpeechDataBase>> ProcessSpeechTask(string format, double speechRate, int pitchRate, string text, string filename, string voice, double volume, string appLang, BackgroundMusic backgroundMusic, int truncation, CancellationToken token = default)
         {
-            try
+            return HttpHelper.Result(async () => (await HttpHelper.RunTask("ai/speech/tasks", new
             {
-                var data = await HttpHelper.RunTask("ai/speech/tasks", new
-                {
-                    format, speech_rate = speechRate, pitch_rate = pitchRate, text, filename, voice, volume, app_lang = appLang,
-                    background_music = backgroundMusic, truncation_at = truncation, function_id = functionId
-                }, apiToken, ProgressCallBack, token);
-                return new SpeechResult<SpeechDataBase> { status = 200, message = "success", data = data.ToObject<SpeechDataBase>() };
-            }
-            catch (WebServerException e)
-            {
-                return new SpeechResult<SpeechDataBase> { status = e.Code, message = e.Message };
-            }
+                format, speech_rate = speechRate, pitch_rate = pitchRate, text, filename, voice, volume, app_lang = appLang,
+                background_music = backgroundMusic, truncation_at = truncation, function_id = functionId
+            }, apiToken, ProgressCallBack, token)).ToObject<SpeechDataBase>());
         }
 
         /// <summary>Splits a text among speakers and gives them voices.</summary>
-        public async Task<SpeechResult<SpeechMultipleData>> MultipleProcessMatchSpeechTask(string appLang, string text, CancellationToken token = default)
+        public Task<SpeechResult<SpeechMultipleData>> MultipleProcessMatchSpeechTask(string appLang, string text, CancellationToken token = default)
         {
-            try
-            {
-                var data = await HttpHelper.RunTask("ai/speech/multiple/match", new { app_lang = appLang, text }, apiToken, ProgressCallBack, token);
-                return new SpeechResult<SpeechMultipleData> { status = 200, message = "success", data = data.ToObject<SpeechMultipleData>() };
-            }
-            catch (WebServerException e)
-            {
-                return new SpeechResult<SpeechMultipleData> { status = e.Code, message = e.Message };
-            }
+            return HttpHelper.Result(async () => (await HttpHelper.RunTask("ai/speech/multiple/match", new { app_lang = appLang, text }, apiToken, ProgressCallBack, token)).ToObject<SpeechMultipleData>());
         }
 
         public Task<SpeechResult<SpeechMultipleData>> GetMultipleMatchSpeechResult(string task_id)
@@ -237,17 +232,9 @@ namespace RecCloud.WebServer
         }
 
         /// <summary>Multi-speaker synthesis.</summary>
-        public async Task<SpeechResult<SpeechDataBase>> SynthesisTask(SynthesisTask synthesisTask, CancellationToken token = default)
+        public Task<SpeechResult<SpeechDataBase>> SynthesisTask(SynthesisTask synthesisTask, CancellationToken token = default)
         {
-            try
-            {
-                var data = await HttpHelper.RunTask("ai/speech/multiple/tasks", synthesisTask, apiToken, ProgressCallBack, token);
-                return new SpeechResult<SpeechDataBase> { status = 200, message = "success", data = data.ToObject<SpeechDataBase>() };
-            }
-            catch (WebServerException e)
-            {
-                return new SpeechResult<SpeechDataBase> { status = e.Code, message = e.Message };
-            }
+            return HttpHelper.Result(async () => (await HttpHelper.RunTask("ai/speech/multiple/tasks", synthesisTask, apiToken, ProgressCallBack, token)).ToObject<SpeechDataBase>());
         }
 
         public Task<HistoryData> GetMultipleHistoryResult(int page = 1, string name = "")

@@ -298,20 +298,17 @@ namespace RecCloud.WebServer.Model
 
         public static async Task<string> CreateTranslateRetryTask(string taskId, string apiToken)
         {
-            var data = await HttpHelper.Request("POST", "ai/video-translation/" + taskId + "/retry", null, apiToken);
-            return data?.Type == JTokenType.Object ? data.Value<string>("task_id") : data?.ToString();
+            return HttpHelper.TaskId(await HttpHelper.Request("POST", "ai/video-translation/" + taskId + "/retry", null, apiToken));
         }
 
         public static async Task<string> CreateRefreshRecordTask(object requestData, string apiToken)
         {
-            var data = await HttpHelper.Request("POST", "ai/video-translation/refresh", requestData, apiToken);
-            return data?.Type == JTokenType.Object ? data.Value<string>("task_id") : data?.ToString();
+            return HttpHelper.TaskId(await HttpHelper.Request("POST", "ai/video-translation/refresh", requestData, apiToken));
         }
 
         public static async Task<string> CreateParialTranslateAudioTask(string taskId, string apiToken)
         {
-            var data = await HttpHelper.Request("POST", "ai/video-translation/" + taskId + "/partial-audio", null, apiToken);
-            return data?.Type == JTokenType.Object ? data.Value<string>("task_id") : data?.ToString();
+            return HttpHelper.TaskId(await HttpHelper.Request("POST", "ai/video-translation/" + taskId + "/partial-audio", null, apiToken));
         }
 
         public static async Task<TranslateResultData> GetVideoTranslateAudioTaskResult(string audioTaskId, string apiToken, Action<int> progress, CancellationToken token = default)
