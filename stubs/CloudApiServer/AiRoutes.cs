@@ -48,11 +48,7 @@ namespace CloudApiServer
         public void Register(CloudApiServer server)
         {
             this.server = server;
-            server.Map("GET", "/ai/(speech/tasks|speech/multiple/match|speech/multiple/tasks|audio-to-text/tasks|audio-to-text/[^/]+/(summary|translation)|chat-video/tasks|video-translation/tasks|video-translation/audio|video-translation/[^/]+/full-audio)/(?<id>[^/]+)", request =>
-            {
-                var reply = server.TaskReply(request["id"]);
-                return reply == null ? CloudReply.Fail(404, "no such task") : CloudReply.Data(reply);
-            });
+            server.Map("GET", "/ai/(speech/tasks|speech/multiple/match|speech/multiple/tasks|audio-to-text/tasks|audio-to-text/[^/]+/(summary|translation)|chat-video/tasks|video-translation/tasks|video-translation/audio|video-translation/[^/]+/full-audio)/(?<id>[^/]+)", server.TaskStatus);
             RegisterSpeech(server);
             RegisterAudioToText(server);
             RegisterChatVideo(server);

@@ -10,8 +10,8 @@
 // end of the path (repeated slashes collapsed), e.g. "/tasks/audio/speech/(?<id>[^/]+)"; the
 // first registered route that matches answers, so a file registers its specific paths first.
 // Replies: CloudReply.Data (the {status, message, data} envelope), Envelope, Fail, Bytes, Text.
-// Server helpers: Store (keep bytes, get their URL), StartTask/TaskReply (background tasks),
-// Handle (answer a request in-process). Sign-in, account, purchase and licence routes answer
+// Server helpers: Store (keep bytes, get their URL), StartTask/TaskReply/TaskStatus (background
+// tasks), Handle (answer a request in-process). Sign-in, account, purchase and licence routes answer
 // "not logged in / not paid / refused".
 using System;
 using System.Collections.Concurrent;
@@ -152,6 +152,13 @@ namespace CloudApiServer
             if (task.Result != null)
                 reply.Merge(task.Result);
             return reply;
+        }
+
+        /// <summary>A route's answer for the task named by its pattern's id group: TaskReply, or 404 for an unknown id.</summary>
+        public CloudReply TaskStatus(CloudRequest request)
+        {
+            var reply = TaskReply(request["id"]);
+            return reply == null ? CloudReply.Fail(404, "no such task") : CloudReply.Data(reply);
         }
 
         public void Dispose()

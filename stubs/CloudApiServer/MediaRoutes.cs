@@ -68,17 +68,8 @@ namespace CloudApiServer
                 });
                 return CloudReply.Data(new { task_id = id });
             });
-            server.Map("GET", "/tasks/audio/(?<kind>recognition|speech)/(?<id>[^/]+)", TaskRoute(server));
-            server.Map("GET", "/tasks/media/spleeter/(?<id>[^/]+)", TaskRoute(server));
-        }
-
-        private static Func<CloudRequest, CloudReply> TaskRoute(CloudApiServer server)
-        {
-            return request =>
-            {
-                var reply = server.TaskReply(request["id"]);
-                return reply == null ? CloudReply.Fail(404, "no such task") : CloudReply.Data(reply);
-            };
+            server.Map("GET", "/tasks/audio/(?<kind>recognition|speech)/(?<id>[^/]+)", server.TaskStatus);
+            server.Map("GET", "/tasks/media/spleeter/(?<id>[^/]+)", server.TaskStatus);
         }
 
         /// <summary>Segments where the 16 kHz mono signal is loud, split at pauses of 300 ms or more.</summary>

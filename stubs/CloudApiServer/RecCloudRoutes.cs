@@ -138,11 +138,7 @@ namespace CloudApiServer
                     return CloudReply.Fail(404, "resource not found");
                 return CloudReply.Data(new { task_id = server.StartTask(() => new { result = MediaRoutes.Recognize(MediaRoutes.Decode(File.ReadAllBytes(path), 1, 16000)) }) });
             });
-            server.Map("GET", "/ai/recognition/(?<id>[^/]+)", request =>
-            {
-                var reply = server.TaskReply(request["id"]);
-                return reply == null ? CloudReply.Fail(404, "no such task") : CloudReply.Data(reply);
-            });
+            server.Map("GET", "/ai/recognition/(?<id>[^/]+)", server.TaskStatus);
             server.Map("GET", "/bee-cut/materials/:", request =>
             {
                 int page = int.Parse(request.Query("page") ?? "1"), perPage = int.Parse(request.Query("per_page") ?? "20");
