@@ -12,12 +12,10 @@ using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.Collections.Specialized;
-using System.Diagnostics;
 using System.IO;
 using System.Linq;
 using System.Text;
 using System.Text.RegularExpressions;
-using System.Threading;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Linq;
 
@@ -28,8 +26,6 @@ namespace CloudApiServer
         private const int Rate = 16000;
         private const int PerPage = 20;
 
-        /// <summary>The voices MediaRoutes synthesizes.</summary>
-        private static readonly string[] Voices = { "xiaoyun", "xiaogang", "ruilin", "siqi", "sijia", "donna", "annie" };
         private static readonly string[][] Languages =
         {
             new[] { "en", "English" }, new[] { "zh", "中文" }, new[] { "ja", "日本語" }, new[] { "ko", "한국어" },
@@ -59,7 +55,7 @@ namespace CloudApiServer
         {
             server.Map("POST", "/ai/speech/voices", request => CloudReply.Data(new
             {
-                items = Voices.Select(v => new { id = v, voice = v, title = v, url = "", icon = "", voice_tag = "", language = "", gender = "", favorite = favorites.ContainsKey(v) ? 1 : 0 }),
+                items = MediaRoutes.Voices.Select(v => new { id = v, voice = v, title = v, url = "", icon = "", voice_tag = "", language = "", gender = "", favorite = favorites.ContainsKey(v) ? 1 : 0 }),
             }));
             server.Map("POST", "/ai/speech/voices/favorites", request =>
             {
@@ -457,7 +453,7 @@ namespace CloudApiServer
                 var m = Regex.Match(l, @"^([^:：]{1,20})[:：]\s*(.+)$");
                 return m.Success ? Tuple.Create(m.Groups[1].Value.Trim(), m.Groups[2].Value) : Tuple.Create("Narrator", l);
             }).ToList();
-            var characters = contents.Select(c => c.Item1).Distinct().Select((c, i) => new { Character = c, Voice = Voices[i % Voices.Length], Volume = 100, Rate = 1.0 }).ToList();
+            var characters = contents.Select(c => c.Item1).Distinct().Select((c, i) => new { Character = c, Voice = MediaRoutes.Voices[i % MediaRoutes.Voices.Length], Volume = 100, Rate = 1.0 }).ToList();
             return new
             {
                 language = Detect(text),
@@ -598,19 +594,12 @@ namespace CloudApiServer
             return reply.Body;
         }
 
-        /// <summary>The text spoken by MediaRoutes' synthesis (its speech task, run here), as 16 kHz samples.</summary>
-        private short[] Speak(string text, string voice, int volume)
+        /// <summary>The text spoken by MediaRoutes' synthesis (the first voice when none is named), as 16 kHz samples; what its speech route refuses fails the task.</summary>
+        private static short[] Speak(string text, string voice, int volume)
         {
-            var body = JsonConvert.SerializeObject(new { text, voice = string.IsNullOrEmpty(voice) ? Voices[0] : voice, format = "wav", sample_rate = Rate, volume });
-            var reply = JObject.Parse(Encoding.UTF8.GetString(server.Handle(new CloudRequest("POST", new Uri(server.BaseAddress + "tasks/audio/speech"), new NameValueCollection(), Encoding.UTF8.GetBytes(body))).Body));
-            if ((int)reply["status"] != 200)
-                throw new TaskFailedException(-1, (string)reply["message"]);
-            JObject task;
-            while ((int)(task = server.TaskReply((string)reply["data"]["task_id"]))["state"] == 2)
-                Thread.Sleep(20);
-            if ((int)task["state"] != 1)
-                throw new TaskFailedException((int)task["state"], (string)task["message"]);
-            return MediaRoutes.Decode(Get((string)task["file"]), 1, Rate);
+            if (string.IsNullOrWhiteSpace(text) || !MediaRoutes.Voices.Contains(string.IsNullOrEmpty(voice) ? MediaRoutes.Voices[0] : voice))
+                throw new TaskFailedException(-1, "invalid text, voice, format or sample_rate");
+            return MediaRoutes.Synthesize(text, Rate, volume);
         }
 
         /// <summary>The samples played rate times as fast.</summary>
@@ -637,26 +626,7 @@ namespace CloudApiServer
         /// <summary>Encodes 16 kHz mono samples (the file name's extension: mp3 or wav) and stores them.</summary>
         private string StoreAudio(short[] samples, string fileName)
         {
-            var folder = Path.Combine(Path.GetTempPath(), "CloudApiServer", NewId());
-            Directory.CreateDirectory(folder);
-            try
-            {
-                string source = Path.Combine(folder, "in"), target = Path.Combine(folder, "out" + Path.GetExtension(fileName));
-                var raw = new byte[samples.Length * 2];
-                Buffer.BlockCopy(samples, 0, raw, 0, raw.Length);
-                File.WriteAllBytes(source, raw);
-                using (var process = Process.Start(new ProcessStartInfo("ffmpeg", $"-nostdin -loglevel error -f s16le -ac 1 -ar {Rate} -i \"{source}\" -y \"{target}\"") { UseShellExecute = false }))
-                {
-                    process.WaitForExit();
-                    if (process.ExitCode != 0)
-                        throw new TaskFailedException(-1, "cannot encode " + fileName);
-                }
-                return server.Store(File.ReadAllBytes(target), fileName);
-            }
-            finally
-            {
-                Directory.Delete(folder, true);
-            }
+            return server.Store(MediaRoutes.Encode(samples, 1, Rate, Path.GetExtension(fileName).TrimStart('.')), fileName);
         }
     }
 }

@@ -13,7 +13,7 @@ namespace CloudApiServer
 {
     public class MediaRoutes : ICloudRoutes
     {
-        private static readonly string[] Voices = { "xiaoyun", "xiaogang", "ruilin", "siqi", "sijia", "donna", "annie" };
+        internal static readonly string[] Voices = { "xiaoyun", "xiaogang", "ruilin", "siqi", "sijia", "donna", "annie" };
         private static readonly string[] Formats = { "mp3", "wav" };
 
         public void Register(CloudApiServer server)
@@ -99,7 +99,7 @@ namespace CloudApiServer
         }
 
         /// <summary>A 440 Hz burst of 80 ms a letter for each word, with 400 ms between words.</summary>
-        private static short[] Synthesize(string text, int rate, int volume)
+        internal static short[] Synthesize(string text, int rate, int volume)
         {
             var samples = new List<short>();
             foreach (var word in text.Split(new[] { ' ', '\n', '\t' }, StringSplitOptions.RemoveEmptyEntries))
@@ -119,7 +119,7 @@ namespace CloudApiServer
             return samples;
         }
 
-        private static byte[] Encode(short[] samples, int channels, int rate, string format)
+        internal static byte[] Encode(short[] samples, int channels, int rate, string format)
         {
             var raw = new byte[samples.Length * 2];
             Buffer.BlockCopy(samples, 0, raw, 0, raw.Length);
