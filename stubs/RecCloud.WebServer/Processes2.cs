@@ -133,10 +133,9 @@ namespace RecCloud.WebServer
             return answer;
         }
 
-        public Task<ChatHistoryResult> ConversationHistoryRequest(string task_id, int page)
+        public async Task<ChatHistoryResult> ConversationHistoryRequest(string task_id, int page)
         {
-            return HttpHelper.Request<ChatHistoryData>("GET", $"ai/audio-to-text/{task_id}/chats?page={page}", null, apiToken)
-                .ContinueWith(t => new ChatHistoryResult { status = 200, data = t.Result }, TaskContinuationOptions.OnlyOnRanToCompletion);
+            return new ChatHistoryResult { status = 200, data = await HttpHelper.Request<ChatHistoryData>("GET", $"ai/audio-to-text/{task_id}/chats?page={page}", null, apiToken) };
         }
 
         public async Task<bool> DeleteChatHistory(string apiToken, string messageId)
@@ -214,10 +213,9 @@ namespace RecCloud.WebServer
             return HttpHelper.Request<List<ChatVideoItem>>("GET", "ai/chat-video/conversations", null, apiToken);
         }
 
-        public Task<ChatHistoryResult> GetChatHistoryReuest(string conversation_id)
+        public async Task<ChatHistoryResult> GetChatHistoryReuest(string conversation_id)
         {
-            return HttpHelper.Request<ChatHistoryData>("GET", "ai/chat-video/conversations/" + conversation_id, null, apiToken)
-                .ContinueWith(t => new ChatHistoryResult { status = 200, data = t.Result }, TaskContinuationOptions.OnlyOnRanToCompletion);
+            return new ChatHistoryResult { status = 200, data = await HttpHelper.Request<ChatHistoryData>("GET", "ai/chat-video/conversations/" + conversation_id, null, apiToken) };
         }
 
         /// <summary>Asks a question of the conversation (retry: ask again in the message's own conversation); the answer also goes to OnCharacterReceived.</summary>
