@@ -102,12 +102,10 @@ Public Class Updater
             Using stream As Stream = Task.Run(Function() HttpHelper.Download(info.DownloadURL)).Result
                 HttpHelper.ReadAllAsFile(stream, -1, info.ExecutablePath)
             End Using
-            Using md5 = Security.Cryptography.MD5.Create(), file As FileStream = IO.File.OpenRead(info.ExecutablePath)
-                If BitConverter.ToString(md5.ComputeHash(file)).Replace("-", "").ToLower() <> info.MD5.ToLower() Then
-                    Logger.e("Update download does not match its MD5: " & info.DownloadURL)
-                    Return False
-                End If
-            End Using
+            If Services.Helper.Utils.ComputeFileMD5(info.ExecutablePath) <> info.MD5.ToLower() Then
+                Logger.e("Update download does not match its MD5: " & info.DownloadURL)
+                Return False
+            End If
             Process.Start(info.ExecutablePath)
             Return True
         Catch ex As Exception
