@@ -13,9 +13,10 @@ namespace Zenvitor.CommUtilities.Native
     public static class Config
     {
         /// <summary>
-        /// The product services (feedback, usage data, updates, plug-ins).
+        /// The product services (feedback, usage data, updates, plug-ins), which the updater of
+        /// Zenvitor.CommUtilities asks too.
         /// </summary>
-        internal const string ServiceUrl = "https://api.zenvitor.example/";
+        public const string ServiceUrl = "https://api.zenvitor.example/";
 
         private static string userAppDataPath;
 

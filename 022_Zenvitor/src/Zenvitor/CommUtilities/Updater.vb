@@ -16,11 +16,6 @@ Public Class Updater
     Public Shared Property ModalWindow As Boolean = True
 
     ''' <summary>
-    ''' The product services, which CommUtilities.Native's updater asks too.
-    ''' </summary>
-    Friend Const ServiceUrl As String = "https://api.zenvitor.example/"
-
-    ''' <summary>
     ''' Shows the checking dialog while the services are asked, then the "latest version" message,
     ''' or offers the newer release and installs it; a failure shows the update notice.
     ''' </summary>
@@ -67,7 +62,7 @@ Public Class Updater
     Friend Shared Function GetUpdateInfo() As UpdateInfo
         Try
             Dim installed As Version = If(Reflection.Assembly.GetEntryAssembly(), GetType(Updater).Assembly).GetName().Version
-            Dim url As String = String.Format("{0}update?app_id={1}&version={2}", ServiceUrl, CInt(CommInfo.AppInfo.AppID), installed)
+            Dim url As String = String.Format("{0}update?app_id={1}&version={2}", Native.Config.ServiceUrl, CInt(CommInfo.AppInfo.AppID), installed)
             Using result As HttpResult = HttpHelper.Get(url).Result
                 If result.Status <> Net.HttpStatusCode.OK Then
                     Logger.e("Update check: " & result.StatusCode & " " & If(result.Exception Is Nothing, "", result.Exception.Message))
