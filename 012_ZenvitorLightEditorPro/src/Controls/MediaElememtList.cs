@@ -6,6 +6,7 @@ using System.Threading;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media;
+using Zenvitor.LightEditorPro.Infrastructure.Extension;
 using Zenvitor.Media.Editing.Model;
 
 namespace Zenvitor.LightEditorPro.Controls
@@ -80,7 +81,7 @@ namespace Zenvitor.LightEditorPro.Controls
         {
             if (CancellerLoaded.IsCancellationRequested)
                 CancellerLoaded = new CancellationTokenSource();
-            ScrollViewer = FindAncestor<ScrollViewer>(this);
+            ScrollViewer = this.FindVisualAncestorByType<ScrollViewer>();
             if (ScrollViewer != null)
                 ScrollViewer.ScrollChanged += (s, e2) => { SetDisplayRectValue(); SetDisplayElementRange(); };
         }
@@ -126,13 +127,6 @@ namespace Zenvitor.LightEditorPro.Controls
         {
             if (ElementWidth > 0)
                 ElementCount = (int)Math.Ceiling(ActualWidth / ElementWidth);
-        }
-
-        private static T FindAncestor<T>(DependencyObject element) where T : DependencyObject
-        {
-            for (var parent = VisualTreeHelper.GetParent(element); parent != null; parent = VisualTreeHelper.GetParent(parent))
-                if (parent is T found) return found;
-            return null;
         }
     }
 }
