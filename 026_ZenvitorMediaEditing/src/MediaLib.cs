@@ -472,6 +472,14 @@ namespace Zenvitor.Media.Editing
         {
             return Set(((System.Linq.Expressions.MemberExpression)propertyExpression.Body).Member.Name, ref field, newValue);
         }
+
+        /// <summary>
+        /// The same, named after the calling property: Set(ref name, value).
+        /// </summary>
+        protected bool Set<T>(ref T field, T newValue = default(T), [System.Runtime.CompilerServices.CallerMemberName] string propertyName = null)
+        {
+            return Set(propertyName, ref field, newValue);
+        }
         #endregion
     }
     #endregion

@@ -27,14 +27,14 @@ namespace Zenvitor.LightEditorPro.Models
         public bool HasSpeaker
         {
             get { return hasSpeaker; }
-            set { Set(nameof(HasSpeaker), ref hasSpeaker, value); }
+            set { Set(ref hasSpeaker, value); }
         }
 
         private VoicesItem voicesItem;
         public VoicesItem VoicesItem
         {
             get { return voicesItem; }
-            set { Set(nameof(VoicesItem), ref voicesItem, value); }
+            set { Set(ref voicesItem, value); }
         }
 
         private string speakerTitle;
@@ -43,7 +43,7 @@ namespace Zenvitor.LightEditorPro.Models
             get { return speakerTitle; }
             set
             {
-                Set(nameof(SpeakerTitle), ref speakerTitle, value);
+                Set(ref speakerTitle, value);
             }
         }
 
@@ -51,14 +51,14 @@ namespace Zenvitor.LightEditorPro.Models
         public bool IsLight
         {
             get { return isLight; }
-            set { Set(nameof(IsLight), ref isLight, value); }
+            set { Set(ref isLight, value); }
         }
 
         private int maxInputLength = 500;
         public int MaxInputLength
         {
             get { return maxInputLength; }
-            set { Set(nameof(MaxInputLength), ref maxInputLength, value); }
+            set { Set(ref maxInputLength, value); }
         }
         /// <summary>
         /// Plain field with the same starting value as MaxInputLength; changing one does not change
@@ -72,7 +72,7 @@ namespace Zenvitor.LightEditorPro.Models
             get { return inputingLength; }
             set
             {
-                Set(nameof(InputingLength), ref inputingLength, value);
+                Set(ref inputingLength, value);
             }
         }
 
@@ -85,7 +85,7 @@ namespace Zenvitor.LightEditorPro.Models
             }
             set
             {
-                Set(nameof(InputTip), ref inputTip, value);
+                Set(ref inputTip, value);
             }
         }
 
