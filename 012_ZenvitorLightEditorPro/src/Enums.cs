@@ -1,17 +1,7 @@
 namespace Zenvitor.LightEditorPro
 {
-    /// <summary>The crop frame's aspect ratio (the crop tool's list).</summary>
+    /// <summary>The crop frame's aspect ratio (the crop tool's list, whose names the list's text converter matches).</summary>
     public enum CropRatio
-    {
-        Free,
-        Original,
-        S16_9,
-        S9_16,
-        S1_1
-    }
-
-    /// <summary>The aspect-ratio names the crop list's text converter matches.</summary>
-    public enum EAspectRatio
     {
         Free,
         Original,

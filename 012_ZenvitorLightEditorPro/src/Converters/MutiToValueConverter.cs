@@ -6,6 +6,7 @@ using System.Windows.Data;
 using System.Windows.Media;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
+using EAspectRatio = Zenvitor.LightEditorPro.CropRatio;
 
 namespace Zenvitor.LightEditorPro.Converters
 {
