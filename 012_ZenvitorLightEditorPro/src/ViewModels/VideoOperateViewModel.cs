@@ -394,17 +394,12 @@ namespace Zenvitor.LightEditorPro.ViewModels
         /// <summary>A free path for outPath: "name(1).ext" and so on when it exists; "" when its folder cannot be made.</summary>
         public string SetOutputFilePath(string outPath)
         {
-            try
+            var dir = FileDirectoryHelper.GetPathDir(outPath);
+            if (!FileDirectoryHelper.CreatPath(dir))
             {
-                Directory.CreateDirectory(Path.GetDirectoryName(outPath));
-            }
-            catch (Exception ex)
-            {
-                log.Error("SetOutputFilePath", ex);
                 MessageDialogHelper.ShowExportFail(Name ?? "", Localization.Localization.Get("FailedRenew"));
                 return "";
             }
-            var dir = Path.GetDirectoryName(outPath);
             var name = Path.GetFileNameWithoutExtension(outPath);
             var ext = Path.GetExtension(outPath);
             for (int i = 1; File.Exists(outPath); i++)
@@ -422,18 +417,13 @@ namespace Zenvitor.LightEditorPro.ViewModels
         {
             var dir = AppSettings.UseSelectDir || string.IsNullOrEmpty(sourcePath) || !string.IsNullOrEmpty(AppSettings.ExportSaveDir)
                 ? OutputDir : Path.GetDirectoryName(sourcePath);
-            try
+            if (!FileDirectoryHelper.CreatPath(dir))
             {
-                Directory.CreateDirectory(dir);
-                OutputDir = dir;
-                return true;
-            }
-            catch (Exception ex)
-            {
-                log.Error("SetOutputDir", ex);
                 MessageDialogHelper.ShowExportFail(Name ?? "", Localization.Localization.Get("FailedRenew"));
                 return false;
             }
+            OutputDir = dir;
+            return true;
         }
 
         /// <summary>The watermark of a free export, sized for the output; none for a member.</summary>
@@ -572,7 +562,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             if (!IsExporting)
             {
                 // Cancelled: the part written is removed.
-                TryDelete(outPath);
+                FileDirectoryHelper.TryDelFile(outPath);
                 OutPath = "";
                 return;
             }
@@ -724,17 +714,6 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void LoadToast(string message)
         {
             ViewModelLocator.Instance.Main?.LoadToast(message);
-        }
-
-        private static void TryDelete(string path)
-        {
-            try
-            {
-                if (File.Exists(path)) File.Delete(path);
-            }
-            catch (Exception)
-            {
-            }
         }
 
         #endregion
