@@ -92,11 +92,6 @@ namespace Zenvitor.LightEditorPro
             });
         }
 
-        public void ActiveMain()
-        {
-            ActiveMain(true);
-        }
-
         /// <summary>Applies the editor's look: the language's font.</summary>
         public void ChangeTheme()
         {
