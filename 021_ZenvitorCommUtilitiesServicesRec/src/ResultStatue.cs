@@ -45,6 +45,13 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
         Error_FileSizeAndStorageLimited = StorageLimited,
         ErrorUnknown = Faild,
         WpsFileCheckFailed = Faild,
+
+        // The names the editor's tools use for the same outcomes.
+        Oss_Ok = Success,
+        LastProcess = Repeat,
+        其他原因 = UploadFaild,
+        Vip_End = Inadequate,
+        AccountOrToken_Forbid = InvalidToken,
         /// <summary>
         /// 额度检查失败
         /// </summary>

@@ -23,22 +23,6 @@ using Zenvitor.Media.Editing.SubtitleEdit;
 namespace Zenvitor.LightEditorPro.ViewModels
 {
     /// <summary>
-    /// Where a cloud step stands: the upload's result (the RecCloud codes, NoError to Faild) or
-    /// the AI service's state.
-    /// </summary>
-    enum ResultStatue
-    {
-        NoError = 0,
-        /// <summary>The file was already in the cloud.</summary>
-        LastProcess = 1,
-        Oss_Ok = NoError,
-        其他原因 = -10,
-        Vip_End = -11,
-        AccountOrToken_Forbid = -13,
-        Faild = -14,
-    }
-
-    /// <summary>
     /// One tool of the editor: its source, its player, the local or cloud export with the VIP
     /// export limit, and the upload of a file to the cloud. Home and the recorder tile are plain
     /// instances; every tool derives from it.
@@ -657,8 +641,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
             var request = new VideoEditRequest(Title ?? Path.GetFileName(path), langCode == "da" ? "dk" : langCode);
             var result = await recCloudUploader.DoUpload(VipInfo.ApiToken, VipInfo.Uid, path, request, DoCheckHash);
             recCloudUploader = null;
-            StatueCode = (ResultStatue)(int)result.ResultStatue;
-            FailText = result.ResultStatue == Zenvitor.CommUtilities.Services.RecCloud.ResultStatue.NetworkError ? Localization.Localization.Get("CheckNetwork") : FailText;
+            StatueCode = result.ResultStatue;
+            FailText = result.ResultStatue == ResultStatue.NetworkError ? Localization.Localization.Get("CheckNetwork") : FailText;
             if (result.VideoInfo != null)
             {
                 uniqid = result.VideoInfo.UniqId ?? "";

@@ -39,6 +39,7 @@ using System.Windows.Input;
 using System.Windows.Media;
 using System.Windows.Data;
 using Timer = System.Timers.Timer;
+using ResultStatue = Zenvitor.CommUtilities.Services.RecCloud.ResultStatue;
 using Newtonsoft.Json.Linq;
 using RecCloud.WebServer.Model.AITextToVoice;
 using RecCloud.WebServer.Model;

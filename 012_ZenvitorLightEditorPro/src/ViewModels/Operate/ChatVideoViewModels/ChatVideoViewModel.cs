@@ -16,6 +16,7 @@ using RecCloud.WebServer;
 using RecCloud.WebServer.Exceptions;
 using RecCloud.WebServer.Model;
 using RecCloud.WebServer.Model.ChatVideo;
+using ResultStatue = Zenvitor.CommUtilities.Services.RecCloud.ResultStatue;
 using log4net;
 using System;
 using System.Collections.Generic;
