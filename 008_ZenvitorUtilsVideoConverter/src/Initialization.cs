@@ -115,7 +115,11 @@ namespace Zenvitor.Utils.VideoConverter
         }
 
         #region log4net        
-        private static void InitializeLog4Net()
+        /// <summary>
+        /// Also the grabber's log set-up (Zenvitor.Utils.VideoGrabber.Initialization), under its
+        /// own file name.
+        /// </summary>
+        internal static void InitializeLog4Net(string logFileName = @"Zenvitor.Utils.VideoConverter.dll.log")
         {
             var entryAssembly = Assembly.GetExecutingAssembly();
 
@@ -146,7 +150,7 @@ namespace Zenvitor.Utils.VideoConverter
             // log. MinimalLock opens the file only while writing, so other processes can read it.
             var appender = new RollingFileAppender
             {
-                File = System.IO.Path.Combine(Config.UserAppLogDir, @"Zenvitor.Utils.VideoConverter.dll.log"),
+                File = System.IO.Path.Combine(Config.UserAppLogDir, logFileName),
                 Layout = layout,
                 MaxSizeRollBackups = 3,
                 MaximumFileSize = @"3MB",

@@ -1,10 +1,5 @@
-using Zenvitor.CommUtilities.Native;
 using Zenvitor.Utils.VideoGrabber.Utilities;
 using log4net;
-using log4net.Appender;
-using log4net.Layout;
-using log4net.Repository.Hierarchy;
-using log4net.Util;
 using System;
 using System.ComponentModel;
 using System.Reflection;
@@ -25,7 +20,7 @@ namespace Zenvitor.Utils.VideoGrabber
         [MethodImpl(MethodImplOptions.Synchronized)]
         public static void Initialize()
         {
-            InitializeLog4Net();
+            VideoConverter.Initialization.InitializeLog4Net(@"Zenvitor.Utils.VideoGrabber.dll.log");
             var assembly = Assembly.GetExecutingAssembly();
             AnotarLogger.InfoFormat(@"{0} @ {1} @ {2} ({3} @ {4})",
                 assembly.GetAssemblyAttribute<AssemblyFileVersionAttribute>()?.Version ?? assembly.GetName().Version.ToString(),
@@ -79,36 +74,6 @@ namespace Zenvitor.Utils.VideoGrabber
         {
             appSettingsChangedHandler.Raise(CallbackService.OnAppSettingsChanged);
             languageChangedHandler.Raise(CallbackService.OnLanguageChanged);
-        }
-
-        private static void InitializeLog4Net()
-        {
-            var header = new PatternString { ConversionPattern = @"%date=====================================================================================================================================%newline" };
-            header.ActivateOptions();
-            var footer = new PatternString { ConversionPattern = @"%newline" };
-            footer.ActivateOptions();
-            var layout = new PatternLayout
-            {
-                Header = header.Format(),
-                Footer = footer.Format(),
-                ConversionPattern = @"%date %-5level [%thread] %logger - %message%newline",
-            };
-            layout.ActivateOptions();
-            var appender = new RollingFileAppender
-            {
-                File = System.IO.Path.Combine(Config.UserAppLogDir, @"Zenvitor.Utils.VideoGrabber.dll.log"),
-                Layout = layout,
-                MaxSizeRollBackups = 3,
-                MaximumFileSize = @"3MB",
-                RollingStyle = RollingFileAppender.RollingMode.Size,
-                StaticLogFileName = true,
-                LockingModel = new FileAppender.MinimalLock(),
-            };
-            appender.ActivateOptions();
-            var hierarchy = (Hierarchy)LogManager.GetRepository(Assembly.GetExecutingAssembly());
-            hierarchy.Root.AddAppender(appender);
-            hierarchy.Root.Level = log4net.Core.Level.Info;
-            hierarchy.Configured = true;
         }
     }
 }
