@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq.Expressions;
+using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;
 
 namespace Zenvitor.Utils.VideoConverter.Infrastructure.Helper
 {
@@ -25,7 +26,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Helper
 
         protected void OnPropertyChanged<T>(Expression<Func<T>> property)
         {
-            OnPropertyChanged(((MemberExpression)property.Body).Member.Name);
+            OnPropertyChanged(property.ExtractPropertyName());
         }
 
         protected virtual void OnPropertyChanged(string propertyName)
