@@ -6,15 +6,12 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
 {
     /// <summary>
     /// Drag-image feedback while files are dragged over the converter. The shell drag image is a
-    /// Windows COM service that this library does not host, so these calls only track the drag.
+    /// Windows COM service that this library does not host, so these calls show nothing.
     /// </summary>
     public static class DragDropExt
     {
-        public static Control Target { get; private set; }
-
         public static void DragEnter(Control control, IDataObject data, Point cursor, DragDropEffects effect)
         {
-            Target = control;
         }
 
         public static void DragOver(Point cursor, DragDropEffects effect)
@@ -23,7 +20,6 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
 
         public static void DragLeave()
         {
-            Target = null;
         }
 
         /// <summary>
@@ -38,7 +34,6 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
 
         public static void Drop(this IDataObject data, Point cursor, DragDropEffects effect)
         {
-            Target = null;
         }
     }
 }
