@@ -24,8 +24,6 @@ namespace Zenvitor.ScreenRecorderPro3.Recording
                     return new AudioRecord();
                 case enumRecType.Game:
                     return new GameRecord();
-                case enumRecType.FixedArea:
-                    return new FixedAreaRecord();
                 case enumRecType.MouseArea:
                     return new MouseAreaRecord();
                 default:
@@ -77,15 +75,6 @@ namespace Zenvitor.ScreenRecorderPro3.Recording
             }
             recBkgWin.Show();
             return StartRecording("fullscreen");
-        }
-    }
-
-    /// <summary>A region chosen on the screen (custom or fixed size).</summary>
-    class FixedAreaRecord : RegionRecord
-    {
-        public FixedAreaRecord() : base()
-        {
-            RecOptions.RecordType = enumRecType.FixedArea;
         }
     }
 

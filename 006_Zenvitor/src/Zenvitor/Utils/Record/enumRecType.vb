@@ -19,7 +19,7 @@ Public Enum enumRecType
     OnlyAudio = 4
     Game = 5
     GameFall = 6
-    FixedArea = 7
+    FixedArea = 1
     MouseArea = 8
     Custom = 9
     Gif = 10
