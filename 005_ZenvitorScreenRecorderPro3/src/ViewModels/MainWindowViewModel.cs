@@ -2085,6 +2085,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         UIRecOptions.Instance.NonRecordingCtrlsVisibility = Visibility.Collapsed;
                         UIRecOptions.Instance.NonRecordingCtrlsVisibilityStart = Visibility.Visible;
                         UIRecOptions.Instance.NonRecordingCtrlsVisibilityTool = Visibility.Visible;
+                        MainRecControl.CurrentPageViewModel = MainRecControl.AudioRecControl;
                         MainRecControl.AudioRecControl.CheckingAudioWaveData = true;
                         RaisePropertyChanged(nameof(MainRecControl.AudioRecControl.CheckingAudioWaveData));
                         UIRecOptions.Instance.RaisePropertyChanged(nameof(UIRecOptions.NonRecordingCtrlsVisibility));
@@ -2144,6 +2145,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                             UIRecOptions.Instance.NonRecordingCtrlsVisibility = Visibility.Visible;
                             UIRecOptions.Instance.NonRecordingCtrlsVisibilityStart = Visibility.Visible;
                             UIRecOptions.Instance.NonRecordingCtrlsVisibilityTool = Visibility.Visible;
+                            ViewModelLocator.Instance.Main.MainRecControl.CurrentPageViewModel = ViewModelLocator.Instance.Main.MainRecControl.ScreenWindowRecControl;
                             UIRecOptions.Instance.RaisePropertyChanged(nameof(UIRecOptions.NonRecordingCtrlsVisibility));
                         }
                         RecRegin.ShowLockWindowTip = false;
