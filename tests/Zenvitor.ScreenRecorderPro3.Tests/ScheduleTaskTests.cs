@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Drawing;
+using Microsoft.Win32.TaskScheduler;
 using Xunit;
 using Zenvitor.ScreenRecorderPro3.Models;
 using Zenvitor.Utils.Record;
@@ -76,6 +77,18 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             Assert.Equal(TimeSpan.FromSeconds(90), task.TaskDuration);
             task.TaskDuration = TimeSpan.FromMinutes(2);
             Assert.Equal(120, task.Duration);
+        }
+
+        [Fact]
+        public void OneOffTaskGetsATriggerThatFiresOnce()
+        {
+            // The Windows task that starts the program a minute before the recording (CreateTask).
+            var start = new DateTime(2030, 5, 6, 10, 0, 0);
+            var once = ScheduleTaskOperate.CreateTrigger(start, new List<int>());
+            Assert.IsType<TimeTrigger>(once);
+            Assert.Equal(start.AddMinutes(-1), once.StartBoundary);
+            var weekly = Assert.IsType<WeeklyTrigger>(ScheduleTaskOperate.CreateTrigger(start, new List<int> { 1, 3 }));
+            Assert.Equal(DaysOfTheWeek.Monday | DaysOfTheWeek.Wednesday, weekly.DaysOfWeek);
         }
 
         [Fact]

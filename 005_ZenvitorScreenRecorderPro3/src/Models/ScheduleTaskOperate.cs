@@ -28,10 +28,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                     var td = taskService.NewTask();
                     td.RegistrationInfo.Description = "Scheduled recording";
                     td.RegistrationInfo.Author = "Zenvitor company";
-                    DaysOfTheWeek days = 0;
-                    foreach (var day in daysOn)
-                        days |= (DaysOfTheWeek)(1 << day);
-                    td.Triggers.Add(new WeeklyTrigger(days) { StartBoundary = startTime.AddMinutes(-1) });
+                    td.Triggers.Add(CreateTrigger(startTime, daysOn));
                     td.Actions.Add(new ExecAction(Assembly.GetExecutingAssembly().Location, "/autoStart", null));
                     taskService.RootFolder.RegisterTaskDefinition(taskName, td);
                     return true;
@@ -42,6 +39,17 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 log.ErrorFormat("Failed to create task {0}, {1}.", taskName, e.Message);
                 return false;
             }
+        }
+
+        /// <summary>A minute before startTime: once for a one-off task (no days), else weekly on daysOn.</summary>
+        internal static Trigger CreateTrigger(DateTime startTime, List<int> daysOn)
+        {
+            DaysOfTheWeek days = 0;
+            foreach (var day in daysOn)
+                days |= (DaysOfTheWeek)(1 << day);
+            Trigger trigger = daysOn.Count == 0 ? new TimeTrigger() : (Trigger)new WeeklyTrigger(days);
+            trigger.StartBoundary = startTime.AddMinutes(-1);
+            return trigger;
         }
 
         public static bool EnableTask(string taskName)
