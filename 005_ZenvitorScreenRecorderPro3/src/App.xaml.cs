@@ -148,21 +148,43 @@ namespace Zenvitor.ScreenRecorderPro3
             if (!string.IsNullOrEmpty(InitLanguage))
                 Localization.Localization.Instance.ChangeLanguage(InitLanguage);
 
+            // The update check and the feedback name this program by its catalogue id.
+            CommNative.CommAppInfo.AppID = ProductID;
+
             if (ScreenRecorderPro3.MainWindow.StartPageProcessID == 0 && !StartedWithWindows && !IsRestart)
                 ShowStartPage();
+
+            // The recorder lists the audio devices that the main window's options read when they
+            // are made; MainWindow starts it in the background instead when RecAsycInit is set.
+            if (!AppSettings.RecAsycInit)
+                RecordModel.InitRecorder();
+            ScreenshotModel.Initialize();
 
             ShutdownMode = ShutdownMode.OnMainWindowClose;
             MainWindow = new MainWindow();
             MainWindow.Show();
+
+            // Scheduled and follow recordings start through the main window's options.
+            ScheduleTaskManager.Initialize();
+            FollowRecordManager.Initialize();
         }
 
         protected override void OnExit(ExitEventArgs e)
         {
             base.OnExit(e);
             log.Info("Exit.");
-            // The mutex goes first so that the restarted instance can take it.
+            // A second instance started nothing and loaded no settings, so it ends and saves nothing.
             if (mutex != null)
             {
+                FollowRecordManager.UnInitialize();
+                ScheduleTaskManager.UnInitialize();
+                ScreenshotModel.Uninitialize();
+                // A clean exit (MainWindowViewModel.CheckBrokenFile), and what the dialogs and the
+                // tray changed, are kept for the next start.
+                AppSettings.IsRunning = false;
+                AppSettings.SaveConfig();
+                RecordModel.UninitRecorder();
+                // The mutex goes first so that the restarted instance can take it.
                 mutex.ReleaseMutex();
                 mutex.Dispose();
                 mutex = null;

@@ -2,6 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Drawing;
+using System.Linq;
+using System.Threading;
 using Microsoft.Win32.TaskScheduler;
 using Xunit;
 using Zenvitor.ScreenRecorderPro3.Models;
@@ -89,6 +91,32 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             Assert.Equal(start.AddMinutes(-1), once.StartBoundary);
             var weekly = Assert.IsType<WeeklyTrigger>(ScheduleTaskOperate.CreateTrigger(start, new List<int> { 1, 3 }));
             Assert.Equal(DaysOfTheWeek.Monday | DaysOfTheWeek.Wednesday, weekly.DaysOfWeek);
+        }
+
+        [Fact]
+        public void SavedTasksLoadAtStartWithoutTheOutdatedOnes()
+        {
+            // App.OnStartup starts the schedule with ScheduleTaskManager.Initialize.
+            string file = Path.Combine(AppSettings.UserAppDataDir, "ScheduleTasks.xml");
+            Directory.CreateDirectory(AppSettings.UserAppDataDir);
+            string saved = File.Exists(file) ? File.ReadAllText(file) : null;
+            try
+            {
+                ScheduleTaskIO.SaveTaskListToXml(new List<ScheduleTask>
+                {
+                    new ScheduleTask { Name = "Later", StartTime = DateTime.Now.AddHours(1), Duration = 60 },
+                    new ScheduleTask { Name = "Past", StartTime = DateTime.Now.AddHours(-1), Duration = 60 },
+                });
+                ScheduleTaskManager.Initialize();
+                for (int i = 0; i < 100 && !ScheduleTaskManager.HasTask(); i++)
+                    Thread.Sleep(50);
+                Assert.Equal(new[] { "Later" }, ScheduleTaskManager.TaskListArray.Select(t => t.Name));
+            }
+            finally
+            {
+                ScheduleTaskManager.UnInitialize();
+                if (saved == null) File.Delete(file); else File.WriteAllText(file, saved);
+            }
         }
 
         [Fact]
