@@ -1129,7 +1129,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                             {
                                 Rec.Stop(1);
                             }
-                            else if (AutoStop.AutoStopModel.ReachedAutoCut(AppSettings.AutoCutRecord, AppSettings.AutoCutTime, AppSettings.AutoCutFileSize, nowSecond, dataSize))
+                            else if (nowSecond >= AppSettings.AutoCutTime * 60)
                             {
                                 log.InfoFormat("AutoCut By Time {0}.", AppSettings.AutoCutTime);
                                 Rec.Stop(1);
@@ -1159,7 +1159,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                             {
                                 Rec.Stop(1);
                             }
-                            else if (AutoStop.AutoStopModel.ReachedAutoCut(AppSettings.AutoCutRecord, AppSettings.AutoCutTime, AppSettings.AutoCutFileSize, nowSecond, dataSize))
+                            else if (Utilities.FileSizeFormatter.FormatMByteFromByte(dataSize) >= AppSettings.AutoCutFileSize)
                             {
                                 log.InfoFormat("AutoCut By Size {0}.", AppSettings.AutoCutFileSize);
                                 Rec.Stop(1);
@@ -1882,12 +1882,24 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 return;
             }
 
-            // The trial logo is placed in the recording region (CalcWatermarkImageBounds); the
-            // limits themselves are TrialLimit's.
-            System.Drawing.Image logoImage = null;
-            Rectangle logoBounds = Rectangle.Empty;
-            if (!RegisterMgr.IsRegistered && !App.IsWPS)
+            if (RegisterMgr.IsRegistered)
             {
+                // For registered users a leftover watermark and stop duration are cleared only
+                // when watermark text is set. With empty text, StopForDuration is left unchanged.
+                if (record.RecOptions.WatermarkText != "")
+                {
+                    record.RecOptions.WatermarkText = "";
+                    record.RecOptions.WatermarkImage = null;
+                    record.RecOptions.StopForDuration = 0;
+                }
+
+                return;
+            }
+
+            // Trial limits are not applied to the WPS edition here.
+            if(!App.IsWPS)
+            {
+                System.Drawing.Image logoImage;
                 if (AppSettings.Language == "ChineseSimplified")
                 {
                     logoImage = Resources.ZHlogoPrint;
@@ -1896,13 +1908,24 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 {
                     logoImage = Resources.logoPrint;
                 }
-                logoBounds = CalcWatermarkImageBounds(record, logoImage);
+                record.RecOptions.WatermarkImage = logoImage;
+                record.RecOptions.WatermarkImageBounds = CalcWatermarkImageBounds(record, logoImage);
+
+                // The trial limit is converted from minutes to milliseconds. For example, 3
+                // minutes gives 3 * 60 * 1000 = 180000 ms. A requested stop duration longer than
+                // this, or a different stop type, is replaced by it.
+                long trialDurition = RegisterMgr.TrialRecMinutes * 60 * 1000;
+
+                // Durations equal to the limit are kept as they are. Only longer or non-duration
+                // stops are replaced.
+                if (record.RecOptions.StopType != enumRecStopType.Duration || record.RecOptions.StopForDuration > trialDurition)
+                {
+                    record.RecOptions.StopType = enumRecStopType.Duration;
+                    record.RecOptions.StopForDuration = trialDurition;
+                    record.IsTrialLimited = true;
+                }
             }
 
-            if (TrialLimit.Apply(record.RecOptions, RegisterMgr.IsRegistered, App.IsWPS, RegisterMgr.TrialRecMinutes, logoImage, logoBounds))
-            {
-                record.IsTrialLimited = true;
-            }
         }
 
         private static Image GetWaterMark(IRecord record)

@@ -2674,12 +2674,40 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 // (IsAutoStopRecording) takes priority over the AutoStopRecord setting.
                 if (RecordManager.CurRecord != null && RecordManager.CurRecord.CreateType != RecordCreateType.Task && RecordManager.CurRecord.CreateType != RecordCreateType.Follow)
                 {
-                    if (AutoStop.AutoStopModel.ReachedAutoStop(AppSettings.IsAutoStopRecording, AppSettings.RecorderTime, AppSettings.AutoStopRecord,
-                        AppSettings.AutoStopTime, AppSettings.AutoStopFileSize, RecTime, RecDataSize))
+                    if (AppSettings.IsAutoStopRecording)
                     {
-                        RecordManager.IsOnStopTime = true;
-                        log.InfoFormat("Stop by auto stop: {0} s, {1} bytes (timer {2} s; setting {3}: {4} s, {5} MB).", RecTime, RecDataSize,
-                            AppSettings.IsAutoStopRecording ? AppSettings.RecorderTime : 0, AppSettings.AutoStopRecord, AppSettings.AutoStopTime, AppSettings.AutoStopFileSize);
+                        if (RecTime >= AppSettings.RecorderTime)
+                        {
+                            RecordManager.IsOnStopTime = true;
+                            log.InfoFormat("Stop By RecordingStop Time {0}.", AppSettings.RecorderTime.ToString());
+                        }
+                    }
+                    else
+                    {
+                        switch (AppSettings.AutoStopRecord)
+                        {
+                            case 0:
+                                break;
+                            case 1:
+                                if (RecTime >= AppSettings.AutoStopTime)
+                                {
+                                    RecordManager.IsOnStopTime = true;
+                                    log.InfoFormat("Stop By AutoStop Time {0}.", AppSettings.AutoStopTime.ToString());
+                                }
+
+                                break;
+                            case 2:
+                                // Size auto-stop compares megabytes against AutoStopFileSize.
+                                if (FileSizeFormatter.FormatMByteFromByte(RecDataSize) >= AppSettings.AutoStopFileSize)
+                                {
+                                    RecordManager.IsOnStopTime = true;
+                                    log.InfoFormat("Stop By AutoStop Size {0}.", AppSettings.AutoStopFileSize.ToString());
+                                }
+
+                                break;
+                            default:
+                                break;
+                        }
                     }
                 }
 
