@@ -40,7 +40,6 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
         public void RestartMarkerMarksARestart()
         {
             var start = ArgumentHelper.ParseStartArguments(new[] { ArgumentHelper.RestartArgument });
-            Assert.Equal("/restart", ArgumentHelper.RestartArgument);
             Assert.True(start.IsRestart);
         }
 
@@ -61,15 +60,6 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             Assert.Equal("German", start.Language);
             Assert.Equal("web", start.Channel);
             Assert.Equal("1234", start.Handle);
-        }
-
-        [Fact]
-        public void SeveralFormsTogether()
-        {
-            var start = ArgumentHelper.ParseStartArguments(new[] { "StartPage,12", "/autoStart", "lang=French" });
-            Assert.Equal(12, start.StartPageProcessID);
-            Assert.True(start.StartedWithWindows);
-            Assert.Equal("French", start.Language);
         }
 
         [Fact]

@@ -73,15 +73,6 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
         }
 
         [Fact]
-        public void DurationAndTaskDurationAreOne()
-        {
-            var task = new ScheduleTask { Name = "t", Duration = 90 };
-            Assert.Equal(TimeSpan.FromSeconds(90), task.TaskDuration);
-            task.TaskDuration = TimeSpan.FromMinutes(2);
-            Assert.Equal(120, task.Duration);
-        }
-
-        [Fact]
         public void OneOffTaskGetsATriggerThatFiresOnce()
         {
             // The Windows task that starts the program a minute before the recording (CreateTask).

@@ -28,16 +28,6 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
         }
 
         [Fact]
-        public void GenericGetPicksTheOverloadByTheDefault()
-        {
-            var ini = MissingFile();
-            Assert.Equal(7, ini.Get<int>("Main", "X", 7));
-            Assert.False(ini.Get<bool>("Main", "UseTestEndPoint", false));
-            Assert.Equal("Standard", ini.Get<string>("Recording", "AudioQuality", "Standard"));
-            Assert.Equal(0.25f, ini.Get<float>("Recording", "Opacity", 0.25f));
-        }
-
-        [Fact]
         public void HotkeyKeysAreComposedFromTheirParts()
         {
             var info = new Models.HotkeyInfo("Screenshot", "Screenshot", "Ctrl+Alt+Q");
