@@ -234,7 +234,10 @@ namespace Zenvitor.Media.Editing
             return await this.Export(outMedia, cancellationToken);
         }
 
-        public async Task<bool> ExportAudio(List<AudioItem> audioItems, string outFilePath)
+        /// <summary>
+        /// audioBitrate (Kbps) replaces the format's when above 0.
+        /// </summary>
+        public async Task<bool> ExportAudio(List<AudioItem> audioItems, string outFilePath, int audioBitrate = 0)
         {
             VideoTrack track = new VideoTrack();
             var trackAudio = new Zenvitor.Media.Editing.Model.AudioTrack { Items = audioItems };
@@ -245,7 +248,8 @@ namespace Zenvitor.Media.Editing
                 FrameSize = new System.Windows.Size { Width = size.Width, Height = size.Height },
                 VideoTrack = track,
                 AudioTrack = trackAudio,
-                SubtitleInfos = null
+                SubtitleInfos = null,
+                OutAbitrate = audioBitrate
             };
 
             outMedia.MediaEditor.Out_Convert_task.out_file = outFilePath;

@@ -76,6 +76,11 @@ namespace Zenvitor.Media.Editing
         public long OutVbitrate { get; set; }
 
         /// <summary>
+        /// Gets or sets the output audio bitrate (Kbps); 0 keeps the format's.
+        /// </summary>
+        public int OutAbitrate { get; set; }
+
+        /// <summary>
         /// Gets or sets the ouput quality
         /// </summary>
         public int Quality { get; set; }
@@ -228,7 +233,7 @@ namespace Zenvitor.Media.Editing
             arg.out_acname = formatInfo.AudioEncoder;
             arg.out_samplerate = formatInfo.AudioSampleRate;
             arg.out_channel_layout = formatInfo.AudioChannel;
-            arg.out_abitrate = formatInfo.AudioBitRate * 1000;
+            arg.out_abitrate = (OutAbitrate > 0 ? OutAbitrate : formatInfo.AudioBitRate) * 1000;
 
             //设置质量优先//视频质量优先
             if (OutVbitrate <= 0)

@@ -391,7 +391,8 @@ namespace Zenvitor.Media.FFMpeg
                     task.in_reso_w = video.Width ?? 0;
                     task.in_reso_h = video.Height ?? 0;
                     task.in_framerate = video.AverageFrameRate;
-                    task.in_vbitrate = video.BitRate ?? 0;
+                    // MKV and WebM give no bitrate for the stream: the container's stands for it.
+                    task.in_vbitrate = (video.BitRate > 0 ? video.BitRate : info.Format.BitRate) ?? 0;
                     var turns = ((video.Rotation % 360) + 360) % 360 / 90;
                     task.in_rotate_flip = new[] { RotateFlipType.RotateNoneFlipNone, RotateFlipType.Rotate90FlipNone, RotateFlipType.Rotate180FlipNone, RotateFlipType.Rotate270FlipNone }[turns];
                 }

@@ -1,4 +1,6 @@
 using System;
+using System.Drawing;
+using System.IO;
 using System.Linq;
 using GuiLabs.Undo;
 using Xunit;
@@ -104,6 +106,19 @@ namespace Zenvitor.LightEditorPro.Tests
             manager.Redo();
             Assert.Equal(2, pieces[0]);
             Assert.False(manager.CanRedo);
+        }
+    }
+
+    public class FreeExportTests
+    {
+        [Fact]
+        public void TheFreeExportsWatermarkShipsBesideTheEditorAndShows()
+        {
+            // RefreshWatermarkImage hands a non-member's export App.RootDir\PlayData\watermark.png, there
+            // or not; App.RootDir is the editor assembly's folder, here the tests' (xunit runs a shadow copy).
+            var path = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PlayData", "watermark.png");
+            using (var mark = new Bitmap(path))
+                Assert.True(mark.GetPixel(mark.Width / 2, mark.Height / 2).A > 0 && mark.GetPixel(0, 0).A == 255);
         }
     }
 }

@@ -42,6 +42,18 @@ namespace Zenvitor.Media.Editing.Tests
         }
 
         [Fact]
+        public void CheckInputMedia_TakesTheContainersBitrateWhereTheStreamGivesNone()
+        {
+            // Compress aims below the source's video bitrate; an MKV states none for its stream.
+            var clip = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".mkv");
+            Process.Start(new ProcessStartInfo("ffmpeg", $"-v error -f lavfi -i testsrc=size=320x240:rate=25 -t 2 -c:v libx264 -y \"{clip}\"") { UseShellExecute = false }).WaitForExit();
+            var task = new ConvertTask(clip);
+
+            Assert.Equal(0, ConvertTask.CheckInputMedia(task));
+            Assert.InRange(task.in_vbitrate, 50000, 1000000);
+        }
+
+        [Fact]
         public void Export_CommandFollowsTheEditorAndOutputSettings()
         {
             // As EditeOperate.Export and OutputMedia.SetTaskPara set up an mp4 export with a watermark.

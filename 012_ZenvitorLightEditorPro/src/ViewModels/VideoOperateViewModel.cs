@@ -40,7 +40,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
             ExportCommand = new RelayCommand(async () => await ExportCommandImpl());
             ExportCloudCommand = new RelayCommand<object>(async o => await ExportCloudCommandImpl(o));
             DefaultCommand = new RelayCommand<object>(DefaultCommandImpl);
-            ImportCommand = new RelayCommand(() => ImportFile(OpenVideoFileDialog(false)));
+            // Merge takes several files at once; the other tools one.
+            ImportCommand = new RelayCommand(() => ImportFile(OpenVideoFileDialog(this is VideoMergeViewModel)));
         }
 
         #region 属性
@@ -410,7 +411,10 @@ namespace Zenvitor.LightEditorPro.ViewModels
             return true;
         }
 
-        /// <summary>The watermark of a free export, sized for the output; none for a member.</summary>
+        /// <summary>
+        /// The watermark of a free export, sized for the output; none for a member. It is set
+        /// even when the file is missing, so such an export fails rather than goes without it.
+        /// </summary>
         public static void RefreshWatermarkImage(Size outSize)
         {
             if (VipInfo.IsActived)
@@ -418,8 +422,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 EditeOperate.Instance.WarterImagPath = "";
                 return;
             }
-            var path = Path.Combine(App.RootDir, "PlayData", "watermark.png");
-            EditeOperate.Instance.WarterImagPath = File.Exists(path) ? path : "";
+            EditeOperate.Instance.WarterImagPath = Path.Combine(App.RootDir, "PlayData", "watermark.png");
             var width = (int)(outSize.Width / 5);
             EditeOperate.Instance.WaterRect = new System.Drawing.Rectangle((int)outSize.Width - width - 10, 10, width, width / 4);
         }
@@ -433,7 +436,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void Export(List<VideoTrackBaseItem> videoItems, Size outSize, string outPath, string tipTitle, List<SubtitleInfo> subtitleInfos = null, List<AudioItem> audioItems = null)
         {
             RefreshWatermarkImage(outSize);
-            RunExport(tipTitle, outPath, () => audioItems == null
+            RunExport(tipTitle, new[] { outPath }, () => audioItems == null
                 ? EditeOperate.Instance.Export(videoItems, outSize, outPath, subtitleInfos)
                 : EditeOperate.Instance.Export(videoItems, audioItems, outSize, outPath, subtitleInfos));
         }
@@ -441,17 +444,17 @@ namespace Zenvitor.LightEditorPro.ViewModels
         /// <summary>Writes the audio of the items to outPath.</summary>
         public void ExportAudio(List<AudioItem> audioItems, string outPath, string tipTitle)
         {
-            RunExport(tipTitle, outPath, () => EditeOperate.Instance.ExportAudio(audioItems, outPath));
+            RunExport(tipTitle, new[] { outPath }, () => EditeOperate.Instance.ExportAudio(audioItems, outPath));
         }
 
-        /// <summary>Converts one item to outPath at outSize (a video at the given bitrate, else its own).</summary>
+        /// <summary>Converts one item to outPath at outSize (a video at the given bitrate, else its own; an audio at the given Kbps).</summary>
         public void ExportConvert(TrackItem item, Size outSize, string outPath, string tipTitle, long bitrate = 0)
         {
             RefreshWatermarkImage(outSize);
-            RunExport(tipTitle, outPath, () =>
+            RunExport(tipTitle, new[] { outPath }, () =>
             {
                 if (item is AudioItem audio)
-                    return EditeOperate.Instance.ExportAudio(new List<AudioItem> { audio }, outPath);
+                    return EditeOperate.Instance.ExportAudio(new List<AudioItem> { audio }, outPath, (int)bitrate);
                 var video = (VideoItem)item;
                 var outMedia = new OutputMedia
                 {
@@ -474,7 +477,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void ExportSeparate(Dictionary<VideoItem, string> outPaths, Size outSize, string tipTitle)
         {
             RefreshWatermarkImage(outSize);
-            RunExport(tipTitle, outPaths.Values.FirstOrDefault(), async () =>
+            RunExport(tipTitle, outPaths.Values.ToList(), async () =>
             {
                 foreach (var pair in outPaths)
                 {
@@ -511,10 +514,11 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
         /// <summary>
         /// The export itself: a progress dialog whose cancel stops the render; afterwards the
-        /// result dialog, or for a cloud export the upload of the written file.
+        /// result dialog, or for a cloud export the upload of the written files.
         /// </summary>
-        private void RunExport(string tipTitle, string outPath, Func<Task<bool>> export)
+        private void RunExport(string tipTitle, IList<string> outPaths, Func<Task<bool>> export)
         {
+            var outPath = outPaths.FirstOrDefault();
             if (string.IsNullOrEmpty(outPath)) return;
             IsExporting = true;
             OutPath = outPath;
@@ -545,8 +549,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
             if (!IsExporting)
             {
-                // Cancelled: the part written is removed.
-                FileDirectoryHelper.TryDelFile(outPath);
+                // Cancelled: what was written is removed.
+                foreach (var path in outPaths) FileDirectoryHelper.TryDelFile(path);
                 OutPath = "";
                 return;
             }
@@ -558,7 +562,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
             else if (IsUpload)
             {
-                UploadExported(tipTitle, outPath);
+                UploadExported(tipTitle, outPaths);
             }
             else
             {
@@ -567,20 +571,26 @@ namespace Zenvitor.LightEditorPro.ViewModels
             OutPath = "";
         }
 
-        /// <summary>Uploads a cloud export and shows its address, or why it failed.</summary>
-        private void UploadExported(string tipTitle, string outPath)
+        /// <summary>Uploads the files of a cloud export in turn and shows the address, or why it failed.</summary>
+        private void UploadExported(string tipTitle, IList<string> outPaths)
         {
-            Title = Path.GetFileName(outPath);
             UploadProgress = new OperateProgress();
+            bool cancelled = false;
             MessageDialogHelper.ShowExportProcess(dialog =>
             {
                 Task.Run(async () =>
                 {
-                    await InitUploadFile(outPath);
+                    foreach (var path in outPaths)
+                    {
+                        Title = Path.GetFileName(path);
+                        await InitUploadFile(path);
+                        if (cancelled || (StatueCode != ResultStatue.NoError && StatueCode != ResultStatue.LastProcess)) break;
+                    }
                     Application.Current.Dispatcher.Invoke(() => dialog.CloseDialog());
                 });
             }, dialog =>
             {
+                cancelled = true;
                 CancelUploadWithRemove();
                 return true;
             }, Localization.Localization.Get("CloudExport"), UploadProgress);

@@ -60,7 +60,7 @@ namespace Zenvitor.Media.Editing.Model
 
         public override TimeLine ToTimeLine(Size size, TimeLine timeLine, bool isTrackMuted = false, bool isOutput = false)
         {
-            return this.SetClip(this.GenerateTimeLine(PreviewType.Full, size, timeLine, isTrackMuted), isTrackMuted);
+            return this.SetClip(this.GenerateTimeLine(PreviewType.Full, size, timeLine, isTrackMuted), size, isTrackMuted);
         }
 
         /// <summary>
@@ -69,21 +69,51 @@ namespace Zenvitor.Media.Editing.Model
         public override TimeLine SetPreview()
         {
             var size = CommonExt.Scale2(this.PixelSize, EditeOperate.Instance.RenderingSize);
-            return this.SetClip(this.GenerateTimeLine(PreviewType.Single, size, new TimeLine()), false);
+            return this.SetClip(this.GenerateTimeLine(PreviewType.Single, size, new TimeLine()), size, false);
         }
 
         /// <summary>
         /// Clip times are microseconds and the header takes seconds: start 2,500,000 with duration
-        /// 4,000,000 plays 2.5 to 6.5.
+        /// 4,000,000 plays 2.5 to 6.5. A crop places the frame so that only CropRect shows.
         /// </summary>
-        private TimeLine SetClip(TimeLine timeLine, bool isTrackMuted)
+        private TimeLine SetClip(TimeLine timeLine, Size size, bool isTrackMuted)
         {
+            if (!this.CropRect.IsEmpty)
+            {
+                this.VideoContext.rect = this.GetCropPlacement(size);
+            }
             this.VideoContext.header.start = this.InnerClipTime.Start_time / 1000000f;
             this.VideoContext.header.end = (this.InnerClipTime.Start_time + this.InnerClipTime.Clip_duration) / 1000000f;
             this.VideoContext.header.speed = Convert.ToSingle(this.Speed);
             this.VideoContext.header.volume = isTrackMuted || this.IsMuted ? 0 : this.Volume;
             timeLine.VideoTrack = new[] { this.VideoContext };
             return timeLine;
+        }
+
+        /// <summary>
+        /// Where the whole frame goes so that CropRect (source pixels), turned and flipped with the
+        /// clip, fills size, fitted and centred; the frame outside 0 to 1 is cut off. Cropping
+        /// 960x540 at (480, 270) out of 1920x1080 into 960x540 gives -0.5 to 1.5 on both axes.
+        /// </summary>
+        private RECTF GetCropPlacement(Size size)
+        {
+            var turn = Matrix.Identity;
+            turn.Rotate(this.Angle + (int)this.RotateFlip % 4 * 90);
+            if ((int)this.RotateFlip >= 4)
+            {
+                turn.Scale(-1, 1);
+            }
+            var frame = Rect.Transform(new Rect(this.PixelSize), turn);
+            var crop = Rect.Transform(this.CropRect, turn);
+            var place = this.GetRect(this.CropRect.Size, size, this.Angle, true);
+            double scale = place.Width / crop.Width;
+            return new RECTF
+            {
+                left = (float)((place.Left + (frame.Left - crop.Left) * scale) / size.Width),
+                right = (float)((place.Left + (frame.Right - crop.Left) * scale) / size.Width),
+                top = (float)((place.Top + (frame.Top - crop.Top) * scale) / size.Height),
+                bottom = (float)((place.Top + (frame.Bottom - crop.Top) * scale) / size.Height)
+            };
         }
 
         /// <summary>
