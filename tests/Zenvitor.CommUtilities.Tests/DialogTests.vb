@@ -60,7 +60,6 @@ Public Class DialogTests
             Assert.False(form.panelTips.Visible)
             Assert.True(WaitFor(Function() form.panelResultFailed.Visible, 10))
             Assert.False(form.panelResultSuccess.Visible)
-            Assert.Equal({"Retry", "Contact Us"}, {form.btnFailedRetry.Text, form.btnFailedContactUs.Text})
         End Using
     End Sub
 

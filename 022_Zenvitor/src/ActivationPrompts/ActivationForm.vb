@@ -25,17 +25,17 @@ Friend Class ActivationForm
 
             '设置国际化
             SetLanguage()
-            lblTitle.Text = Lang.GetComm("ActivationTitle")
-            lblMessageBefore.Text = Lang.GetComm("ActivationMessageBefore")
-            lblMessageAfter.Text = Lang.GetComm("ActivationMessageAfter")
-            btnComplete.Text = Lang.GetComm("ActivationComplete")
-            btnRetry.Text = Lang.GetComm("Retry")
-            btnFailedRetry.Text = Lang.GetComm("Retry")
+            lblTitle.Text = Lang.GetComm("")
+            lblMessageBefore.Text = Lang.GetComm("")
+            lblMessageAfter.Text = Lang.GetComm("")
+            btnComplete.Text = Lang.GetComm("")
+            btnRetry.Text = Lang.GetComm("")
+            btnFailedRetry.Text = Lang.GetComm("")
             btnClose.Text = Lang.GetComm("Close")
-            lblChecking.Text = Lang.GetComm("ActivationChecking")
-            lblCongratulations.Text = Lang.GetComm("ActivationSucceed")
-            lblFailed.Text = Lang.GetComm("ActivationFailed")
-            btnFailedContactUs.Text = Lang.GetComm("ContactUs")
+            lblChecking.Text = Lang.GetComm("")
+            lblCongratulations.Text = Lang.GetComm("")
+            lblFailed.Text = Lang.GetComm("")
+            btnFailedContactUs.Text = Lang.GetComm("")
 
             lblTitle.Font = Fonts.Font14Bold
             lblMessageBefore.Font = Fonts.Font14
