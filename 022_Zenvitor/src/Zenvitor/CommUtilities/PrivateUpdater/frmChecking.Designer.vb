@@ -79,6 +79,7 @@ Partial Class frmChecking
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
+        ldr.bb.load_resources(Me)
 
     End Sub
 

@@ -81,6 +81,7 @@ Partial Class frmMessagebox
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
+        ldr.bb.load_resources(Me)
 
 
     End Sub
