@@ -508,6 +508,11 @@ namespace RecCloud.WebServer.Model.AITextToVoice
         public Equity equity { get; set; } = new Equity();
     }
 
+    public class LanguageData
+    {
+        public List<LanguageItem> language_list { get; set; }
+    }
+
     public class RandomData
     {
         public string keyword { get; set; }
@@ -525,6 +530,15 @@ namespace RecCloud.WebServer.Model.AITextToVoice
     {
         public int state { get; set; }
         public string content { get; set; }
+    }
+
+    /// <summary>A translation reply; as a string, the translated text (null when there is none).</summary>
+    public class TranslationResult : SpeechResult<TranslationContent>
+    {
+        public static implicit operator string(TranslationResult result)
+        {
+            return result?.data?.content;
+        }
     }
 
     public class HelpWriteRequestResult

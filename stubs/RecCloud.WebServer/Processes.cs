@@ -138,6 +138,10 @@ namespace RecCloud.WebServer
             this.apiToken = apiToken;
         }
 
+        public AITextToAudioProcess(string apiToken) : this(null, apiToken)
+        {
+        }
+
         public Action<int> ProgressCallBack;
 
         /// <summary>Gets the text of a streamed answer as it arrives.</summary>
@@ -148,7 +152,7 @@ namespace RecCloud.WebServer
             this.apiToken = apiToken;
         }
 
-        public Task<VoicesData> GetVoicesAsync(string soundType, string appLang, string language, string text, int type, CancellationToken token = default)
+        public Task<VoicesData> GetVoicesAsync(string soundType, string appLang, string language, string text, int type = 0, CancellationToken token = default)
         {
             return HttpHelper.Request<VoicesData>("POST", "ai/speech/voices", new { sound_type = soundType, app_lang = appLang, language, text, type }, apiToken, token);
         }
@@ -158,9 +162,14 @@ namespace RecCloud.WebServer
             return HttpHelper.Request<SoundCategoriesData>("GET", $"ai/speech/categories?language={language}&app_lang={appLang}", null, apiToken, token);
         }
 
-        public async Task<List<LanguageItem>> GetTranslationLanguagesAsync(string appLang, CancellationToken token = default)
+        public async Task<List<LanguageItem>> GetTranslationLanguagesAsync(string appLang, CancellationToken token)
         {
             return await HttpHelper.Request<List<LanguageItem>>("GET", $"ai/speech/languages?app_lang={appLang}", null, apiToken, token) ?? new List<LanguageItem>();
+        }
+
+        public async Task<LanguageData> GetTranslationLanguagesAsync(string appLang)
+        {
+            return new LanguageData { language_list = await GetTranslationLanguagesAsync(appLang, default) };
         }
 
         /// <summary>The language of the text (its tag), or "" when not known.</summary>
@@ -180,24 +189,25 @@ namespace RecCloud.WebServer
             return HttpHelper.Request<EquityData>("GET", $"ai/speech/equity?app_lang={appLang}&type={type}", null, apiToken);
         }
 
-        public Task<RandomStoryData> GetRandomStoryAsync(string appLang, int index, int type)
+        public Task<RandomStoryData> GetRandomStoryAsync(string appLang, int index, int type = 0)
         {
             return HttpHelper.Request<RandomStoryData>("GET", $"ai/speech/random-story?app_lang={appLang}&index={index}&type={type}", null, apiToken);
         }
 
-        public Task<RandomData> GetRandomWordsAsync(string appLang, int index, int type)
+        public Task<RandomData> GetRandomWordsAsync(string appLang, int index, int type = 0)
         {
             return HttpHelper.Request<RandomData>("GET", $"ai/speech/random-words?app_lang={appLang}&index={index}&type={type}", null, apiToken);
         }
 
         /// <summary>Translates the text into the language; status 19105 when the points are lacking.</summary>
-        public Task<SpeechResult<TranslationContent>> ExecuteTranslationProcess(string text, string languageName)
+        public async Task<TranslationResult> ExecuteTranslationProcess(string text, string languageName)
         {
-            return HttpHelper.Result<TranslationContent>("POST", "ai/translation", new { text, language = languageName }, apiToken);
+            var result = await HttpHelper.Result<TranslationContent>("POST", "ai/translation", new { text, language = languageName }, apiToken);
+            return new TranslationResult { status = result.status, message = result.message, data = result.data };
         }
 
         /// <summary>Writes a text on the keywords; the text also goes to OnCharacterReceived.</summary>
-        public async Task<HelpWriteRequestResult> HelpWriteRequest(string keywords, string appLang, int type, CancellationToken token = default)
+        public async Task<HelpWriteRequestResult> HelpWriteRequest(string keywords, string appLang, int type = 0, CancellationToken token = default)
         {
             var answer = await HttpHelper.Request<ChatAnswerText>("POST", "ai/speech/help-write", new { keywords, app_lang = appLang, type }, apiToken, token) ?? new ChatAnswerText();
             OnCharacterReceived?.Invoke(answer.text ?? "");
@@ -212,6 +222,12 @@ namespace RecCloud.WebServer
                 format, speech_rate = speechRate, pitch_rate = pitchRate, text, filename, voice, volume, app_lang = appLang,
                 background_music = backgroundMusic, truncation_at = truncation, function_id = functionId
             }, apiToken, ProgressCallBack, token)).ToObject<SpeechDataBase>());
+        }
+
+        /// <summary>Single-speaker synthesis of the whole text: the task's data, or null when it failed.</summary>
+        public async Task<SpeechDataBase> ProcessSpeechTask(string format, double speechRate, int pitchRate, string text, string filename, string voice, double volume)
+        {
+            return (await ProcessSpeechTask(format, speechRate, pitchRate, text, filename, voice, volume, "", null, 0)).data;
         }
 
         /// <summary>Splits a text among speakers and gives them voices.</summary>

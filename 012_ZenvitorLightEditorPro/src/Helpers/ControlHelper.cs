@@ -10,6 +10,7 @@ using System.Windows;
 using System.Windows.Interop;
 using Zenvitor.LightEditorPro.Extensions;
 using Zenvitor.LightEditorPro.Models;
+using Zenvitor.LightEditorPro.Services;
 using Zenvitor.LightEditorPro.ViewModels;
 using Zenvitor.Utils.WinAPI;
 using Zenvitor.WPS;

@@ -16,6 +16,7 @@ using Zenvitor.LightEditorPro.Helpers;
 using System.IO;
 using Zenvitor.WPS;
 using System.Windows;
+using Zenvitor.LightEditorPro.Services;
 using log4net;
 using log4net.Util;
 using RecCloud.CustomControl.Dialogs;
@@ -44,7 +45,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
         public AITextToVoiceViewModel()
         {
-            AITextToAudioProcess = new AITextToAudioProcess("text-to-speech", Passport.Instance.ApiToken);
+            AITextToAudioProcess = new AITextToAudioProcess(Passport.Instance.ApiToken);
             // Fire-and-forget call. LoadAndUpdateLanguageAsync catches its own exceptions, so a
             // failed load only leaves the lists empty.
             _ = LoadAndUpdateLanguageAsync(DetectionCurrentLanguage);
@@ -416,7 +417,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         {
             // CurrentIndex is sent and replaced by the returned index, so successive requests move
             // through the service's list. RandomStoryCommand shares the same counter.
-            RandomData dataItem = await AITextToAudioProcess.GetRandomWordsAsync(Lang.GetLangCode(AppSettings.Language), CurrentIndex, 0);
+            RandomData dataItem = await AITextToAudioProcess.GetRandomWordsAsync(Lang.GetLangCode(AppSettings.Language), CurrentIndex);
 
             HelpWriteText = dataItem.keyword;
 
@@ -433,7 +434,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
              // The box is cleared first, which also disables conversion until the story arrives.
              InputText = "";
 
-             RandomStoryData dataItem = await AITextToAudioProcess.GetRandomStoryAsync(Lang.GetLangCode(AppSettings.Language), CurrentIndex, 0);
+             RandomStoryData dataItem = await AITextToAudioProcess.GetRandomStoryAsync(Lang.GetLangCode(AppSettings.Language), CurrentIndex);
 
              InputText = dataItem.story;
 
@@ -451,7 +452,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             IsGifEnabled = true;
 
             // Requires SelectedLanguageItemIndex within LanguageNames; the value -1 would throw.
-            var translateResults = (await AITextToAudioProcess.ExecuteTranslationProcess(InputText, LanguageNames[SelectedLanguageItemIndex])).data?.content;
+            var translateResults = await AITextToAudioProcess.ExecuteTranslationProcess(InputText, LanguageNames[SelectedLanguageItemIndex]);
 
             // An empty translation keeps the original text.
             if (!string.IsNullOrEmpty(translateResults))
@@ -488,7 +489,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     });
                 };
 
-                HelpWriteRequestResult result = await AITextToAudioProcess.HelpWriteRequest(HelpWriteText, DetectionCurrentLanguage, 0);
+                HelpWriteRequestResult result = await AITextToAudioProcess.HelpWriteRequest(HelpWriteText, DetectionCurrentLanguage);
 
                 // A non-empty final answer replaces the streamed text as a whole.
                 if (!string.IsNullOrEmpty(result.Answer?.text))
@@ -518,7 +519,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             // Without Pro, the purchase dialog is shown and nothing is sent.
             if (!Config.IsPro)
             {
-                Models.VipInfo.DoPurchase("time_toVoice");
+                PublicHelper.ShowPurchaseDialog("time_toVoice");
                
                 return;
             }
@@ -539,12 +540,12 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 AITextToAudioProcess.ProgressCallBack += AITextToAudioProcess_ProgressCallBack;
 
                 // Requires a selected voice; a null SelectedVoiceItem throws before the request.
-                var result = await AITextToAudioProcess.ProcessSpeechTask("mp3", 1, 2, InputText, filename, SelectedVoiceItem.voice, 100, Lang.GetLangCode(AppSettings.Language), null, 0);
+                var result = await AITextToAudioProcess.ProcessSpeechTask("mp3", 1, 2, InputText, filename, SelectedVoiceItem.voice, 100);
 
                 AITextToAudioProcess.ProgressCallBack -= AITextToAudioProcess_ProgressCallBack;
 
                 // Only state 1 counts as success. A null result or any other state is only logged.
-                if (!(result?.data?.state == 1))
+                if (!(result?.state == 1))
                 {
                     Console.WriteLine("处理失败或未获取到结果数据。");
                 }
@@ -554,7 +555,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
             catch (FileFormatException fEx)
             {
-                MessageDialogHelper.ShowFail("fileformat_err", Lang.Get("ObjectsCapture"));
+                PublicHelper.ShowErrorMsg("fileformat_err", Lang.Get("ObjectsCapture"));
                 return;
             }
             catch (Exception ex)
@@ -579,7 +580,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 // The list is always fetched in the software language; newLanguage only drives the
                 // style and voice reload.
                 var languageData = await AITextToAudioProcess.GetTranslationLanguagesAsync(Lang.GetLangCode(AppSettings.Language));
-                CacheLanguageList = languageData;
+                CacheLanguageList = languageData.language_list;
 
                 var softwareLangCode = Lang.GetLangCode(AppSettings.Language);
                 // Items whose language_name equals the software language code are left out of the
@@ -641,7 +642,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 SoundTypeItems[SelectedSoundTypeIndex],
                 applang,
                 DetectionCurrentLanguage,
-                trimmedInputText, 0);
+                trimmedInputText);
 
             VoicesItems = new ObservableCollection<VoicesItem>(voicesResult.items);
 

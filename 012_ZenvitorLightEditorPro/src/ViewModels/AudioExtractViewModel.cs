@@ -8,6 +8,7 @@ using Zenvitor.LightEditorPro.Localization;
 using System.Linq;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Ioc;
+using Zenvitor.LightEditorPro.Services;
 using GalaSoft.MvvmLight.Command;
 using Zenvitor.LightEditorPro;
 using System.Collections.Generic;

@@ -11,6 +11,7 @@ using Zenvitor.CommUtilities.Services.Oss;
 using Zenvitor.LightEditorPro.Localization;
 using log4net;
 using System.Windows;
+using Zenvitor.LightEditorPro.Services;
 using System.Windows.Input;
 using Zenvitor.CommUtilities.Services.Oss.Models;
 using System.Xaml.Permissions;

@@ -2,6 +2,7 @@ using Zenvitor.LightEditorPro.Extensions;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.Models;
+using Zenvitor.LightEditorPro.Services;
 using Zenvitor.LightEditorPro.Views;
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.Extension;

@@ -4,6 +4,7 @@ using Zenvitor.Media.Editing.Model;
 using Zenvitor.Media.Editing.Profiles;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
+using Zenvitor.LightEditorPro.Services;
 using GalaSoft.MvvmLight;
 using GalaSoft.MvvmLight.Command;
 using System;
