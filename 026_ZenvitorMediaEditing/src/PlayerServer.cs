@@ -370,19 +370,19 @@ namespace Zenvitor.Media.Editing
                     }
                     break;
                 case nameof(Playing):
-                    ServerPropertyChanged?.Invoke(nameof(Playing));
+                    ServerPropertyChanged.Invoke(nameof(Playing));
                     break;
                 // A user-driven Progress change becomes a seek here.
                 case nameof(Progress):
                     //For ServerChanged
                     SeekTo(this.Progress);
-                    ServerPropertyChanged?.Invoke(nameof(Progress));
+                    ServerPropertyChanged.Invoke(nameof(Progress));
                     break;
                 case nameof(ChangingProgressOnPlayer):
-                    ServerPropertyChanged?.Invoke(nameof(ChangingProgressOnPlayer));
+                    ServerPropertyChanged.Invoke(nameof(ChangingProgressOnPlayer));
                     break;
                 case nameof(ChangingProgress2OnRuler):
-                    ServerPropertyChanged?.Invoke(nameof(ChangingProgress2OnRuler));
+                    ServerPropertyChanged.Invoke(nameof(ChangingProgress2OnRuler));
                     break;
                 default:
                     break;

@@ -23,8 +23,8 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert
 {
     public partial class UserControlConvert : UserControl
     {
-        public static Func<bool> WarnTrialT = () => Zenvitor.Utils.VideoConverter.Controls.Forms.Invoker.FormTrialReminder.ShowDialog() == DialogResult.OK;
-        public static Func<bool> WarnTrialWithCommT = () => Zenvitor.Utils.VideoConverter.Controls.Forms.Invoker.FormTrialReminder.ShowDialog() == DialogResult.OK;
+        public static Func<bool> WarnTrialT;
+        public static Func<bool> WarnTrialWithCommT;
         public static bool IsProduct;
 
         private const string DragDropIndexFormat = "Zenvitor.Utils.VideoConverter.UserControlConvert.UserControlConvert.conversionTaskBindingSource.Index";
