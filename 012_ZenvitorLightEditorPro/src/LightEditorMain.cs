@@ -11,8 +11,6 @@ namespace Zenvitor.LightEditorPro
         public static string FilePath { get; set; }
         public static EditorFuncionID EditorFuncionID { get; set; } = EditorFuncionID.home;
 
-        private static bool mainShown;
-
         public static bool IsLoaded => MainWindow.Instance != null && MainWindow.Instance.IsLoaded;
         
         /// <summary>
@@ -26,15 +24,8 @@ namespace Zenvitor.LightEditorPro
             FilePath = filePath;
             EditorFuncionID = functionID;
 
-            // The locator's first use builds a main view model; each later opening starts from a
-            // new one.
-            var locator = ViewModels.ViewModelLocator.Instance;
-            if (mainShown)
-            {
-                locator.SetMain();
-            }
-            mainShown = true;
-            var viewModel = locator.Main;
+            ViewModels.ViewModelLocator.Instance.SetMain();
+            var viewModel = ViewModels.ViewModelLocator.Instance.Main;
             
             //merge the style resources
             var theme = new ResourceDictionary() { Source = new Uri("pack://application:,,,/Zenvitor.LightEditorPro;component/Resources/GlobalResources.xaml") };
