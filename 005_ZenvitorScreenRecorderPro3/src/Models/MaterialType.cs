@@ -9,14 +9,14 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         Picture,
     }
 
-    /// <summary>The list a file belongs to.</summary>
+    /// <summary>The list a file belongs to; every recording is stored as AVFiles, which the list's checks also name RecFiles, RealTimeFiles and ScreenCaptureFiles.</summary>
     public enum enumFilePropertity
     {
         AVFiles,
         ScreenShotFiles,
-        RecFiles,
-        RealTimeFiles,
-        ScreenCaptureFiles,
+        RecFiles = AVFiles,
+        RealTimeFiles = AVFiles,
+        ScreenCaptureFiles = AVFiles,
     }
 
     public enum SortByEnum
