@@ -59,6 +59,11 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                 instance.VideoPlayer.PauseOnStart = !(videoEditWindowViewModel.VideoPlayer.CurPlayState == VideoPlayer.PlayState.Playing);
             }
             instance.FilePath = filePath;
+            // Without an edit view model the window's own player opens the file.
+            if (videoEditWindowViewModel == null)
+            {
+                instance.VideoPlayer.Initialize(filePath);
+            }
 
             if (ownerViewModel != null)
             {
