@@ -2916,11 +2916,16 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
         private void btnExport_Click_1(object sender, RoutedEventArgs e)
         {
-            // Exports directly only when App.ShowLuka is off.
+            // Exports directly only when App.ShowLuka is off; otherwise the choice of export
+            // video, export audio and trim online opens.
             if (!App.ShowLuka)
             {
                 vm.ExportCommand?.Execute(null);
                 vm.IsChoosingExportFile = false;
+            }
+            else
+            {
+                vm.IsChoosingExportFile = true;
             }
         }
 
