@@ -249,6 +249,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         }
         private void UploadCommandImp()
         {
+            // The exported file, added to the list when the export completed.
+            VideoFileUploadHelper.UploadRecordAVFile(ViewModelLocator.Instance.Main, RecordAVFileList.FileList.FirstOrDefault(o => o.FullPath == converter?.DstFile), "ShowMore");
             CloseCommand.Execute(null);
         }
 
