@@ -102,6 +102,19 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         {
             return value.ToString("0.###", CultureInfo.InvariantCulture);
         }
+
+        /// <summary>
+        /// Input i's sound in a filter graph: its own, or, for a file without sound (a recording
+        /// made without), silence as long as the file, from a chain added to silence.
+        /// </summary>
+        protected static string Sound(string file, int i, ref string silence)
+        {
+            var media = Zenvitor.Media.FFMpeg.CommonClass.Analyse(file);
+            if (media == null || media.audioList.Count > 0)
+                return "[" + i + ":a]";
+            silence += "anullsrc=r=44100:cl=stereo,atrim=duration=" + F(media.duration / 1e6) + "[s" + i + "];";
+            return "[s" + i + "]";
+        }
     }
 
     /// <summary>
@@ -241,8 +254,9 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         internal bool Concat(List<string> parts, string dstFile, double seconds)
         {
             string inputs = string.Join(" ", parts.Select(p => "-i " + Q(p)));
-            string streams = string.Concat(parts.Select((p, i) => "[" + i + ":v][" + i + ":a]"));
-            string args = inputs + " -filter_complex " + Q(streams + "concat=n=" + parts.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Q(dstFile) + " -y";
+            string silence = "";
+            string streams = string.Concat(parts.Select((p, i) => "[" + i + ":v]" + Sound(p, i, ref silence)));
+            string args = inputs + " -filter_complex " + Q(silence + streams + "concat=n=" + parts.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Q(dstFile) + " -y";
             return Run(args, seconds, dstFile);
         }
 
@@ -315,12 +329,21 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
         public void StartCompress(string dstFile, int mode)
         {
+            Compress(dstFile, mode, IsTrialRecContinue && !RegisterMgr.IsRegistered ? RegisterMgr.TrialRecMinutes : 0);
+        }
+
+        /// <summary>With trialMinutes above 0, only the trial part of the file is compressed.</summary>
+        internal void Compress(string dstFile, int mode, int trialMinutes)
+        {
             double rate = QualityRates[Math.Max(0, Math.Min(QualityRates.Length - 1, mode))];
-            long seconds = time > 0 ? Math.Min(time, duration) : duration;
-            if (IsTrialRecContinue && !RegisterMgr.IsRegistered)
-                seconds = Math.Min(seconds, RegisterMgr.TrialRecMinutes * 60);
+            // The main list gives no duration (0): it is read from the file; where it cannot be,
+            // the trial limit still holds.
+            long length = duration > 0 ? duration : Zenvitor.Media.FFMpeg.CommonClass.GetMediaDuration(SrcFile, false) / 1000000;
+            long seconds = time > 0 && (length <= 0 || time < length) ? time : length;
+            if (trialMinutes > 0)
+                seconds = seconds > 0 ? Math.Min(seconds, trialMinutes * 60) : trialMinutes * 60;
             long videoBitrate = (long)(bitrate * rate / 1000);
-            string args = "-i " + Q(SrcFile) + (seconds > 0 && seconds < duration ? " -t " + seconds : "")
+            string args = "-i " + Q(SrcFile) + (seconds > 0 && (length <= 0 || seconds < length) ? " -t " + seconds : "")
                 + (videoBitrate > 0 ? " -b:v " + videoBitrate + "k" : " -crf " + (23 + 5 * mode))
                 + " " + Q(dstFile) + " -y";
             log.InfoFormat("Compress {0}, rec mode {1}.", SrcFile, recMode);
@@ -374,8 +397,9 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             string size = string.IsNullOrEmpty(resolution) ? "" : resolution.Replace('x', ':');
             string inputs = string.Join(" ", FileList.Select(f => "-i " + Q(f.FullPath)));
             string scaled = string.Concat(FileList.Select((f, i) => "[" + i + ":v]" + (size.Length > 0 ? "scale=" + size + "," : "") + "setsar=1[v" + i + "];"));
-            string streams = string.Concat(FileList.Select((f, i) => "[v" + i + "][" + i + ":a]"));
-            string args = inputs + " -filter_complex " + Q(scaled + streams + "concat=n=" + FileList.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Q(dstFile) + " -y";
+            string silence = "";
+            string streams = string.Concat(FileList.Select((f, i) => "[v" + i + "]" + Sound(f.FullPath, i, ref silence)));
+            string args = inputs + " -filter_complex " + Q(silence + scaled + streams + "concat=n=" + FileList.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Q(dstFile) + " -y";
             double seconds = FileList.Sum(f => double.TryParse(f.Duration, out double d) ? d : 0);
             RunAsync(() => Run(args, seconds, dstFile));
         }

@@ -1,0 +1,94 @@
+using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using Xunit;
+using Zenvitor.ScreenRecorderPro3.Models;
+using Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG;
+
+namespace Zenvitor.ScreenRecorderPro3.Tests
+{
+    /// <summary>
+    /// The file list's jobs (Models/VideoProcessing) run with the ffmpeg program, which the program
+    /// takes from beside itself as ffmpeg.exe, on small recordings made here with and without sound.
+    /// </summary>
+    public class VideoJobTests : IDisposable
+    {
+        private readonly string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "videojobs-" + Guid.NewGuid().ToString("N"))).FullName;
+
+        public VideoJobTests()
+        {
+            string exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ffmpeg.exe");
+            if (!File.Exists(exe))
+                Run("ln", "-sf " + Environment.GetEnvironmentVariable("PATH").Split(':').Select(d => Path.Combine(d, "ffmpeg")).First(File.Exists) + " \"" + exe + "\"");
+        }
+
+        public void Dispose()
+        {
+            Directory.Delete(dir, true);
+        }
+
+        private static string Run(string program, string arguments)
+        {
+            using (var process = Process.Start(new ProcessStartInfo(program, arguments) { UseShellExecute = false, RedirectStandardOutput = true }))
+            {
+                string output = process.StandardOutput.ReadToEnd();
+                process.WaitForExit();
+                return output;
+            }
+        }
+
+        private string Recording(string name, int seconds, bool withSound)
+        {
+            string file = Path.Combine(dir, name);
+            Run("ffmpeg", "-v error -f lavfi -i testsrc=size=160x120:rate=10" + (withSound ? " -f lavfi -i sine" : "") + " -t " + seconds + " -pix_fmt yuv420p -y \"" + file + "\"");
+            return file;
+        }
+
+        private static double Seconds(string file)
+        {
+            return double.Parse(Run("ffprobe", "-v error -show_entries format=duration -of csv=p=0 \"" + file + "\""), CultureInfo.InvariantCulture);
+        }
+
+        private static bool HasSound(string file)
+        {
+            return Run("ffprobe", "-v error -show_entries stream=codec_type -of csv=p=0 \"" + file + "\"").Contains("audio");
+        }
+
+
+        /// <summary>
+        /// Titles (VideoConverter: the title clip, made with silence, then the export) and merge
+        /// (VideoMerge, which takes list entries, WPF objects that Mono cannot load) join their
+        /// parts' sound the same way; here a recording without sound follows one with.
+        /// </summary>
+        [Fact]
+        public void TitlesJoinAClipWithSoundAndARecordingWithout()
+        {
+            var parts = new List<string> { Recording("title.mp4", 3, true), Recording("silent.mp4", 2, false) };
+            string titled = Path.Combine(dir, "titled.mp4");
+
+            Assert.True(new VideoConverter().Concat(parts, titled, 5));
+
+            Assert.Equal(5, Seconds(titled), 0);
+            Assert.True(HasSound(titled));
+        }
+
+        /// <summary>The main list passes no duration (0); the trial compresses its first minute only.</summary>
+        [Fact]
+        public void TrialCompressionKeepsTheTrialPartWhenNoDurationIsGiven()
+        {
+            var compressor = new VideoCompressor(Recording("long.mp4", 65, true), 0, 10, 0, 0L);
+            string compressed = Path.Combine(dir, "compressed.mp4");
+
+            compressor.Compress(compressed, 2, 1);
+            for (int i = 0; i < 1200 && compressor.State == ConvertState.Coverting; i++)
+                Thread.Sleep(100);
+
+            Assert.Equal(ConvertState.Completed, compressor.State);
+            Assert.Equal(60, Seconds(compressed), 0);
+        }
+    }
+}
