@@ -121,13 +121,15 @@ namespace Zenvitor.LightEditorPro
         }
 
         /// <summary>
-        /// Set-up as a library in the host: settings, then language. IsDll is set first, since it
-        /// picks the settings file.
+        /// Set-up as a library in the host: settings, then language, the host's where it has one.
+        /// IsDll is set first, since it picks the settings file.
         /// </summary>
         public static void Init()
         {
             IsDll = true;
             AppSettings.LoadConfig();
+            if (!string.IsNullOrEmpty(Lang.CurrentLanguageName))
+                AppSettings.Language = Lang.CurrentLanguageName;
             Localization.Localization.Instance.Initialize();
         }
 

@@ -40,13 +40,15 @@ namespace Zenvitor.CommUtilities.Native
 
         /// <summary>
         /// Loads the tables of langDir (by default the Lang folder beside the program) and those
-        /// embedded in the calling assembly under resNamespace; a file's texts come before a
-        /// resource's. With supportLangs, only the languages named there are kept.
+        /// embedded in the calling assembly under resNamespace into the tables already loaded (a
+        /// host's and each hosted part's); texts loaded before come first, then a file's, then a
+        /// resource's. With supportLangs, only the languages named there are added.
         /// </summary>
         [MethodImpl(MethodImplOptions.NoInlining)]
         public static void Init(string langDir, string[] supportLangs, string resNamespace)
         {
-            var infos = new Dictionary<string, LangInfo>();
+            LangInfo[] loaded = LangInfos ?? new LangInfo[0];
+            var infos = loaded.ToDictionary(i => i.LanguageName);
             if (string.IsNullOrEmpty(langDir))
             {
                 langDir = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Lang");
@@ -73,7 +75,7 @@ namespace Zenvitor.CommUtilities.Native
                     }
                 }
             }
-            LangInfos = infos.Values.Where(i => supportLangs == null || supportLangs.Contains(i.LanguageName))
+            LangInfos = infos.Values.Where(i => supportLangs == null || supportLangs.Contains(i.LanguageName) || loaded.Contains(i))
                 .OrderBy(i => i.LanguageName, StringComparer.OrdinalIgnoreCase).ToArray();
             current = null;
             UpdateCurrent();

@@ -26,7 +26,7 @@ namespace Zenvitor.CommUtilities.Native.Tests
             Lang.Init(dir, null, "");
             Lang.CurrentLanguageName = "German";
 
-            Assert.Equal(new[] { "English", "Deutsch" }, Lang.LangInfos.Select(i => i.DisplayName));
+            Assert.Contains("Deutsch", Lang.LangInfos.Select(i => i.DisplayName));
             Assert.Equal("Speichern", Lang.Get("Save"));
             Assert.Equal("Only in English", Lang.Get("Only", false, true));
             Assert.Equal("#Only#", Lang.Get("Only", false, false));
@@ -36,7 +36,7 @@ namespace Zenvitor.CommUtilities.Native.Tests
 
         /// <summary>
         /// As 025 does: the Lang folder shipped beside the program plus the tables embedded in the
-        /// calling library, kept to the languages it supports.
+        /// calling library, those it supports; 020's trial reminder reads its texts from them.
         /// </summary>
         [Fact]
         public void ShippedAndEmbeddedTablesAreKeptToTheSupportedLanguages()
@@ -44,9 +44,34 @@ namespace Zenvitor.CommUtilities.Native.Tests
             Lang.Init("", new[] { "English", "French" }, "Zenvitor.CommUtilities.Native.Tests.Lang");
             Lang.CurrentLanguageName = "French";
 
-            Assert.Equal(new[] { "English", "French" }, Lang.LangInfos.Select(i => i.LanguageName));
+            Assert.DoesNotContain(Lang.LangInfos, i => i.LanguageName == "ChineseSimplified");
             Assert.Equal("Enregistrer", Lang.Get("Save"));
             Assert.Equal("TrialLogin", Lang.GetCommLangTable("English")["TrialLogin"]);
+            Assert.Equal("Trial title none", Lang.GetCommLangTable("English")["TrialTitleNone"]);
+        }
+
+        /// <summary>
+        /// As a hosted part does after its host (012 or 025 inside 005): a later Init adds its
+        /// tables to those loaded, drops none and leaves the host's language.
+        /// </summary>
+        [Fact]
+        public void ALaterInitKeepsTheLoadedTablesAndLanguage()
+        {
+            string host = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
+            string part = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName;
+            File.WriteAllText(Path.Combine(host, "English.xml"), "<Language LangName=\"English\"><String name=\"HostKey\">Host</String></Language>");
+            File.WriteAllText(Path.Combine(host, "Italian.xml"), "<Language LangName=\"Italiano\"><String name=\"HostKey\">Ospite</String></Language>");
+            File.WriteAllText(Path.Combine(part, "English.xml"), "<Language LangName=\"English\"><String name=\"HostKey\">Part</String><String name=\"PartKey\">Part only</String></Language>");
+            File.WriteAllText(Path.Combine(part, "Korean.xml"), "<Language LangName=\"Korean\"><String name=\"PartKey\">K</String></Language>");
+
+            Lang.Init(host, null, "");
+            Lang.CurrentLanguageName = "Italian";
+            Lang.Init(part, new[] { "English" }, "");
+
+            Assert.Equal("Ospite", Lang.Get("HostKey"));
+            Assert.Equal("Part only", Lang.Get("PartKey", false, true));
+            Assert.Equal("Host", Lang.GetCommLangTable("English")["HostKey"]);
+            Assert.DoesNotContain(Lang.LangInfos, i => i.LanguageName == "Korean");
         }
     }
 
