@@ -249,8 +249,22 @@ namespace Zenvitor.Utils.ScreenshotLight
             return true;
         }
 
+        /// <summary>
+        /// Saves to the host's auto-save folder in its format, or, once a "save as" has picked
+        /// one, to the last folder in the last format.
+        /// </summary>
         public bool SaveToLastFolder()
         {
+            if (string.IsNullOrEmpty(AppConfig.OutputLastSaveDir))
+            {
+                var autoSave = new FileDestination();
+                if (!Export(autoSave))
+                {
+                    return false;
+                }
+                OnSaved(autoSave.FullPath);
+                return true;
+            }
             var destination = new LastSaveFileDestionation();
             if (!Export(destination))
             {

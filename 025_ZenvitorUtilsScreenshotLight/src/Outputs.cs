@@ -133,8 +133,8 @@ namespace Zenvitor.Utils.ScreenshotLight
     }
 
     /// <summary>
-    /// The trial mark: the image watermark (when the host chose one) or the watermark text, laid
-    /// over the middle of the image.
+    /// The trial mark: the image watermark (when the host chose one) or the watermark text (else
+    /// the host's name, else the program's), laid over the middle of the image.
     /// </summary>
     static class WaterMarkHelper
     {
@@ -162,7 +162,8 @@ namespace Zenvitor.Utils.ScreenshotLight
                     graphics.DrawImage(mark, new RectangleF((image.Width - size.Width) / 2, (image.Height - size.Height) / 2, size.Width, size.Height));
                     return;
                 }
-                string text = string.IsNullOrEmpty(Initialization.WatermarkText) ? Initialization.AppName : Initialization.WatermarkText;
+                string text = !string.IsNullOrEmpty(Initialization.WatermarkText) ? Initialization.WatermarkText
+                    : !string.IsNullOrEmpty(Initialization.AppName) ? Initialization.AppName : Application.ProductName;
                 float fontSize = Math.Max(8f, Math.Min(image.Width / 20f, image.Height / 4f));
                 using (Font font = new Font(SystemFonts.CaptionFont.FontFamily, fontSize, FontStyle.Bold, GraphicsUnit.Pixel))
                 using (Brush shadow = new SolidBrush(Color.FromArgb(160, Color.Black)))

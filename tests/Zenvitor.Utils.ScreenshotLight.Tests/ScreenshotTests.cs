@@ -148,6 +148,29 @@ namespace Zenvitor.Utils.ScreenshotLight.Tests
             }
         }
 
+        /// <summary>
+        /// 005's screenshot: the quick save (Enter) goes to the host's folder in its format, with
+        /// the trial mark even when the host named neither a mark nor itself.
+        /// </summary>
+        [Fact]
+        public void QuickSave_GoesToTheHostsFolderAndFormat_WithTheTrialMark()
+        {
+            AppConfig.OutputLastSaveDir = "";
+            AppConfig.OutputAutoSaveFormat = "bmp";
+            Initialization.WatermarkText = Initialization.AppName = "";
+            Initialization.UseImageWatermark = false;
+            Initialization.GetIfRegisteredCallback = () => false;
+            using (var surface = new CaptureSurface(White(400, 200)))
+            using (var form = new CaptureForm(surface, false))
+            {
+                form.SelectCanvas(new Rectangle(0, 0, 400, 200));
+                Assert.True(form.SaveToLastFolder());
+                Assert.Equal(dir, Path.GetDirectoryName(form.SavedPath));
+                Assert.Equal(".bmp", Path.GetExtension(form.SavedPath));
+                Assert.True(CountNonWhite(Load(form.SavedPath)) > 100);
+            }
+        }
+
         private static int CountNonWhite(Bitmap bmp)
         {
             int n = 0;
