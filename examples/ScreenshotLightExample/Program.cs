@@ -53,8 +53,9 @@ namespace ScreenshotLightExample
 
             if (Array.IndexOf(args, "--interactive") >= 0)
             {
-                // Drag out a region, draw with the toolbar, then Enter (save to the last folder and
-                // copy), Ctrl+S (save as), the right-click menu (pin, print, upload) or Esc.
+                // Drag out a region, draw with the toolbar, then Enter (save to the save folder,
+                // or after a save as to that folder, and copy), Ctrl+S (save as), the right-click
+                // menu (pin, print, upload) or Esc.
                 Screenshot.DoScreenshot(0);
             }
 
