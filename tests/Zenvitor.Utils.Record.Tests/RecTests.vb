@@ -18,6 +18,9 @@ Public Class RecTests
         Rec.Options.VideoFramerate = 10
         Rec.Options.RecordType = enumRecType.Region
         Rec.Options.RecordRect = New Rectangle(0, 0, 200, 100)
+        Rec.Options.MouseOptions = New Rec.MouseOption()
+        Rec.Options.WatermarkImage = Nothing
+        Rec.SetCaptureWatermark("", 0, 0)
     End Sub
 
     ''' <summary>
@@ -57,6 +60,105 @@ Public Class RecTests
         p.WaitForExit()
         Return size
     End Function
+
+    Private Shared Function LastFrame(ByVal file As String) As Bitmap
+        Dim png = Path.ChangeExtension(file, "png")
+        Process.Start(New ProcessStartInfo("ffmpeg", "-v error -y -sseof -0.3 -i """ & file & """ -frames:v 1 """ & png & """") With {.UseShellExecute = False}).WaitForExit()
+        Using img = Image.FromFile(png)
+            Return New Bitmap(img)
+        End Using
+    End Function
+
+    Private Shared Function Filled(ByVal size As Integer, ByVal color As Color) As Bitmap
+        Dim img As New Bitmap(size, size)
+        Using g = Graphics.FromImage(img)
+            g.Clear(color)
+        End Using
+        Return img
+    End Function
+
+    Private Shared Function IsColor(ByVal pixel As Color, ByVal color As Color) As Boolean
+        Return Math.Abs(CInt(pixel.R) - color.R) < 60 AndAlso Math.Abs(CInt(pixel.G) - color.G) < 60 AndAlso Math.Abs(CInt(pixel.B) - color.B) < 60
+    End Function
+
+    ''' <summary>
+    ''' A red hotspot of radius 30 marks the pointer in the frames.
+    ''' </summary>
+    Private Shared Sub MarkThePointer()
+        With Rec.Options.MouseOptions
+            .ShowMouseHotSpot = True
+            .MouseHotSpotColor = Color.Red
+            .MouseHotSpotOpacity = 1
+            .MouseSpotRadius = 30
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub FramesCarryTheCursorTheHotspotAndTheCaptureWatermark()
+        Dim stopType As enumRecStopType
+        MarkThePointer()
+        Dim watermark = Path.Combine(m_folder, "watermark.png")
+        Filled(10, Color.Blue).Save(watermark, Imaging.ImageFormat.Png)
+        Rec.SetCaptureWatermark(watermark, 80, 0)
+        Cursor.Position = New Point(150, 150)
+        Rec.Options.RecordRect = New Rectangle(100, 100, 100, 100)
+        Dim mi = Record("mouse.mp4", Sub()
+                                         Thread.Sleep(1000)
+                                         Rec.Stop(1)
+                                     End Sub, stopType)
+        Using frame = LastFrame(mi.FileName)
+            Assert.True(IsColor(frame.GetPixel(35, 50), Color.Red), "hotspot")
+            Dim cursor = Enumerable.Range(50, 12).SelectMany(Function(x) Enumerable.Range(50, 20).Select(Function(y) frame.GetPixel(x, y)))
+            Assert.True(cursor.Count(Function(c) c.R < 100) > 10, "cursor")
+            Assert.True(IsColor(frame.GetPixel(85, 5), Color.Blue), "capture watermark")
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MouseAreaFollowsThePointer()
+        Dim stopType As enumRecStopType
+        MarkThePointer()
+        Rec.Options.RecordType = enumRecType.MouseArea
+        Rec.Options.RecordRect = New Rectangle(0, 0, 100, 100)
+        Cursor.Position = New Point(400, 300)
+        Dim mi = Record("mousearea.mp4", Sub()
+                                             Thread.Sleep(500)
+                                             Cursor.Position = New Point(800, 600)
+                                             Thread.Sleep(1000)
+                                             Rec.Stop(1)
+                                         End Sub, stopType)
+        Assert.Equal("100,100", Probe(mi.FileName, "-select_streams v -show_entries stream=width,height"))
+        Using frame = LastFrame(mi.FileName)
+            Assert.True(IsColor(frame.GetPixel(35, 50), Color.Red))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub FrameRateZeroRecordsAtTheDefaultRate()
+        Dim stopType As enumRecStopType
+        Rec.Options.VideoFramerate = 0
+        Dim mi = Record("autorate.mp4", Sub()
+                                            Thread.Sleep(1000)
+                                            Rec.Stop(1)
+                                        End Sub, stopType)
+        Assert.Equal("24/1", Probe(mi.FileName, "-select_streams v -show_entries stream=r_frame_rate"))
+    End Sub
+
+    <Fact>
+    Public Sub ScreenshotCarriesTheWatermarkInTheFormatOfItsName()
+        Dim stopType As enumRecStopType
+        Rec.Options.WatermarkImage = Filled(20, Color.Red)
+        Dim shot As String = Nothing
+        Record("shot.mp4", Sub()
+                               Thread.Sleep(300)
+                               Rec.TakeScreenshot(Path.Combine(m_folder, "shot.jpg"), "jpg", False, Sub(f) shot = f)
+                               Rec.Stop(1)
+                           End Sub, stopType)
+        Assert.Equal(New Byte() {&HFF, &HD8}, File.ReadAllBytes(shot).Take(2))
+        Using img As New Bitmap(shot)
+            Assert.True(IsColor(img.GetPixel(10, 10), Color.Red))
+        End Using
+    End Sub
 
     <Fact>
     Public Sub RecordsFullScreenAndRegionToVideoFile()

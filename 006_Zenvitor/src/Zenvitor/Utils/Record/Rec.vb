@@ -36,6 +36,15 @@ Public Class Rec
     Private Shared m_audioInit As Boolean = False
     Private Shared m_audioStopped As New Threading.ManualResetEvent(True)
     Private Shared m_lastAudioRecordingDuration As Long = 0
+    Private Shared m_followMouse As Boolean = False
+    Private Shared m_clickButtons As MouseButtons = MouseButtons.None
+    Private Shared m_clickTick As Integer = 0
+
+    ''' <summary>
+    ''' The image drawn over every frame at CaptureWatermarkLocation (SetCaptureWatermark).
+    ''' </summary>
+    Friend Shared CaptureWatermark As Image = Nothing
+    Friend Shared CaptureWatermarkLocation As Point = Point.Empty
 
 #Region " Events "
     Shared Event onStart(ByVal sessionID As String)
@@ -149,7 +158,10 @@ Public Class Rec
             Case enumRecType.FullScreen
                 Dim scr = Screen.AllScreens.FirstOrDefault(Function(s) s.DeviceName = Options.FullScreenDevice)
                 rect = If(scr, Screen.PrimaryScreen).Bounds
+            Case enumRecType.MouseArea
+                rect = AroundMouse(rect.Size)
         End Select
+        m_followMouse = Options.RecordType = enumRecType.MouseArea
         If Options.RecordType <> enumRecType.Webcam Then rect.Intersect(SystemInformation.VirtualScreen)
         If rect.Width < 2 OrElse rect.Height < 2 Then Return enumErrorCode.eNoDevice
 
@@ -183,7 +195,7 @@ Public Class Rec
             m_webcam = Options.WebcamDevice
             AddHandler m_webcam.NewFrame, AddressOf OnWebcamFrame
         Else
-            m_stream = New ScreenshotCaptureStream(rect, CInt(Math.Max(1, Options.VideoFramerate)), 10)
+            m_stream = New ScreenshotCaptureStream(rect, CInt(Math.Max(1, Options.FrameRate)), 10)
             AddHandler m_stream.onNewFrame, AddressOf OnNewFrame
             m_stream.Start()
         End If
@@ -246,11 +258,61 @@ Public Class Rec
 #End Region
 
 #Region " Frames "
+    ''' <summary>
+    ''' The mouse is drawn on each screen frame; in a mouse-area recording the next frame is
+    ''' taken around where the cursor is now.
+    ''' </summary>
     Private Shared Sub OnNewFrame(ByVal sender As Object, ByVal frame As Image)
         If frame Is Nothing Then Return
+        Dim stream = CType(sender, IScreenshotStream)
+        DrawMouseOn(frame, stream.CaptureRectangle, Options.MouseOptions, Options.MouseOptions.Enable)
+        If m_followMouse Then stream.CaptureRectangle = AroundMouse(stream.CaptureRectangle.Size)
         Dim writer = m_writer
         If writer IsNot Nothing Then writer.WriteFrame(frame, m_stopwatch.ElapsedMilliseconds)
         frame.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' A rectangle of size centred on the cursor, moved inside the screens where it would leave
+    ''' them.
+    ''' </summary>
+    Private Shared Function AroundMouse(ByVal size As Size) As Rectangle
+        Dim screens = SystemInformation.VirtualScreen
+        Dim p = Cursor.Position
+        Return New Rectangle(Math.Max(screens.Left, Math.Min(p.X - size.Width \ 2, screens.Right - size.Width)),
+                             Math.Max(screens.Top, Math.Min(p.Y - size.Height \ 2, screens.Bottom - size.Height)), size.Width, size.Height)
+    End Function
+
+    ''' <summary>
+    ''' Draws on an image of rect (screen coordinates) what mouse asks for: the hotspot circle,
+    ''' the click circle (for AnimationDuration ms after a button was down, or while it is held
+    ''' with AnimateMouseButtons) and, with drawCursor, the cursor.
+    ''' </summary>
+    Private Shared Sub DrawMouseOn(ByVal image As Image, ByVal rect As Rectangle, ByVal mouse As MouseOption, ByVal drawCursor As Boolean)
+        Dim p = Cursor.Position
+        p.Offset(-rect.X, -rect.Y)
+        Dim buttons = Control.MouseButtons
+        If buttons <> MouseButtons.None Then
+            m_clickButtons = buttons
+            m_clickTick = Environment.TickCount
+        End If
+        Using g = Graphics.FromImage(image)
+            If mouse.ShowMouseHotSpot Then FillCircle(g, mouse.MouseHotSpotColor, mouse.MouseHotSpotOpacity, p, mouse.MouseSpotRadius)
+            If m_clickButtons <> MouseButtons.None AndAlso (mouse.AnimateMouseClicks AndAlso Environment.TickCount - m_clickTick < mouse.AnimationDuration OrElse
+                                                            mouse.AnimateMouseButtons AndAlso buttons <> MouseButtons.None) Then
+                FillCircle(g, If(m_clickButtons = MouseButtons.Right, mouse.RightClickAnimationColor, mouse.LeftClickAnimationColor), mouse.ClickAnimationOpacity, p, mouse.MouseAnimationRadius)
+            End If
+            If drawCursor Then
+                Dim arrow = Cursors.Default
+                arrow.Draw(g, New Rectangle(p.X - arrow.HotSpot.X, p.Y - arrow.HotSpot.Y, arrow.Size.Width, arrow.Size.Height))
+            End If
+        End Using
+    End Sub
+
+    Private Shared Sub FillCircle(ByVal g As Graphics, ByVal color As Color, ByVal opacity As Single, ByVal center As Point, ByVal radius As Integer)
+        Using brush As New SolidBrush(Color.FromArgb(CInt(Math.Max(0, Math.Min(1, opacity)) * color.A), color))
+            g.FillEllipse(brush, center.X - radius, center.Y - radius, radius * 2, radius * 2)
+        End Using
     End Sub
 
     Private Shared Sub OnWebcamFrame(ByVal sender As Object, ByVal buff As IntPtr, ByVal width As Integer, ByVal height As Integer)
@@ -385,21 +447,46 @@ Public Class Rec
     End Sub
 
     ''' <summary>
-    ''' Saves the region being recorded as an image file (format: png, jpg, bmp or gif), then
-    ''' calls callback with its path.
+    ''' Saves the region being recorded as an image file (format: png, jpg, bmp, gif or tiff),
+    ''' with the mouse when drawMouse and the watermarks the frames carry, then calls callback
+    ''' with its path.
     ''' </summary>
     Public Shared Sub TakeScreenshot(ByVal file As String, ByVal format As String, ByVal drawMouse As Boolean, ByVal callback As TakeScreenshotCompleteCallback)
         Dim stream = m_stream
         Dim rect = If(stream IsNot Nothing, stream.CaptureRectangle, Options.RecordRect)
         Using img = ScreenCapture.CaptureScreen(rect)
             If img Is Nothing Then Return
-            Dim fmt = Array.Find({Imaging.ImageFormat.Jpeg, Imaging.ImageFormat.Bmp, Imaging.ImageFormat.Gif},
+            If drawMouse Then DrawMouseOn(img, rect, Options.MouseOptions, True)
+            Using g = Graphics.FromImage(img)
+                VideoUtils.DrawWatermarks(g, Options)
+            End Using
+            If String.Equals(format, "jpg", StringComparison.OrdinalIgnoreCase) Then format = "jpeg"
+            Dim fmt = Array.Find({Imaging.ImageFormat.Jpeg, Imaging.ImageFormat.Bmp, Imaging.ImageFormat.Gif, Imaging.ImageFormat.Tiff},
                                  Function(f) f.ToString().StartsWith(format, StringComparison.OrdinalIgnoreCase))
             img.Save(file, If(fmt, Imaging.ImageFormat.Png))
         End Using
         If callback IsNot Nothing Then callback(file)
     End Sub
 #End Region
+
+    ''' <summary>
+    ''' From now on, draws the image file over every frame with its top-left corner at x,y (in
+    ''' the frame); "" or a file that cannot be read draws none.
+    ''' </summary>
+    Public Shared Sub SetCaptureWatermark(ByVal imageFile As String, ByVal x As Integer, ByVal y As Integer)
+        Dim image As Image = Nothing
+        Try
+            If IO.File.Exists(imageFile) Then
+                Using img = Image.FromFile(imageFile)
+                    image = New Bitmap(img)
+                End Using
+            End If
+        Catch ex As Exception
+            Logger.Log.e(ex)
+        End Try
+        CaptureWatermark = image
+        CaptureWatermarkLocation = New Point(x, y)
+    End Sub
 
     Public Class MouseOption
         Public Property Enable As Boolean = True
@@ -446,6 +533,15 @@ Public Class Rec
         Public Property VideoCodec As String = "H264"
         Public Property VideoBitrate As Integer = 0
         Public Property VideoFramerate As Single = 24
+
+        ''' <summary>
+        ''' The rate recorded: VideoFramerate, or RecVideo's default rate for 0 ("AutoAdapt").
+        ''' </summary>
+        Friend ReadOnly Property FrameRate As Single
+            Get
+                Return If(VideoFramerate > 0, VideoFramerate, RecVideo.DefaultOptions.FrameRate)
+            End Get
+        End Property
         Public Property Priority As enumPriority = enumPriority.Balance
         Public Property MouseOptions As New MouseOption()
 

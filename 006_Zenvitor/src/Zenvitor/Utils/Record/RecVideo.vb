@@ -4,8 +4,8 @@ Namespace Zenvitor.Utils.Record
 ''' </summary>
 Public Class RecVideo
     Private Shared ReadOnly Codecs As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase) From {
-        {"mp4", {"H264", "MPEG4"}}, {"mkv", {"H264", "MPEG4"}}, {"mov", {"H264", "MPEG4"}}, {"avi", {"MPEG4", "H264"}},
-        {"flv", {"FLV1", "H264"}}, {"wmv", {"WMV2"}}, {"gif", {"GIF"}}}
+        {"MP4", {"H264", "MPEG4"}}, {"MKV", {"H264", "MPEG4"}}, {"MOV", {"H264", "MPEG4"}}, {"AVI", {"MPEG4", "H264"}},
+        {"FLV", {"FLV1", "H264"}}, {"WMV", {"WMV2"}}, {"GIF", {"GIF"}}}
 
     Public Class DefaultOption
         Public Property VideoCodec As String = "H264"
@@ -21,7 +21,7 @@ Public Class RecVideo
     Public Shared ReadOnly Property VideoPresetRegions As String() = {"1920x1080", "1280x720", "854x480", "640x480", "640x360"}
 
     ''' <summary>
-    ''' The codecs of a format ("mp4"); none for an unknown one.
+    ''' The codecs of a format ("MP4", in any case); none for an unknown one.
     ''' </summary>
     Public Shared Function GetVideoCodecs(ByVal format As String) As String()
         Dim list As String() = Nothing

@@ -41,7 +41,7 @@ Public Class VideoUtils
 
         Public Sub New(ByVal file As String, ByVal size As Size, ByVal options As Rec.Option)
             m_options = options
-            m_fps = Math.Max(1, options.VideoFramerate)
+            m_fps = Math.Max(1, options.FrameRate)
             m_frame = New Bitmap(size.Width And Not 1, size.Height And Not 1, PixelFormat.Format32bppArgb)
             ReDim m_buffer(m_frame.Width * m_frame.Height * 4 - 1)
             Dim encoder As String = Nothing
@@ -61,14 +61,7 @@ Public Class VideoUtils
                 If m_output Is Nothing Then Return
                 Using g = Graphics.FromImage(m_frame)
                     g.DrawImage(frame, 0, 0, m_frame.Width, m_frame.Height)
-                    If m_options.WatermarkImage IsNot Nothing Then
-                        g.DrawImage(m_options.WatermarkImage, If(m_options.WatermarkImageBounds.IsEmpty, New Rectangle(Point.Empty, m_options.WatermarkImage.Size), m_options.WatermarkImageBounds))
-                    End If
-                    If Not String.IsNullOrEmpty(m_options.WatermarkText) Then
-                        Using brush As New SolidBrush(m_options.WatermarkTextColor)
-                            g.DrawString(m_options.WatermarkText, If(m_options.WatermarkTextFont, SystemFonts.DefaultFont), brush, m_options.WatermarkTextPosition)
-                        End Using
-                    End If
+                    DrawWatermarks(g, m_options)
                 End Using
                 Dim data = m_frame.LockBits(New Rectangle(Point.Empty, m_frame.Size), ImageLockMode.ReadOnly, PixelFormat.Format32bppArgb)
                 Marshal.Copy(data.Scan0, m_buffer, 0, m_buffer.Length)
@@ -103,6 +96,23 @@ Public Class VideoUtils
             Return m_process.ExitCode = 0
         End Function
     End Class
+
+    ''' <summary>
+    ''' Draws the watermark image and text of the options and the capture's watermark
+    ''' (Rec.SetCaptureWatermark), as every frame and screenshot carries them.
+    ''' </summary>
+    Friend Shared Sub DrawWatermarks(ByVal g As Graphics, ByVal options As Rec.Option)
+        If options.WatermarkImage IsNot Nothing Then
+            g.DrawImage(options.WatermarkImage, If(options.WatermarkImageBounds.IsEmpty, New Rectangle(Point.Empty, options.WatermarkImage.Size), options.WatermarkImageBounds))
+        End If
+        If Not String.IsNullOrEmpty(options.WatermarkText) Then
+            Using brush As New SolidBrush(options.WatermarkTextColor)
+                g.DrawString(options.WatermarkText, If(options.WatermarkTextFont, SystemFonts.DefaultFont), brush, options.WatermarkTextPosition)
+            End Using
+        End If
+        Dim capture = Rec.CaptureWatermark
+        If capture IsNot Nothing Then g.DrawImage(capture, New Rectangle(Rec.CaptureWatermarkLocation, capture.Size))
+    End Sub
 
     ''' <summary>
     ''' Merges a recorded video and sound into the session's OutputFile.
