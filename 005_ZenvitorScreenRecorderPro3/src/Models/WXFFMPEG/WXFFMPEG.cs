@@ -1,11 +1,22 @@
 using System;
+using System.Collections.Generic;
+using System.Diagnostics;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
 using System.Runtime.InteropServices;
+using FFMpegCore;
+using Zenvitor.Media.FFMpeg;
+using Zenvitor.Utils.Record;
 
 namespace Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG
 {
-    // The program's native media engine (WXMedia.dll, with libffmpeg.dll): playback, media
-    // information, audio levels and test sound, the recording watermark and global values. A
-    // renderer and device layer: its declarations are the program's calls, kept as written.
+    // Stand-in for the program's native media engine (WXMedia.dll, with libffmpeg.dll), which is
+    // not in the checkout: a renderer and device layer. Media information, pictures and ffmpeg
+    // command lines go to the ffmpeg and ffprobe programs through Zenvitor.Media.FFMpeg
+    // (FFMpegCore); the player keeps the clock of the file it opened and draws nothing; audio
+    // devices, the audio test and player and the sound levels find no device; the capture
+    // watermark is handed to 006's engine; global values are kept.
 
     /// <summary>A decoded frame (BGRA) of the player.</summary>
     [UnmanagedFunctionPointer(CallingConvention.StdCall)]
@@ -35,93 +46,302 @@ namespace Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG
         Fast,
     }
 
+    /// <summary>
+    /// The engine's handles: an IntPtr standing for a managed object until it is destroyed.
+    /// </summary>
+    static class WXHandle
+    {
+        public static IntPtr Create(object target)
+        {
+            return GCHandle.ToIntPtr(GCHandle.Alloc(target));
+        }
+
+        public static T Get<T>(IntPtr handle) where T : class
+        {
+            return handle == IntPtr.Zero ? null : GCHandle.FromIntPtr(handle).Target as T;
+        }
+
+        public static void Destroy(IntPtr handle)
+        {
+            if (handle != IntPtr.Zero) GCHandle.FromIntPtr(handle).Free();
+        }
+
+        /// <summary>Saves a picture as JPEG (a .jpg or .jpeg name) or PNG; 0 when saved.</summary>
+        public static int Save(Bitmap picture, string filePath)
+        {
+            if (picture == null) return -1;
+            using (picture)
+            {
+                var ext = Path.GetExtension(filePath).ToLower();
+                picture.Save(filePath, ext == ".jpg" || ext == ".jpeg" ? ImageFormat.Jpeg : ImageFormat.Png);
+            }
+            return 0;
+        }
+    }
+
     public static class WXPlayLib
     {
-        private const string Dll = "WXMedia.dll";
+        /// <summary>
+        /// An opened file: its length and the clock of the play position, in ms.
+        /// </summary>
+        private class Player
+        {
+            public ConvertTask Media;
+            public long Total;
+            public int Speed = 100;
+            public int Volume = 100;
+            private int state = 1;
+            private long position;
+            private DateTime started;
 
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern IntPtr WXFfplayCreate(string type, string filePath, int speed, long seek);
-        [DllImport(Dll)]
-        public static extern void WXFfplayDestroy(IntPtr ptr);
-        [DllImport(Dll)]
-        public static extern bool WXFfplayStart(IntPtr ptr);
-        [DllImport(Dll)]
-        public static extern void WXFfplayStop(IntPtr ptr);
-        [DllImport(Dll)]
-        public static extern void WXFfplayPause(IntPtr ptr);
-        [DllImport(Dll)]
-        public static extern void WXFfplayResume(IntPtr ptr);
-        [DllImport(Dll)]
-        public static extern void WXFfplaySeek(IntPtr ptr, long pts);
-        [DllImport(Dll)]
-        public static extern void WXFfplaySpeed(IntPtr ptr, int speed);
-        [DllImport(Dll)]
-        public static extern void WXFfplaySetVolume(IntPtr ptr, int volume);
-        [DllImport(Dll)]
-        public static extern int WXFfplayGetState(IntPtr ptr);
-        [DllImport(Dll)]
-        public static extern long WXFfplayGetTotalTime(IntPtr ptr);
-        [DllImport(Dll)]
-        public static extern long WXFfplayGetCurrTime(IntPtr ptr);
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern int WXFfplayShotPicture(IntPtr ptr, string filePath, int quality);
-        [DllImport(Dll)]
-        public static extern void WXFfplaySetVideoCB(IntPtr ptr, VideoDataCallbck cb);
-        [DllImport(Dll)]
-        public static extern void WXFfplaySetEventCb(IntPtr ptr, WXFfmpegOnEvent cb);
+            /// <summary>1 stopped, 2 playing, 3 paused, 4 played to the end.</summary>
+            public int State
+            {
+                get { return state == 2 && Time >= Total ? 4 : state; }
+            }
+
+            /// <summary>Runs while playing, at Speed percent.</summary>
+            public long Time
+            {
+                get { return state != 2 ? position : Math.Min(Total, position + (long)((DateTime.Now - started).TotalMilliseconds * Speed / 100)); }
+                set { position = Math.Max(0, Math.Min(value, Total)); started = DateTime.Now; }
+            }
+
+            /// <summary>Enters a state at the position reached.</summary>
+            public void Go(int newState)
+            {
+                Time = Time;
+                state = newState;
+            }
+        }
+
+        /// <summary>
+        /// Opens a file at speed percent and seek ms; zero when it is not readable media.
+        /// </summary>
+        public static IntPtr WXFfplayCreate(string type, string filePath, int speed, long seek)
+        {
+            var media = CommonClass.Analyse(filePath);
+            if (media == null) return IntPtr.Zero;
+            var player = new Player { Media = media, Total = media.duration / 1000, Speed = speed > 0 ? speed : 100 };
+            player.Time = seek;
+            return WXHandle.Create(player);
+        }
+
+        public static void WXFfplayDestroy(IntPtr ptr)
+        {
+            WXHandle.Destroy(ptr);
+        }
+
+        public static bool WXFfplayStart(IntPtr ptr)
+        {
+            var player = WXHandle.Get<Player>(ptr);
+            player?.Go(2);
+            return player != null;
+        }
+
+        public static void WXFfplayStop(IntPtr ptr)
+        {
+            var player = WXHandle.Get<Player>(ptr);
+            if (player == null) return;
+            player.Go(1);
+            player.Time = 0;
+        }
+
+        public static void WXFfplayPause(IntPtr ptr)
+        {
+            var player = WXHandle.Get<Player>(ptr);
+            if (player != null && (player.State == 2 || player.State == 4)) player.Go(3);
+        }
+
+        public static void WXFfplayResume(IntPtr ptr)
+        {
+            var player = WXHandle.Get<Player>(ptr);
+            if (player != null && player.State == 3) player.Go(2);
+        }
+
+        public static void WXFfplaySeek(IntPtr ptr, long pts)
+        {
+            var player = WXHandle.Get<Player>(ptr);
+            if (player != null) player.Time = pts;
+        }
+
+        public static void WXFfplaySpeed(IntPtr ptr, int speed)
+        {
+            var player = WXHandle.Get<Player>(ptr);
+            if (player == null || speed <= 0) return;
+            player.Time = player.Time;
+            player.Speed = speed;
+        }
+
+        public static void WXFfplaySetVolume(IntPtr ptr, int volume)
+        {
+            var player = WXHandle.Get<Player>(ptr);
+            if (player != null) player.Volume = volume;
+        }
+
+        /// <summary>1 stopped (also with no player), 2 playing, 3 paused, 4 ended.</summary>
+        public static int WXFfplayGetState(IntPtr ptr)
+        {
+            return WXHandle.Get<Player>(ptr)?.State ?? 1;
+        }
+
+        public static long WXFfplayGetTotalTime(IntPtr ptr)
+        {
+            return WXHandle.Get<Player>(ptr)?.Total ?? 0;
+        }
+
+        public static long WXFfplayGetCurrTime(IntPtr ptr)
+        {
+            return WXHandle.Get<Player>(ptr)?.Time ?? 0;
+        }
+
+        /// <summary>Saves the frame at the play position; 0 when saved.</summary>
+        public static int WXFfplayShotPicture(IntPtr ptr, string filePath, int quality)
+        {
+            var player = WXHandle.Get<Player>(ptr);
+            return player == null ? -1 : WXHandle.Save(CommonClass.GetFrame(player.Media, TimeSpan.FromMilliseconds(player.Time), Size.Empty), filePath);
+        }
+
+        /// <summary>The player draws nothing, so no frame is passed on.</summary>
+        public static void WXFfplaySetVideoCB(IntPtr ptr, VideoDataCallbck cb)
+        {
+        }
+
+        /// <summary>No player event is raised.</summary>
+        public static void WXFfplaySetEventCb(IntPtr ptr, WXFfmpegOnEvent cb)
+        {
+        }
     }
 
     public static class WXMediaInfoLib
     {
-        private const string Dll = "WXMedia.dll";
+        /// <summary>Reads a media file; error is 0 and the handle non-zero when it is readable.</summary>
+        public static IntPtr WXMediaInfoCreateFast(string filePath, ref int error)
+        {
+            var media = CommonClass.Analyse(filePath);
+            error = media == null ? -1 : 0;
+            return media == null ? IntPtr.Zero : WXHandle.Create(media);
+        }
 
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern IntPtr WXMediaInfoCreateFast(string filePath, ref int error);
-        [DllImport(Dll)]
-        public static extern void WXMediaInfoDestroy(IntPtr info);
-        [DllImport(Dll)]
-        public static extern long WXMediaInfoGetFileSize(IntPtr info);
-        [DllImport(Dll)]
-        public static extern long WXMediaInfoGetFileDuration(IntPtr info);
-        [DllImport(Dll)]
-        public static extern long WXMediaInfoGetVideoBitrate(IntPtr info);
-        [DllImport(Dll)]
-        public static extern double WXMediaInfoGetVideoAvgFps(IntPtr info);
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern int WXMediaInfoGetCusPicture(IntPtr info, string picPath, int quality);
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern int FfmpegExeProcess2Wrap(string cmd);
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern string WXWasapiGetDefaultName(int type);
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern IntPtr WXAudioFilePlayerStart(string filePath);
-        [DllImport(Dll)]
-        public static extern void WXAudioFilePlayerStop(IntPtr player);
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern IntPtr WXAudioTestStart(string device, int type);
-        [DllImport(Dll)]
-        public static extern void WXAudioTestStop(IntPtr test);
+        public static void WXMediaInfoDestroy(IntPtr info)
+        {
+            WXHandle.Destroy(info);
+        }
+
+        public static long WXMediaInfoGetFileSize(IntPtr info)
+        {
+            return new FileInfo(WXHandle.Get<ConvertTask>(info).in_file).Length;
+        }
+
+        /// <summary>In ms.</summary>
+        public static long WXMediaInfoGetFileDuration(IntPtr info)
+        {
+            return WXHandle.Get<ConvertTask>(info).duration / 1000;
+        }
+
+        /// <summary>In bits per second.</summary>
+        public static long WXMediaInfoGetVideoBitrate(IntPtr info)
+        {
+            return WXHandle.Get<ConvertTask>(info).in_bitrate;
+        }
+
+        public static double WXMediaInfoGetVideoAvgFps(IntPtr info)
+        {
+            return WXHandle.Get<ConvertTask>(info).in_framerate;
+        }
+
+        /// <summary>Saves the file's first picture; 0 when saved.</summary>
+        public static int WXMediaInfoGetCusPicture(IntPtr info, string picPath, int quality)
+        {
+            return WXHandle.Save(CommonClass.GetFrame(WXHandle.Get<ConvertTask>(info), TimeSpan.Zero, Size.Empty), picPath);
+        }
+
+        /// <summary>
+        /// Runs an ffmpeg command line ("ffmpeg -i ..."); returns ffmpeg's exit code, -1 when it
+        /// cannot run.
+        /// </summary>
+        public static int FfmpegExeProcess2Wrap(string cmd)
+        {
+            var args = cmd.Trim();
+            var space = args.IndexOf(' ');
+            try
+            {
+                using (var process = Process.Start(new ProcessStartInfo(GlobalFFOptions.GetFFMpegBinaryPath(), space < 0 ? "" : args.Substring(space + 1)) { UseShellExecute = false, CreateNoWindow = true }))
+                {
+                    process.WaitForExit();
+                    return process.ExitCode;
+                }
+            }
+            catch (Exception)
+            {
+                return -1;
+            }
+        }
+
+        /// <summary>The default device's name (0 microphone, 1 system sound): there is none.</summary>
+        public static string WXWasapiGetDefaultName(int type)
+        {
+            return "";
+        }
+
+        /// <summary>No output device plays the file: no player.</summary>
+        public static IntPtr WXAudioFilePlayerStart(string filePath)
+        {
+            return IntPtr.Zero;
+        }
+
+        public static void WXAudioFilePlayerStop(IntPtr player)
+        {
+        }
+
+        /// <summary>No microphone to test: no test.</summary>
+        public static IntPtr WXAudioTestStart(string device, int type)
+        {
+            return IntPtr.Zero;
+        }
+
+        public static void WXAudioTestStop(IntPtr test)
+        {
+        }
     }
 
     public static class WXConvertLib
     {
-        private const string Dll = "WXMedia.dll";
+        private static int listenWaveLength;
 
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern void WXCaptureSetWM(string imagePath, int x, int y);
-        [DllImport(Dll)]
-        public static extern void WXSetListenWaveLength(int length);
-        [DllImport(Dll)]
-        public static extern void WXGetSystemData(IntPtr data);
-        [DllImport(Dll)]
-        public static extern void WXGetMicData(IntPtr data);
+        /// <summary>
+        /// The image drawn over the recording at x,y ("" for none), handed to 006's engine.
+        /// </summary>
+        public static void WXCaptureSetWM(string imagePath, int x, int y)
+        {
+            Rec.SetCaptureWatermark(imagePath, x, y);
+        }
+
+        /// <summary>The number of level values WXGetSystemData and WXGetMicData write.</summary>
+        public static void WXSetListenWaveLength(int length)
+        {
+            listenWaveLength = length;
+        }
+
+        /// <summary>No device is heard: the levels are silence.</summary>
+        public static void WXGetSystemData(IntPtr data)
+        {
+            Marshal.Copy(new int[listenWaveLength], 0, data, listenWaveLength);
+        }
+
+        public static void WXGetMicData(IntPtr data)
+        {
+            Marshal.Copy(new int[listenWaveLength], 0, data, listenWaveLength);
+        }
     }
 
     public static class WXCaptureLibEx
     {
-        private const string Dll = "WXMedia.dll";
+        private static readonly Dictionary<string, int> values = new Dictionary<string, int>();
 
-        [DllImport(Dll, CharSet = CharSet.Unicode)]
-        public static extern void WXSetGlobalValue(string name, int value);
+        public static void WXSetGlobalValue(string name, int value)
+        {
+            lock (values) values[name] = value;
+        }
     }
 }
