@@ -98,6 +98,7 @@ namespace CefSharp.WinForms
         private void Navigate(string url, string html, bool addToHistory)
         {
             bool canGoBack, canGoForward;
+            CancellationToken token;
             lock (history)
             {
                 if (addToHistory)
@@ -108,9 +109,9 @@ namespace CefSharp.WinForms
                 }
                 canGoBack = position > 0;
                 canGoForward = position < history.Count - 1;
+                loading.Cancel();
+                token = (loading = new CancellationTokenSource()).Token;
             }
-            loading.Cancel();
-            var token = (loading = new CancellationTokenSource()).Token;
             Address = url;
             browser.Frame.Url = url;
             Task.Run(() =>
@@ -128,7 +129,10 @@ namespace CefSharp.WinForms
                         page?.Dispose();
                     }
                     var title = Regex.Match(html, @"<title[^>]*>(.*?)</title>", RegexOptions.IgnoreCase | RegexOptions.Singleline);
-                    TitleChanged?.Invoke(this, new TitleChangedEventArgs(title.Success ? System.Net.WebUtility.HtmlDecode(title.Groups[1].Value.Trim()) : url));
+                    // A navigation that another has replaced shows no title.
+                    lock (history)
+                        if (!token.IsCancellationRequested)
+                            TitleChanged?.Invoke(this, new TitleChangedEventArgs(title.Success ? System.Net.WebUtility.HtmlDecode(title.Groups[1].Value.Trim()) : url));
                     var icons = Regex.Matches(html, @"<link\b(?=[^>]*\brel\s*=\s*[""'][^""']*icon)[^>]*\bhref\s*=\s*[""']([^""']+)", RegexOptions.IgnoreCase)
                         .Cast<Match>().Select(m => Resolve(url, m.Groups[1].Value)).Where(u => u != null).ToList();
                     if (icons.Count > 0)

@@ -89,11 +89,11 @@ namespace Zenvitor.Utils.VideoGrabber.Tests
                 detection.OpenTab("https://tab-b.example/sample/text.html");
                 form.Controls.Add(detection);
                 form.Show();
-                Pump(() => Find<ChromiumWebBrowser>(detection).Count(b => b.Tag != null) == 2 && DetectedUrls().Any(u => u.Contains("tab-a")));
+                var header = Find<UserControlChromeHeader>(detection).Single();
+                Pump(() => Find<ChromiumWebBrowser>(detection).Count(b => header[b.Name]?.Text != null) == 2 && DetectedUrls().Any(u => u.Contains("tab-a")));
 
                 var browsers = Find<ChromiumWebBrowser>(detection).ToList();
                 Assert.Equal(new object[] { "A page with a video", "A page without video" }, browsers.Select(b => b.Tag));
-                var header = Find<UserControlChromeHeader>(detection).Single();
                 Assert.Equal("A page without video", header[browsers[1].Name].Text);
                 Assert.Equal("https://tab-b.example/sample/text.html", header[browsers[1].Name].Url);
                 Pump(() => false, 1);
@@ -126,6 +126,25 @@ namespace Zenvitor.Utils.VideoGrabber.Tests
         }
 
         [Fact]
+        public void Detection_EachStreamCarriesTheTitleOfItsOwnPageWhileTheWindowIsBusy()
+        {
+            using (var form = new Form { Size = new Size(900, 600) })
+            {
+                var detection = new Detection.UserControlDetection { Dock = DockStyle.Fill };
+                detection.OpenTab("https://titles.example/first.html", "<title>First</title><video src=\"/sample/clip.mp4?first\"></video>");
+                detection.OpenTab("https://titles.example/second.html", "<title>Second</title><video src=\"/sample/clip.mp4?second\"></video>");
+                form.Controls.Add(detection);
+                form.Show();
+                // The pages load while the UI thread handles no message.
+                SpinWait.SpinUntil(() => DetectedUrls().Count(u => u.Contains("titles.example")) == 2, 20000);
+
+                lock (_detected)
+                    Assert.Equal(new[] { "First first", "Second second" }, _detected.Where(item => item.Item2.Contains("titles.example"))
+                        .Select(item => item.Item1 + " " + new Uri(item.Item2).Query.TrimStart('?')).OrderBy(s => s));
+            }
+        }
+
+        [Fact]
         public void Library_ListsTheFilesInTheHostLanguageAndReloadsWhenTheLanguageChanges()
         {
             var file = Host.Server.Store(new byte[16], "downloaded.mp4");
@@ -134,8 +153,10 @@ namespace Zenvitor.Utils.VideoGrabber.Tests
                 var library = new Library.UserControlLibrary { Dock = DockStyle.Fill };
                 form.Controls.Add(library);
                 form.Show();
-                Pump(() => Find<ChromiumWebBrowser>(library).Any(b => (b.Tag as string) == "Library (en)") && DetectedUrls().Contains(file));
-                Assert.Contains(file, DetectedUrls());
+                // The page loads while the UI thread handles no message; the file carries the page's title.
+                SpinWait.SpinUntil(() => DetectedUrls().Contains(file), 20000);
+                lock (_detected)
+                    Assert.Equal("Library (en)", _detected.Single(item => item.Item2 == file).Item1);
 
                 Host.SetLanguage("ChineseSimplified");
                 try

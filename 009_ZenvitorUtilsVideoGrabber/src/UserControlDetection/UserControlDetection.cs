@@ -200,6 +200,7 @@ namespace Zenvitor.Utils.VideoGrabber.UserControlDetection
                 .Subscribe(BrowserOnAddressChanged, _cancelSubscribe.Token);
 
             Observable.FromEventPattern<TitleChangedEventArgs>(h => browser.TitleChanged += h, h => browser.TitleChanged -= h)
+                .Do(pattern => browser.Tag = pattern.EventArgs.Title)
                 .ObserveOn(new ControlSchedulerEx(this))
                 .Subscribe(BrowserOnTitleChanged, _cancelSubscribe.Token);
 
@@ -341,7 +342,6 @@ namespace Zenvitor.Utils.VideoGrabber.UserControlDetection
         {
             if (pattern.Sender is Control browser)
             {
-                browser.Tag = pattern.EventArgs.Title;
                 var tabInfo = tabHeader[browser.Name];
                 if (tabInfo != null)
                 {

@@ -138,7 +138,6 @@ namespace Zenvitor.Utils.VideoGrabber.UserControlLibrary
 					.FromEventPattern<TitleChangedEventArgs>(
 						handler => _browser.TitleChanged += handler,
 						handler => _browser.TitleChanged -= handler)
-					.ObserveOn(new ControlSchedulerEx(this))
 					.Subscribe(
 						BrowserOnTitleChanged,
 						_cancelSubscribe.Token);
