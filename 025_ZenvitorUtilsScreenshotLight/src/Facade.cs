@@ -298,9 +298,13 @@ namespace Zenvitor.Utils.ScreenshotLight
             return new WindowDetails(GetDesktopWindowHandle());
         }
 
-        /// <summary>The visible top-level windows, topmost first, at most maxCount.</summary>
+        /// <summary>The visible top-level windows, topmost first, at most maxCount; none off Windows (no user32).</summary>
         public static List<WindowDetails> GetCurrentWindowDetails(int maxCount)
         {
+            if (Environment.OSVersion.Platform != PlatformID.Win32NT)
+            {
+                return new List<WindowDetails>();
+            }
             List<WindowDetails> windows = new WindowsEnumerator().GetWindows().Items;
             return windows.Count > maxCount ? windows.GetRange(0, maxCount) : windows;
         }

@@ -8,7 +8,7 @@ namespace ScreenRecorderHost
     /// <summary>
     /// Does a recorder host's part for the screen recorder library: loads its settings, takes the
     /// recording region (the middle of the screen, or with --select the one the user drags out on
-    /// the frozen screen: Windows only, as it lists the windows through user32) and puts the
+    /// the frozen screen and confirms with Enter or a double-click) and puts the
     /// region's move handle on its top left corner. Dragging the handle moves the region, which is
     /// printed. The handle closes after three seconds, or with --interactive on a double-click.
     /// Usage: ScreenRecorderHost.exe [--select] [--interactive]

@@ -70,6 +70,27 @@ namespace Zenvitor.Utils.ScreenRecorder.Tests
         }
 
         [Fact]
+        public void SelectScreenRegion_ReturnsTheRegionDraggedOnTheFrozenScreen()
+        {
+            // Once the frozen screen is up, the user drags a region with the mouse (xdotool) and
+            // presses Enter; a screen still up after ten seconds is closed.
+            int ticks = 0;
+            using (var timer = new System.Windows.Forms.Timer { Interval = 500 })
+            {
+                timer.Tick += (s, e) =>
+                {
+                    var form = Application.OpenForms.OfType<CaptureForm>().FirstOrDefault(f => f.Visible);
+                    if (form != null && ticks++ == 0)
+                        Process.Start(new ProcessStartInfo("xdotool", "mousemove 100 120 mousedown 1 sleep 0.2 mousemove 200 200 sleep 0.2 mousemove 420 350 sleep 0.2 mouseup 1 sleep 0.5 key Return") { UseShellExecute = false });
+                    else if (ticks > 20)
+                        form?.Close();
+                };
+                timer.Start();
+                Assert.Equal(new Rectangle(100, 120, 320, 230), CaptureRegionProcessor.SelectScreenRegion(null));
+            }
+        }
+
+        [Fact]
         public void TextInputForm_ReturnsTypedText_AndGrowsWithIt()
         {
             using (var form = new RecTextInputForm())
