@@ -96,12 +96,14 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Custom
         {
             get
             {
-                Point? point = InfoDisplayLocation.GetValue(this) as Point?;
+                // Mono's ToolStripDropDown has no displayLocation field: there it reads as empty
+                // and setting it does nothing.
+                Point? point = InfoDisplayLocation?.GetValue(this) as Point?;
                 return point ?? Point.Empty;
             }
             set
             {
-                InfoDisplayLocation.SetValue(this, value);
+                InfoDisplayLocation?.SetValue(this, value);
             }
         }
 
