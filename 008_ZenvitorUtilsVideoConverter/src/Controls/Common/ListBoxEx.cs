@@ -62,6 +62,8 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
 
         public Cursor CursorDefault { get; set; }
 
+        private Color? _baseBackColor;
+
         protected override Cursor DefaultCursor => this.CursorDefault ?? base.DefaultCursor;
 
         protected override bool ShowFocusCues => false;
@@ -124,7 +126,11 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
         protected override void OnPaint(PaintEventArgs e)
         {
             // Rounded corners need an empty base background so only the rounded fill is painted.
-            base.BackColor = this.CornerRadius.IsEmpty ? this.BackColor : Color.Empty;
+            // It is set once per change: Mono's ListBox repaints at once on each BackColor set
+            // its getter does not echo (Color.Empty never is), which would recurse here.
+            var backColor = this.CornerRadius.IsEmpty ? this.BackColor : Color.Empty;
+            if (this._baseBackColor != backColor)
+                base.BackColor = (this._baseBackColor = backColor).Value;
             var rect = this.ClientRectangle;
             Graphics g = e.Graphics;
             if (!this.CornerRadius.IsEmpty)
