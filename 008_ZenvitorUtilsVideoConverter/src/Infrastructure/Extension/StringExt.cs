@@ -27,6 +27,9 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension {
 
         #region C# 动态运行JavaScript代码
         private static readonly Lazy<object> Evaluator = new Lazy<object>(() => {
+            // Mono has no JScript engine: there is no evaluator, and a statement stands for itself.
+            if (!CodeDomProvider.IsDefinedLanguage("JScript"))
+                return null;
             using (var scriptCompiler = CodeDomProvider.CreateProvider("JScript")) {
                 var parameters = new CompilerParameters {GenerateInMemory = true};
                 var results = scriptCompiler.CompileAssemblyFromSource(parameters, "class Evaluator { public function Eval(expr : String) : String { return eval(expr); } }");
@@ -36,7 +39,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension {
         public static object Eval(this string statement) {
             return Evaluator.Value != null && !string.IsNullOrEmpty(statement) && !string.IsNullOrEmpty(statement.Trim())
                 ? RuntimeExt.InvokeMethod("Eval", Evaluator.Value, statement)
-                : null;
+                : Evaluator.Value == null ? statement : null;
         }
         #endregion
 
