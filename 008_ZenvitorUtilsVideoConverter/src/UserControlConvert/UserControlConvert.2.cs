@@ -85,7 +85,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert
                 {
                     Width = conversionTask.IsToAudio ? 0 : convertTask.out_reso_w,
                     Height = conversionTask.IsToAudio ? 0 : convertTask.out_reso_h,
-                    Framerate = conversionTask.IsToAudio ? 0 : convertTask.out_framerate,
+                    Framerate = conversionTask.IsToAudio ? 0 : convertTask.out_framerate > 0 ? convertTask.out_framerate : convertTask.in_framerate,
                     Duration = outDuration.TotalSeconds,
                     Audio_bitrate = convertTask.out_abitrate / 1000,
                     Video_bitrate = conversionTask.IsToAudio || convertTask.qscale >= 0 ? 0 : convertTask.out_vbitrate / 1000,
