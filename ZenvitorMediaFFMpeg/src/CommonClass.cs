@@ -70,7 +70,7 @@ namespace Zenvitor.Media.FFMpeg
                 in_framerate = video == null ? 0 : Math.Round(video.AverageFrameRate, 3),
                 in_vcname = video?.CodecName,
                 in_acname = audio?.CodecName,
-                in_bitrate = (long)analysis.Format.BitRate,
+                in_bitrate = analysis.Format.BitRate ?? 0,
                 duration = analysis.Duration.Ticks / 10,
                 audioList = analysis.AudioStreams.Select(stream => new Stream_Info { stream_index = stream.Index, codec_name = stream.CodecName, language = stream.Language, channels = stream.Channels ?? 0, sample_rate = stream.SampleRateHz ?? 0 }).ToList(),
                 subList = analysis.SubtitleStreams.Select(stream => new Stream_Info { stream_index = stream.Index, codec_name = stream.CodecName, language = stream.Language }).ToList(),

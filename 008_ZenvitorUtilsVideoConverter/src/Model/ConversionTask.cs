@@ -35,7 +35,7 @@ namespace Zenvitor.Utils.VideoConverter.Model
 
         /// <summary>
         /// Unregistered copies convert 30% of the length, at most one minute
-        /// (see FormTrialReminder).
+        /// (see FormTrialReminder); one minute where the length is unknown.
         /// </summary>
         private const double TrialPart = 0.3;
         private static readonly TimeSpan TrialMaximum = TimeSpan.FromMinutes(1);
@@ -219,10 +219,17 @@ namespace Zenvitor.Utils.VideoConverter.Model
                     if (cancel.IsCancellationRequested) return;
                     State = TaskState.Converting;
                     var task = Task.DeepClone();
+                    if (isMerging)
+                    {
+                        // Merged parts are joined without re-encoding, so they share one sound
+                        // format: the profile's, else the one the engine gives a part with no sound.
+                        if (task.out_samplerate <= 0) task.out_samplerate = 44100;
+                        if (task.out_channels <= 0) task.out_channels = 2;
+                    }
                     task.out_file = tempFile = DestDirectory.GetValidPath(Path.GetFileNameWithoutExtension(FileInfo.Name), "." + (OutProfile?.Extension ?? "mp4"));
                     task.warter_img_path = RenderWatermarks(task);
                     if (!isRegistered)
-                        task.max_duration = Math.Min(Convert.ToInt64(task.OutDuration.Ticks * TrialPart), TrialMaximum.Ticks) / 10;
+                        task.max_duration = (task.OutDuration > TimeSpan.Zero ? Math.Min(Convert.ToInt64(task.OutDuration.Ticks * TrialPart), TrialMaximum.Ticks) : TrialMaximum.Ticks) / 10;
                     var started = DateTime.Now;
                     var code = CommonClass.ConvertFile(task, data =>
                     {
