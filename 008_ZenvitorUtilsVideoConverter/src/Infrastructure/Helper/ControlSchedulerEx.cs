@@ -21,7 +21,16 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Helper
 
         public override IDisposable Schedule<TState>(TState state, TimeSpan dueTime, Func<IScheduler, TState, IDisposable> action)
         {
-            return _scheduler.Schedule(state, dueTime, (scheduler, s) => _control.IsDisposed ? System.Reactive.Disposables.Disposable.Empty : action(this, s));
+            try
+            {
+                return _scheduler.Schedule(state, dueTime, (scheduler, s) => _control.IsDisposed ? System.Reactive.Disposables.Disposable.Empty : action(this, s));
+            }
+            catch (InvalidOperationException) when (!_control.IsHandleCreated)
+            {
+                // A window being closed loses its handle before IsDisposed is set, and
+                // BeginInvoke then throws on the scheduling (timer) thread.
+                return System.Reactive.Disposables.Disposable.Empty;
+            }
         }
     }
 }
