@@ -4,6 +4,7 @@ using System.Diagnostics;
 using System.Globalization;
 using System.IO;
 using System.Linq;
+using System.Reactive.Concurrency;
 using System.Reactive.Linq;
 using System.Reflection;
 using System.Threading;
@@ -32,7 +33,7 @@ namespace Zenvitor.Utils.VideoConverter.Tests
         public readonly string Dir = Path.Combine(Path.GetTempPath(), "vc_tests_" + Guid.NewGuid().ToString("N"));
         public readonly Dictionary<string, object> Settings = new Dictionary<string, object>();
         public bool Registered = true;
-        public string A, B, Long, Bad;
+        public string A, B, Long, Unknown, Bad;
 
         public Media()
         {
@@ -43,8 +44,10 @@ namespace Zenvitor.Utils.VideoConverter.Tests
             Application.EnableVisualStyles();
             Directory.CreateDirectory(Dir);
             A = Make("a.mp4", "testsrc=size=160x120:rate=10:duration=3", 3);
-            B = Make("b.mp4", "testsrc2=size=160x120:rate=10:duration=2", 2);
+            B = Make("b.mp4", "testsrc2=size=160x120:rate=10:duration=2", 2, 48000);
             Long = Make("long.mp4", "testsrc=size=160x120:rate=10:duration=60", 60);
+            // Written as a live stream: the file tells no length.
+            Unknown = Make("unknown.mkv", "testsrc=size=160x120:rate=10:duration=70", 70, 44100, "-live 1");
             Bad = Path.Combine(Dir, "bad.mp4");
             File.WriteAllText(Bad, "not a video");
             Initialization.Initialize();
@@ -59,10 +62,10 @@ namespace Zenvitor.Utils.VideoConverter.Tests
             return dir;
         }
 
-        private string Make(string name, string video, int seconds)
+        private string Make(string name, string video, int seconds, int sampleRate = 44100, string options = "")
         {
             var file = Path.Combine(Dir, name);
-            Run("ffmpeg", $"-v error -f lavfi -i {video} -f lavfi -i sine=duration={seconds} -c:v mpeg4 -c:a aac -shortest -y \"{file}\"");
+            Run("ffmpeg", $"-v error -f lavfi -i {video} -f lavfi -i sine=duration={seconds}:sample_rate={sampleRate} -c:v mpeg4 -c:a aac -shortest {options} -y \"{file}\"");
             return file;
         }
 
@@ -84,6 +87,14 @@ namespace Zenvitor.Utils.VideoConverter.Tests
             var stream = Run("ffprobe", $"-v error -select_streams v:0 -show_entries stream=codec_name,width,height -of csv=p=0 \"{file}\"").Split(',');
             var seconds = double.Parse(Run("ffprobe", $"-v error -show_entries format=duration -of csv=p=0 \"{file}\""), CultureInfo.InvariantCulture);
             return (stream[0], stream.Length > 2 ? stream[1] + "x" + stream[2] : null, seconds);
+        }
+
+        /// <summary>
+        /// Each stream's duration in seconds, video first.
+        /// </summary>
+        public static double[] StreamSeconds(string file)
+        {
+            return Run("ffprobe", $"-v error -show_entries stream=duration -of csv=p=0 \"{file}\"").Split('\n').Select(line => double.Parse(line, CultureInfo.InvariantCulture)).ToArray();
         }
 
         public void Dispose()
@@ -189,6 +200,17 @@ namespace Zenvitor.Utils.VideoConverter.Tests
         }
 
         [Fact]
+        public void Convert_Unregistered_CutsAFileOfUnknownLengthAtTheTrialMaximum()
+        {
+            _media.OutputDir();
+            _media.Registered = false;
+            var task = ConversionTask.Create(_media.Unknown, false);
+            Assert.Equal(TimeSpan.Zero, task.InDuration);
+
+            Assert.InRange(Media.Probe(Convert(task).Item1.Single().Item2).seconds, 59.5, 60.5);
+        }
+
+        [Fact]
         public void Merge_JoinsTheConvertedFilesIntoOne()
         {
             var dir = _media.OutputDir();
@@ -198,6 +220,59 @@ namespace Zenvitor.Utils.VideoConverter.Tests
             Assert.True(result.Item2.Item1);
             Assert.Equal(Path.Combine(dir, "a_Merged.avi"), result.Item2.Item2);
             Assert.Equal(5, Media.Probe(result.Item2.Item2).seconds, 0);
+            // b's sound is 48 kHz, a's 44.1 kHz: the joined sound lasts as long as the picture.
+            var seconds = Media.StreamSeconds(result.Item2.Item2);
+            Assert.InRange(seconds[1], seconds[0] - 0.1, seconds[0] + 0.1);
+        }
+
+        [Fact]
+        public void ProfileDropDown_ChoosesTheFormatAndPreset()
+        {
+            using (var form = new Form())
+            {
+                var control = new UserControlConvert.UserControlConvert { Dock = DockStyle.Fill };
+                form.Controls.Add(control);
+                form.Show();
+                var button = Field<ImageDropDownButton>(control, "drpbtnProfile");
+                button.ShowDropDown();
+                Pump(() => button.DropDownMenu.Visible, 5);
+                var selector = ((Popup)button.DropDownMenu).Content;
+                Field<ListBox>(selector, "_listProfiles").SelectedItem = Parameters.Profiles.First(profile => profile.Name == "AVI");
+                var presets = Field<ListBox>(selector, "_listPresets");
+                presets.SelectedItem = presets.Items.OfType<ProfilePreset>().First(preset => preset.Video?.Width == "640");
+                typeof(Control).GetMethod("OnClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(presets, new object[] { EventArgs.Empty });
+
+                Assert.Equal("AVI", Parameters.CurrentProfile.Name);
+                Assert.Equal("480", Parameters.CurrentProfile.Presets.Single().Video.Height);
+            }
+        }
+
+        [Fact]
+        public void SizeDialog_OffersTheRangeAtTheSourceFrameRate()
+        {
+            UseProfile("AVI", new ProfileVideo { Codec = "MPEG-4", Width = "1920", Height = "1080" }, new ProfileAudio { Codec = "MP3" });
+            var task = ConversionTask.Create(_media.A, false);
+            using (var form = new Form())
+            {
+                var control = new UserControlConvert.UserControlConvert { Dock = DockStyle.Fill };
+                form.Controls.Add(control);
+                form.Show();
+                double max = 0;
+                EventHandler idle = (sender, args) =>
+                {
+                    var dialog = Application.OpenForms.OfType<FormConvertSizeLimit>().FirstOrDefault();
+                    if (dialog == null) return;
+                    max = dialog.CustomSizeMax;
+                    dialog.Close();
+                };
+                Application.Idle += idle;
+                typeof(UserControlConvert.UserControlConvert).GetMethod("SetTaskSize", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(control, new object[] { task });
+                Application.Idle -= idle;
+
+                // 1920x1080 at a's 10 fps and 0.5 bits a pixel, with 128 kbps of sound, for 3 s.
+                Assert.Equal(4, max);
+            }
+            task.Dispose();
         }
 
         [Fact]
@@ -276,6 +351,60 @@ namespace Zenvitor.Utils.VideoConverter.Tests
             var rect = new System.Drawing.Rectangle();
             Zenvitor.Media.FFMpeg.CommonClass.GetCropRect(ref rect, width, height, ratio);
             Assert.Equal(new System.Drawing.Rectangle(x, y, w, h), rect);
+        }
+
+        [Fact]
+        public void TypedTime_IsReadAsHoursMinutesSeconds()
+        {
+            using (var box = new UpDownBoxTime { MaxValue = long.MaxValue, SetValueOnTextChanged = true })
+            {
+                box.Controls.OfType<TextBox>().Single().Text = "1:02:03";
+
+                Assert.Equal(3723000, box.Value);
+            }
+        }
+
+        private class PaintDepthList : ImageListBox
+        {
+            private int _depth;
+            public int MaxDepth;
+
+            protected override void OnPaint(PaintEventArgs e)
+            {
+                MaxDepth = Math.Max(MaxDepth, ++_depth);
+                // Stops a paint that paints itself again, as setting BackColor does on Mono.
+                if (_depth < 3) base.OnPaint(e);
+                _depth--;
+            }
+        }
+
+        [Fact]
+        public void ListDropDown_PaintsOnceARefresh()
+        {
+            using (var form = new Form())
+            {
+                var list = new PaintDepthList { Dock = DockStyle.Fill };
+                list.Items.AddRange(new object[] { "1: aac", ProfileAudio.Empty });
+                form.Controls.Add(list);
+                form.Show();
+                list.Refresh();
+                list.MaxDepth = 0;
+                list.Refresh();
+
+                Assert.Equal(1, list.MaxDepth);
+            }
+        }
+
+        [Fact]
+        public void ControlScheduler_DropsWorkForAWindowWithoutHandle()
+        {
+            using (var control = new Control())
+            {
+                var ran = false;
+                new ControlSchedulerEx(control).Schedule(() => ran = true);
+
+                Assert.False(ran);
+            }
         }
 
         [Fact]
