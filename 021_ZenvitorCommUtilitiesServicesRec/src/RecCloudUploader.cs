@@ -183,13 +183,14 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
             }
             else
             {
-                // A missing user or "0" sets NeedLogin, but execution continues, and a later step
-                // can overwrite this status.
+                // A missing user or "0" ends the upload at NeedLogin, before anything is sent.
                 if (string.IsNullOrEmpty(userId) || userId == "0")
                 {
                     uploaderResultArgs.ResultStatue = ResultStatue.NeedLogin;
                     uploaderResultArgs.Message = "userid is null or empty or zero.";
                     uploaderResultArgs.VideoInfo = videoInfo;
+                    Completed?.Invoke(this, uploaderResultArgs);
+                    return uploaderResultArgs;
                 }
                 UserId = userId;
                 try

@@ -6,9 +6,11 @@ using System.Net;
 using System.Text;
 using System.Threading.Tasks;
 using Xunit;
+using Zenvitor.CommUtilities.Native.Passport;
 using Zenvitor.CommUtilities.Services.Base;
 using Zenvitor.CommUtilities.Services.Http;
 using Zenvitor.CommUtilities.Services.RecCloud.Models;
+using Zenvitor.CommUtilities.Services.RecCloud.Services;
 
 namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
 {
@@ -51,6 +53,18 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
             Assert.Equal(ResultStatue.Repeat, again.ResultStatue);
             Assert.Equal(first.VideoInfo.UniqId, again.VideoInfo.UniqId);
             Assert.Equal(first.VideoInfo.PlayUrl, await RecCloudUploader.GetVideoPlayUrl("token", first.VideoInfo.UniqId, "en"));
+        }
+
+        [Fact]
+        public async Task ASignedOutUploadIsRefusedAndStoresNothing()
+        {
+            // As 005 uploads a recording: with the sign-in service's token and user id, and no one signed in.
+            var stored = (await RecCloudMaterialService.GetCloudMaterialInfo("token", 1, 1)).total_count;
+
+            var result = await new RecCloudUploader("1.0", "Recorder").DoUpload(Passport.Instance.ApiToken, Passport.Instance.UserId, Video(), new VideoEditRequest("clip", "en"));
+
+            Assert.Equal(ResultStatue.NeedLogin, result.ResultStatue);
+            Assert.Equal(stored, (await RecCloudMaterialService.GetCloudMaterialInfo("token", 1, 1)).total_count);
         }
 
         [Fact]
