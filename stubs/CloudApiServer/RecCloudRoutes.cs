@@ -3,7 +3,9 @@
 // by hash, video info, play URLs, playlists, cloud recognition tasks, materials) and the tech
 // gateway's edit uploads (/tech/authorizations/oss, needing an X-API-KEY, and /editor/video-info).
 // Accounts are a sign-in service and are not rebuilt: a user's account answers "not logged in".
-// Each user may store StorageQuota bytes; an upload past it gets status 19100.
+// A bearer token stands for one account: the look-up by hash finds only that account's videos. An
+// upload without one (cloud recognition sends none) is in no account's library. Each user may store
+// StorageQuota bytes; an upload past it gets status 19100.
 using System;
 using System.Collections.Concurrent;
 using System.IO;
@@ -33,7 +35,8 @@ namespace CloudApiServer
                     "filename=${filename}&object=${object}&size=${size}&mimeType=${mimeType}&task_type=" + args["task_type"]));
             });
             server.Map("POST", "/authorizations/oss", request => CloudReply.Data(OssRoutes.Token(request.Json["filenames"].Values<string>(),
-                server.BaseAddress + "app/portal/v2/oss/callback", "filename=${filename}&x:user_id=${user_id}&object=${object}&size=${size}&mimeType=${mimeType}")));
+                server.BaseAddress + "app/portal/v2/oss/callback", "filename=${filename}&x:user_id=${user_id}&object=${object}&size=${size}&mimeType=${mimeType}"
+                + "&account=" + HttpUtility.UrlEncode(Account(request)))));
             server.Map("POST", "/tech/oss/callback", request =>
             {
                 var form = HttpUtility.ParseQueryString(request.Text);
@@ -69,6 +72,7 @@ namespace CloudApiServer
                     ["cover_url"] = "",
                     ["type"] = 1,
                     ["user_id"] = user,
+                    ["account"] = form["account"],
                     ["hash"] = form["x:file_md5"],
                     ["created_at"] = DateTimeOffset.UtcNow.ToUnixTimeSeconds(),
                 };
@@ -77,7 +81,8 @@ namespace CloudApiServer
             server.Map("POST", "/storage/resources", request =>
             {
                 var hash = (string)request.Json["hash"];
-                var video = videos.Values.FirstOrDefault(v => !string.IsNullOrEmpty(hash) && (string)v["hash"] == hash);
+                var account = Account(request);
+                var video = videos.Values.FirstOrDefault(v => !string.IsNullOrEmpty(hash) && account != null && (string)v["hash"] == hash && (string)v["account"] == account);
                 return video == null ? CloudReply.Fail(404, "resource not found")
                     : CloudReply.Data(new { video_url = video["url"], hash, resource_id = video["resource_id"], uniq_id = video["uniqid"] });
             });
@@ -154,6 +159,13 @@ namespace CloudApiServer
             });
             server.Map("GET", "/bee-cut/materials/download/(?<uniqid>[^/]+)", request => videos.TryGetValue(request["uniqid"], out var video)
                 ? CloudReply.Data(new { url = video["url"] }) : CloudReply.Fail(404, "material not found"));
+        }
+
+        /// <summary>The request's bearer token, or null when it has none.</summary>
+        private static string Account(CloudRequest request)
+        {
+            var token = (request.Header("Authorization") ?? "").Trim();
+            return token.StartsWith("Bearer ") ? token.Substring(7).Trim() : null;
         }
     }
 }

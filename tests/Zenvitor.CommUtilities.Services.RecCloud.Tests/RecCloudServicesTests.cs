@@ -44,8 +44,9 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
             var progress = new List<int>();
             uploader.ProgressChanged = (s, e) => progress.Add(e.ProgressPercentage);
 
-            var first = await uploader.DoUpload("", "42", file, new VideoEditRequest("clip", "en"));
-            var again = await uploader.DoUpload("", "42", file, new VideoEditRequest("clip", "en"));
+            var first = await uploader.DoUpload("token", "42", file, new VideoEditRequest("clip", "en"));
+            var again = await uploader.DoUpload("token", "42", file, new VideoEditRequest("clip", "en"));
+            var otherAccount = await uploader.DoUpload("other-token", "43", file, new VideoEditRequest("clip", "en"));
 
             Assert.Equal(ResultStatue.Success, first.ResultStatue);
             Assert.Equal(File.ReadAllBytes(file), new WebClient().DownloadData(first.VideoInfo.PlayUrl));
@@ -53,6 +54,9 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
             Assert.Equal(ResultStatue.Repeat, again.ResultStatue);
             Assert.Equal(first.VideoInfo.UniqId, again.VideoInfo.UniqId);
             Assert.Equal(first.VideoInfo.PlayUrl, await RecCloudUploader.GetVideoPlayUrl("token", first.VideoInfo.UniqId, "en"));
+            // Another account's library does not hold it: it gets its own video.
+            Assert.Equal(ResultStatue.Success, otherAccount.ResultStatue);
+            Assert.NotEqual(first.VideoInfo.UniqId, otherAccount.VideoInfo.UniqId);
         }
 
         [Fact]
