@@ -138,6 +138,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
         public virtual async Task<string[]> DoVideosUpload(string apiToken, string uid, string langCode, MultiVideoUploadModel[] multiVideoUploadModels, string playListUniqid="")
         {
             List<string> videoUniqids = new List<string>();
+            List<string> repeatedUniqids = new List<string>();
             foreach (var rvuModel in multiVideoUploadModels)
             {
                 
@@ -166,9 +167,13 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                         {
                             rvuModel.FileUploadState = MultiVideoUploadModel.UploadState.Success;
                             rvuModel.VideoInfo = upRes.VideoInfo;
-                            // Callbacks may finish on other threads and add to this List without a
-                            // lock.
-                            videoUniqids.Add(upRes.VideoInfo.UniqId);
+                            // Callbacks finish on other threads, so the lists are locked.
+                            lock (videoUniqids)
+                            {
+                                videoUniqids.Add(upRes.VideoInfo.UniqId);
+                                if (upRes.ResultStatue == ResultStatue.Repeat)
+                                    repeatedUniqids.Add(upRes.VideoInfo.UniqId);
+                            }
                         }
                         else
                         {
@@ -193,6 +198,12 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                 return isUploading;
             });
             
+            // A video already in the library is not edited, which is what puts an upload in the
+            // playlist, so it is added to the playlist here.
+            if (repeatedUniqids.Count > 0 && !string.IsNullOrEmpty(playListUniqid))
+            {
+                await PlaylistsServer.AddVideoToPlayList(apiToken, playListUniqid, repeatedUniqids.ToArray());
+            }
 
             // Order follows completion, not the input array, for newly uploaded videos.
             return videoUniqids.ToArray();

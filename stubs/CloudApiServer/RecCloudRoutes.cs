@@ -96,7 +96,8 @@ namespace CloudApiServer
                         video[field] = edit[field];
                 foreach (var id in edit["playlist_uniqids"]?.Values<string>() ?? Enumerable.Empty<string>())
                     if (playlists.TryGetValue(id, out var playlist))
-                        ((JArray)playlist["videos"]).Add(video["uniqid"]);
+                        lock (playlist)
+                            ((JArray)playlist["videos"]).Add(video["uniqid"]);
                 return CloudReply.Data(new
                 {
                     category = new { id = "0", title = "uncategorized" }, uniq_id = video["uniqid"], title = video["title"], description = video["description"], size = video["size"],
@@ -112,9 +113,12 @@ namespace CloudApiServer
             {
                 if (!playlists.TryGetValue(request["id"], out var playlist))
                     return CloudReply.Fail(404, "playlist not found");
-                foreach (var id in request.Json["video_uniqids"].Values<string>().Where(videos.ContainsKey))
-                    ((JArray)playlist["videos"]).Add(id);
-                return CloudReply.Data(playlist);
+                lock (playlist)
+                {
+                    foreach (var id in request.Json["video_uniqids"].Values<string>().Where(videos.ContainsKey))
+                        ((JArray)playlist["videos"]).Add(id);
+                    return CloudReply.Data(playlist);
+                }
             });
             server.Map("POST", "/playlists", request =>
             {

@@ -5,6 +5,7 @@ using System.Linq;
 using System.Net;
 using System.Text;
 using System.Threading.Tasks;
+using Newtonsoft.Json.Linq;
 using Xunit;
 using Zenvitor.CommUtilities.Native.Passport;
 using Zenvitor.CommUtilities.Services.Base;
@@ -21,6 +22,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
     public class RecCloudServicesTests
     {
         private static readonly CloudApiServer.CloudApiServer Server = CloudApiServer.CloudApiServer.Shared;
+        private static readonly Random Random = new Random();
 
         static RecCloudServicesTests()
         {
@@ -31,7 +33,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
         {
             var path = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".mp4");
             var data = new byte[size];
-            new Random().NextBytes(data);
+            Random.NextBytes(data);
             File.WriteAllBytes(path, data);
             return path;
         }
@@ -72,16 +74,21 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
         }
 
         [Fact]
-        public async Task SeveralVideosAreUploadedIntoANewPlaylist()
+        public async Task VideosOneAlreadyUploadedEndInOneNewPlaylist()
         {
-            var models = new[] { new MultiVideoUploadModel("one", Video()), new MultiVideoUploadModel("two", Video()) };
+            var uploaded = Video();
+            await new RecCloudUploader("1.0", "Recorder").DoUpload("token", "42", uploaded, new VideoEditRequest("one", "en"));
+            var models = new[] { new MultiVideoUploadModel("one", uploaded), new MultiVideoUploadModel("two", Video()) };
             var result = await new MutiVideoUploader().DoMutiVideoUpload("token", "42", "en", models, new CreatePlayListRequest("holiday", "en"));
 
             Assert.Equal(ResultStatue.Success, result.ResultStatue);
-            Assert.False(string.IsNullOrEmpty(result.PlayListInfo.uniq_id));
             Assert.All(models, m => Assert.Equal(MultiVideoUploadModel.UploadState.Success, m.FileUploadState));
-            Assert.All(models, m => Assert.Equal(100, m.ProgressPercentage));
-            Assert.Equal(2, models.Select(m => m.VideoInfo.UniqId).Distinct().Count());
+            Assert.Equal(100, models[1].ProgressPercentage);
+            // The playlist as the server holds it (adding no video answers it).
+            var client = new WebClient();
+            client.Headers[HttpRequestHeader.ContentType] = "application/json";
+            var playlist = JObject.Parse(client.UploadString(result.PlayListInfo.open_url + "/videos", "{\"video_uniqids\":[]}"));
+            Assert.Equal(models.Select(m => m.VideoInfo.UniqId).OrderBy(id => id), playlist["data"]["videos"].Values<string>().OrderBy(id => id));
         }
 
         [Fact]
