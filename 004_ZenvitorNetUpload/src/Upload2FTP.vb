@@ -30,13 +30,15 @@ Class Upload2FTP
     Private Sub Send(file As String, progress As UploadProgress)
         Try
             m_Request = CType(WebRequest.Create(UploadUrl), FtpWebRequest)
+            ' A Stop that came before the request was made could not abort it: nothing is sent.
+            If m_Stopped Then Throw New WebException("A task was canceled.", WebExceptionStatus.RequestCanceled)
             m_Request.Method = WebRequestMethods.Ftp.UploadFile
             m_Request.UseBinary = True
             m_Request.Credentials = New NetworkCredential(Credential.FTP.UserName, Credential.FTP.Password)
             Using source As FileStream = IO.File.OpenRead(file), target As Stream = m_Request.GetRequestStream()
                 Dim buffer(65535) As Byte
                 Dim read As Integer = source.Read(buffer, 0, buffer.Length)
-                While read > 0
+                While read > 0 AndAlso Not m_Stopped
                     target.Write(buffer, 0, read)
                     progress.SentSize += read
                     progress.Percent = CInt(progress.SentSize * 100 \ Math.Max(progress.TotalSize, 1))

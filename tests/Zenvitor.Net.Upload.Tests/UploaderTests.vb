@@ -2,7 +2,7 @@ Imports System.Net
 Imports System.Net.Sockets
 
 ''' <summary>
-''' Uploads through the Uploader to the local stand-in server, and to an FTP server that refuses.
+''' Uploads through the Uploader to the local stand-in server, and to an FTP server that refuses or is never reached.
 ''' </summary>
 Public Class UploaderTests
     Private Shared ReadOnly Server As CloudApiServer.CloudApiServer = CloudApiServer.CloudApiServer.Shared
@@ -93,5 +93,24 @@ Public Class UploaderTests
         Assert.Equal(UploadStatus.Failed, final.Status)
         Assert.Equal(ErrCode.ERR_EXCEPTION, final.ErrorCode)
         Assert.Contains("530", final.ErrorMessage)
+    End Sub
+
+    <Fact>
+    Public Sub AnFtpUploadStoppedBeforeItStartsSendsNothing()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Credential.FTP.Server = "127.0.0.1"
+        Credential.FTP.Port = CType(listener.LocalEndpoint, IPEndPoint).Port.ToString()
+        Dim uploader As New Uploader(Nothing)
+        ' The Starting report comes before the send begins, so this Stop comes first.
+        AddHandler uploader.UploadProgressChanged, Sub(s As Object, e As UploadProgress) If e.Status = UploadStatus.Starting Then uploader.Stop()
+
+        Dim final = Run(uploader, SupportedWebsite.FTPServer, MakeFile(1024 * 1024)).Last()
+
+        Dim reached As Boolean = listener.Pending()
+        listener.Stop()
+        Assert.False(reached, "the FTP server was reached")
+        Assert.Equal(UploadStatus.Failed, final.Status)
+        Assert.Equal(ErrCode.ERR_USER_CANCELED, final.ErrorCode)
     End Sub
 End Class
