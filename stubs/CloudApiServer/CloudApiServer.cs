@@ -3,7 +3,7 @@
 // work on each request itself. HttpHelper sends every request here when the environment variable
 // ZENVITOR_SERVER holds BaseAddress; the request's host is dropped, its path and query kept.
 // Tests and examples start it in-process (CloudApiServer.Shared also sets ZENVITOR_SERVER); as an
-// exe it takes an optional port: mono CloudApiServer.exe [port].
+// exe it takes an optional port, mono CloudApiServer.exe [port], and serves until it is ended.
 //
 // Adding routes: put a class implementing ICloudRoutes in a file of this project; every server
 // calls its Register at start. A route is a method and a regular expression that must match the
@@ -96,8 +96,9 @@ namespace CloudApiServer
         {
             using (var server = new CloudApiServer(args.Length > 0 ? int.Parse(args[0]) : 0))
             {
-                Console.WriteLine("Listening on " + server.BaseAddress + " (set ZENVITOR_SERVER to it); Enter stops.");
-                Console.ReadLine();
+                Console.WriteLine("Listening on " + server.BaseAddress + " (set ZENVITOR_SERVER to it) until the process is ended.");
+                // Input is not read: run in the background it has none, or reading would stop it.
+                System.Threading.Thread.Sleep(System.Threading.Timeout.Infinite);
             }
         }
 
