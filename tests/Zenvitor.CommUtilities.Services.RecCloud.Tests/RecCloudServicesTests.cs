@@ -5,10 +5,13 @@ using System.Linq;
 using System.Net;
 using System.Text;
 using System.Threading.Tasks;
+using Newtonsoft.Json.Linq;
 using Xunit;
+using Zenvitor.CommUtilities.Native.Passport;
 using Zenvitor.CommUtilities.Services.Base;
 using Zenvitor.CommUtilities.Services.Http;
 using Zenvitor.CommUtilities.Services.RecCloud.Models;
+using Zenvitor.CommUtilities.Services.RecCloud.Services;
 
 namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
 {
@@ -19,6 +22,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
     public class RecCloudServicesTests
     {
         private static readonly CloudApiServer.CloudApiServer Server = CloudApiServer.CloudApiServer.Shared;
+        private static readonly Random Random = new Random();
 
         static RecCloudServicesTests()
         {
@@ -29,7 +33,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
         {
             var path = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".mp4");
             var data = new byte[size];
-            new Random().NextBytes(data);
+            Random.NextBytes(data);
             File.WriteAllBytes(path, data);
             return path;
         }
@@ -42,8 +46,9 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
             var progress = new List<int>();
             uploader.ProgressChanged = (s, e) => progress.Add(e.ProgressPercentage);
 
-            var first = await uploader.DoUpload("", "42", file, new VideoEditRequest("clip", "en"));
-            var again = await uploader.DoUpload("", "42", file, new VideoEditRequest("clip", "en"));
+            var first = await uploader.DoUpload("token", "42", file, new VideoEditRequest("clip", "en"));
+            var again = await uploader.DoUpload("token", "42", file, new VideoEditRequest("clip", "en"));
+            var otherAccount = await uploader.DoUpload("other-token", "43", file, new VideoEditRequest("clip", "en"));
 
             Assert.Equal(ResultStatue.Success, first.ResultStatue);
             Assert.Equal(File.ReadAllBytes(file), new WebClient().DownloadData(first.VideoInfo.PlayUrl));
@@ -51,19 +56,39 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
             Assert.Equal(ResultStatue.Repeat, again.ResultStatue);
             Assert.Equal(first.VideoInfo.UniqId, again.VideoInfo.UniqId);
             Assert.Equal(first.VideoInfo.PlayUrl, await RecCloudUploader.GetVideoPlayUrl("token", first.VideoInfo.UniqId, "en"));
+            // Another account's library does not hold it: it gets its own video.
+            Assert.Equal(ResultStatue.Success, otherAccount.ResultStatue);
+            Assert.NotEqual(first.VideoInfo.UniqId, otherAccount.VideoInfo.UniqId);
         }
 
         [Fact]
-        public async Task SeveralVideosAreUploadedIntoANewPlaylist()
+        public async Task ASignedOutUploadIsRefusedAndStoresNothing()
         {
-            var models = new[] { new MultiVideoUploadModel("one", Video()), new MultiVideoUploadModel("two", Video()) };
+            // As 005 uploads a recording: with the sign-in service's token and user id, and no one signed in.
+            var stored = (await RecCloudMaterialService.GetCloudMaterialInfo("token", 1, 1)).total_count;
+
+            var result = await new RecCloudUploader("1.0", "Recorder").DoUpload(Passport.Instance.ApiToken, Passport.Instance.UserId, Video(), new VideoEditRequest("clip", "en"));
+
+            Assert.Equal(ResultStatue.NeedLogin, result.ResultStatue);
+            Assert.Equal(stored, (await RecCloudMaterialService.GetCloudMaterialInfo("token", 1, 1)).total_count);
+        }
+
+        [Fact]
+        public async Task VideosOneAlreadyUploadedEndInOneNewPlaylist()
+        {
+            var uploaded = Video();
+            await new RecCloudUploader("1.0", "Recorder").DoUpload("token", "42", uploaded, new VideoEditRequest("one", "en"));
+            var models = new[] { new MultiVideoUploadModel("one", uploaded), new MultiVideoUploadModel("two", Video()) };
             var result = await new MutiVideoUploader().DoMutiVideoUpload("token", "42", "en", models, new CreatePlayListRequest("holiday", "en"));
 
             Assert.Equal(ResultStatue.Success, result.ResultStatue);
-            Assert.False(string.IsNullOrEmpty(result.PlayListInfo.uniq_id));
             Assert.All(models, m => Assert.Equal(MultiVideoUploadModel.UploadState.Success, m.FileUploadState));
-            Assert.All(models, m => Assert.Equal(100, m.ProgressPercentage));
-            Assert.Equal(2, models.Select(m => m.VideoInfo.UniqId).Distinct().Count());
+            Assert.Equal(100, models[1].ProgressPercentage);
+            // The playlist as the server holds it (adding no video answers it).
+            var client = new WebClient();
+            client.Headers[HttpRequestHeader.ContentType] = "application/json";
+            var playlist = JObject.Parse(client.UploadString(result.PlayListInfo.open_url + "/videos", "{\"video_uniqids\":[]}"));
+            Assert.Equal(models.Select(m => m.VideoInfo.UniqId).OrderBy(id => id), playlist["data"]["videos"].Values<string>().OrderBy(id => id));
         }
 
         [Fact]
