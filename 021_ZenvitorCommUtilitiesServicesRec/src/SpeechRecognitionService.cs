@@ -66,9 +66,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     return Utils.ComputeFileMD5(args.FilePath);
                 });
                 tags.Add("file_md5", fileMd5);
-                // The upload is sent with an empty token and uid; ApiToken is used only for the
-                // recognition calls.
-                var ossResource = await recCloudOssService.UploadFile(args.FilePath, "", "", fileMd5, tags, true);
+                var ossResource = await recCloudOssService.UploadFile(args.FilePath, ApiToken, "", fileMd5, tags, true);
 
                 if (ossResource != null && !string.IsNullOrEmpty(ossResource.uri))
                 {

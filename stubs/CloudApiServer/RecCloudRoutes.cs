@@ -3,8 +3,8 @@
 // by hash, video info, play URLs, playlists, cloud recognition tasks, materials) and the tech
 // gateway's edit uploads (/tech/authorizations/oss, needing an X-API-KEY, and /editor/video-info).
 // Accounts are a sign-in service and are not rebuilt: a user's account answers "not logged in".
-// A bearer token stands for one account: the look-up by hash finds only that account's videos. An
-// upload without one (cloud recognition sends none) is in no account's library. Each user may store
+// A bearer token stands for one account: the look-up by hash finds only that account's videos; an
+// upload token is refused to a request without one. Each user may store
 // StorageQuota bytes; an upload past it gets status 19100.
 using System;
 using System.Collections.Concurrent;
@@ -34,7 +34,7 @@ namespace CloudApiServer
                 return CloudReply.Data(OssRoutes.Token(args["filenames"].Values<string>(), server.BaseAddress + "tech/oss/callback",
                     "filename=${filename}&object=${object}&size=${size}&mimeType=${mimeType}&task_type=" + args["task_type"]));
             });
-            server.Map("POST", "/authorizations/oss", request => CloudReply.Data(OssRoutes.Token(request.Json["filenames"].Values<string>(),
+            server.Map("POST", "/authorizations/oss", request => string.IsNullOrEmpty(Account(request)) ? CloudReply.Fail(401, "not logged in") : CloudReply.Data(OssRoutes.Token(request.Json["filenames"].Values<string>(),
                 server.BaseAddress + "app/portal/v2/oss/callback", "filename=${filename}&x:user_id=${user_id}&object=${object}&size=${size}&mimeType=${mimeType}"
                 + "&account=" + HttpUtility.UrlEncode(Account(request)))));
             server.Map("POST", "/tech/oss/callback", request =>

@@ -48,7 +48,7 @@ namespace Zenvitor.CommUtilities.Services.Oss.Tests
             var progress = new List<int>();
             service.ProgressChanged += (s, e) => progress.Add(e.ProgressPercentage);
 
-            var resource = await service.UploadFile(file, "", "42", "", new Dictionary<string, string> { { "file_md5", "abc" } });
+            var resource = await service.UploadFile(file, "token", "42", "", new Dictionary<string, string> { { "file_md5", "abc" } });
 
             Assert.Equal(200, resource.Status);
             Assert.False(string.IsNullOrEmpty(resource.ResourceId));

@@ -119,7 +119,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
                     writer.Write(sample);
             }
 
-            var result = await new SpeechRecognitionService().DoConvertAsync(new SpeechRecognitionRequestArgs(wav, "en"));
+            var result = await new SpeechRecognitionService().DoConvertAsync(new SpeechRecognitionRequestArgs(wav, "en"), "token");
 
             Assert.Equal(RecCloudResultStatue.Success, result.ResultStatue);
             var segment = Assert.Single(result.ResultDetiels);
@@ -145,7 +145,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud.Tests
             CloudApiServer.RecCloudRoutes.StorageQuota = 1000;
             try
             {
-                var full = await new RecCloudUploader("1.0", "Recorder").DoUpload("", "quota-user", Video(), new VideoEditRequest("clip", "en"));
+                var full = await new RecCloudUploader("1.0", "Recorder").DoUpload("token", "quota-user", Video(), new VideoEditRequest("clip", "en"));
                 Assert.Equal(ResultStatue.Inadequate, full.ResultStatue);
             }
             finally

@@ -44,7 +44,7 @@ namespace Zenvitor.LightEditorPro.Tests
 
         private static async Task<string> Upload(string path)
         {
-            var result = await new RecCloudUploader("1.0", "LightEditor").DoUpload("", "42", path, new VideoEditRequest("talk", "en"));
+            var result = await new RecCloudUploader("1.0", "LightEditor").DoUpload("token", "42", path, new VideoEditRequest("talk", "en"));
             Assert.False(string.IsNullOrEmpty(result.VideoInfo?.UniqId));
             return result.VideoInfo.UniqId;
         }
