@@ -271,26 +271,30 @@ namespace Zenvitor.Utils.ScreenshotLight
             get { return WindowRect.Location; }
         }
 
-        public bool Contains(Point point)
+        /// <summary>Whether the screen point (device pixels) is in the window.</summary>
+        public bool Contains(double x, double y)
         {
-            return WindowRect.Contains(point);
+            return WindowRect.Contains((int)x, (int)y);
         }
 
-        /// <summary>The innermost visible child window under the point, or null.</summary>
-        public WindowDetails FindChildUnderPoint(Point point)
+        /// <summary>
+        /// The innermost visible child window under the point; where no child is under it, this
+        /// window when orSelf, else null (also null when the point is not in this window).
+        /// </summary>
+        public WindowDetails FindChildUnderPoint(double x, double y, bool orSelf)
         {
-            if (!Contains(point))
+            if (!Contains(x, y))
             {
                 return null;
             }
             foreach (WindowDetails child in new WindowsEnumerator().GetWindows(this).Items)
             {
-                if (child.Contains(point))
+                if (child.Contains(x, y))
                 {
-                    return child.FindChildUnderPoint(point) ?? child;
+                    return child.FindChildUnderPoint(x, y, true);
                 }
             }
-            return null;
+            return orSelf ? this : null;
         }
 
         public static WindowDetails GetDesktopWindow()

@@ -198,8 +198,8 @@ namespace Zenvitor.Utils.ScreenshotLight
         private void OnSurfaceMouseMove(object sender, MouseEventArgs e)
         {
             Point screen = surface.PointToScreen(e.Location);
-            WindowDetails window = windows.Find(w => w.Contains(screen));
-            window = window?.FindChildUnderPoint(screen) ?? window;
+            WindowDetails window = windows.Find(w => w.Contains(screen.X, screen.Y));
+            window = window?.FindChildUnderPoint(screen.X, screen.Y, true);
             if (window != hovered)
             {
                 hovered = window;

@@ -191,9 +191,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
                     double y = (location.Y + desktopRect.Y).ToDeviceDependent();
                     foreach (WindowDetails wd in temp)
                     {
-                        if (wd.Contains(new System.Drawing.Point((int)x, (int)y)))
+                        if (wd.Contains(x, y))
                         {
-                            WindowDetails wdd = wd.FindChildUnderPoint(new System.Drawing.Point((int)x, (int)y));
+                            WindowDetails wdd = wd.FindChildUnderPoint(x, y, true);
                             // The first window containing the point is taken. A match whose child
                             // is at least as large in both dimensions as an earlier candidate is
                             // skipped, but tempWin is only set right before the break, so this
