@@ -48,8 +48,8 @@ Class Upload2WebServer
             m_wc = New XWebClient()
             AddHandler m_wc.UploadProgressChanged,
                 Sub(s As Object, e As UploadProgressChangedEventArgs)
-                    ' Integer percent of bytes sent, e.g. 512 of 2048 bytes gives 25. An unknown
-                    ' total (-1) gives a negative result, kept at -1, which is stored but not reported.
+                    ' Integer percent of bytes sent, e.g. 512 of 2048 bytes gives 25. Negative
+                    ' results are stored but not reported.
                     Dim percent As Short = CShort(Math.Max(-1.0, CDbl(e.BytesSent) / CDbl(e.TotalBytesToSend) * 100.0))
                     m_currentPercent = percent
                     If percent >= 0 Then
