@@ -101,5 +101,5 @@ namespace Zenvitor.Utils.ScreenshotLight
 namespace Zenvitor.Utils.ScreenshotLight.BaseForms
 {
     /// <summary>Which corners of a form are rounded.</summary>
-    internal enum RoundStyle { None, All, Left, Right, Top, Bottom, BottomLeft, BottomRight }
+    public enum RoundStyle { None, All, Left, Right, Top, Bottom, BottomLeft, BottomRight }
 }

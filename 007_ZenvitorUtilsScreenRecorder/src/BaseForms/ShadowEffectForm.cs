@@ -4,7 +4,7 @@ using System.Windows.Forms;
 using System.Drawing.Drawing2D;
 
 using System.ComponentModel;
-using Zenvitor.Utils.Imaging;
+using Zenvitor.Utils.ScreenRecorder.Imaging;
 using Zenvitor.Utils.WinAPI;
 
 namespace Zenvitor.Utils.ScreenRecorder.BaseForms
@@ -242,7 +242,7 @@ namespace Zenvitor.Utils.ScreenRecorder.BaseForms
     /// <summary>
     ///  这个类实现了 阴影效果
     /// </summary>
-    internal class ShadowEffectForm : LayeredForm
+    public class ShadowEffectForm : LayeredForm
     {
         System.ComponentModel.IContainer components;
         private ShadowedForm ownerForm;

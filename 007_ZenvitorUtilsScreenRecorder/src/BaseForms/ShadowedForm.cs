@@ -12,7 +12,7 @@ namespace Zenvitor.Utils.ScreenRecorder.BaseForms
     /// A borderless form with a rounded window region, plus a separate layered shadow window sized
     /// to surround it.
     /// </summary>
-    internal class ShadowedForm : BaseForm
+    public class ShadowedForm : BaseForm
     {
         private ShadowEffectForm shadow;
         private RoundStyle roundStyle;

@@ -4,7 +4,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Text;
 using System.Windows.Forms;
-using Zenvitor.Utils.Imaging;
+using Zenvitor.Utils.ScreenRecorder.Imaging;
 
 namespace Zenvitor.Utils.ScreenRecorder.Recording.Edit
 {
