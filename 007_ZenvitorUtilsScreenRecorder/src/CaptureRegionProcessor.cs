@@ -22,7 +22,7 @@ namespace Zenvitor.Utils.ScreenRecorder
             Rectangle selectedRegion = Rectangle.Empty;
             try
             {
-                using (CaptureSurface surface = CaptureHandler.CaptureFullScreen(false))
+                using (CaptureSurface surface = CaptureHandler.CaptureFullScreen(null, false))
                 {
                     if (surface != null)
                     {

@@ -165,10 +165,18 @@ namespace Zenvitor.Utils.ScreenshotLight
 
     internal static class CaptureHandler
     {
-        /// <summary>The whole (virtual) screen on a capture surface, or null when it can't be read.</summary>
         public static CaptureSurface CaptureFullScreen(bool captureCursor)
         {
-            Rectangle bounds = SystemInformation.VirtualScreen;
+            return CaptureFullScreen(null, captureCursor);
+        }
+
+        /// <summary>
+        /// The screen given, or with null the whole (virtual) screen, on a capture surface; null when
+        /// it can't be read.
+        /// </summary>
+        public static CaptureSurface CaptureFullScreen(Screen screen, bool captureCursor)
+        {
+            Rectangle bounds = screen != null ? screen.Bounds : SystemInformation.VirtualScreen;
             Bitmap image = (Bitmap)CaptureScreenRectangle(bounds);
             if (image == null)
             {
