@@ -44,7 +44,7 @@ namespace Zenvitor.Utils.ScreenRecorder
 		public static float DpiScaleFactorX
 		{
 			get {return dpiScaleFactorX;}
-			private set {dpiScaleFactorX = value;}
+			set {dpiScaleFactorX = value;}
 		}
 
         /// <summary>
@@ -53,7 +53,7 @@ namespace Zenvitor.Utils.ScreenRecorder
 		public static float DpiScaleFactorY
 		{
 			get {return dpiScaleFactorY;}
-			private set {dpiScaleFactorY = value;}
+			set {dpiScaleFactorY = value;}
 		}
 
         /// <summary>
