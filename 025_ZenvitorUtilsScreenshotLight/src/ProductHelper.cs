@@ -1,4 +1,5 @@
 using Zenvitor.CommUtilities.Native;
+using Common = Zenvitor.CommUtilities.Native.Common;
 
 namespace Zenvitor.Utils.ScreenshotLight
 {
@@ -10,7 +11,7 @@ namespace Zenvitor.Utils.ScreenshotLight
         /// <summary>
         /// 获取产品名字。
         /// </summary>
-        public static string GetProductName(Zenvitor.CommUtilities.Native.Common.enumProductID poductID)
+        public static string GetProductName(Common.enumProductID poductID)
         {
             try
             {
@@ -29,7 +30,7 @@ namespace Zenvitor.Utils.ScreenshotLight
         /// <summary>
         /// 获取产品网址。
         /// </summary>
-        public static string GetProductUrl(Zenvitor.CommUtilities.Native.Common.enumProductID poductID)
+        public static string GetProductUrl(Common.enumProductID poductID)
         {
             try
             {

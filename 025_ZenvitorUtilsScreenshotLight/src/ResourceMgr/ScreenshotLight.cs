@@ -1151,7 +1151,7 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
                 if (roundStyle != value) {
                     roundStyle = value;
                     SetReion();
-                    // None gets the RectGray shadow and any rounded style gets RoundGray; OnShown uses the
+                    // None gets the Gray shadow and any rounded style gets Round; OnShown uses the
                     // same mapping.
                     if (shadow != null) shadow.ShadowStyle = this.RoundStyle == RoundStyle.None ? FormShadowStyle.RectGray : FormShadowStyle.RoundGray;
                 }
