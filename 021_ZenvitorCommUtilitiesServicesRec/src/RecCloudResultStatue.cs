@@ -12,6 +12,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
         InternetError = 4,
         Timeout = 5,
         Empty = 6,
+
         注册用户点数不足 = 7,
         文件过大 = 8,
         文件格式不支持 = 9,

@@ -5,7 +5,7 @@ namespace Zenvitor.Media.Editing
 
     /// <summary>
     /// Messages only reach subscribers and are dropped when none are attached. Debug goes to
-    /// LogInfoEvent, Error to LogErrorEvent.
+    /// LogInfoEvent.
     /// </summary>
     public class Log
     {
