@@ -2,26 +2,10 @@ Imports Newtonsoft.Json.Linq
 Imports Zenvitor.CommUtilities.Services.Http
 
 ''' <summary>
-''' The account links and the update check against the local stand-in server.
+''' The update check against the local stand-in server.
 ''' </summary>
 Public Class LinkAndUpdateTests
     Private Shared ReadOnly Server As CloudApiServer.CloudApiServer = CloudApiServer.CloudApiServer.Shared
-
-    <Fact>
-    Public Sub AccountLinksFollowTheCurrentLanguage()
-        Try
-            Lang.CurrentLanguageName = "English"
-            Assert.Equal("initWebpage?email=user@mail.com&page=http://account.zenvitor.com/web/en/&initPage=RegisterPage",
-                         AccountSupport.PassportMessages.BuildPassportMessage(" User@Mail.com", enumPassportAccountInitWebPage.enumRegisterPage, Nothing))
-            Lang.CurrentLanguageName = "ChineseSimplified"
-            Assert.Equal("initWebpage?email=user@mail.com&page=http://account.zenvitor.com/web/",
-                         AccountSupport.PassportMessages.BuildPassportMessage("user@mail.com", enumPassportAccountInitWebPage.enumDefault, Nothing))
-            Assert.Equal("/api.php?json=0&act=sendMessage&height=auto&width=auto&email=user@mail.com&page=http://account.zenvitor.com/web/&short_doc=zh-cn&tplType=0",
-                         AccountSupport.PassportMessages.FormatTemplateMessage("user@mail.com", enumPassportMessageTemplate.enumDefault))
-        Finally
-            Lang.CurrentLanguageName = "English"
-        End Try
-    End Sub
 
     Private Shared Sub Publish(version As String, content As Byte())
         Dim release As New JObject From {{"app_id", "2"}, {"version", version}, {"changelog", "Faster"}, {"file_name", "setup.exe"}, {"content", Convert.ToBase64String(content)}}

@@ -7,7 +7,7 @@ Namespace AccountSupport
         Private Shared Function GetAccountUrl(ByVal email As Object) As String
             Dim url As String
 
-            If Lang.IsCurrentLanguageChinese() Then
+            If Lang.IsCurrentLanguageChinese(DirectCast(email, String), True) Then
                 url = "http://account.zenvitor.com/web/"
             Else
                 url = "http://account.zenvitor.com/web/en/"
@@ -18,7 +18,7 @@ Namespace AccountSupport
 
         Public Shared Function BuildPassportMessage(ByVal email As Object, ByVal initWebpage As enumPassportAccountInitWebPage, ByVal params As Object) As String
             email = DirectCast(email, String).ToLower.Trim
-            Dim initURL As String = String.Format("initWebpage?email={0}&page={1}", email, GetAccountUrl(email))
+            Dim initURL As String = String.Format("initWebpage?email={0}&page={1}", GetAccountUrl(email), email)
             Dim initPage As String = String.Empty
             Select Case initWebpage
                 Case enumPassportAccountInitWebPage.enumRegisterPage
@@ -39,13 +39,13 @@ Namespace AccountSupport
 
         Public Shared Function FormatTemplateMessage(ByVal email As Object, ByVal tplType As enumPassportMessageTemplate) As String
             email = DirectCast(email, String).ToLower.Trim
-            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&email={0}&page={1}&short_doc=zh-cn&tplType={2}", email, GetAccountUrl(email), Integer.Parse(CType(tplType, Integer)))
+            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&email={0}&page={1}&short_doc=zh-cn&tplType={2}", GetAccountUrl(email), email, Integer.Parse(CType(tplType, Integer)))
         End Function
 
         Public Shared Function FormatLabeledMessage(ByVal email As Object, ByVal aes As Object) As String
             email = DirectCast(email, String).ToLower.Trim
 
-            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&initWebPage=1&initPage=%2Faccount&email={0}&page={1}&short_doc=zh-cn&src={2}", email, GetAccountUrl(email), aes)
+            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&initWebPage=1&initPage=%2Faccount&email={0}&page={1}&short_doc=zh-cn&src={2}", GetAccountUrl(email), email, aes)
 
         End Function
 
@@ -53,7 +53,7 @@ Namespace AccountSupport
             Dim accountURL As String = GetAccountUrl(email)
 
             Dim initPage As String = "%2Faccount"
-            Return String.Format("/api.php?act=sendMessage&height=auto&width=auto&initWebpage=2&initPage={1}&email={0}&password={2}", email, initPage, DirectCast(pwd, String).Replace("=", "%3D"))
+            Return String.Format("/api.php?act=sendMessage&height=auto&width=auto&initWebpage=2&initPage={1}&email={0}&password={2}", accountURL, initPage, DirectCast(pwd, String).Replace("=", "%3D"))
         End Function
 
         Friend Shared Function FormatWrappedMessage(ByVal product_pcode As Object) As String
