@@ -20,7 +20,7 @@ namespace Zenvitor.ScreenRecorderPro3.Globals
             LightEditorMain.LightEditorChanged = LightEditorChang;
             LightEditorMain.Init(AppSettings.AppType, App.ShowLuka);
         }
-        public static void Show(string filePath="", EditorFuncionID functionID = EditorFuncionID.home)
+        public static void Show(string filePath="", EditorFuncionID functionID = EditorFuncionID.None)
         {
             FromWin = FromWin.Main;
             if (VideoEditWindow.Instance != null && VideoEditWindow.Instance.IsLoaded)
