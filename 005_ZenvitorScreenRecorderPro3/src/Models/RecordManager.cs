@@ -7,7 +7,7 @@ using Zenvitor.ScreenRecorderPro3.Properties;
 using Zenvitor.ScreenRecorderPro3.Recording;
 using Zenvitor.ScreenRecorderPro3.Utilities;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
-using Zenvitor.LightEditorPro.Windows;
+using Zenvitor.ScreenRecorderPro3.Windows;
 using Zenvitor.Utils.Record;
 using log4net;
 using System;
