@@ -6,6 +6,7 @@ using System;
 using System.IO;
 using System.Reflection;
 using System.Runtime.InteropServices;
+using Config = Zenvitor.CommUtilities.Native.Config;
 
 namespace Zenvitor.ScreenRecorderPro3
 {
@@ -74,7 +75,7 @@ namespace Zenvitor.ScreenRecorderPro3
                     // language feed startup.
                     App.UserInfo = userInfo;
                     App.InitLanguage = language;
-                    CommUtilities.Native.Config.RefreshRegion(isCnRegion);
+                    Config.RefreshRegion(isCnRegion);
                     app = new App(); //for create mutex.
                     app.InitializeComponent();
                     app.Run();

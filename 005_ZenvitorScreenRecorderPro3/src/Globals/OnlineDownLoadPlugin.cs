@@ -4,6 +4,7 @@ using System.Threading.Tasks;
 using System.Windows;
 using Zenvitor.CommUtilities.Native;
 using Zenvitor.CommUtilities.Native.Helpers;
+using Common = Zenvitor.CommUtilities.Native.Common;
 
 namespace Zenvitor.ScreenRecorderPro3.Globals
 {
@@ -30,9 +31,9 @@ namespace Zenvitor.ScreenRecorderPro3.Globals
             pluginExecFile = Path.Combine(execDir, "Video Editor Pro\\Video Editor Pro.exe");
             string realAppType = "apowerrec";
             if (AppSettings.Language != "Slovenian")
-                return new AppPlugin(CommUtilities.Native.Common.enumProductID.VIDEO_EDITOR_PRO, realAppType, pluginExecFile,
+                return new AppPlugin(Common.enumProductID.VIDEO_EDITOR_PRO, realAppType, pluginExecFile,
                     AppSettings.Language, "1.7.1.17"); ;
-            return new AppPlugin(CommUtilities.Native.Common.enumProductID.VIDEO_EDITOR_PRO, realAppType, pluginExecFile,
+            return new AppPlugin(Common.enumProductID.VIDEO_EDITOR_PRO, realAppType, pluginExecFile,
                 "English", "1.7.1.17");
         }
 

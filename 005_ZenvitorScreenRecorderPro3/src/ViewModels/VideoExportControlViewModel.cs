@@ -20,6 +20,7 @@ using AccountInfo = Zenvitor.CommUtilities.Services.RecCloud.AccountInfo;
 using Account = Zenvitor.ScreenRecorderPro3.Models.Account;
 using System.Windows.Input;
 using Zenvitor.ScreenRecorderPro3.Helpers;
+using Common = Zenvitor.CommUtilities.Native.Common;
 
 namespace Zenvitor.ScreenRecorderPro3.ViewModels
 {
@@ -675,7 +676,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 {"file_size", (Size.ToString()).Replace(",", ".")},
                 {"file_time", (Duration.ToString()).Replace(",", ".")},
                 {"file_format", (Extention)},
-                {"source_from", ((CommUtilities.Native.Common.enumProductID)App.ProductInfo.Id).ToString().ToLower()},
+                {"source_from", ((Common.enumProductID)App.ProductInfo.Id).ToString().ToLower()},
                 {"user_id", Account.Uid},
             };
             BehaviorStatistics.RealTimeSetDataNew(dictionaryData, 293);
