@@ -1568,6 +1568,10 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
         }
 
+        // The view calls these without an argument: no row is edited, the source side is uploaded.
+        public void SetEditState() => SetEditState(null);
+        public void SetPreviewEditState() => SetPreviewEditState(null);
+        public void UpdateSubtitleToServer() => UpdateSubtitleToServer(0);
         public void SetEditState(SubtitleInfo subtitleInfo)
         {
             // Only one subtitle row is editable at a time.

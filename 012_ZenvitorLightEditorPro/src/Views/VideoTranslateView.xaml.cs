@@ -233,19 +233,20 @@ namespace Zenvitor.LightEditorPro.Views
                         && temSubtitleInfo.OtherSubtitleInfo != temp
                         && temSubtitleInfo != temp.OtherSubtitleInfo))
                     {
-                        vm?.SetEditState(null);
-                        vm?.SetPreviewEditState(null);
+                        vm?.SetEditState();
+                        vm?.SetPreviewEditState();
 
                         if (hasSourceChanged)
                         {
                             hasSourceChanged = false;
-                            vm?.UpdateSubtitleToServer(0);
+                            vm?.UpdateSubtitleToServer();
                         }
 
                         if (hasTargetChanged)
                         {
                             hasTargetChanged = false;
-                            // The argument 1 marks the translated side, 0 the source side.
+                            // The argument 1 marks the translated side. The call without an
+                            // argument covers the source side.
                             vm?.UpdateSubtitleToServer(1);
                         }
                     }
