@@ -7,6 +7,7 @@ using System.Windows.Input;
 using System.Windows.Media;
 using Zenvitor.CommUtilities.Native;
 using Zenvitor.LightEditorPro.Models;
+using ChatVideoModel = Zenvitor.LightEditorPro.Models.ChatVideoModel;
 using Zenvitor.LightEditorPro.ViewModels.Operate.ChatVideoViewModels;
 
 namespace Zenvitor.LightEditorPro.Pages
@@ -123,7 +124,7 @@ namespace Zenvitor.LightEditorPro.Pages
         private void Grid_MouseLeftButtonDown(object sender, MouseButtonEventArgs e)
         {
             var item = sender as Grid;
-            if (item?.DataContext is Models.ChatVideoModel.JsonParsingData chatItem)
+            if (item?.DataContext is ChatVideoModel.JsonParsingData chatItem)
             {
                 // 通过视频播放控件进行跳转
                 video.Seek(chatItem.start);
