@@ -2,6 +2,7 @@ using Zenvitor.LightEditorPro.Controls;
 using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Localization;
 using Zenvitor.LightEditorPro.ViewModels;
+using AiTextToVoiceViewModel = Zenvitor.LightEditorPro.ViewModels.OldAiTextToVoiceViewModel;
 using System;
 using System.Threading.Tasks;
 using System.Windows;
@@ -17,7 +18,7 @@ namespace Zenvitor.LightEditorPro.Views
     /// </summary>
     public partial class AiTextToVoiceView : UserControl
     {
-        private OldAiTextToVoiceViewModel vm;
+        private AiTextToVoiceViewModel vm;
         public AiTextToVoiceView()
         {
             InitializeComponent();
@@ -27,8 +28,8 @@ namespace Zenvitor.LightEditorPro.Views
         private void AiTextToVoiceView_Loaded(object sender, RoutedEventArgs e)
         {
             // Read on Loaded rather than in the constructor so an inherited or later-set
-            // DataContext is seen; stays null if it is not an OldAiTextToVoiceViewModel.
-            vm = this.DataContext as OldAiTextToVoiceViewModel;
+            // DataContext is seen; stays null if it is not an AiTextToVoiceViewModel.
+            vm = this.DataContext as AiTextToVoiceViewModel;
         }
 
         private void fileListbox2_SelectionChanged(object sender, SelectionChangedEventArgs e)
