@@ -47,6 +47,9 @@ namespace Zenvitor.LightEditorPro.Helpers
             speechRecognitionService?.Cancel();
         }
 
+        // A caller that shows no progress gets a holder that nothing displays.
+        public static Task<List<SubtitleInfo>> AutoToText(TrackItem videoItem, string convertToLanguage) => AutoToText(videoItem, convertToLanguage, new OperateProgress());
+
         /// <summary>
         /// 自动转文本
         /// </summary>

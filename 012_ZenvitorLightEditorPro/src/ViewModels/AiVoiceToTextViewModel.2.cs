@@ -178,7 +178,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         {
             IsConverting = true;
             var lang = ConvertLang == "origin" ? "" : ConvertLang;
-            var subtitles = await VideoTextHelper.AutoToText(SourceItem, lang, new OperateProgress());
+            var subtitles = await VideoTextHelper.AutoToText(SourceItem, lang);
             // Clear the list before resetting TextSource so the HasSubtitle notification sees the
             // emptied list.
             SubtitleList.Clear();
