@@ -2,6 +2,7 @@ using Zenvitor.ScreenRecorderPro3.Components;
 using Zenvitor.ScreenRecorderPro3.Controls;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
+using Zenvitor.ScreenRecorderPro3.Windows;
 using Zenvitor.LightEditorPro.Windows;
 using log4net;
 using System;

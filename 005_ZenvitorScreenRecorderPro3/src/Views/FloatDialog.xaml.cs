@@ -9,6 +9,7 @@ using System.Windows.Shapes;
 using System.Windows.Threading;
 using Threading = System.Threading;
 using System.Windows.Interop;
+using Drawing = System.Drawing;
 
 using Zenvitor.Utils.WinAPI;
 using Interop = Zenvitor.Utils.WinAPI.Interop;

@@ -1,3 +1,4 @@
+using Zenvitor.ScreenRecorderPro3.Windows;
 using Zenvitor.LightEditorPro.Windows;
 using System.Windows;
 using System.Windows.Controls;

@@ -1,4 +1,5 @@
 using Zenvitor.ScreenRecorderPro3.Models;
+using Zenvitor.ScreenRecorderPro3.Windows;
 using Zenvitor.LightEditorPro.Windows;
 using System.Windows;
 using System.Windows.Controls;

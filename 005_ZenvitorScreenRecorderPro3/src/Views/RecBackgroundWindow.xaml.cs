@@ -2,6 +2,7 @@ using System;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media;
+using Drawing = System.Drawing;
 using Zenvitor.ScreenRecorderPro3.Helpers;
 using System.Windows.Input;
 using System.Diagnostics;

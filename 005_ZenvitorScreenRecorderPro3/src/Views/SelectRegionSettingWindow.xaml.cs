@@ -1,5 +1,6 @@
 using System;
 using System.Windows;
+using Zenvitor.ScreenRecorderPro3.Windows;
 using Zenvitor.LightEditorPro.Windows;
 using Zenvitor.Utils.ScreenshotLight;
 using System.Windows.Controls;

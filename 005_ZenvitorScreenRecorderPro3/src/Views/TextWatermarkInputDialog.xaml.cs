@@ -2,6 +2,7 @@ using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
+using Zenvitor.ScreenRecorderPro3.Windows;
 using Zenvitor.LightEditorPro.Windows;
 
 namespace Zenvitor.ScreenRecorderPro3.Views

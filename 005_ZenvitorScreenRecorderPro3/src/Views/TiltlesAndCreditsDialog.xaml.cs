@@ -6,6 +6,7 @@ using System.Windows.Interop;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
+using Zenvitor.ScreenRecorderPro3.Windows;
 using Zenvitor.LightEditorPro.Windows;
 using log4net;
 

@@ -6,6 +6,7 @@ using Zenvitor.ScreenRecorderPro3.Helpers;
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Utilities;
 using Zenvitor.ScreenRecorderPro3.ViewModels;
+using Zenvitor.ScreenRecorderPro3.Windows;
 using Zenvitor.LightEditorPro.Windows;
 using log4net;
 using Microsoft.WindowsAPICodePack.Taskbar;

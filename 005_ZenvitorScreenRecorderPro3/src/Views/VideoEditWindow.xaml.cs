@@ -2916,8 +2916,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
         private void btnExport_Click_1(object sender, RoutedEventArgs e)
         {
-            // Exports directly only when App.ShowLuka is off; otherwise the choice of export
-            // video, export audio and trim online opens.
+            // Exports directly only when App.ShowLuka is off.
             if (!App.ShowLuka)
             {
                 vm.ExportCommand?.Execute(null);
@@ -2925,6 +2924,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             }
             else
             {
+                // Otherwise the choice of export video, export audio and trim online opens.
                 vm.IsChoosingExportFile = true;
             }
         }

@@ -1,5 +1,6 @@
 using Zenvitor.ScreenRecorderPro3.Localization;
 using Zenvitor.ScreenRecorderPro3.Models;
+using Zenvitor.ScreenRecorderPro3.Windows;
 using Zenvitor.LightEditorPro.Windows;
 using System.Windows;
 using System.Windows.Controls;
