@@ -13,14 +13,24 @@ namespace Zenvitor.Utils.VideoConverter.Component
         public SyncBindingSource()
         {
             SynchronizationContext = SynchronizationContext.Current;
+            ListChanged += ReadBindingsOnItemChanged;
         }
 
         public SyncBindingSource(IContainer container) : base(container)
         {
             SynchronizationContext = SynchronizationContext.Current;
+            ListChanged += ReadBindingsOnItemChanged;
         }
 
         public SynchronizationContext SynchronizationContext { get; }
+
+        // Mono's bindings do not read a changed property of the current item again (.NET's follow
+        // CurrentItemChanged), so a label bound to it kept its first text; they are read here.
+        private void ReadBindingsOnItemChanged(object sender, ListChangedEventArgs e)
+        {
+            if (e.ListChangedType == ListChangedType.ItemChanged && e.NewIndex == Position)
+                foreach (Binding binding in CurrencyManager.Bindings) binding.ReadValue();
+        }
 
         protected override void OnListChanged(ListChangedEventArgs e)
         {
