@@ -38,8 +38,9 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert
                 if (item == null) return;
 
                 var rowStyle = e.InheritedRowStyle;
-                // Mono leaves the inherited font unset; the grid's font is what it inherits.
-                rowStyle.Font = rowStyle.Font ?? view.Font;
+                // Mono's inherited row style holds only the row's own style; on .NET the grid's
+                // default cell style (colours, font) lies under it.
+                if (rowStyle.Font == null) { rowStyle = new DataGridViewCellStyle(view.DefaultCellStyle); rowStyle.ApplyStyle(e.InheritedRowStyle); }
                 RectangleF rect = e.RowBounds;
                 // Without DPI scaling, the rectangle is shrunk by one pixel so borders drawn on
                 // the right and bottom edges stay inside the row bounds.
