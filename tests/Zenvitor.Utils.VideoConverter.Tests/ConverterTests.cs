@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
+using System.Drawing;
 using System.Globalization;
 using System.IO;
 using System.Linq;
@@ -143,7 +144,7 @@ namespace Zenvitor.Utils.VideoConverter.Tests
         [Fact]
         public void AddFiles_ListsMediaWithTheirInfoAndDropsTheRest()
         {
-            using (var form = new Form())
+            using (var form = new Form { Width = 1280, Height = 700 })
             {
                 var control = new UserControlConvert.UserControlConvert { Dock = DockStyle.Fill };
                 form.Controls.Add(control);
@@ -161,6 +162,13 @@ namespace Zenvitor.Utils.VideoConverter.Tests
                 Assert.Equal(3, a.InDuration.TotalSeconds, 0);
                 Assert.Equal(2, tasks.Single(task => task.FileInfo.FullName == _media.B).InDuration.TotalSeconds, 0);
                 Assert.DoesNotContain(tasks, task => task.FileInfo.FullName == _media.Bad);
+                // A row is painted on the grid's cell colours (black where they were left out).
+                var grid = Field<DataGridView>(control, "dgvConversions");
+                using (var bitmap = new Bitmap(grid.Width, grid.Height))
+                {
+                    grid.DrawToBitmap(bitmap, new Rectangle(Point.Empty, bitmap.Size));
+                    Assert.True(bitmap.GetPixel(170, 5).R > 200);
+                }
                 tasks.ForEach(task => task.Dispose());
             }
         }
@@ -228,6 +236,7 @@ namespace Zenvitor.Utils.VideoConverter.Tests
         [Fact]
         public void ProfileDropDown_ChoosesTheFormatAndPreset()
         {
+            UseProfile("MP4", new ProfileVideo { Codec = "H.264" }, new ProfileAudio { Codec = "AAC" });
             using (var form = new Form())
             {
                 var control = new UserControlConvert.UserControlConvert { Dock = DockStyle.Fill };
@@ -244,6 +253,8 @@ namespace Zenvitor.Utils.VideoConverter.Tests
 
                 Assert.Equal("AVI", Parameters.CurrentProfile.Name);
                 Assert.Equal("480", Parameters.CurrentProfile.Presets.Single().Video.Height);
+                // The button's label follows the choice.
+                Assert.StartsWith("AVI - 640x480", button.Text);
             }
         }
 
