@@ -38,7 +38,7 @@ namespace VideoConverterHost
             UserControlConvert.WarnTrialT = UserControlConvert.WarnTrialWithCommT = () =>
                 MessageBox.Show("Unregistered: only 30% of each file is converted (at most one minute).", "Trial", MessageBoxButtons.OK, MessageBoxIcon.Information) == DialogResult.OK;
 
-            using (var form = new Form { Text = "Video Converter", Width = 1000, Height = 700 })
+            using (var form = new Form { Text = "Video Converter", Width = 1280, Height = 700 })
             {
                 var converter = new UserControlConvert { Dock = DockStyle.Fill };
                 form.Controls.Add(converter);
