@@ -28,8 +28,9 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
             where TTarget : Control
         {
             // Both property names are read from the lambda expressions, e.g. c => c.Text, instead
-            // of being passed as strings. Formatting is on so that a value pushed before the
-            // caller attaches its Format handler (Mono pushes at once) cannot throw.
+            // of being passed as strings.
+            // Formatting is on so that a value pushed before the caller attaches its Format
+            // handler (Mono pushes at once) cannot throw.
             return control.DataBindings.Add(controlProperty.ExtractPropertyName(), @object,
                                      objectProperty.ExtractPropertyName(), true);
         }

@@ -10,9 +10,9 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
     {
         /// <summary>
         /// These wrappers add optional and params forms to the reflection calls and throw whatever
-        /// those calls throw; a member this runtime lacks (null info) reads as null and invokes
-        /// nothing. Inside each wrapper, the framework's instance method is chosen over this
-        /// extension method, so the wrapper does not call itself.
+        /// those calls throw. Inside each wrapper, the framework's instance method is chosen over
+        /// this extension method, so the wrapper does not call itself.
+        /// A member this runtime lacks (null info, as on Mono) reads as null and invokes nothing.
         /// </summary>
         public static object Invoke(this ConstructorInfo info, params object[] parameters)
         {
