@@ -55,6 +55,8 @@ Public Class DialogTests
             GetType(ActivationPrompts.ActivationForm).GetField("_CountdownMax", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(form, 2)
             form.Show()
             Assert.True(form.panelTips.Visible)
+            ' Both buttons of the tips lie inside the dialog (its MinimumSize width at the least).
+            Assert.True(form.panelTips.ClientRectangle.Contains(Drawing.Rectangle.Union(form.btnComplete.Bounds, form.btnRetry.Bounds)))
             form.btnComplete.PerformClick()
             Assert.True(form.panelCheck.Visible)
             Assert.False(form.panelTips.Visible)

@@ -57,6 +57,8 @@ Friend Class ActivationForm
             ' The form width is the widest of the three auto-sized labels plus an 80 px scaled
             ' margin. Centring below depends on this width being set first.
             Me.Width = titleWidth + DpiHelper.GetScaledValue(80, DpiHelper.ScaleXY.X)
+            ' Line written here for Mono, whose Form does not hold its MinimumSize against a smaller Width as .NET does.
+            Me.Width = Math.Max(Me.Width, Me.MinimumSize.Width)
             AdjustHorizontalCenter(lblTitle)
             AdjustHorizontalCenter(lblMessageBefore)
             AdjustHorizontalCenter(lblMessageAfter)
