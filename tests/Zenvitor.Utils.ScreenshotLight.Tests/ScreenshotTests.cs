@@ -101,6 +101,24 @@ namespace Zenvitor.Utils.ScreenshotLight.Tests
         }
 
         [Fact]
+        public void BrushHighlighter_MarksTheBandAlongTheStroke()
+        {
+            using (var surface = new DrivenSurface(White(200, 100)))
+            {
+                surface.DrawingMode = DrawingModes.Freelight;
+                surface.Drag(20, 50, 180, 50);
+                string path = Path.Combine(dir, "highlight.png");
+
+                Assert.True(new FileDestination(path).Export(surface, false));
+                using (var saved = Load(path))
+                {
+                    Assert.NotEqual(Color.White.ToArgb(), saved.GetPixel(100, 52).ToArgb());
+                    Assert.Equal(Color.White.ToArgb(), saved.GetPixel(100, 80).ToArgb());
+                }
+            }
+        }
+
+        [Fact]
         public void CaptureForm_SavesSelectedRegion_ThenToLastFolder_AndPins()
         {
             string saved = null;

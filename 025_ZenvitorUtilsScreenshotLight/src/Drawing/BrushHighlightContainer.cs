@@ -82,7 +82,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                     lineThickness = 12;
                 }
                 widenPen.Width = lineThickness * ShowScale / 100f;
-                path.Widen(widenPen);
+                WidenPath(path, widenPen);
                 using (Region region = new Region(path))
                 {
                     filter.ApplyRegion = region;

@@ -68,7 +68,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing {
 						lineThickness = 12;
 					}
 					widenPen.Width = lineThickness * ShowScale / 100f;
-					path.Widen(widenPen);
+					WidenPath(path, widenPen);
 					// The region assigned to the filter is left undisposed here and stays
 					// referenced by the filter.
 					filter.ApplyRegion = new Region(path);

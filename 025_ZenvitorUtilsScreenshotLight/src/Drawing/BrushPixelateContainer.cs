@@ -106,7 +106,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                     // The width follows the display scale: thickness 12 at a ShowScale of 150
                     // gives an 18 pixel pen.
                     widenPen.Width = lineThickness * ShowScale / 100f;
-                    gp.Widen(widenPen);
+                    WidenPath(gp, widenPen);
 
                     brushFilter.ApplyRegion = new Region(gp);
 

@@ -41,7 +41,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
 		{
 			using (GraphicsPath path = new GraphicsPath(freehandPath.PathPoints, freehandPath.PathTypes))
 			{
-				path.Widen(widenPen);
+				WidenPath(path, widenPen);
 				using (Region region = new Region(path))
 				{
 					using (Brush brush = new TextureBrush(parent.OriginalImage))

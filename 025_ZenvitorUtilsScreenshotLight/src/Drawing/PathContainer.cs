@@ -100,6 +100,49 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
         {
         }
 
+        /// <summary>
+        /// Widens the stroke into the band the pen covers. Mono's GDI+ leaves a path as it is on
+        /// Widen (GdipWidenPath is not implemented there), and the thin stroke encloses no area, so
+        /// there the band is built from a disc at each point and a strip along each segment.
+        /// </summary>
+        protected static void WidenPath(GraphicsPath path, Pen pen)
+        {
+            if (Type.GetType("Mono.Runtime") == null)
+            {
+                path.Widen(pen);
+                return;
+            }
+            path.Flatten();
+            PointF[] points = path.PathPoints;
+            float r = pen.Width / 2;
+            using (Region band = new Region())
+            using (GraphicsPath piece = new GraphicsPath())
+            using (Matrix matrix = new Matrix())
+            {
+                band.MakeEmpty();
+                for (int i = 0; i < points.Length; i++)
+                {
+                    PointF a = points[Math.Max(i - 1, 0)], b = points[i];
+                    float length = (float)Math.Sqrt((b.X - a.X) * (b.X - a.X) + (b.Y - a.Y) * (b.Y - a.Y));
+                    piece.Reset();
+                    piece.AddEllipse(b.X - r, b.Y - r, 2 * r, 2 * r);
+                    band.Union(piece);
+                    if (length > 0)
+                    {
+                        float nx = (a.Y - b.Y) / length * r, ny = (b.X - a.X) / length * r;
+                        piece.Reset();
+                        piece.AddPolygon(new[] { new PointF(a.X + nx, a.Y + ny), new PointF(b.X + nx, b.Y + ny), new PointF(b.X - nx, b.Y - ny), new PointF(a.X - nx, a.Y - ny) });
+                        band.Union(piece);
+                    }
+                }
+                path.Reset();
+                foreach (RectangleF scan in band.GetRegionScans(matrix))
+                {
+                    path.AddRectangle(scan);
+                }
+            }
+        }
+
         protected override void Dispose(bool disposing)
         {
             if (disposing)

@@ -33,7 +33,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
             {
                 // Widening turns the freehand line into a band as wide as the line thickness. At
                 // thickness 8 the band is 8 pixels wide around the path.
-                path.Widen(widenPen);
+                WidenPath(path, widenPen);
 
                 using (Region region = new Region(path))
                 {
