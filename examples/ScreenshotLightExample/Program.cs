@@ -57,6 +57,13 @@ namespace ScreenshotLightExample
                 // or after a save as to that folder, and copy), Ctrl+S (save as), the right-click
                 // menu (pin, print, upload) or Esc.
                 Screenshot.DoScreenshot(0);
+
+                // The recorder keeps running after the editor closes, so what it leaves open (a
+                // pinned screenshot) stays until it is closed.
+                var timer = new Timer { Interval = 200 };
+                timer.Tick += (s, e) => { if (Application.OpenForms.Count == 0) Application.ExitThread(); };
+                timer.Start();
+                Application.Run();
             }
 
             Initialization.UnInitialize();
