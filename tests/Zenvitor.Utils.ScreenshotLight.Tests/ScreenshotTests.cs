@@ -144,6 +144,17 @@ namespace Zenvitor.Utils.ScreenshotLight.Tests
         }
 
         [Fact]
+        public void PopupDialog_Opens()
+        {
+            using (var form = new PopupFrameForm())
+            {
+                form.Show();
+                Application.DoEvents();
+                Assert.True(form.Visible);
+            }
+        }
+
+        [Fact]
         public void Outputs_CarryWatermark_OnlyWhenNotRegistered()
         {
             Initialization.WatermarkText = "Trial Version";

@@ -1181,8 +1181,8 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
         {
             base.OnShown(e);
             // The shadow is created on first show only. shadow starts as null and is reset only in
-            // OnClosed.
-            if ((!DesignMode) && (shadow == null)) {
+            // OnClosed. Off Windows there is none: it is a layered window drawn through user32.
+            if ((!DesignMode) && (shadow == null) && Environment.OSVersion.Platform == PlatformID.Win32NT) {
                 shadow = new ShadowEffectForm(this);
                 shadow.DisableUserClose = DisableUserClose;
                 shadow.ShadowStyle = this.RoundStyle == RoundStyle.None ? FormShadowStyle.RectGray : FormShadowStyle.RoundGray;
