@@ -101,6 +101,24 @@ namespace Zenvitor.Utils.ScreenshotLight.Tests
         }
 
         [Fact]
+        public void BrushHighlighter_MarksTheBandAlongTheStroke()
+        {
+            using (var surface = new DrivenSurface(White(200, 100)))
+            {
+                surface.DrawingMode = DrawingModes.Freelight;
+                surface.Drag(20, 50, 180, 50);
+                string path = Path.Combine(dir, "highlight.png");
+
+                Assert.True(new FileDestination(path).Export(surface, false));
+                using (var saved = Load(path))
+                {
+                    Assert.NotEqual(Color.White.ToArgb(), saved.GetPixel(100, 52).ToArgb());
+                    Assert.Equal(Color.White.ToArgb(), saved.GetPixel(100, 80).ToArgb());
+                }
+            }
+        }
+
+        [Fact]
         public void CaptureForm_SavesSelectedRegion_ThenToLastFolder_AndPins()
         {
             string saved = null;
@@ -123,6 +141,17 @@ namespace Zenvitor.Utils.ScreenshotLight.Tests
                 Assert.Equal(new Size(100, 60), ScreenPinForm.Pins[0].Surface.Image.Size);
             }
             Screenshot.OnScreenshotFileSavedCallback = null;
+        }
+
+        [Fact]
+        public void PopupDialog_Opens()
+        {
+            using (var form = new PopupFrameForm())
+            {
+                form.Show();
+                Application.DoEvents();
+                Assert.True(form.Visible);
+            }
         }
 
         [Fact]
