@@ -115,6 +115,28 @@ Public Class RecTests
     End Sub
 
     <Fact>
+    Public Sub AClickOutsideTheProgramIsCircledInTheFrames()
+        Dim stopType As enumRecStopType
+        With Rec.Options.MouseOptions
+            .AnimateMouseClicks = True
+            .AnimationDuration = 60000
+            .LeftClickAnimationColor = Color.Yellow
+            .MouseAnimationRadius = 30
+        End With
+        Cursor.Position = New Point(150, 150)
+        Rec.Options.RecordRect = New Rectangle(100, 100, 100, 100)
+        Dim mi = Record("click.mp4", Sub()
+                                         Thread.Sleep(300)
+                                         Process.Start(New ProcessStartInfo("xdotool", "mousedown 1 sleep 0.3 mouseup 1") With {.UseShellExecute = False}).WaitForExit()
+                                         Thread.Sleep(700)
+                                         Rec.Stop(1)
+                                     End Sub, stopType)
+        Using frame = LastFrame(mi.FileName)
+            Assert.True(IsColor(frame.GetPixel(35, 50), Color.Yellow))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub MouseAreaFollowsThePointer()
         Dim stopType As enumRecStopType
         MarkThePointer()

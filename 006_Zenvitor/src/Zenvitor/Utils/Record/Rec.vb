@@ -291,7 +291,7 @@ Public Class Rec
     Private Shared Sub DrawMouseOn(ByVal image As Image, ByVal rect As Rectangle, ByVal mouse As MouseOption, ByVal drawCursor As Boolean)
         Dim p = Cursor.Position
         p.Offset(-rect.X, -rect.Y)
-        Dim buttons = Control.MouseButtons
+        Dim buttons = WinAPI.MouseButtons()
         If buttons <> MouseButtons.None Then
             m_clickButtons = buttons
             m_clickTick = Environment.TickCount

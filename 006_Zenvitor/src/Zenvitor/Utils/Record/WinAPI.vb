@@ -2,7 +2,8 @@ Imports System.Runtime.InteropServices
 
 Namespace Zenvitor.Utils.Record
 ''' <summary>
-''' The GDI and user32 calls of ScreenCapture (Windows only).
+''' The GDI and user32 calls of ScreenCapture (Windows only), and the X11 calls that read the
+''' mouse buttons under Mono.
 ''' </summary>
 Friend Class WinAPI
     <StructLayout(LayoutKind.Sequential)>
@@ -32,6 +33,30 @@ Friend Class WinAPI
     <DllImport("gdi32.dll")> Public Shared Function DeleteDC(ByVal hDC As IntPtr) As Boolean
     End Function
     <DllImport("gdi32.dll")> Public Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
+    End Function
+
+    <DllImport("libX11")> Private Shared Function XOpenDisplay(ByVal name As IntPtr) As IntPtr
+    End Function
+    <DllImport("libX11")> Private Shared Function XDefaultRootWindow(ByVal display As IntPtr) As IntPtr
+    End Function
+    <DllImport("libX11")> Private Shared Function XQueryPointer(ByVal display As IntPtr, ByVal window As IntPtr, ByRef root As IntPtr, ByRef child As IntPtr, ByRef rootX As Integer, ByRef rootY As Integer, ByRef winX As Integer, ByRef winY As Integer, ByRef mask As UInteger) As Boolean
+    End Function
+
+    Private Shared m_display As IntPtr = IntPtr.Zero
+
+    ''' <summary>
+    ''' The mouse buttons held now, wherever the pointer is. Off Windows, Mono's
+    ''' Control.MouseButtons knows only the buttons pressed over the program's own windows, so
+    ''' they are read from the X server (Button1Mask, Button2Mask, Button3Mask).
+    ''' </summary>
+    Public Shared Function MouseButtons() As Windows.Forms.MouseButtons
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then Return Windows.Forms.Control.MouseButtons
+        Dim root, child As IntPtr, x, y, winX, winY As Integer, mask As UInteger
+        SyncLock GetType(WinAPI)
+            If m_display = IntPtr.Zero Then m_display = XOpenDisplay(IntPtr.Zero)
+            If m_display = IntPtr.Zero OrElse Not XQueryPointer(m_display, XDefaultRootWindow(m_display), root, child, x, y, winX, winY, mask) Then Return Windows.Forms.Control.MouseButtons
+        End SyncLock
+        Return If((mask And &H100UI) <> 0, Windows.Forms.MouseButtons.Left, 0) Or If((mask And &H200UI) <> 0, Windows.Forms.MouseButtons.Middle, 0) Or If((mask And &H400UI) <> 0, Windows.Forms.MouseButtons.Right, 0)
     End Function
 End Class
 End Namespace
