@@ -1,7 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
 using System.Windows.Media.Imaging;
-using Zenvitor.Media.Editing;
 
 namespace Zenvitor.LightEditorPro.Components
 {
@@ -18,9 +17,54 @@ namespace Zenvitor.LightEditorPro.Components
             public int right;
             public int bottom;
         };
+        public struct ChromaKeyContext
+        {
+            public int color;
+            public int darkColor;
+            public float _Threshhold;
+            public float _BlurSize;
+        };
+
         public struct HWND__
         {
             public int unused;
+        }
+        public struct ColorAdjustContext
+        {
+            public float hue;
+            public float sat;
+            public float bright;
+            public float cont;
+            public float highlights;
+            public float shadows;
+        };
+
+        /// <summary>
+        /// The path is stored inline in a fixed 260-character buffer that includes the terminator,
+        /// so longer paths are cut to fit.
+        /// </summary>
+        public struct LutContext
+        {
+            [MarshalAs(UnmanagedType.ByValTStr, SizeConst = 260)]
+            public string lutFilePath;
+        }
+
+        public struct ImageEnhanceContext
+        {
+            public int enable;
+            public int threshold;
+            public float degree;
+        }
+
+        /// <summary>
+        /// Nested structs are laid out inline in declaration order, so this must match the native
+        /// preview struct field for field.
+        /// </summary>
+        public struct PreviewContext
+        {
+            public ImageEnhanceContext imageenhance;
+            public ColorAdjustContext coloradjust;
+            public LutContext lut;
         }
 
         public class NativeMethods
