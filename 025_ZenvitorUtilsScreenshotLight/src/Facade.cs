@@ -58,6 +58,12 @@ namespace Zenvitor.Utils.ScreenshotLight
         }
     }
 
+    /// <summary>The program's name, as the host set it, for the forms' titles.</summary>
+    internal static class App
+    {
+        public static string Name => Initialization.AppName;
+    }
+
     /// <summary>The library's settings; the host sets the language and the auto-save folder and format.</summary>
     public static class AppConfig
     {

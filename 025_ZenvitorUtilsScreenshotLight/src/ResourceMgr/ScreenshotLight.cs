@@ -538,7 +538,7 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms
         {
             this.InitializeComponent();
             if (!DesignMode)
-                this.Text = Initialization.AppName;
+                this.Text = App.Name;
         }
 
         protected override void OnLoad(EventArgs e)
