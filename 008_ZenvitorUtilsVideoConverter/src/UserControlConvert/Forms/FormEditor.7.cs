@@ -8,6 +8,7 @@ using System.Reactive.Disposables;
 using System.Reactive.Linq;
 using System.Timers;
 using System.Windows.Forms;
+using Zenvitor.CommUtilities.Native;
 using Zenvitor.CustomTypes;
 using Zenvitor.Media.FFMpeg;
 using Zenvitor.Utils.VideoConverter.Controls;
