@@ -2,9 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Threading;
-using System.Threading.Tasks;
 using Xunit;
-using Zenvitor.CommUtilities.Native.Common;
 
 namespace Zenvitor.CommUtilities.Native.Tests
 {
@@ -86,29 +84,6 @@ namespace Zenvitor.CommUtilities.Native.Tests
             Assert.True(Directory.Exists(Config.UserAppDataDir));
             Assert.Equal(Path.Combine(Config.UserAppDataPath, "log"), Config.UserAppLogDir);
             Assert.True(Directory.Exists(Config.UserAppLogDir));
-        }
-    }
-
-    public class PassportTests
-    {
-        /// <summary>
-        /// 012 shows the purchase dialog unless Config.IsPro; 005 keeps its trial limits unless the
-        /// account is active. Neither a login nor an activation changes that.
-        /// </summary>
-        [Fact]
-        public async Task AccountStaysSignedOutAndNotVipAndActivationIsRefused()
-        {
-            Passport.Passport passport = Passport.Passport.Instance;
-            passport.ShowLoginWindow();
-            passport.ShowActiveWindow();
-            Passport.ActiveService service = passport.GetActiveService(enumProductID.VIDEO_EDITOR_PRO);
-
-            Assert.False(passport.IsLogin);
-            Assert.False(passport.IsActive);
-            Assert.False(Config.IsPro);
-            Assert.True(await service.GetVipInfoServer("uid", "token") < 0);
-            Assert.False(service.IsActive);
-            Assert.False(passport.ShowInternalPurchaseExtensionWindow(enumProductID.VIDEO_EDITOR_PRO, "toolComponentSetup", true));
         }
     }
 

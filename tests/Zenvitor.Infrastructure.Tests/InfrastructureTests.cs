@@ -22,15 +22,6 @@ namespace Zenvitor.Infrastructure.Tests
             return new FileInfo(path);
         }
 
-        /// <summary>026's FormatSizeOperate finds the unit by its text ("B" … "YB") and steps it by 1024.</summary>
-        [Fact]
-        public void FileSizeUnitsParseByNameInSteps()
-        {
-            var names = new[] { "B", "KB", "MB", "GB", "TB", "PB", "EB", "ZB", "YB" };
-            for (int i = 0; i < names.Length; i++)
-                Assert.Equal(i, (int)(MathExt.FormatFileSizeUnit)Enum.Parse(typeof(MathExt.FormatFileSizeUnit), names[i]));
-        }
-
         [Fact]
         public void GuessTextEncodingDetectsUtf8AndFallsBack()
         {

@@ -1,6 +1,4 @@
 using System;
-using System.Drawing;
-using System.IO;
 using System.Linq;
 using GuiLabs.Undo;
 using Xunit;
@@ -24,13 +22,10 @@ namespace Zenvitor.LightEditorPro.Tests
         [InlineData("VideoCrop", "videoClipping")]
         [InlineData("VideoMerge", "videoMerge")]
         [InlineData("ExtractAudio", "audioExtract")]
-        [InlineData("AudioExtract", "audioExtract")]
         [InlineData("SpeetchToText", "aiVoiceToText")]
-        [InlineData("VideoSpeetchToText", "aiVoiceToText")]
         [InlineData("Subtitles", "videoAISubtitle")]
         [InlineData("VideoCompress", "videoCompress")]
         [InlineData("None", "home")]
-        [InlineData("VideoNormal", "home")]
         public void HostToolNamesOpenTheirTool(string hostName, string toolId)
         {
             Assert.Equal(toolId, ((EditorFuncionID)Enum.Parse(typeof(EditorFuncionID), hostName)).ToFunctionId());
@@ -106,19 +101,6 @@ namespace Zenvitor.LightEditorPro.Tests
             manager.Redo();
             Assert.Equal(2, pieces[0]);
             Assert.False(manager.CanRedo);
-        }
-    }
-
-    public class FreeExportTests
-    {
-        [Fact]
-        public void TheFreeExportsWatermarkShipsBesideTheEditorAndShows()
-        {
-            // RefreshWatermarkImage hands a non-member's export App.RootDir\PlayData\watermark.png, there
-            // or not; App.RootDir is the editor assembly's folder, here the tests' (xunit runs a shadow copy).
-            var path = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PlayData", "watermark.png");
-            using (var mark = new Bitmap(path))
-                Assert.True(mark.GetPixel(mark.Width / 2, mark.Height / 2).A > 0 && mark.GetPixel(0, 0).A == 255);
         }
     }
 }

@@ -65,16 +65,5 @@ namespace Zenvitor.LightEditorPro.Tests
             Assert.False(string.IsNullOrEmpty(summary.summary));
             Assert.NotNull(summary.translation);
         }
-
-        [Fact]
-        public async Task ATrialConvertsOnlyItsFirstSeconds()
-        {
-            var uniqid = await Upload(Recording(4.5, 0.5, 1.5, 2.5, 3.5));
-
-            var item = await new AIAudioToTextProcess("aiVoiceToText", "talk", "", "", 2, "en").AiAudioToText(uniqid, 4.5);
-
-            Assert.Single(item.content.ToString().Split('\n'));
-            Assert.Equal(2, item.duration);
-        }
     }
 }

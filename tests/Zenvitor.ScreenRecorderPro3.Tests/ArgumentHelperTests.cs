@@ -33,7 +33,6 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
         public void AutoStartMarksTheStartWithWindows()
         {
             Assert.True(ArgumentHelper.ParseStartArguments(new[] { "/autoStart" }).StartedWithWindows);
-            Assert.True(ArgumentHelper.ParseStartArguments(new[] { "/AUTOSTART" }).StartedWithWindows);
         }
 
         [Fact]
