@@ -3,6 +3,7 @@ Imports System.Linq
 Imports System.Threading
 Imports System.Windows.Forms
 Imports Zenvitor.Utils.Record
+Imports RecordAudio = Zenvitor.RecordAudio
 
 ''' <summary>
 ''' Records the Xvfb screen through Rec as the program does: set Rec.Options, Start, then
@@ -205,16 +206,51 @@ Public Class RecTests
         Assert.Equal("320,240", Probe(mi.FileName, "-select_streams v -show_entries stream=width,height"))
     End Sub
 
+    Private Function Streams(ByVal file As String) As String
+        Return Probe(file, "-show_entries stream=codec_type").Replace(vbCr, "").Replace(vbLf, ",")
+    End Function
+
+    ''' <summary>
+    ''' As 005 starts a recording: AudioInput Both, and the level of each source not chosen 0.
+    ''' </summary>
     <Fact>
-    Public Sub MergesTheRecordedSoundIntoTheVideo()
+    Public Sub MergesTheSoundSourcesWhoseLevelIsAboveZeroIntoTheVideo()
         Dim stopType As enumRecStopType
         Rec.Options.AudioInput = enumAudioInput.Both
-        Dim mi = Record("sound.mp4", Sub()
-                                         Thread.Sleep(2000)
-                                         Rec.Stop(1)
-                                     End Sub, stopType)
-        Assert.Equal("video" & vbLf & "audio", Probe(mi.FileName, "-show_entries stream=codec_type").Replace(vbCr, ""))
-        Assert.Equal({"sound.mp4"}, Directory.GetFiles(m_folder, "sound*").Select(AddressOf Path.GetFileName))
+        For Each choice In {enumAudioInput.System, enumAudioInput.Microphone, enumAudioInput.Both, enumAudioInput.None}
+            Rec.Options.AudioSystemLevel = If((choice And enumAudioInput.System) <> 0, 80, 0)
+            Rec.Options.AudioMicrophoneLevel = If((choice And enumAudioInput.Microphone) <> 0, 80, 0)
+            Dim name = "sound" & choice.ToString()
+            RecordAudio.Rec.Options.AudioInput = -1
+            Dim mi = Record(name & ".mp4", Sub()
+                                               Thread.Sleep(1000)
+                                               Rec.Stop(1)
+                                           End Sub, stopType)
+            Assert.Equal(If(choice = enumAudioInput.None, -1, choice - 1), CInt(RecordAudio.Rec.Options.AudioInput))
+            Assert.Equal(If(choice = enumAudioInput.None, "video", "video,audio"), Streams(mi.FileName))
+            Assert.Equal({name & ".mp4"}, Directory.GetFiles(m_folder, name & ".*").Select(AddressOf Path.GetFileName))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub WithOneSoundDeviceMissingTheOtherIsRecorded()
+        Dim stopType As enumRecStopType
+        Rec.InitAudio()
+        Dim speakers = RecordAudio.RecAudio.DefaultPlaybackDevice
+        speakers.IsDefault = False
+        Try
+            Rec.Options.AudioInput = enumAudioInput.Both
+            Rec.Options.AudioSystemLevel = 80
+            Rec.Options.AudioMicrophoneLevel = 80
+            Dim mi = Record("nosystem.mp4", Sub()
+                                                Thread.Sleep(1000)
+                                                Rec.Stop(1)
+                                            End Sub, stopType)
+            Assert.Equal(RecordAudio.enumAudioInput.Microphone, RecordAudio.Rec.Options.AudioInput)
+            Assert.Equal("video,audio", Streams(mi.FileName))
+        Finally
+            speakers.IsDefault = True
+        End Try
     End Sub
 
     <Fact>

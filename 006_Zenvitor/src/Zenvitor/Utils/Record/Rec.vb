@@ -170,7 +170,7 @@ Public Class Rec
         m_tempVideoFile = Options.OutputFile
         m_tempAudioFile = ""
         Dim audioError As String = Nothing
-        If Options.AudioInput <> enumAudioInput.None Then
+        If ChosenAudioInput() <> enumAudioInput.None Then
             Dim code = StartAudio(Path.ChangeExtension(Options.OutputFile, "audio.wav"))
             If code = enumErrorCode.NoError Then
                 m_tempAudioFile = RecordAudio.Rec.Options.OutputFile
@@ -204,7 +204,7 @@ Public Class Rec
 
         RaiseEvent onStart(SessionID)
         If audioError IsNot Nothing Then
-            RaiseEvent AudioDeviceError(audioError, Options.AudioInput = enumAudioInput.Microphone, False)
+            RaiseEvent AudioDeviceError(audioError, ChosenAudioInput() = enumAudioInput.Microphone, False)
         End If
         Return enumErrorCode.NoError
     End Function
@@ -212,7 +212,7 @@ Public Class Rec
     Private Shared Function StartAudioOnly() As enumErrorCode
         m_tempVideoFile = ""
         m_tempAudioFile = Options.OutputFile
-        If Options.AudioInput = enumAudioInput.None Then Return enumErrorCode.eNoDevice
+        If ChosenAudioInput() = enumAudioInput.None Then Return enumErrorCode.eNoDevice
         Dim code = StartAudio(Options.OutputFile)
         If code <> enumErrorCode.NoError Then Return code
         m_stopwatch.Reset()
@@ -224,22 +224,39 @@ Public Class Rec
     End Function
 
     ''' <summary>
-    ''' Records the chosen inputs into file through the audio engine.
+    ''' The inputs of AudioInput whose level is above 0: 005 always asks for both and sets the
+    ''' level of an input the user did not choose to 0.
+    ''' </summary>
+    Private Shared Function ChosenAudioInput() As enumAudioInput
+        Return Options.AudioInput And (If(Options.AudioSystemLevel > 0, enumAudioInput.System, enumAudioInput.None) Or If(Options.AudioMicrophoneLevel > 0, enumAudioInput.Microphone, enumAudioInput.None))
+    End Function
+
+    ''' <summary>
+    ''' Records the chosen inputs into file through the audio engine; of both, when one device is
+    ''' missing, the other alone.
     ''' </summary>
     Private Shared Function StartAudio(ByVal file As String) As enumErrorCode
         Try
             InitAudio()
+            Dim input = ChosenAudioInput()
             With RecordAudio.Rec.Options
                 .OutputFile = file
                 .AudioFormat = Path.GetExtension(file).TrimStart("."c)
-                .AudioInput = CType(Options.AudioInput - 1, RecordAudio.enumAudioInput)
+                .AudioInput = CType(input - 1, RecordAudio.enumAudioInput)
                 .AudioQuality = CType(Options.AudioQuality, RecordAudio.enumAudioQuality)
                 .AudioSystemDevice = Options.AudioSystemDevice?.Device
                 .AudioMicrophoneDevice = Options.AudioMicrophoneDevice?.Device
                 .PlaySoundTip = Options.PlaySoundTip
             End With
             m_audioStopped.Reset()
-            Select Case RecordAudio.Rec.Start()
+            Dim result = RecordAudio.Rec.Start()
+            For Each one In {enumAudioInput.System, enumAudioInput.Microphone}
+                If input <> enumAudioInput.Both OrElse result <> RecordAudio.enumErrorCode.ERR_NO_DEVICE Then Exit For
+                RecordAudio.Rec.Options.PlaySoundTip = False
+                RecordAudio.Rec.Options.AudioInput = CType(one - 1, RecordAudio.enumAudioInput)
+                result = RecordAudio.Rec.Start()
+            Next
+            Select Case result
                 Case RecordAudio.enumErrorCode.ERR_NO_ERROR
                     Return enumErrorCode.NoError
                 Case RecordAudio.enumErrorCode.ERR_NO_DEVICE, RecordAudio.enumErrorCode.ERR_NOT_READY
