@@ -254,6 +254,34 @@ Public Class RecTests
     End Sub
 
     <Fact>
+    Public Sub AWindowRecordingFollowsTheWindowAtItsStartSize()
+        Dim stopType As enumRecStopType
+        Dim form As New Form With {.Text = "RecTestsWindow", .BackColor = Color.Lime, .FormBorderStyle = FormBorderStyle.None,
+                                   .StartPosition = FormStartPosition.Manual, .Bounds = New Rectangle(100, 100, 160, 120)}
+        Dim ui As New Thread(Sub() Application.Run(form))
+        ui.Start()
+        Dim search = Process.Start(New ProcessStartInfo("xdotool", "search --sync --name RecTestsWindow") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim window = search.StandardOutput.ReadLine()
+        Rec.Options.RecordType = enumRecType.Window
+        Rec.Options.WindowHandleToRecord = New IntPtr(CLng(window))
+        Cursor.Position = Point.Empty
+        Try
+            Dim mi = Record("window.mp4", Sub()
+                                              Thread.Sleep(500)
+                                              Process.Start(New ProcessStartInfo("xdotool", "windowmove " & window & " 600 400") With {.UseShellExecute = False}).WaitForExit()
+                                              Thread.Sleep(1000)
+                                              Rec.Stop(1)
+                                          End Sub, stopType)
+            Assert.Equal("160,120", Probe(mi.FileName, "-select_streams v -show_entries stream=width,height"))
+            Using frame = LastFrame(mi.FileName)
+                Assert.True(IsColor(frame.GetPixel(80, 60), Color.Lime))
+            End Using
+        Finally
+            form.Invoke(Sub() form.Close())
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub PausedTimeIsLeftOutOfTheVideo()
         Dim stopType As enumRecStopType
         Dim events As New List(Of String)

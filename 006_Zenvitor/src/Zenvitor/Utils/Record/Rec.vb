@@ -37,6 +37,7 @@ Public Class Rec
     Private Shared m_audioStopped As New Threading.ManualResetEvent(True)
     Private Shared m_lastAudioRecordingDuration As Long = 0
     Private Shared m_followMouse As Boolean = False
+    Private Shared m_followWindow As IntPtr = IntPtr.Zero
     Private Shared m_clickButtons As MouseButtons = MouseButtons.None
     Private Shared m_clickTick As Integer = 0
 
@@ -152,9 +153,7 @@ Public Class Rec
             Case enumRecType.Game
                 If Not RecGame.IsHookedGameInfoValid Then Return enumErrorCode.eNoDevice
             Case enumRecType.Window
-                Dim r As New WinAPI.RECT()
-                WinAPI.GetWindowRect(Options.WindowHandleToRecord, r)
-                rect = Rectangle.FromLTRB(r.left, r.top, r.right, r.bottom)
+                rect = WinAPI.WindowRect(Options.WindowHandleToRecord)
             Case enumRecType.FullScreen
                 Dim scr = Screen.AllScreens.FirstOrDefault(Function(s) s.DeviceName = Options.FullScreenDevice)
                 rect = If(scr, Screen.PrimaryScreen).Bounds
@@ -162,6 +161,7 @@ Public Class Rec
                 rect = AroundMouse(rect.Size)
         End Select
         m_followMouse = Options.RecordType = enumRecType.MouseArea
+        m_followWindow = If(Options.RecordType = enumRecType.Window, Options.WindowHandleToRecord, IntPtr.Zero)
         If Options.RecordType <> enumRecType.Webcam Then rect.Intersect(SystemInformation.VirtualScreen)
         If rect.Width < 2 OrElse rect.Height < 2 Then Return enumErrorCode.eNoDevice
 
@@ -277,13 +277,14 @@ Public Class Rec
 #Region " Frames "
     ''' <summary>
     ''' The mouse is drawn on each screen frame; in a mouse-area recording the next frame is
-    ''' taken around where the cursor is now.
+    ''' taken around where the cursor is now, in a window recording where the window is now.
     ''' </summary>
     Private Shared Sub OnNewFrame(ByVal sender As Object, ByVal frame As Image)
         If frame Is Nothing Then Return
         Dim stream = CType(sender, IScreenshotStream)
         DrawMouseOn(frame, stream.CaptureRectangle, Options.MouseOptions, Options.MouseOptions.Enable)
         If m_followMouse Then stream.CaptureRectangle = AroundMouse(stream.CaptureRectangle.Size)
+        If m_followWindow <> IntPtr.Zero Then stream.CaptureRectangle = OnScreens(WinAPI.WindowRect(m_followWindow).Location, stream.CaptureRectangle.Size)
         Dim writer = m_writer
         If writer IsNot Nothing Then writer.WriteFrame(frame, m_stopwatch.ElapsedMilliseconds)
         frame.Dispose()
@@ -294,10 +295,17 @@ Public Class Rec
     ''' them.
     ''' </summary>
     Private Shared Function AroundMouse(ByVal size As Size) As Rectangle
-        Dim screens = SystemInformation.VirtualScreen
         Dim p = Cursor.Position
-        Return New Rectangle(Math.Max(screens.Left, Math.Min(p.X - size.Width \ 2, screens.Right - size.Width)),
-                             Math.Max(screens.Top, Math.Min(p.Y - size.Height \ 2, screens.Bottom - size.Height)), size.Width, size.Height)
+        Return OnScreens(New Point(p.X - size.Width \ 2, p.Y - size.Height \ 2), size)
+    End Function
+
+    ''' <summary>
+    ''' A rectangle of size at location, moved inside the screens where it would leave them.
+    ''' </summary>
+    Private Shared Function OnScreens(ByVal location As Point, ByVal size As Size) As Rectangle
+        Dim screens = SystemInformation.VirtualScreen
+        Return New Rectangle(Math.Max(screens.Left, Math.Min(location.X, screens.Right - size.Width)),
+                             Math.Max(screens.Top, Math.Min(location.Y, screens.Bottom - size.Height)), size.Width, size.Height)
     End Function
 
     ''' <summary>

@@ -3,7 +3,7 @@ Imports System.Runtime.InteropServices
 Namespace Zenvitor.Utils.Record
 ''' <summary>
 ''' The GDI and user32 calls of ScreenCapture (Windows only), and the X11 calls that read the
-''' mouse buttons under Mono.
+''' mouse buttons and a window's place under Mono.
 ''' </summary>
 Friend Class WinAPI
     <StructLayout(LayoutKind.Sequential)>
@@ -42,7 +42,30 @@ Friend Class WinAPI
     <DllImport("libX11")> Private Shared Function XQueryPointer(ByVal display As IntPtr, ByVal window As IntPtr, ByRef root As IntPtr, ByRef child As IntPtr, ByRef rootX As Integer, ByRef rootY As Integer, ByRef winX As Integer, ByRef winY As Integer, ByRef mask As UInteger) As Boolean
     End Function
 
+    <DllImport("libX11")> Private Shared Function XGetGeometry(ByVal display As IntPtr, ByVal drawable As IntPtr, ByRef root As IntPtr, ByRef x As Integer, ByRef y As Integer, ByRef width As UInteger, ByRef height As UInteger, ByRef border As UInteger, ByRef depth As UInteger) As Integer
+    End Function
+    <DllImport("libX11")> Private Shared Function XTranslateCoordinates(ByVal display As IntPtr, ByVal source As IntPtr, ByVal destination As IntPtr, ByVal sourceX As Integer, ByVal sourceY As Integer, ByRef x As Integer, ByRef y As Integer, ByRef child As IntPtr) As Boolean
+    End Function
+
     Private Shared m_display As IntPtr = IntPtr.Zero
+
+    ''' <summary>
+    ''' The window's rectangle on the screen (GetWindowRect). Off Windows, handle is an X window
+    ''' and its place is read from the X server.
+    ''' </summary>
+    Public Shared Function WindowRect(ByVal handle As IntPtr) As Rectangle
+        Dim r As New RECT()
+        If Environment.OSVersion.Platform = PlatformID.Win32NT Then
+            GetWindowRect(handle, r)
+            Return Rectangle.FromLTRB(r.left, r.top, r.right, r.bottom)
+        End If
+        Dim root, child As IntPtr, x, y As Integer, width, height, border, depth As UInteger
+        SyncLock GetType(WinAPI)
+            If m_display = IntPtr.Zero Then m_display = XOpenDisplay(IntPtr.Zero)
+            If m_display <> IntPtr.Zero AndAlso XGetGeometry(m_display, handle, root, x, y, width, height, border, depth) <> 0 Then XTranslateCoordinates(m_display, handle, root, 0, 0, x, y, child)
+        End SyncLock
+        Return New Rectangle(x, y, CInt(width), CInt(height))
+    End Function
 
     ''' <summary>
     ''' The mouse buttons held now, wherever the pointer is. Off Windows, Mono's
