@@ -2085,11 +2085,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         UIRecOptions.Instance.NonRecordingCtrlsVisibility = Visibility.Collapsed;
                         UIRecOptions.Instance.NonRecordingCtrlsVisibilityStart = Visibility.Visible;
                         UIRecOptions.Instance.NonRecordingCtrlsVisibilityTool = Visibility.Visible;
-                        MainRecControl.CurrentPageViewModel = MainRecControl.AudioRecControl;
                         MainRecControl.AudioRecControl.CheckingAudioWaveData = true;
                         RaisePropertyChanged(nameof(MainRecControl.AudioRecControl.CheckingAudioWaveData));
                         UIRecOptions.Instance.RaisePropertyChanged(nameof(UIRecOptions.NonRecordingCtrlsVisibility));
                     }
+                    MainRecControl.CurrentPageViewModel = MainRecControl.AudioRecControl;
                     RecRegin.UpdateVisible();
                 });
             }
@@ -2145,9 +2145,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                             UIRecOptions.Instance.NonRecordingCtrlsVisibility = Visibility.Visible;
                             UIRecOptions.Instance.NonRecordingCtrlsVisibilityStart = Visibility.Visible;
                             UIRecOptions.Instance.NonRecordingCtrlsVisibilityTool = Visibility.Visible;
-                            ViewModelLocator.Instance.Main.MainRecControl.CurrentPageViewModel = ViewModelLocator.Instance.Main.MainRecControl.ScreenWindowRecControl;
                             UIRecOptions.Instance.RaisePropertyChanged(nameof(UIRecOptions.NonRecordingCtrlsVisibility));
                         }
+                        ViewModelLocator.Instance.Main.MainRecControl.CurrentPageViewModel = ViewModelLocator.Instance.Main.MainRecControl.ScreenWindowRecControl;
                         RecRegin.ShowLockWindowTip = false;
                         RecRegin.UpdateVisible();
                         // The flag is consumed here. When it is already set, the auto lock that
