@@ -37,6 +37,7 @@ Public Class Rec
     Private Shared m_audioStopped As New Threading.ManualResetEvent(True)
     Private Shared m_lastAudioRecordingDuration As Long = 0
     Private Shared m_followMouse As Boolean = False
+    Private Shared m_followWindow As IntPtr = IntPtr.Zero
     Private Shared m_clickButtons As MouseButtons = MouseButtons.None
     Private Shared m_clickTick As Integer = 0
 
@@ -152,9 +153,7 @@ Public Class Rec
             Case enumRecType.Game
                 If Not RecGame.IsHookedGameInfoValid Then Return enumErrorCode.eNoDevice
             Case enumRecType.Window
-                Dim r As New WinAPI.RECT()
-                WinAPI.GetWindowRect(Options.WindowHandleToRecord, r)
-                rect = Rectangle.FromLTRB(r.left, r.top, r.right, r.bottom)
+                rect = WinAPI.WindowRect(Options.WindowHandleToRecord)
             Case enumRecType.FullScreen
                 Dim scr = Screen.AllScreens.FirstOrDefault(Function(s) s.DeviceName = Options.FullScreenDevice)
                 rect = If(scr, Screen.PrimaryScreen).Bounds
@@ -162,6 +161,7 @@ Public Class Rec
                 rect = AroundMouse(rect.Size)
         End Select
         m_followMouse = Options.RecordType = enumRecType.MouseArea
+        m_followWindow = If(Options.RecordType = enumRecType.Window, Options.WindowHandleToRecord, IntPtr.Zero)
         If Options.RecordType <> enumRecType.Webcam Then rect.Intersect(SystemInformation.VirtualScreen)
         If rect.Width < 2 OrElse rect.Height < 2 Then Return enumErrorCode.eNoDevice
 
@@ -170,7 +170,7 @@ Public Class Rec
         m_tempVideoFile = Options.OutputFile
         m_tempAudioFile = ""
         Dim audioError As String = Nothing
-        If Options.AudioInput <> enumAudioInput.None Then
+        If ChosenAudioInput() <> enumAudioInput.None Then
             Dim code = StartAudio(Path.ChangeExtension(Options.OutputFile, "audio.wav"))
             If code = enumErrorCode.NoError Then
                 m_tempAudioFile = RecordAudio.Rec.Options.OutputFile
@@ -204,7 +204,7 @@ Public Class Rec
 
         RaiseEvent onStart(SessionID)
         If audioError IsNot Nothing Then
-            RaiseEvent AudioDeviceError(audioError, Options.AudioInput = enumAudioInput.Microphone, False)
+            RaiseEvent AudioDeviceError(audioError, ChosenAudioInput() = enumAudioInput.Microphone, False)
         End If
         Return enumErrorCode.NoError
     End Function
@@ -212,7 +212,7 @@ Public Class Rec
     Private Shared Function StartAudioOnly() As enumErrorCode
         m_tempVideoFile = ""
         m_tempAudioFile = Options.OutputFile
-        If Options.AudioInput = enumAudioInput.None Then Return enumErrorCode.eNoDevice
+        If ChosenAudioInput() = enumAudioInput.None Then Return enumErrorCode.eNoDevice
         Dim code = StartAudio(Options.OutputFile)
         If code <> enumErrorCode.NoError Then Return code
         m_stopwatch.Reset()
@@ -224,22 +224,39 @@ Public Class Rec
     End Function
 
     ''' <summary>
-    ''' Records the chosen inputs into file through the audio engine.
+    ''' The inputs of AudioInput whose level is above 0: 005 always asks for both and sets the
+    ''' level of an input the user did not choose to 0.
+    ''' </summary>
+    Private Shared Function ChosenAudioInput() As enumAudioInput
+        Return Options.AudioInput And (If(Options.AudioSystemLevel > 0, enumAudioInput.System, enumAudioInput.None) Or If(Options.AudioMicrophoneLevel > 0, enumAudioInput.Microphone, enumAudioInput.None))
+    End Function
+
+    ''' <summary>
+    ''' Records the chosen inputs into file through the audio engine; of both, when one device is
+    ''' missing, the other alone.
     ''' </summary>
     Private Shared Function StartAudio(ByVal file As String) As enumErrorCode
         Try
             InitAudio()
+            Dim input = ChosenAudioInput()
             With RecordAudio.Rec.Options
                 .OutputFile = file
                 .AudioFormat = Path.GetExtension(file).TrimStart("."c)
-                .AudioInput = CType(Options.AudioInput - 1, RecordAudio.enumAudioInput)
+                .AudioInput = CType(input - 1, RecordAudio.enumAudioInput)
                 .AudioQuality = CType(Options.AudioQuality, RecordAudio.enumAudioQuality)
                 .AudioSystemDevice = Options.AudioSystemDevice?.Device
                 .AudioMicrophoneDevice = Options.AudioMicrophoneDevice?.Device
                 .PlaySoundTip = Options.PlaySoundTip
             End With
             m_audioStopped.Reset()
-            Select Case RecordAudio.Rec.Start()
+            Dim result = RecordAudio.Rec.Start()
+            For Each one In {enumAudioInput.System, enumAudioInput.Microphone}
+                If input <> enumAudioInput.Both OrElse result <> RecordAudio.enumErrorCode.ERR_NO_DEVICE Then Exit For
+                RecordAudio.Rec.Options.PlaySoundTip = False
+                RecordAudio.Rec.Options.AudioInput = CType(one - 1, RecordAudio.enumAudioInput)
+                result = RecordAudio.Rec.Start()
+            Next
+            Select Case result
                 Case RecordAudio.enumErrorCode.ERR_NO_ERROR
                     Return enumErrorCode.NoError
                 Case RecordAudio.enumErrorCode.ERR_NO_DEVICE, RecordAudio.enumErrorCode.ERR_NOT_READY
@@ -260,13 +277,14 @@ Public Class Rec
 #Region " Frames "
     ''' <summary>
     ''' The mouse is drawn on each screen frame; in a mouse-area recording the next frame is
-    ''' taken around where the cursor is now.
+    ''' taken around where the cursor is now, in a window recording where the window is now.
     ''' </summary>
     Private Shared Sub OnNewFrame(ByVal sender As Object, ByVal frame As Image)
         If frame Is Nothing Then Return
         Dim stream = CType(sender, IScreenshotStream)
         DrawMouseOn(frame, stream.CaptureRectangle, Options.MouseOptions, Options.MouseOptions.Enable)
         If m_followMouse Then stream.CaptureRectangle = AroundMouse(stream.CaptureRectangle.Size)
+        If m_followWindow <> IntPtr.Zero Then stream.CaptureRectangle = OnScreens(WinAPI.WindowRect(m_followWindow).Location, stream.CaptureRectangle.Size)
         Dim writer = m_writer
         If writer IsNot Nothing Then writer.WriteFrame(frame, m_stopwatch.ElapsedMilliseconds)
         frame.Dispose()
@@ -277,10 +295,17 @@ Public Class Rec
     ''' them.
     ''' </summary>
     Private Shared Function AroundMouse(ByVal size As Size) As Rectangle
-        Dim screens = SystemInformation.VirtualScreen
         Dim p = Cursor.Position
-        Return New Rectangle(Math.Max(screens.Left, Math.Min(p.X - size.Width \ 2, screens.Right - size.Width)),
-                             Math.Max(screens.Top, Math.Min(p.Y - size.Height \ 2, screens.Bottom - size.Height)), size.Width, size.Height)
+        Return OnScreens(New Point(p.X - size.Width \ 2, p.Y - size.Height \ 2), size)
+    End Function
+
+    ''' <summary>
+    ''' A rectangle of size at location, moved inside the screens where it would leave them.
+    ''' </summary>
+    Private Shared Function OnScreens(ByVal location As Point, ByVal size As Size) As Rectangle
+        Dim screens = SystemInformation.VirtualScreen
+        Return New Rectangle(Math.Max(screens.Left, Math.Min(location.X, screens.Right - size.Width)),
+                             Math.Max(screens.Top, Math.Min(location.Y, screens.Bottom - size.Height)), size.Width, size.Height)
     End Function
 
     ''' <summary>
