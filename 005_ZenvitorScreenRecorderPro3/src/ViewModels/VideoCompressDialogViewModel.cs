@@ -114,12 +114,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             if (!RegisterMgr.IsRegistered && RegisterMgr.TrialRecContinue)
                 vm.IsTrialRecContinue = RegisterMgr.TrialRecContinue;
 
-            // From the main list no file list is open: it opens on the file, as the list's edit
-            // does, and shows the compression once it is loaded.
-            if (VideoEditWindowHelper.instance == null)
+            // From the main list no file list is open (never opened, or closed): it opens on the
+            // file, as the list's edit does, and shows the compression once it is loaded.
+            if (VideoEditWindowHelper.instance?.BoundedWindow == null)
             {
                 ViewModelLocator.Instance.Main.CloseToTray();
-                VideoEditWindowHelper.Show(null, FilePath, 0, compressor.SrcFileFps, true);
+                VideoEditWindowHelper.Show(null, FilePath, 0, compressor.SrcFileFps, true, RecordAVFileList.FileList.FirstOrDefault(o => o.FullPath == FilePath));
                 var editWindow = VideoEditWindowHelper.instance;
                 System.Windows.Application.Current.Dispatcher.BeginInvoke(new System.Action(() => editWindow.StartEditFileCompression(vm)), System.Windows.Threading.DispatcherPriority.ContextIdle);
                 return;
