@@ -41,10 +41,10 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             }
         }
 
-        private string Recording(string name, int seconds, bool withSound)
+        private string Recording(string name, int seconds, bool withSound, string size = "160x120")
         {
             string file = Path.Combine(dir, name);
-            Run("ffmpeg", "-v error -f lavfi -i testsrc=size=160x120:rate=10" + (withSound ? " -f lavfi -i sine" : "") + " -t " + seconds + " -pix_fmt yuv420p -y \"" + file + "\"");
+            Run("ffmpeg", "-v error -f lavfi -i testsrc=size=" + size + ":rate=10" + (withSound ? " -f lavfi -i sine" : "") + " -t " + seconds + " -pix_fmt yuv420p -y \"" + file + "\"");
             return file;
         }
 
@@ -74,6 +74,18 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
 
             Assert.Equal(5, Seconds(titled), 0);
             Assert.True(HasSound(titled));
+        }
+
+        /// <summary>The main list gives no size: the parts take the first file's.</summary>
+        [Fact]
+        public void MainListMergeScalesThePartsToTheFirstFilesSize()
+        {
+            var parts = new List<string> { Recording("wide.mp4", 2, true, "640x360"), Recording("small.mp4", 1, true, "320x240") };
+            string merged = Path.Combine(dir, "merged.mp4");
+
+            Assert.True(new VideoMerge(null, "").Merge(parts, merged, 3));
+            Assert.Equal("640,360", Run("ffprobe", "-v error -show_entries stream=width,height -of csv=p=0 \"" + merged + "\"").Trim());
+            Assert.Equal(3, Seconds(merged), 0);
         }
 
         /// <summary>The main list passes no duration (0); the trial compresses its first minute only.</summary>

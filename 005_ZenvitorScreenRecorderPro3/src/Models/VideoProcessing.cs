@@ -394,14 +394,22 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 SetState(ConvertState.Errored);
                 return;
             }
-            string size = string.IsNullOrEmpty(resolution) ? "" : resolution.Replace('x', ':');
-            string inputs = string.Join(" ", FileList.Select(f => "-i " + Q(f.FullPath)));
-            string scaled = string.Concat(FileList.Select((f, i) => "[" + i + ":v]" + (size.Length > 0 ? "scale=" + size + "," : "") + "setsar=1[v" + i + "];"));
-            string silence = "";
-            string streams = string.Concat(FileList.Select((f, i) => "[v" + i + "]" + Sound(f.FullPath, i, ref silence)));
-            string args = inputs + " -filter_complex " + Q(silence + scaled + streams + "concat=n=" + FileList.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Q(dstFile) + " -y";
+            var files = FileList.Select(f => f.FullPath).ToList();
             double seconds = FileList.Sum(f => double.TryParse(f.Duration, out double d) ? d : 0);
-            RunAsync(() => Run(args, seconds, dstFile));
+            RunAsync(() => Merge(files, dstFile, seconds));
+        }
+
+        /// <summary>Joins the files (paths) into dstFile, an output of seconds.</summary>
+        internal bool Merge(List<string> files, string dstFile, double seconds)
+        {
+            var first = string.IsNullOrEmpty(resolution) ? Zenvitor.Media.FFMpeg.CommonClass.Analyse(files[0]) : null;
+            string size = first != null ? first.in_reso_w + ":" + first.in_reso_h : (resolution ?? "").Replace('x', ':');
+            string inputs = string.Join(" ", files.Select(f => "-i " + Q(f)));
+            string scaled = string.Concat(files.Select((f, i) => "[" + i + ":v]" + (size.Length > 0 ? "scale=" + size + "," : "") + "setsar=1[v" + i + "];"));
+            string silence = "";
+            string streams = string.Concat(files.Select((f, i) => "[v" + i + "]" + Sound(f, i, ref silence)));
+            string args = inputs + " -filter_complex " + Q(silence + scaled + streams + "concat=n=" + files.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Q(dstFile) + " -y";
+            return Run(args, seconds, dstFile);
         }
 
         public void StopMerge()
