@@ -76,6 +76,12 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             Assert.True(HasSound(titled));
         }
 
+        private static void Wait(VideoJob job)
+        {
+            for (int i = 0; i < 1200 && job.State == ConvertState.Coverting; i++)
+                Thread.Sleep(100);
+        }
+
         /// <summary>The main list gives no size: the parts take the first file's.</summary>
         [Fact]
         public void MainListMergeScalesThePartsToTheFirstFilesSize()
@@ -88,6 +94,22 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             Assert.Equal(3, Seconds(merged), 0);
         }
 
+        /// <summary>The file list passes its duration in milliseconds: progress climbs to the last frame (99 or 100).</summary>
+        [Fact]
+        public void CompressionProgressReachesTheEndInSteps()
+        {
+            var compressor = new VideoCompressor(Recording("long.mp4", 65, false, "1280x720"), 0, 10, 0, 65000L);
+            var ticks = new List<int>();
+            compressor.ConvertTick += ticks.Add;
+
+            compressor.Compress(Path.Combine(dir, "compressed.mp4"), 2, 0);
+            Wait(compressor);
+
+            Assert.Equal(ConvertState.Completed, compressor.State);
+            Assert.Contains(ticks, t => t > 0 && t < 100);
+            Assert.InRange(ticks.Last(), 99, 100);
+        }
+
         /// <summary>The main list passes no duration (0); the trial compresses its first minute only.</summary>
         [Fact]
         public void TrialCompressionKeepsTheTrialPartWhenNoDurationIsGiven()
@@ -96,8 +118,7 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             string compressed = Path.Combine(dir, "compressed.mp4");
 
             compressor.Compress(compressed, 2, 1);
-            for (int i = 0; i < 1200 && compressor.State == ConvertState.Coverting; i++)
-                Thread.Sleep(100);
+            Wait(compressor);
 
             Assert.Equal(ConvertState.Completed, compressor.State);
             Assert.Equal(60, Seconds(compressed), 0);

@@ -286,7 +286,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
         /// <param name="recMode">how the file was recorded (AppSettings.RecPriority's index)</param>
         /// <param name="bitrate">the source's video bitrate in bits per second</param>
-        /// <param name="duration">the source's duration in seconds</param>
+        /// <param name="duration">the source's duration in milliseconds</param>
         public VideoCompressor(string srcFile, int recMode, int fps, int bitrate, long duration)
         {
             SrcFile = srcFile;
@@ -338,7 +338,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             double rate = QualityRates[Math.Max(0, Math.Min(QualityRates.Length - 1, mode))];
             // The main list gives no duration (0): it is read from the file; where it cannot be,
             // the trial limit still holds.
-            long length = duration > 0 ? duration : Zenvitor.Media.FFMpeg.CommonClass.GetMediaDuration(SrcFile, false) / 1000000;
+            long length = duration > 0 ? duration / 1000 : Zenvitor.Media.FFMpeg.CommonClass.GetMediaDuration(SrcFile, false) / 1000000;
             long seconds = time > 0 && (length <= 0 || time < length) ? time : length;
             if (trialMinutes > 0)
                 seconds = seconds > 0 ? Math.Min(seconds, trialMinutes * 60) : trialMinutes * 60;
