@@ -94,7 +94,7 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             Assert.Equal(3, Seconds(merged), 0);
         }
 
-        /// <summary>The file list passes its duration in milliseconds: progress climbs to the last frame (99 or 100).</summary>
+        /// <summary>The file list passes its duration in milliseconds: progress climbs in steps to 100.</summary>
         [Fact]
         public void CompressionProgressReachesTheEndInSteps()
         {
@@ -107,7 +107,7 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
 
             Assert.Equal(ConvertState.Completed, compressor.State);
             Assert.Contains(ticks, t => t > 0 && t < 100);
-            Assert.InRange(ticks.Last(), 99, 100);
+            Assert.Equal(100, ticks.Last());
         }
 
         /// <summary>The main list passes no duration (0); the trial compresses its first minute only.</summary>

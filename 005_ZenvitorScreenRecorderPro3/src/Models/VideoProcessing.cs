@@ -54,7 +54,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             if (stopped)
                 return false;
             if (ran && File.Exists(dstFile) && new FileInfo(dstFile).Length > 0)
+            {
+                // ffmpeg's last progress line is the last frame's time, short of the end.
+                OnProgress(100);
                 return true;
+            }
             LastError = FFmpegConvert.FFpegLog.Trim().Split('\n').LastOrDefault() ?? "";
             return false;
         }
