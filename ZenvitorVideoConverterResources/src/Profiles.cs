@@ -176,9 +176,19 @@ namespace Zenvitor.VideoConverter.Resources
 
         internal bool Same(ProfileAudio other) => BitRate == other.BitRate && Channels == other.Channels && SampleRate == other.SampleRate;
 
-        public override bool Equals(object obj) => ReferenceEquals(this, obj) || obj is ProfileAudio other && Codec != null && string.Equals(Codec, other.Codec, StringComparison.OrdinalIgnoreCase);
+        /// <summary>
+        /// Settings are equal when their codecs are; external files when their paths are (the
+        /// task's current file is left out of its history list by ==).
+        /// </summary>
+        public override bool Equals(object obj) => ReferenceEquals(this, obj) || obj is ProfileAudio other && (Codec != null
+            ? string.Equals(Codec, other.Codec, StringComparison.OrdinalIgnoreCase)
+            : other.Codec == null && AudioInfo?.AudioPath != null && string.Equals(AudioInfo.AudioPath, other.AudioInfo?.AudioPath, StringComparison.OrdinalIgnoreCase));
 
-        public override int GetHashCode() => Codec == null ? base.GetHashCode() : Codec.ToLowerInvariant().GetHashCode();
+        public override int GetHashCode() => Codec != null ? Codec.ToLowerInvariant().GetHashCode() : AudioInfo?.AudioPath != null ? AudioInfo.AudioPath.ToLowerInvariant().GetHashCode() : base.GetHashCode();
+
+        public static bool operator ==(ProfileAudio x, ProfileAudio y) => Equals(x, y);
+
+        public static bool operator !=(ProfileAudio x, ProfileAudio y) => !Equals(x, y);
 
         public override string ToString() => IsEmpty ? Languages.Get("none") : IsNew ? Languages.Get("open") : AudioInfo != null ? System.IO.Path.GetFileName(AudioInfo.AudioPath) : Codec;
     }
@@ -209,6 +219,19 @@ namespace Zenvitor.VideoConverter.Resources
         public bool IsEmpty { get; private set; }
 
         public bool IsNew { get; private set; }
+
+        /// <summary>
+        /// Subtitle files are equal when their paths are (the task's current file is left out of
+        /// its history list by ==).
+        /// </summary>
+        public override bool Equals(object obj) => ReferenceEquals(this, obj) || obj is ProfileSubtitle other && SubInfo?.SubtitlesPath != null &&
+                                                   string.Equals(SubInfo.SubtitlesPath, other.SubInfo?.SubtitlesPath, StringComparison.OrdinalIgnoreCase);
+
+        public override int GetHashCode() => SubInfo?.SubtitlesPath != null ? SubInfo.SubtitlesPath.ToLowerInvariant().GetHashCode() : base.GetHashCode();
+
+        public static bool operator ==(ProfileSubtitle x, ProfileSubtitle y) => Equals(x, y);
+
+        public static bool operator !=(ProfileSubtitle x, ProfileSubtitle y) => !Equals(x, y);
 
         public override string ToString() => IsEmpty ? Languages.Get("none") : IsNew ? Languages.Get("add_subtitle_file") : System.IO.Path.GetFileName(SubInfo?.SubtitlesPath);
     }

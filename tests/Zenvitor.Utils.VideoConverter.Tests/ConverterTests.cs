@@ -343,6 +343,49 @@ namespace Zenvitor.Utils.VideoConverter.Tests
             Assert.NotEqual(plain, marked);
         }
 
+        /// <summary>
+        /// The drop-downs Mono has open (its ToolStripManager keeps them; .NET has no such list).
+        /// </summary>
+        private static Popup OpenPopup()
+        {
+            var strips = (IEnumerable<WeakReference>)typeof(ToolStripManager).GetField("toolstrips", BindingFlags.Static | BindingFlags.NonPublic).GetValue(null);
+            return strips.Select(strip => strip.Target).OfType<Popup>().Single(popup => popup.Visible);
+        }
+
+        [Fact]
+        public void TrackChoices_ListTheTasksOwnFileOnce()
+        {
+            var subtitles = Path.Combine(_media.Dir, "a.srt");
+            File.WriteAllText(subtitles, "1\n00:00:00,000 --> 00:00:01,000\nHello\n");
+            var task = ConversionTask.Create(_media.A, false);
+            // A file chosen earlier, as the drop-downs' "open" entries store it: in the task's
+            // history, and as its current sound or subtitles.
+            var audio = new Zenvitor.VideoConverter.Resources.ExternalAudioInfo { AudioPath = _media.B, Duration = 2000000 };
+            task.AudiosHistory[new ProfileAudio(audio)] = null;
+            task.Task.external_audioinfo = (Zenvitor.Media.FFMpeg.ExternalAudioInfo)audio;
+            var subtitle = new Zenvitor.VideoConverter.Resources.SubtitleInfo { SubtitlesPath = subtitles };
+            task.SubtitlesHistory[new ProfileSubtitle(subtitle)] = null;
+            task.Task.sub_info = (Zenvitor.Media.FFMpeg.SubtitleInfo)subtitle;
+            using (var form = new Form { Width = 1280, Height = 700 })
+            {
+                var control = new UserControlConvert.UserControlConvert { Dock = DockStyle.Fill };
+                form.Controls.Add(control);
+                form.Show();
+                foreach (var method in new[] { "SetTaskAudio", "SetTaskSubtitle" })
+                {
+                    typeof(UserControlConvert.UserControlConvert).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(control, new object[] { task, new System.Drawing.Rectangle(10, 10, 100, 20) });
+                    var popup = OpenPopup();
+                    var list = (ListBox)popup.Content;
+                    var items = list.Items.OfType<object>().Select(list.GetItemText).ToList();
+
+                    Assert.Equal(0, list.SelectedIndex);
+                    Assert.Single(items, item => item == (method == "SetTaskAudio" ? "b.mp4" : "a.srt"));
+                    popup.Close();
+                }
+            }
+            task.Dispose();
+        }
+
         private byte[] FirstFrame(string video)
         {
             var frame = Path.Combine(_media.Dir, Guid.NewGuid().ToString("N") + ".bmp");
