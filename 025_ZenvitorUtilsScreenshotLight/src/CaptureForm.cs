@@ -89,6 +89,11 @@ namespace Zenvitor.Utils.ScreenshotLight
         public void AttachSettingWindow(ISelectRegionSettingWindow window)
         {
             settingWindow = window;
+            // Owned by the (topmost) capture form, so the window stays above it; its ratio lock
+            // holds the canvas's sides in proportion while a handle is dragged.
+            window.OwnerForm = this;
+            surface.LockRatio = window.IsLockedRatio;
+            window.IsLockedRatioChanged += () => surface.LockRatio = window.IsLockedRatio;
             window.OkButtonClicked += () => { DialogResult = DialogResult.OK; };
             window.CloseButtonClicked += () => { DialogResult = DialogResult.Cancel; };
             window.SelectedRegionChanged += () =>

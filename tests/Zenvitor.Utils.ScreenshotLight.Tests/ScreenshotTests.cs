@@ -23,6 +23,26 @@ namespace Zenvitor.Utils.ScreenshotLight.Tests
         }
     }
 
+    /// <summary>A host's region setting window (005 hands in its own) with the ratio locked.</summary>
+    class LockedSettingWindow : ISelectRegionSettingWindow
+    {
+        public Rectangle SelectedRegion { get; set; }
+        public bool IsLockedRatio { get { return true; } }
+        public bool EvenValueOnly { get; set; }
+        public void Close() { }
+        public void Show() { Visible = true; }
+        public Form OwnerForm { get; set; }
+        public bool Visible { get; set; }
+        public int WindowWidth { get { return 200; } }
+        public int WindowHeight { get { return 100; } }
+        public Point WindowLocation { get; set; }
+        public event Action SelectedRegionChanged = delegate { };
+        public event Action IsLockedRatioChanged = delegate { };
+        public event Action CloseButtonClicked = delegate { };
+        public event Action OkButtonClicked = delegate { };
+        public event Action CustomSelected = delegate { };
+    }
+
     public class ScreenshotTests : IDisposable
     {
         private readonly string dir = Path.Combine(Path.GetTempPath(), "shotlight-" + Guid.NewGuid().ToString("N"));
@@ -141,6 +161,28 @@ namespace Zenvitor.Utils.ScreenshotLight.Tests
                 Assert.Equal(new Size(100, 60), ScreenPinForm.Pins[0].Surface.Image.Size);
             }
             Screenshot.OnScreenshotFileSavedCallback = null;
+        }
+
+        /// <summary>
+        /// The recorder's region selection: the host's setting window stays above the capture
+        /// form, and with its ratio locked a corner drag keeps the region's proportions.
+        /// </summary>
+        [Fact]
+        public void SelectRegion_SettingWindowIsOwned_AndItsRatioLockHolds()
+        {
+            var window = new LockedSettingWindow();
+            using (var surface = new DrivenSurface(White(400, 300)) { MinSize = 100 })
+            using (var form = new CaptureForm(surface, true))
+            {
+                form.AttachSettingWindow(window);
+                form.Show();
+                form.SelectCanvas(new Rectangle(50, 50, 200, 100));
+                surface.Refresh();
+                surface.Drag(250, 150, 350, 170);
+
+                Assert.Same(form, window.OwnerForm);
+                Assert.Equal(new Rectangle(50, 50, 240, 120), surface.CanvasRectangle);
+            }
         }
 
         [Fact]
