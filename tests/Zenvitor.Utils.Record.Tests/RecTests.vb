@@ -232,6 +232,14 @@ Public Class RecTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' 005's scheduled and followed recordings choose the sources by the input's name.
+    ''' </summary>
+    <Fact>
+    Public Sub AnInputIsNamedAs005ReadsIt()
+        Assert.Equal({"None", "System", "Microphone", "Both"}, {enumAudioInput.El_None, enumAudioInput.va_system, enumAudioInput.AudioInput_Mic, enumAudioInput.va_2_input}.Select(Function(i) i.ToString()))
+    End Sub
+
     <Fact>
     Public Sub WithOneSoundDeviceMissingTheOtherIsRecorded()
         Dim stopType As enumRecStopType
