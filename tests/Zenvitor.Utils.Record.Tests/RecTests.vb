@@ -340,6 +340,42 @@ Public Class RecTests
         Assert.Equal(enumRecStatus.Stopped, Rec.Status)
     End Sub
 
+    ''' <summary>
+    ''' 005 reads its current record in onCreatFile, and clears it in onStopped: a file that was not
+    ''' made is reported before onStopped (no output format for .xyz: none; GIF in MP4: empty).
+    ''' </summary>
+    <Fact>
+    Public Sub AFileNotMadeIsReportedBeforeOnStopped()
+        For Each c In {New With {.File = "bad.xyz", .Codec = "H264", .Code = enumCreatFileError.DoesNotExist},
+                       New With {.File = "bad.mp4", .Codec = "GIF", .Code = enumCreatFileError.WriteFailed}}
+            Dim events As New List(Of String)
+            Dim done As New ManualResetEvent(False)
+            Dim onCreatFile As Rec.onCreatFileEventHandler = Sub(code) events.Add(code.ToString())
+            Dim onAdminRestart As Rec.onAdminRestartEventHandler = Sub() events.Add("restart")
+            Dim onStopped As Rec.onStoppedEventHandler = Sub(id, t, f) events.Add("stopped")
+            Dim onCompleted As Rec.onCompletedEventHandler = Sub(id, mi) done.Set()
+            AddHandler Rec.onCreatFile, onCreatFile
+            AddHandler Rec.onAdminRestart, onAdminRestart
+            AddHandler Rec.onStopped, onStopped
+            AddHandler Rec.onCompleted, onCompleted
+            Rec.Options.OutputFile = Path.Combine(m_folder, c.File)
+            Rec.Options.VideoCodec = c.Codec
+            Try
+                Assert.Equal(enumErrorCode.NoError, Rec.Start())
+                Thread.Sleep(500)
+                Rec.Stop(1)
+                Assert.True(done.WaitOne(30000), "onCompleted")
+            Finally
+                Rec.Options.VideoCodec = "H264"
+                RemoveHandler Rec.onCreatFile, onCreatFile
+                RemoveHandler Rec.onAdminRestart, onAdminRestart
+                RemoveHandler Rec.onStopped, onStopped
+                RemoveHandler Rec.onCompleted, onCompleted
+            End Try
+            Assert.Equal({c.Code.ToString(), "restart", "stopped"}, events)
+        Next
+    End Sub
+
     <Fact>
     Public Sub CancelDeletesTheRecording()
         Dim stopped As New ManualResetEvent(False)

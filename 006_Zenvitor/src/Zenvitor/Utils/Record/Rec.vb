@@ -435,17 +435,18 @@ Public Class Rec
                     RaiseEvent onStopped(id, stopType, opts.OutputFile)
                     Return
                 End If
+                ' A file not made is reported before onStopped: 005's handler reads the record
+                ' that its onStopped clears.
+                Dim recorded = If(videoFile <> "", videoFile, audioFile)
+                If Not File.Exists(recorded) OrElse New FileInfo(recorded).Length = 0 Then
+                    RaiseEvent onCreatFile(If(File.Exists(recorded), enumCreatFileError.WriteFailed, enumCreatFileError.DoesNotExist))
+                    RaiseEvent onAdminRestart()
+                End If
                 RaiseEvent onStopped(id, stopType, opts.OutputFile)
                 If audioFile = "" Then m_lastAudioRecordingDuration = ms
                 Dim helper As New VideoProcessHelper(id, opts, videoFile, audioFile, m_lastAudioRecordingDuration)
                 AddHandler helper.onProcessing, Sub(s, percent, v, a, o) RaiseEvent onProcessing(s, percent, v, a, o)
-                AddHandler helper.onCompleted, Sub(s, mi)
-                                                   If mi.SizeBytes = 0 Then
-                                                       RaiseEvent onCreatFile(If(File.Exists(mi.FileName), enumCreatFileError.WriteFailed, enumCreatFileError.DoesNotExist))
-                                                       RaiseEvent onAdminRestart()
-                                                   End If
-                                                   RaiseEvent onCompleted(s, mi)
-                                               End Sub
+                AddHandler helper.onCompleted, Sub(s, mi) RaiseEvent onCompleted(s, mi)
                 helper.Process()
             End Sub)
         finish.Start()
