@@ -110,6 +110,26 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             Assert.Equal(100, ticks.Last());
         }
 
+        /// <summary>
+        /// A recording's list entry holds its bitrate as recorded (Rec.Option.VideoBitrate, kbps):
+        /// high quality compresses it to 70 % of that (not of 2000 bits per second).
+        /// </summary>
+        [Fact]
+        public void CompressionLowersTheListEntrysBitrate()
+        {
+            string source = Path.Combine(dir, "noise.mp4");
+            Run("ffmpeg", "-v error -f lavfi -i nullsrc=s=320x240:r=10,geq=random(1)*255:128:128 -t 3 -pix_fmt yuv420p -b:v 2000k -y \"" + source + "\"");
+            var compressor = new VideoCompressor(source, 0, 10, 2000, 3000L);
+            string compressed = Path.Combine(dir, "compressed.mp4");
+
+            compressor.Compress(compressed, 0, 0);
+            Wait(compressor);
+
+            Assert.Equal(ConvertState.Completed, compressor.State);
+            Func<string, long> bitrate = f => long.Parse(Run("ffprobe", "-v error -select_streams v -show_entries stream=bit_rate -of csv=p=0 \"" + f + "\"").Trim());
+            Assert.InRange(bitrate(compressed), 500000, bitrate(source));
+        }
+
         /// <summary>The main list passes no duration (0); the trial compresses its first minute only.</summary>
         [Fact]
         public void TrialCompressionKeepsTheTrialPartWhenNoDurationIsGiven()

@@ -29,7 +29,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         public double FileHeight { get; private set; }
         public string Vcodec { get; private set; } = "";
         public string Acodec { get; private set; } = "";
-        /// <summary>Bits per second.</summary>
+        /// <summary>Kilobits per second, as a list entry's bitrate.</summary>
         public long Bitrate { get; private set; }
         public float Fps { get; private set; }
         /// <summary>Whether Initialize also takes the first picture (OnVideoInitialImage).</summary>
@@ -54,7 +54,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 FileHeight = task.in_reso_h;
                 Vcodec = task.in_vcname ?? "";
                 Acodec = task.in_acname ?? "";
-                Bitrate = task.in_bitrate;
+                Bitrate = task.in_bitrate / 1000;
                 Fps = (float)task.in_framerate;
                 IsAudioKnown?.Invoke();
                 if (NeedPictureOnInitialize && task.HasVideo)
@@ -81,7 +81,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
         public override string ToString()
         {
-            return string.Format("VideoInfo {0}: {1}x{2}, video {3}, audio {4}, {5} bps, {6} fps.", filePath, FileWidth, FileHeight, Vcodec, Acodec, Bitrate, Fps);
+            return string.Format("VideoInfo {0}: {1}x{2}, video {3}, audio {4}, {5} kbps, {6} fps.", filePath, FileWidth, FileHeight, Vcodec, Acodec, Bitrate, Fps);
         }
     }
 }

@@ -289,7 +289,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         private int time;
 
         /// <param name="recMode">how the file was recorded (AppSettings.RecPriority's index)</param>
-        /// <param name="bitrate">the source's video bitrate in bits per second</param>
+        /// <param name="bitrate">the source's video bitrate in kilobits per second (the list entry's)</param>
         /// <param name="duration">the source's duration in milliseconds</param>
         public VideoCompressor(string srcFile, int recMode, int fps, int bitrate, long duration)
         {
@@ -346,7 +346,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             long seconds = time > 0 && (length <= 0 || time < length) ? time : length;
             if (trialMinutes > 0)
                 seconds = seconds > 0 ? Math.Min(seconds, trialMinutes * 60) : trialMinutes * 60;
-            long videoBitrate = (long)(bitrate * rate / 1000);
+            long videoBitrate = (long)(bitrate * rate);
             string args = "-i " + Q(SrcFile) + (seconds > 0 && (length <= 0 || seconds < length) ? " -t " + seconds : "")
                 + (videoBitrate > 0 ? " -b:v " + videoBitrate + "k" : " -crf " + (23 + 5 * mode))
                 + " " + Q(dstFile) + " -y";

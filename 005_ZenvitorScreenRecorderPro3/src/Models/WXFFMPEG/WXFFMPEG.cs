@@ -239,10 +239,10 @@ namespace Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG
             return WXHandle.Get<ConvertTask>(info).duration / 1000;
         }
 
-        /// <summary>In bits per second.</summary>
+        /// <summary>In kilobits per second, as a list entry's bitrate (a recording's VideoBitrate).</summary>
         public static long WXMediaInfoGetVideoBitrate(IntPtr info)
         {
-            return WXHandle.Get<ConvertTask>(info).in_bitrate;
+            return WXHandle.Get<ConvertTask>(info).in_bitrate / 1000;
         }
 
         public static double WXMediaInfoGetVideoAvgFps(IntPtr info)
