@@ -86,6 +86,31 @@ namespace Zenvitor.ScreenRecorderPro3.Recording
             RecOptions.RecordType = enumRecType.MouseArea;
             HasMovingGripper = false;
         }
+
+        // The drawing board and the zoom work on the border's fixed region, which this has not.
+        public override bool SupportEdit { get { return false; } }
+        public override bool SupportZoom { get { return false; } }
+
+        /// <summary>
+        /// No border: nothing moves it with the mouse, and each of its redraws would set the
+        /// engine's region back to RecordRect (Rec.ChangeRegionSynchronized), at 0,0.
+        /// </summary>
+        public override bool DoRecording()
+        {
+            if (RecordManager.IsNewBegin)
+                UpdateSelfRecOptions();
+            else
+                UpdateCutRecOptions();
+
+            if (!CheckStatusBeforeDoRecording())
+                return false;
+
+            if (RecordManager.IsNewBegin && AppSettings.RecShowCountdown && !RunInBackground)
+            {
+                RecCountdownWindow.ShowCountdown(ScreenHelper.GetHandleInsideScreenBounds(MainWindow.Instance.GetHandle(), false));
+            }
+            return StartRecording("mousearea");
+        }
     }
 
     /// <summary>Sound only, in the audio format.</summary>
