@@ -437,7 +437,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             RecMainRegion = ini.Get("Rec", "RecMainRegion", "");
             recRegionMode = ini.Get("Rec", "RecRegionMode", 1);
             screenDevice = ini.Get("Rec", "ScreenDevice", "");
-            webcamDevice = ini.Get("Recording", "WebcamDevice", "");
+            webcamDevice = ini.Get("Rec", "WebcamDevice", "");
             webcamEnabled = ini.Get("Rec", "WebcamEnabled", false);
             isAudioDeviceInvalid = ini.Get("Rec", "IsAudioDeviceInvalid", false);
             isAudioEnabled = ini.Get("Rec", "IsAudioEnabled", true);
