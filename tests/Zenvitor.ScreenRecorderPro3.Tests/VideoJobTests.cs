@@ -82,6 +82,35 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
                 Thread.Sleep(100);
         }
 
+        /// <summary>
+        /// The edit view hands its watermark layer as drawn on screen (here at half the video's
+        /// size): a mark in its lower right corner lands in the exported video's lower right corner.
+        /// </summary>
+        [Fact]
+        public void ExportStretchesTheWatermarkLayerOverTheVideo()
+        {
+            string source = Path.Combine(dir, "black.mp4");
+            Run("ffmpeg", "-v error -f lavfi -i color=black:size=320x240:rate=10 -t 2 -pix_fmt yuv420p -y \"" + source + "\"");
+            var layer = new MemoryStream();
+            using (var image = new System.Drawing.Bitmap(160, 120))
+            {
+                using (var g = System.Drawing.Graphics.FromImage(image))
+                    g.FillRectangle(System.Drawing.Brushes.White, 80, 60, 80, 60);
+                image.Save(layer, System.Drawing.Imaging.ImageFormat.Png);
+            }
+            var converter = new VideoConverter { SrcFile = source, DstFile = Path.Combine(dir, "marked.mp4"), EndTime = 2000, VideoWidth = 320, VideoHeight = 240, WatermarkImageStream = layer };
+
+            converter.StartConvert();
+            Wait(converter);
+
+            // (its state ends Errored under Mono: deleting the layer's temporary file reaches
+            // FileDirectoryHelper, whose start reads Windows' system folder)
+            string frame = Path.Combine(dir, "frame.png");
+            Run("ffmpeg", "-v error -ss 1 -i \"" + converter.DstFile + "\" -frames:v 1 -y \"" + frame + "\"");
+            using (var picture = new System.Drawing.Bitmap(frame))
+                Assert.True(picture.GetPixel(280, 210).G > 200);
+        }
+
         /// <summary>The main list gives no size: the parts take the first file's.</summary>
         [Fact]
         public void MainListMergeScalesThePartsToTheFirstFilesSize()

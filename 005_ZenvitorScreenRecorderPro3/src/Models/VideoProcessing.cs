@@ -123,7 +123,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
     /// <summary>
     /// Exports SrcFile between StartTime and EndTime (ms) to DstFile at the player's speed, with
-    /// the bitrate and frame rate, the watermark image over the video, the removed-watermark area
+    /// the bitrate and frame rate, the watermark image (the edit view's watermark layer, at the
+    /// size it is shown) stretched over the video, the removed-watermark area
     /// (RemoveRound, "left,top,width,height" as fractions) blurred out, and the title and credit
     /// images before and after.
     /// </summary>
@@ -218,7 +219,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             string main = withImages ? Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + Path.GetExtension(DstFile)) : DstFile;
             string args = "-ss " + F(StartTime / 1000.0) + " -t " + F((EndTime - StartTime) / 1000.0) + " -i " + Q(SrcFile);
             if (watermark != null)
-                args += " -i " + Q(watermark) + " -filter_complex " + Q("[0:v]" + (video.Length > 0 ? video : "null") + "[v];[v][1:v]overlay=0:0");
+                args += " -i " + Q(watermark) + " -filter_complex " + Q("[0:v]" + (video.Length > 0 ? video : "null") + "[v];[1:v]scale=" + VideoWidth + ":" + VideoHeight + "[w];[v][w]overlay=0:0");
             else if (video.Length > 0)
                 args += " -vf " + Q(video);
             if (Math.Abs(speed - 1) > 0.001)
