@@ -111,6 +111,24 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
                 Assert.True(picture.GetPixel(280, 210).G > 200);
         }
 
+        /// <summary>
+        /// The file list's double-click (VideoEditWindowViewModel, WPF) starts the player only when
+        /// its state reads 0: so it must after Stop, else a stopped recording never plays again.
+        /// </summary>
+        [Fact]
+        public void AStoppedPlayerReadsAsTheStateTheListsDoubleClickStarts()
+        {
+            var player = new VideoPlayer();
+            player.Initialize(Recording("played.mp4", 2, false));
+            player.Start(false);
+            Assert.Equal(2, player.GetWXFfplayState());
+
+            player.Stop();
+
+            Assert.Equal(0, player.GetWXFfplayState());
+            player.Dispose();
+        }
+
         /// <summary>The main list gives no size: the parts take the first file's.</summary>
         [Fact]
         public void MainListMergeScalesThePartsToTheFirstFilesSize()

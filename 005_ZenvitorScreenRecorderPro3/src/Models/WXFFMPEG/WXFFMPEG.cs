@@ -90,11 +90,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG
             public long Total;
             public int Speed = 100;
             public int Volume = 100;
-            private int state = 1;
+            private int state;
             private long position;
             private DateTime started;
 
-            /// <summary>1 stopped, 2 playing, 3 paused, 4 played to the end.</summary>
+            /// <summary>0 stopped, 2 playing, 3 paused, 4 played to the end.</summary>
             public int State
             {
                 get { return state == 2 && Time >= Total ? 4 : state; }
@@ -143,7 +143,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG
         {
             var player = WXHandle.Get<Player>(ptr);
             if (player == null) return;
-            player.Go(1);
+            player.Go(0);
             player.Time = 0;
         }
 
@@ -179,10 +179,13 @@ namespace Zenvitor.ScreenRecorderPro3.Models.WXFFMPEG
             if (player != null) player.Volume = volume;
         }
 
-        /// <summary>1 stopped (also with no player), 2 playing, 3 paused, 4 ended.</summary>
+        /// <summary>
+        /// 0 stopped (also with no player: the file list's double-click starts a player in this
+        /// state), 2 playing, 3 paused, 4 ended.
+        /// </summary>
         public static int WXFfplayGetState(IntPtr ptr)
         {
-            return WXHandle.Get<Player>(ptr)?.State ?? 1;
+            return WXHandle.Get<Player>(ptr)?.State ?? 0;
         }
 
         public static long WXFfplayGetTotalTime(IntPtr ptr)
