@@ -129,6 +129,27 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             player.Dispose();
         }
 
+        /// <summary>
+        /// The list's sound export hands the video's size with an .mp3 name: its progress (ffmpeg's
+        /// "size=" lines) climbs in steps on the sound tick.
+        /// </summary>
+        [Fact]
+        public void SoundExportProgressClimbsInSteps()
+        {
+            string source = Path.Combine(dir, "talk.mkv");
+            Run("ffmpeg", "-v error -f lavfi -i testsrc=size=32x32:rate=1 -f lavfi -i sine -t 300 -pix_fmt yuv420p -c:a pcm_s16le -y \"" + source + "\"");
+            var converter = new VideoConverter { SrcFile = source, DstFile = Path.Combine(dir, "talk.mp3"), EndTime = 300000, VideoWidth = 32, VideoHeight = 32, VideoBitrate = 4000, VideoFps = 1 };
+            var ticks = new List<long>();
+            converter.ConvertAudioTick += (done, total) => ticks.Add(done * 100 / total);
+
+            converter.StartConvert();
+            Wait(converter);
+
+            Assert.Equal(ConvertState.Completed, converter.State);
+            Assert.Contains(ticks, t => t > 0 && t < 100);
+            Assert.Equal(100, ticks.Last());
+        }
+
         /// <summary>The main list gives no size: the parts take the first file's.</summary>
         [Fact]
         public void MainListMergeScalesThePartsToTheFirstFilesSize()

@@ -28,6 +28,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
         public ConvertState State { get; private set; } = ConvertState.None;
         public string LastError { get; protected set; } = "";
+        /// <summary>The output is sound only: ffmpeg's progress lines then begin with "size=".</summary>
+        protected bool AudioOnly { get; set; }
 
         protected abstract void OnStateChanged();
 
@@ -47,7 +49,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         protected bool Run(string arguments, double totalSeconds, string dstFile)
         {
             log.InfoFormat("ffmpeg {0}", arguments);
-            ffmpeg = new FFmpegConvert();
+            ffmpeg = new FFmpegConvert { ConvertSource = AudioOnly ? "audioExtract" : "videoConvert" };
             bool ran = ffmpeg.StartConvert(arguments, 0, totalSeconds > 0 ? 100 / totalSeconds : 0,
                 percent => OnProgress(Math.Min(100, Math.Max(0, percent))));
             ffmpeg = null;
@@ -164,7 +166,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
         protected override void OnProgress(int percent)
         {
-            if (VideoWidth > 0 && VideoHeight > 0)
+            if (!AudioOnly)
                 ConvertTick(percent);
             else
                 ConvertAudioTick(percent, 100);
@@ -185,7 +187,9 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             double speed = (GetVedioSpeed?.Invoke() ?? 100) / 100.0;
             if (speed <= 0) speed = 1;
             double seconds = (EndTime - StartTime) / 1000.0 / speed;
-            bool hasVideo = VideoWidth > 0 && VideoHeight > 0;
+            // The list's sound export gives the video's size with an .mp3 name.
+            AudioOnly = VideoWidth <= 0 || VideoHeight <= 0 || Path.GetExtension(DstFile).ToLower() == ".mp3";
+            bool hasVideo = !AudioOnly;
 
             string watermark = null;
             if (hasVideo && WatermarkImageStream != null && WatermarkImageStream.Length > 0)
