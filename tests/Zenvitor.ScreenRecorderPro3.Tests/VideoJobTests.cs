@@ -150,6 +150,19 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             Assert.Equal(100, ticks.Last());
         }
 
+        /// <summary>A watermark removed in the picture's lower right corner (the edit view lets its area reach the edge).</summary>
+        [Fact]
+        public void ExportRemovesAWatermarkAtTheFramesEdge()
+        {
+            var converter = new VideoConverter { SrcFile = Recording("logo.mp4", 2, true, "320x240"), DstFile = Path.Combine(dir, "clean.mp4"), EndTime = 2000, VideoWidth = 320, VideoHeight = 240, RemoveRound = "0.75,0.75,0.25,0.25" };
+
+            converter.StartConvert();
+            Wait(converter);
+
+            Assert.Equal(ConvertState.Completed, converter.State);
+            Assert.Equal(2, Seconds(converter.DstFile), 0);
+        }
+
         /// <summary>The main list gives no size: the parts take the first file's.</summary>
         [Fact]
         public void MainListMergeScalesThePartsToTheFirstFilesSize()

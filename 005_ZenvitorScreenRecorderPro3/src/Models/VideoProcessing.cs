@@ -213,8 +213,12 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
             var filters = new List<string>();
             if (hasVideo && TryParseRound(RemoveRound, out double l, out double t, out double w, out double h))
-                filters.Add(string.Format(CultureInfo.InvariantCulture, "delogo=x={0}:y={1}:w={2}:h={3}",
-                    Math.Max(1, (int)(l * VideoWidth)), Math.Max(1, (int)(t * VideoHeight)), Math.Max(1, (int)(w * VideoWidth)), Math.Max(1, (int)(h * VideoHeight))));
+            {
+                // delogo takes only an area inside the frame's outer pixels: one at an edge is cut to it.
+                int x = Math.Max(1, (int)(l * VideoWidth)), y = Math.Max(1, (int)(t * VideoHeight));
+                filters.Add(string.Format(CultureInfo.InvariantCulture, "delogo=x={0}:y={1}:w={2}:h={3}", x, y,
+                    Math.Max(1, Math.Min((int)(w * VideoWidth), VideoWidth - 1 - x)), Math.Max(1, Math.Min((int)(h * VideoHeight), VideoHeight - 1 - y))));
+            }
             if (Math.Abs(speed - 1) > 0.001)
                 filters.Add("setpts=PTS/" + F(speed));
             string video = string.Join(",", filters);
