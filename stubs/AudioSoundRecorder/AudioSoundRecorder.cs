@@ -3,8 +3,9 @@
 // The sound devices are not rebuilt: the machine is taken to have one capture device
 // ("Microphone") and one playback device ("Speakers", recorded through its loopback), and every
 // device hears SourceFile (a 16-bit PCM WAV file) or, when none is set, silence, in real time.
-// Recording really takes place: the sound is measured (silence detection, spectrum), written,
-// and encoded to the format asked for with the ffmpeg program (WAV is written directly).
+// Recording really takes place: the sound is measured (silence detection, spectrum) and written
+// to the output file as it is heard, encoded to the format asked for by the ffmpeg program (WAV
+// is written directly).
 using System;
 using System.Collections.Generic;
 using System.Diagnostics;
@@ -28,8 +29,9 @@ namespace AudioSoundRecorder
         private System.Threading.Timer timer;
         private Stopwatch clock;
         private BinaryReader source;
-        private FileStream pcm;
-        private string pcmFile, outputFile;
+        private Stream pcm;
+        private Process encoder;
+        private string outputFile;
         private int rate = 44100, channels = 2;
         private long consumed, written, silentMs;
         private bool initialized, silent;
@@ -151,18 +153,17 @@ namespace AudioSoundRecorder
                 source = null;
                 if (!string.IsNullOrEmpty(SourceFile) && !OpenSource(SourceFile))
                     return enumErrorCodes.ERR_CANNOT_OPEN_SOURCE;
+                outputFile = file;
                 try
                 {
                     File.WriteAllBytes(file, new byte[0]);
-                    pcmFile = Path.GetTempFileName();
-                    pcm = File.Create(pcmFile);
+                    OpenOutput();
                 }
                 catch (Exception)
                 {
                     source?.Dispose();
                     return enumErrorCodes.ERR_CANNOT_CREATE_FILE;
                 }
-                outputFile = file;
                 consumed = written = silentMs = 0;
                 silent = false;
                 WASAPI.Mixer.Clear();
@@ -245,12 +246,20 @@ namespace AudioSoundRecorder
                         RecordingAudibleData?.Invoke(this, EventArgs.Empty);
                     }
                 }
-                if (!(silent && activationMode == enumSoundActivationSystemModes.ACTIVATIONSYSTEM_VAD))
+                if (!(silent && activationMode == enumSoundActivationSystemModes.ACTIVATIONSYSTEM_VAD) && pcm != null)
                 {
                     var bytes = new byte[block.Length * 2];
                     Buffer.BlockCopy(block, 0, bytes, 0, bytes.Length);
-                    pcm.Write(bytes, 0, bytes.Length);
-                    written += bytes.Length;
+                    try
+                    {
+                        pcm.Write(bytes, 0, bytes.Length);
+                        pcm.Flush();
+                        written += bytes.Length;
+                    }
+                    catch (IOException)
+                    {
+                        pcm = null; // the encoder has ended: Stop reports it
+                    }
                 }
                 SpectrumValueChange?.Invoke(this, EventArgs.Empty);
                 RecordingSize?.Invoke(this, new RecordingSizeEventArgs { nDataSize = (int)written });
@@ -301,44 +310,79 @@ namespace AudioSoundRecorder
                 state = enumRecorderStates.RECSTATE_STOPPED;
                 timer.Dispose();
                 source?.Dispose();
-                pcm.Dispose();
                 RecordedSound.Duration = WrittenMs;
                 try
                 {
-                    if (EncodeFormats.ForRecording == enumEncodingFormats.ENC_WAV)
-                        WriteWave();
-                    else if (!Encode())
+                    if (!CloseOutput())
                         result = enumErrorCodes.ERR_ENCODER_FAILED;
                 }
                 catch (Exception)
                 {
                     result = enumErrorCodes.ERR_CANNOT_CREATE_FILE;
                 }
-                File.Delete(pcmFile);
             }
             RecordingFinalizationDone?.Invoke(this, new RecordingFinalizationDoneEventArgs());
             return result;
         }
 
-        private void WriteWave()
+        /// <summary>The output that the sound heard is written to: the WAV file, or the encoder's input.</summary>
+        private void OpenOutput()
         {
-            using (var output = new BinaryWriter(File.Create(outputFile)))
+            encoder = null;
+            if (EncodeFormats.ForRecording == enumEncodingFormats.ENC_WAV)
             {
-                output.Write("RIFF".ToCharArray());
-                output.Write((int)(36 + written));
-                output.Write("WAVEfmt ".ToCharArray());
-                output.Write(16);
-                output.Write((short)1);
-                output.Write((short)channels);
-                output.Write(rate);
-                output.Write(rate * channels * 2);
-                output.Write((short)(channels * 2));
-                output.Write((short)16);
-                output.Write("data".ToCharArray());
-                output.Write((int)written);
-                using (var data = File.OpenRead(pcmFile))
-                    data.CopyTo(output.BaseStream);
+                pcm = File.Create(outputFile);
+                WriteWaveHeader();
+                return;
             }
+            var info = new ProcessStartInfo("ffmpeg", string.Format("-y -hide_banner -loglevel error -f s16le -ar {0} -ac {1} -i - {2} -flush_packets 1 \"{3}\"", rate, channels, EncoderArguments(), outputFile))
+            {
+                UseShellExecute = false,
+                CreateNoWindow = true,
+                RedirectStandardInput = true,
+            };
+            encoder = Process.Start(info);
+            pcm = encoder.StandardInput.BaseStream;
+        }
+
+        /// <summary>Finishes the output file; false when the encoder failed.</summary>
+        private bool CloseOutput()
+        {
+            if (encoder == null)
+            {
+                pcm.Position = 0;
+                WriteWaveHeader();
+                pcm.Dispose();
+                return true;
+            }
+            try
+            {
+                encoder.StandardInput.Close();
+            }
+            catch (IOException)
+            {
+            }
+            encoder.WaitForExit();
+            return encoder.ExitCode == 0;
+        }
+
+        /// <summary>The header of the WAV output, for the data written so far.</summary>
+        private void WriteWaveHeader()
+        {
+            var output = new BinaryWriter(pcm);
+            output.Write("RIFF".ToCharArray());
+            output.Write((int)(36 + written));
+            output.Write("WAVEfmt ".ToCharArray());
+            output.Write(16);
+            output.Write((short)1);
+            output.Write((short)channels);
+            output.Write(rate);
+            output.Write(rate * channels * 2);
+            output.Write((short)(channels * 2));
+            output.Write((short)16);
+            output.Write("data".ToCharArray());
+            output.Write((int)written);
+            output.Flush();
         }
 
         /// <summary>The ffmpeg encoder settings that match the chosen format and mode.</summary>
@@ -361,22 +405,6 @@ namespace AudioSoundRecorder
                     return "-c:a aac -b:a " + (int)(Math.Max(f.AAC.Quality, 10) * 3.2) + "k -f adts";
                 default:
                     return "-c:a flac -compression_level " + (int)f.FLAC.EncodeMode + " -f flac";
-            }
-        }
-
-        private bool Encode()
-        {
-            var info = new ProcessStartInfo("ffmpeg", string.Format("-y -hide_banner -loglevel error -f s16le -ar {0} -ac {1} -i \"{2}\" {3} \"{4}\"", rate, channels, pcmFile, EncoderArguments(), outputFile))
-            {
-                UseShellExecute = false,
-                CreateNoWindow = true,
-                RedirectStandardError = true,
-            };
-            using (var process = Process.Start(info))
-            {
-                process.StandardError.ReadToEnd();
-                process.WaitForExit();
-                return process.ExitCode == 0;
             }
         }
 

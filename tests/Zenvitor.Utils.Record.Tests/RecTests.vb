@@ -394,4 +394,28 @@ Public Class RecTests
         Assert.Equal(enumRecStopType.Cancel, stopType)
         Assert.False(File.Exists(Rec.Options.OutputFile))
     End Sub
+
+    ''' <summary>
+    ''' 005 stops or splits an audio recording by size on the dataSize of onRecording: the
+    ''' recorded file grows while it is recorded.
+    ''' </summary>
+    <Fact>
+    Public Sub AnAudioRecordingReportsItsSizeAsItGrows()
+        Dim stopType As enumRecStopType
+        Dim size As Long = 0
+        Dim onRecording As Rec.onRecordingEventHandler = Sub(id, ms, dataSize) size = dataSize
+        Rec.Options.RecordType = enumRecType.Audio
+        Rec.Options.AudioInput = enumAudioInput.Both
+        Rec.Options.AudioQuality = enumAudioQuality.High
+        AddHandler Rec.onRecording, onRecording
+        File.Delete(Path.Combine(m_folder, "sound.mp3"))
+        Dim mi = Record("sound.mp3", Sub()
+                                         Thread.Sleep(3000)
+                                         Assert.InRange(size, 40000, 160000)
+                                         Rec.Stop(1)
+                                     End Sub, stopType)
+        RemoveHandler Rec.onRecording, onRecording
+        Rec.Options.AudioQuality = enumAudioQuality.Standard
+        Assert.Equal("audio", Streams(mi.FileName))
+    End Sub
 End Class
