@@ -418,4 +418,24 @@ Public Class RecTests
         Rec.Options.AudioQuality = enumAudioQuality.Standard
         Assert.Equal("audio", Streams(mi.FileName))
     End Sub
+
+    ''' <summary>
+    ''' Where the file exists, the sound is recorded under a free name, and that file is reported.
+    ''' </summary>
+    <Fact>
+    Public Sub AnAudioRecordingToATakenNameReportsTheFileRecorded()
+        Dim stopType As enumRecStopType
+        Dim taken = Path.Combine(m_folder, "taken.mp3")
+        File.WriteAllText(taken, "old")
+        File.Delete(Path.Combine(m_folder, "taken(1).mp3"))
+        Rec.Options.RecordType = enumRecType.Audio
+        Rec.Options.AudioInput = enumAudioInput.Both
+        Dim mi = Record("taken.mp3", Sub()
+                                         Thread.Sleep(1000)
+                                         Rec.Stop(1)
+                                     End Sub, stopType)
+        Assert.Equal(Path.Combine(m_folder, "taken(1).mp3"), mi.FileName)
+        Assert.Equal("audio", Streams(mi.FileName))
+        Assert.Equal("old", File.ReadAllText(taken))
+    End Sub
 End Class

@@ -215,6 +215,9 @@ Public Class Rec
         If ChosenAudioInput() = enumAudioInput.None Then Return enumErrorCode.eNoDevice
         Dim code = StartAudio(Options.OutputFile)
         If code <> enumErrorCode.NoError Then Return code
+        ' Where the file exists, the audio engine records under a free name: that is the recording.
+        Options.OutputFile = RecordAudio.Rec.Options.OutputFile
+        m_tempAudioFile = Options.OutputFile
         m_stopwatch.Reset()
         m_stopwatch.Start()
         Status = enumRecStatus.Recording
