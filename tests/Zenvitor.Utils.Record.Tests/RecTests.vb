@@ -438,4 +438,28 @@ Public Class RecTests
         Assert.Equal("audio", Streams(mi.FileName))
         Assert.Equal("old", File.ReadAllText(taken))
     End Sub
+
+    ''' <summary>
+    ''' 005 passes its audio bitrate setting in bits per second (kbps times 1000); the sound
+    ''' devices hear noise here.
+    ''' </summary>
+    <Fact>
+    Public Sub TheSoundOfAVideoIsEncodedAtTheAudioBitrate()
+        Dim stopType As enumRecStopType
+        Dim noise = Path.Combine(m_folder, "noise.wav")
+        Process.Start(New ProcessStartInfo("ffmpeg", "-v error -y -f lavfi -i anoisesrc=d=5:r=44100 -ac 2 -c:a pcm_s16le """ & noise & """") With {.UseShellExecute = False}).WaitForExit()
+        AudioSoundRecorder.AudioSoundRecorder.SourceFile = noise
+        Rec.Options.AudioInput = enumAudioInput.Both
+        Rec.Options.AudioBitrate = 32000
+        Try
+            Dim mi = Record("bitrate.mp4", Sub()
+                                               Thread.Sleep(2000)
+                                               Rec.Stop(1)
+                                           End Sub, stopType)
+            Assert.InRange(CInt(Probe(mi.FileName, "-select_streams a -show_entries stream=bit_rate")), 24000, 40000)
+        Finally
+            AudioSoundRecorder.AudioSoundRecorder.SourceFile = Nothing
+            Rec.Options.AudioBitrate = 128000
+        End Try
+    End Sub
 End Class

@@ -128,15 +128,15 @@ Public Class VideoUtils
         End Sub
 
         ''' <summary>
-        ''' Without a sound file the video becomes the output as it is. The temporary files are
-        ''' deleted once the output is written.
+        ''' Without a sound file the video becomes the output as it is; the sound is encoded at
+        ''' AudioBitrate (bits per second). The temporary files are deleted once the output is written.
         ''' </summary>
         Public Sub Start(ByVal videoFile As String, ByVal audioFile As String)
             RaiseEvent onProcessing(SessionID, 0, videoFile, audioFile, m_options.OutputFile)
             If String.IsNullOrEmpty(audioFile) OrElse Not File.Exists(audioFile) Then
                 File.Copy(videoFile, m_options.OutputFile, True)
             Else
-                Dim p = Run(FFmpeg, String.Format("-y -loglevel error -i ""{0}"" -i ""{1}"" -c:v copy -shortest ""{2}""", videoFile, audioFile, m_options.OutputFile))
+                Dim p = Run(FFmpeg, String.Format("-y -loglevel error -i ""{0}"" -i ""{1}"" -c:v copy -b:a {3}k -shortest ""{2}""", videoFile, audioFile, m_options.OutputFile, m_options.AudioBitrate \ 1000))
                 p.StandardOutput.ReadToEnd()
                 p.WaitForExit()
                 If p.ExitCode <> 0 Then Logger.Log.w("Merge failed: " & m_options.OutputFile)
