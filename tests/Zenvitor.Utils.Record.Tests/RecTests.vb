@@ -394,4 +394,72 @@ Public Class RecTests
         Assert.Equal(enumRecStopType.Cancel, stopType)
         Assert.False(File.Exists(Rec.Options.OutputFile))
     End Sub
+
+    ''' <summary>
+    ''' 005 stops or splits an audio recording by size on the dataSize of onRecording: the
+    ''' recorded file grows while it is recorded.
+    ''' </summary>
+    <Fact>
+    Public Sub AnAudioRecordingReportsItsSizeAsItGrows()
+        Dim stopType As enumRecStopType
+        Dim size As Long = 0
+        Dim onRecording As Rec.onRecordingEventHandler = Sub(id, ms, dataSize) size = dataSize
+        Rec.Options.RecordType = enumRecType.Audio
+        Rec.Options.AudioInput = enumAudioInput.Both
+        Rec.Options.AudioQuality = enumAudioQuality.High
+        AddHandler Rec.onRecording, onRecording
+        File.Delete(Path.Combine(m_folder, "sound.mp3"))
+        Dim mi = Record("sound.mp3", Sub()
+                                         Thread.Sleep(3000)
+                                         Assert.InRange(size, 40000, 160000)
+                                         Rec.Stop(1)
+                                     End Sub, stopType)
+        RemoveHandler Rec.onRecording, onRecording
+        Rec.Options.AudioQuality = enumAudioQuality.Standard
+        Assert.Equal("audio", Streams(mi.FileName))
+    End Sub
+
+    ''' <summary>
+    ''' Where the file exists, the sound is recorded under a free name, and that file is reported.
+    ''' </summary>
+    <Fact>
+    Public Sub AnAudioRecordingToATakenNameReportsTheFileRecorded()
+        Dim stopType As enumRecStopType
+        Dim taken = Path.Combine(m_folder, "taken.mp3")
+        File.WriteAllText(taken, "old")
+        File.Delete(Path.Combine(m_folder, "taken(1).mp3"))
+        Rec.Options.RecordType = enumRecType.Audio
+        Rec.Options.AudioInput = enumAudioInput.Both
+        Dim mi = Record("taken.mp3", Sub()
+                                         Thread.Sleep(1000)
+                                         Rec.Stop(1)
+                                     End Sub, stopType)
+        Assert.Equal(Path.Combine(m_folder, "taken(1).mp3"), mi.FileName)
+        Assert.Equal("audio", Streams(mi.FileName))
+        Assert.Equal("old", File.ReadAllText(taken))
+    End Sub
+
+    ''' <summary>
+    ''' 005 passes its audio bitrate setting in bits per second (kbps times 1000); the sound
+    ''' devices hear noise here.
+    ''' </summary>
+    <Fact>
+    Public Sub TheSoundOfAVideoIsEncodedAtTheAudioBitrate()
+        Dim stopType As enumRecStopType
+        Dim noise = Path.Combine(m_folder, "noise.wav")
+        Process.Start(New ProcessStartInfo("ffmpeg", "-v error -y -f lavfi -i anoisesrc=d=5:r=44100 -ac 2 -c:a pcm_s16le """ & noise & """") With {.UseShellExecute = False}).WaitForExit()
+        AudioSoundRecorder.AudioSoundRecorder.SourceFile = noise
+        Rec.Options.AudioInput = enumAudioInput.Both
+        Rec.Options.AudioBitrate = 32000
+        Try
+            Dim mi = Record("bitrate.mp4", Sub()
+                                               Thread.Sleep(2000)
+                                               Rec.Stop(1)
+                                           End Sub, stopType)
+            Assert.InRange(CInt(Probe(mi.FileName, "-select_streams a -show_entries stream=bit_rate")), 24000, 40000)
+        Finally
+            AudioSoundRecorder.AudioSoundRecorder.SourceFile = Nothing
+            Rec.Options.AudioBitrate = 128000
+        End Try
+    End Sub
 End Class
