@@ -217,8 +217,6 @@ namespace Zenvitor.Media.FFMpeg
         public string GetVideoFilters(bool forPreview = false)
         {
             var filters = new List<string>();
-            if (!forPreview && clip_time_list != null && clip_time_list.Count > 0)
-                filters.Add($"select='{ClipExpression()}',setpts=N/FRAME_RATE/TB");
             if (crop_rect.Width > 0 && crop_rect.Height > 0)
                 filters.Add($"crop={crop_rect.Width}:{crop_rect.Height}:{crop_rect.X}:{crop_rect.Y}");
             switch ((transpose % 4 + 4) % 4)
@@ -242,6 +240,9 @@ namespace Zenvitor.Media.FFMpeg
             }
             else if (subtitle_stream >= 0 && subList != null && subList.Any(info => info.stream_index == subtitle_stream))
                 filters.Add($"subtitles='{Escape(in_file)}':si={subList.FindIndex(info => info.stream_index == subtitle_stream)}");
+            // The kept parts are selected after the subtitles, which are timed on the source.
+            if (!forPreview && clip_time_list != null && clip_time_list.Count > 0)
+                filters.Add($"select='{ClipExpression()}',setpts=N/FRAME_RATE/TB");
             if (!forPreview && Math.Abs(pts_rate - 1) > 0.001)
                 filters.Add(string.Format(CultureInfo.InvariantCulture, "setpts=PTS/{0}", pts_rate));
             var chain = string.Join(",", filters);

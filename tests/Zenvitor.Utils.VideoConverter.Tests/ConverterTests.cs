@@ -332,6 +332,20 @@ namespace Zenvitor.Utils.VideoConverter.Tests
         }
 
         [Fact]
+        public void Editor_TrimmedSubtitles_KeepTheSourcesTimes()
+        {
+            _media.OutputDir();
+            var subtitles = Path.Combine(_media.Dir, "early.srt");
+            File.WriteAllText(subtitles, "1\n00:00:00,000 --> 00:00:01,000\nHELLO\n");
+            var task = ConversionTask.Create(_media.A, false);
+            task.Task.clip_time_list = new List<Zenvitor.Media.FFMpeg.ClipInfo> { new Zenvitor.Media.FFMpeg.ClipInfo { clip_start = 1500000, clip_duration = 1500000 } };
+            var plain = FirstFrame(Convert(task).Item1.Single().Item2);
+            task.Task.sub_info = new Zenvitor.Media.FFMpeg.SubtitleInfo { subtitles_path = subtitles };
+
+            Assert.Equal(plain, FirstFrame(Convert(task).Item1.Single().Item2));
+        }
+
+        [Fact]
         public void Convert_DrawsTheWatermarksIntoTheVideo()
         {
             _media.OutputDir();
