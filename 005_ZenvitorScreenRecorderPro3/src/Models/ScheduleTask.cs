@@ -544,7 +544,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         }
 
         /// <summary>
-        /// Only the first session started after binding is claimed; later sessions are ignored
+        /// Only the first session started after StartRec is claimed; later sessions are ignored
         /// while curRecSessionID is set.
         /// </summary>
         private void OnRecStart(string sessionID)
@@ -878,6 +878,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 UpdateVisibility(record);
             });
             bool ret = false;
+            // Each start (the first, a repeat or a retry) claims the engine's new session.
+            curRecSessionID = "";
             ViewModelLocator.Instance.RecEdit.RectangleEdit = new Rect();
             BehaviorStatistics.AddNewCount(RecordManager.EmptySecession, "plan_tasks_recording_times", 1);
             App.Current.Dispatcher.Invoke(() =>
