@@ -34,9 +34,13 @@ namespace CloudApiServer
                 return CloudReply.Data(OssRoutes.Token(args["filenames"].Values<string>(), server.BaseAddress + "tech/oss/callback",
                     "filename=${filename}&object=${object}&size=${size}&mimeType=${mimeType}&task_type=" + args["task_type"]));
             });
-            server.Map("POST", "/authorizations/oss", request => string.IsNullOrEmpty(Account(request)) ? CloudReply.Fail(401, "not logged in") : CloudReply.Data(OssRoutes.Token(request.Json["filenames"].Values<string>(),
-                server.BaseAddress + "app/portal/v2/oss/callback", "filename=${filename}&x:user_id=${user_id}&object=${object}&size=${size}&mimeType=${mimeType}"
-                + "&account=" + HttpUtility.UrlEncode(Account(request)))));
+            server.Map("POST", "/authorizations/oss", request =>
+            {
+                string account = Account(request);
+                return string.IsNullOrEmpty(account) ? CloudReply.Fail(401, "not logged in") : CloudReply.Data(OssRoutes.Token(request.Json["filenames"].Values<string>(),
+                    server.BaseAddress + "app/portal/v2/oss/callback", "filename=${filename}&x:user_id=${user_id}&object=${object}&size=${size}&mimeType=${mimeType}"
+                    + "&account=" + HttpUtility.UrlEncode(account)));
+            });
             server.Map("POST", "/tech/oss/callback", request =>
             {
                 var form = HttpUtility.ParseQueryString(request.Text);
