@@ -172,23 +172,31 @@ namespace Zenvitor.CommUtilities.Services.Oss
 
 
 
-            //使用服务器时间
-            long dateTime = ossToken.server_time;
-
-            // Falls back to formatting this file's name when the batch list is empty.
-            string formatFileName1 = OssServiceBase<ResourceData>.formatFileNames?.FirstOrDefault() ?? this.FileNmeFormat(Path.GetFileName(localFileName));
-
-            OssConfig ossConfig = this.CreateOssConfig(ossToken, formatFileName1, uid, callbackBodyParams);
-
-            //去掉已经使用掉的授权
-            if (OssServiceBase<ResourceData>.formatFileNames != null && OssServiceBase<ResourceData>.formatFileNames.Count > 0)
+            long dateTime;
+            OssConfig ossConfig;
+            try
             {
-                // Consumes one authorization so the next caller takes the following name.
-                OssServiceBase<ResourceData>.formatFileNames.RemoveAt(0);
-            }
+                //使用服务器时间
+                dateTime = ossToken.server_time;
 
-            OssServiceBase<ResourceData>.times--;
-            _mutex.Release();
+                // Falls back to formatting this file's name when the batch list is empty.
+                string formatFileName1 = OssServiceBase<ResourceData>.formatFileNames?.FirstOrDefault() ?? this.FileNmeFormat(Path.GetFileName(localFileName));
+
+                ossConfig = this.CreateOssConfig(ossToken, formatFileName1, uid, callbackBodyParams);
+
+                //去掉已经使用掉的授权
+                if (OssServiceBase<ResourceData>.formatFileNames != null && OssServiceBase<ResourceData>.formatFileNames.Count > 0)
+                {
+                    // Consumes one authorization so the next caller takes the following name.
+                    OssServiceBase<ResourceData>.formatFileNames.RemoveAt(0);
+                }
+
+                OssServiceBase<ResourceData>.times--;
+            }
+            finally
+            {
+                _mutex.Release();
+            }
 
             this.ossClient = new AliyunOss(ossConfig, localFileName);
             this.ossClient.ProgressChanged = this.OnProgressChanged;

@@ -21,11 +21,13 @@ namespace Zenvitor.CommUtilities.Services.Oss.Tests
         private class PortalOssService : OssServiceBase<Resource>
         {
             public string TokenUrl = "https://gw.apigateway.example/app/portal/v2/authorizations/oss";
+            public bool FailConfig;
 
             protected override string GetOssTokenServerUrl() => TokenUrl;
 
             protected override OssConfig CreateOssConfig(OssToken token, string fileName, string uid, Dictionary<string, string> keyValues)
             {
+                if (FailConfig) throw new InvalidOperationException("no credential");
                 var config = base.CreateOssConfig(token, fileName, uid, keyValues);
                 config.UploadPartSize = 100 * 1024;
                 return config;
@@ -70,6 +72,21 @@ namespace Zenvitor.CommUtilities.Services.Oss.Tests
 
             Assert.Equal(ErrorCode.GetTokenFaild, error.ErrorCode);
             Assert.Contains("invalid api key", error.Message);
+        }
+
+        [Fact]
+        public async Task AFailedUploadSetupLeavesTheNextUploadFree()
+        {
+            var file = Path.GetTempFileName();
+            File.WriteAllText(file, "video");
+            var service = new PortalOssService { FailConfig = true };
+            await Assert.ThrowsAsync<InvalidOperationException>(() => service.UploadFile(file, "token", "42"));
+
+            service.FailConfig = false;
+            var upload = service.UploadFile(file, "token", "42");
+
+            Assert.Same(upload, await Task.WhenAny(upload, Task.Delay(30000)));
+            Assert.Equal(200, (await upload).Status);
         }
     }
 }
