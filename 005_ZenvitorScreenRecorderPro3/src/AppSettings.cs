@@ -1898,6 +1898,7 @@ namespace Zenvitor.ScreenRecorderPro3
             ini.Write("Recording", "HotspotEnabled", RecHotspotEnabled);
             ini.Write("Recording", "HotspotColor", RecHotspotColor);
             ini.Write("Recording", "HotspotSize", RecHotspotSize);
+            ini.Write("Recording", "HotspotOpacity", RecHotspotOpacity);
             ini.Write("Recording", "AnimationRadius", RecAnimationRadius);
             ini.Write("Recording", "AnimationOpacity", RecAnimationOpacity);
             ini.Write("Recording", "HotspotCustomColor", RecHotspotCustomColor);
