@@ -272,10 +272,7 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
 
         protected override void OnItemsChanged(NotifyCollectionChangedEventArgs e)
         {
-            if (e.Action != NotifyCollectionChangedAction.Remove)
-            {
-                base.OnItemsChanged(e);
-            }
+            base.OnItemsChanged(e);
             if (e.Action == NotifyCollectionChangedAction.Add)
             {
                 ItemsAdded(e.NewItems);
