@@ -77,7 +77,7 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
                     var start = SelectionStart;
                     var count = SelectionLength;
                     var new_input=Text;
-                    var result = "";
+                    var result = new_input;
                     if (count > 0)
                         result=new_input.Remove(start, count);
                     else if(start>0)
