@@ -114,9 +114,11 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
 
         private void RichComboBox_Loaded(object sender, RoutedEventArgs e)
         {
-            // OnApplyTemplate runs before Loaded and sets contenControlExt. Template and hover
+            // OnApplyTemplate may run after Loaded when the box starts collapsed, and then sets
+            // the part's visibility itself. Template and hover
             // brush fall back to ItemTemplate and Foreground only when left unset.
-            contenControlExt.Visibility = Extension != null ? Visibility.Visible : Visibility.Collapsed;
+            if (contenControlExt != null)
+                contenControlExt.Visibility = Extension != null ? Visibility.Visible : Visibility.Collapsed;
             if (ContentTemplate == null)
                 ContentTemplate = ItemTemplate;
             if (ContentHoverForeground == null)
@@ -183,6 +185,8 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
             base.OnApplyTemplate();
             // Both fields stay null if the template lacks the named part.
             contenControlExt = GetTemplateChild("Part_Extension") as ContentControl;
+            if (contenControlExt != null)
+                contenControlExt.Visibility = Extension != null ? Visibility.Visible : Visibility.Collapsed;
             popup = GetTemplateChild("PART_Popup") as Popup; 
              
         }
