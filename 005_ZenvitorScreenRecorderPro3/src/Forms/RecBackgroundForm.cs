@@ -514,6 +514,7 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
 
                 UnBindRecEvents();
                 StopAnimating();
+                SetMonitorWindow(0);
                 DoClose();
             });
         }
