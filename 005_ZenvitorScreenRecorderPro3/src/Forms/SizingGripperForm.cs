@@ -16,7 +16,7 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
     {
         private bool isInside = false; 
         private SizingPosition sizingPosition = SizingPosition.MiddleCenter;
-        private static Pen borderPen = new Pen(Color.FromArgb(0x3EAAFD), DpiHelper.GetScaledValue(1f, Helpers.ScaleXY.X));
+        private static Pen borderPen = new Pen(Color.FromArgb(255, Color.FromArgb(0x3EAAFD)), DpiHelper.GetScaledValue(1f, Helpers.ScaleXY.X));
         private bool mousIsDown;
         private System.ComponentModel.IContainer components;
         /// <summary>
