@@ -90,12 +90,12 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
             InitializeComponent();
             TopMost = true;
             timer.Interval = 50;
+            timer.SynchronizingObject = this;
             timer.Elapsed += (a, e) =>
             {
                 if (!TopMost)
                 {
-                    // Elapsed runs on a thread-pool thread, so the TopMost change is marshalled
-                    // through the WPF dispatcher.
+                    // The TopMost change is marshalled through the WPF dispatcher.
                     System.Windows.Application.Current.Dispatcher.Invoke(() =>
                     {
                         TopMost = true;
