@@ -25,9 +25,9 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                 DriveInfo[] driveInfos = DriveInfo.GetDrives();
                 foreach (DriveInfo driveInfo in driveInfos)
                 {
-                    // The match is exact and case-sensitive, so "C:\" matches but "c:\" or a UNC
+                    // The match ignores case, so "C:\" and "c:\" both match but a UNC
                     // root does not.
-                    if (driveInfo.RootDirectory.FullName == pathRoot)
+                    if (string.Equals(driveInfo.RootDirectory.FullName, pathRoot, StringComparison.OrdinalIgnoreCase))
                     {
                         return driveInfo.AvailableFreeSpace;
                     }
