@@ -381,7 +381,6 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
 
             //防止创建录制输出夹失败
             if (string.IsNullOrEmpty(FileDirectoryHelper.defaultOutputDirectory)
-                && !Directory.Exists(string.Format("{0}\\Zenvitor\\{1}\\", Environment.GetFolderPath(Environment.SpecialFolder.Personal), "DormemexREC"))
                 && !Environment.GetFolderPath(Environment.SpecialFolder.Personal).Contains("OneDrive")
                 )
             {
