@@ -42,7 +42,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// </summary>
         private const uint SEE_MASK_INVOKEIDLIST = 12;
 
-        [DllImport("shell32.dll", EntryPoint = "ShellExecuteEx", CharSet = CharSet.Unicode, CallingConvention = CallingConvention.Cdecl)]
+        [DllImport("shell32.dll", EntryPoint = "ShellExecuteEx", CharSet = CharSet.Unicode, CallingConvention = CallingConvention.StdCall)]
         static extern bool ShellExecuteEx(ref SHELLEXECUTEINFO lpExecInfo);
 
         public static void ShowFileProperties(string Filename)
