@@ -37,7 +37,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// </summary>
         public static void Close()
         {
-            (floatDialogInst as System.Windows.Window)?.Close();
+            floatDialogInst?.Close();
             floatDialogInst = null;
         }
     }
@@ -74,7 +74,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// </summary>
         public static void Close()
         {
-            (regionFloatDialogInst as System.Windows.Window)?.Close();
+            regionFloatDialogInst?.Close();
             regionFloatDialogInst = null;
             ViewModelLocator.Instance.RegionFloat.IsShow = false;
         }
@@ -91,7 +91,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         {
             get
             {
-                System.Windows.Window w = recEditBoxWindowInst as System.Windows.Window;
+                System.Windows.Window w = (recEditBoxWindowInst as MvvmDialogs.DialogFactories.WindowWrapper)?.CurrentWindow;
                 return w != null && w.IsVisible;
             }
         }
@@ -136,7 +136,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// </summary>
         public static void Close()
         {
-            (recEditBoxWindowInst as System.Windows.Window)?.Close();
+            recEditBoxWindowInst?.Close();
             recEditBoxWindowInst = null;
             ViewModelLocator.Instance.RecEdit.Opener = null;
         }
