@@ -83,9 +83,9 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                 cx += 10;
                 cx += size.Width;
 
-                // Grows the height so tall text fits: text 30 px high raises cy to at least 22.
-                if (cy < size.Height - 8)
-                    cy = size.Height - 8;
+                // Grows the height so tall text fits: text 30 px high raises cy to at least 38.
+                if (cy < size.Height + 8)
+                    cy = size.Height + 8;
             }
 
             using (var bmp = new Bitmap(cx, cy))
