@@ -413,8 +413,8 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         }
 
         /// <summary>
-        /// Encodes rtb in the format picked from filePath's extension. Returns false only for
-        /// missing arguments; a failed write is logged but still returns true.
+        /// Encodes rtb in the format picked from filePath's extension. Returns false for missing
+        /// arguments or a failed write, which is also logged.
         /// </summary>
         public static bool SaveToFile(RenderTargetBitmap rtb, string filePath)
         {
@@ -438,6 +438,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             catch (Exception ex)
             {
                 log.ErrorFormat("Error while saving file: {0}, {1}.", filePath, ex.Message);
+                return false;
             }
             return true;
         }
@@ -524,14 +525,17 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             System.Windows.Media.DrawingVisual dv = new System.Windows.Media.DrawingVisual();
             using (System.Windows.Media.DrawingContext dc = dv.RenderOpen())
             {
-                dc.DrawImage(imgsrc, new Rect(0, 0, imgsrc.Width, imgsrc.Height));
+                dc.DrawImage(imgsrc, new Rect(0, 0, imgsrc.PixelWidth, imgsrc.PixelHeight));
                 dc.Close();
             }
 
-            // Rotation is about the centre in DIPs, but the target size below is in pixels. For a
-            // 90 or 270 turn of a non-square image the result is not moved back into the swapped
-            // frame, unlike the stream overload.
-            dv.Transform = new System.Windows.Media.RotateTransform(orientation, imgsrc.Width / 2, imgsrc.Height / 2);
+            // Rotation is about the centre in pixels, matching the target size below. For a 90 or
+            // 270 turn of a non-square image the result is moved back into the swapped frame.
+            var shift = orientation % 180 == 0 ? 0.0 : (imgsrc.PixelHeight - imgsrc.PixelWidth) / 2.0;
+            var group = new System.Windows.Media.TransformGroup();
+            group.Children.Add(new System.Windows.Media.RotateTransform(orientation, imgsrc.PixelWidth / 2.0, imgsrc.PixelHeight / 2.0));
+            group.Children.Add(new System.Windows.Media.TranslateTransform(shift, -shift));
+            dv.Transform = group;
             // A quarter turn swaps the dimensions: 4000x3000 becomes a 3000x4000 target.
             var w = orientation % 180 == 0 ? imgsrc.PixelWidth : imgsrc.PixelHeight;
             var h = orientation % 180 == 0 ? imgsrc.PixelHeight : imgsrc.PixelWidth;
