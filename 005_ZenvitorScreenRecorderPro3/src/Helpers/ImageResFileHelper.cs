@@ -262,21 +262,21 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                 return null;
             }
 
-            FileStream fs = new FileStream(fileName, FileMode.Open, FileAccess.Read);
-            System.Drawing.Image img = System.Drawing.Image.FromStream(fs);
-            MemoryStream ms = new MemoryStream();
-            img.Save(ms, ImageFormat.Jpeg);
-            ms.Position = 0;
-            BitmapImage bitmapImage = new BitmapImage();
-            bitmapImage.BeginInit();
-            bitmapImage.StreamSource = ms;
-            bitmapImage.CacheOption = BitmapCacheOption.OnLoad;
-            bitmapImage.EndInit();
-            // Freezing makes the image usable from threads other than the one that created it.
-            bitmapImage.Freeze();
-            fs.Close();
-            fs.Dispose();
-            return bitmapImage;
+            using (FileStream fs = new FileStream(fileName, FileMode.Open, FileAccess.Read))
+            using (System.Drawing.Image img = System.Drawing.Image.FromStream(fs))
+            {
+                MemoryStream ms = new MemoryStream();
+                img.Save(ms, ImageFormat.Jpeg);
+                ms.Position = 0;
+                BitmapImage bitmapImage = new BitmapImage();
+                bitmapImage.BeginInit();
+                bitmapImage.StreamSource = ms;
+                bitmapImage.CacheOption = BitmapCacheOption.OnLoad;
+                bitmapImage.EndInit();
+                // Freezing makes the image usable from threads other than the one that created it.
+                bitmapImage.Freeze();
+                return bitmapImage;
+            }
         }
 
         private static System.Drawing.Image GetImage(string filePath)
