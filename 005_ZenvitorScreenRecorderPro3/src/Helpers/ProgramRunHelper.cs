@@ -92,8 +92,8 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             }
 
             // Reached when the value is already cached, or after an exception. In the exception
-            // case isAutoRun may still be null, and .Value would then throw.
-            return isAutoRun.Value;
+            // case isAutoRun may still be null, and false is then returned.
+            return isAutoRun ?? false;
         }
 
         public static bool SetAutoRun(bool run)
