@@ -55,6 +55,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                 if (screenCount != Screen.AllScreens.Length)
                 {
                     screenCount = Screen.AllScreens.Length;
+                    allScreenBounds = Rectangle.Empty;
                 }
 
                 return screenCount;
@@ -86,6 +87,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                 }
 
                 screenCount = screenDevices.Count;
+                allScreenBounds = Rectangle.Empty;
             }
 
             return screenDevices.ToArray();
