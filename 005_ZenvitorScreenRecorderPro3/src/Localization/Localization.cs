@@ -55,8 +55,8 @@ namespace Zenvitor.ScreenRecorderPro3.Localization
                     LangInfos = langInfoList.ToArray();
                 }
 
-                // Picks the saved language from Lang.LangInfos, which is the unfiltered list, so
-                // the chosen language may not appear in LangInfos.
+                // Picks the saved language from LangInfos, the filtered list, so the chosen
+                // language is always one that is offered.
                 CurLangInfo = CheckCurrentLanguage();
 
                 if (CurLangInfo != null)
@@ -130,13 +130,13 @@ namespace Zenvitor.ScreenRecorderPro3.Localization
         /// </summary>
         private LangInfo CheckCurrentLanguage()
         {
-            if (Lang.LangInfos == null || Lang.LangInfos.Length == 0)
+            if (LangInfos == null || LangInfos.Length == 0)
                 return null;
 
             var isLanguageEmpty = string.IsNullOrEmpty(AppSettings.Language);
             LangInfo langInfo = null;
             
-            foreach (var info in Lang.LangInfos)
+            foreach (var info in LangInfos)
             {
                 if (info != null)
                 {
@@ -158,10 +158,9 @@ namespace Zenvitor.ScreenRecorderPro3.Localization
                 return langInfo;
             }
 
-            // The fallback uses index 0 without a null check, even though other entries may be
-            // null.
-            AppSettings.Language = Lang.LangInfos[0].LanguageName;
-            return Lang.LangInfos[0];
+            // The fallback uses index 0; LangInfos holds no null entries.
+            AppSettings.Language = LangInfos[0].LanguageName;
+            return LangInfos[0];
         }
 
         private static void SetUIPromptsLang(string langName)
