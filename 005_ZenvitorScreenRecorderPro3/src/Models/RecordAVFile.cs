@@ -417,11 +417,16 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       IntPtr info = WXMediaInfoLib.WXMediaInfoCreateFast(path, ref iPixelFormat);
       // A nonzero pixel format stops here. The defaults stay and CanOperate stays false.
       if (iPixelFormat != 0)
+      {
+        if (info != IntPtr.Zero)
+          WXMediaInfoLib.WXMediaInfoDestroy(info);
         return;
+      }
       long bitrate = WXMediaInfoLib.WXMediaInfoGetVideoBitrate(info);
       double avgFps = WXMediaInfoLib.WXMediaInfoGetVideoAvgFps(info);
       long fileSize = WXMediaInfoLib.WXMediaInfoGetFileSize(info);
       long fileDuration = WXMediaInfoLib.WXMediaInfoGetFileDuration(info);
+      WXMediaInfoLib.WXMediaInfoDestroy(info);
       this.Bitrate = bitrate;
       this.Fps = (float) avgFps;
       this.Size = fileSize;
