@@ -312,9 +312,9 @@ namespace Zenvitor.ScreenRecorderPro3.Models
     }
 
     /// <summary>
-    /// Saving runs on a pool task and returns at once. The XML is built from a snapshot outside the
-    /// lock, with the newest entries first, and only the file write is locked, so overlapping saves
-    /// never write together and the last one to write wins.
+    /// Saving runs on a pool task and returns at once. The snapshot, the XML (newest entries first)
+    /// and the file write all happen under the lock, so overlapping saves never write together and
+    /// the last one to write holds the newest snapshot.
     /// </summary>
     private static void SaveRecordFileList()
     {
@@ -322,11 +322,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       {
         try
         {
-          XElement content1 = new XElement((XName) "Record");
-          foreach (RecordAVFile recordAvFile in ((IEnumerable<RecordAVFile>) RecordAVFileList.FileListArray).Where<RecordAVFile>((Func<RecordAVFile, bool>) (i => i.FileProperties == enumFilePropertity.AVFiles)).OrderByDescending<RecordAVFile, DateTime>((Func<RecordAVFile, DateTime>) (f => f.CreateTime)))
-            content1.Add((object) new XElement((XName) "Item", (object) new XAttribute((XName) "File", (object) recordAvFile.FullPath), (object) new XAttribute((XName) "Size", (object) recordAvFile.Size), (object) new XAttribute((XName) "Duration", (object) recordAvFile.Duration), (object) new XAttribute((XName) "RecPriority", (object) (int) recordAvFile.RecPriority), (object) new XAttribute((XName) "Bitrate", (object) recordAvFile.Bitrate), (object) new XAttribute((XName) "Fps", (object) recordAvFile.Fps), (object) new XAttribute((XName) "PicPath", (object) (recordAvFile.FilePicName ?? "")), (object) new XAttribute((XName) "FileRenewName", (object) (recordAvFile.FileRenewName ?? "")), (object) new XAttribute((XName) "ShowMoreUrl", (object) (recordAvFile.ShowMoreUrl ?? ""))));
           lock (RecordAVFileList._recFileListMutex)
           {
+            XElement content1 = new XElement((XName) "Record");
+            foreach (RecordAVFile recordAvFile in ((IEnumerable<RecordAVFile>) RecordAVFileList.FileListArray).Where<RecordAVFile>((Func<RecordAVFile, bool>) (i => i.FileProperties == enumFilePropertity.AVFiles)).OrderByDescending<RecordAVFile, DateTime>((Func<RecordAVFile, DateTime>) (f => f.CreateTime)))
+              content1.Add((object) new XElement((XName) "Item", (object) new XAttribute((XName) "File", (object) recordAvFile.FullPath), (object) new XAttribute((XName) "Size", (object) recordAvFile.Size), (object) new XAttribute((XName) "Duration", (object) recordAvFile.Duration), (object) new XAttribute((XName) "RecPriority", (object) (int) recordAvFile.RecPriority), (object) new XAttribute((XName) "Bitrate", (object) recordAvFile.Bitrate), (object) new XAttribute((XName) "Fps", (object) recordAvFile.Fps), (object) new XAttribute((XName) "PicPath", (object) (recordAvFile.FilePicName ?? "")), (object) new XAttribute((XName) "FileRenewName", (object) (recordAvFile.FileRenewName ?? "")), (object) new XAttribute((XName) "ShowMoreUrl", (object) (recordAvFile.ShowMoreUrl ?? ""))));
             XDocument content2 = new XDocument(new XDeclaration("1.0", "utf-8", "yes"), new object[0]);
             content2.Add((object) content1);
             content2.Save(RecordAVFileList.recordFilePath);
@@ -345,21 +345,21 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       {
         try
         {
-          XElement content1 = new XElement((XName) "Screenshot");
-          foreach (RecordAVFile recordAvFile in ((IEnumerable<RecordAVFile>) RecordAVFileList.FileListArray).Where<RecordAVFile>((Func<RecordAVFile, bool>) (i => i.FileProperties == enumFilePropertity.ScreenShotFiles)).OrderByDescending<RecordAVFile, DateTime>((Func<RecordAVFile, DateTime>) (f => f.CreateTime)))
-          {
-            // A screenshot without Duration gets its pixel size, for example "1920*1080". Opening
-            // the image reads the file, and a failure there aborts the whole save.
-            string str = recordAvFile.Duration;
-            if (str == null)
-            {
-              using (Bitmap bitmap = new Bitmap(recordAvFile.FullPath))
-                str = bitmap.Width.ToString() + "*" + bitmap.Height.ToString();
-            }
-            content1.Add((object) new XElement((XName) "Item", (object) new XAttribute((XName) "File", (object) recordAvFile.FullPath), (object) new XAttribute((XName) "Size", (object) recordAvFile.Size), (object) new XAttribute((XName) "Duration", (object) str)));
-          }
           lock (RecordAVFileList._recFileListMutex)
           {
+            XElement content1 = new XElement((XName) "Screenshot");
+            foreach (RecordAVFile recordAvFile in ((IEnumerable<RecordAVFile>) RecordAVFileList.FileListArray).Where<RecordAVFile>((Func<RecordAVFile, bool>) (i => i.FileProperties == enumFilePropertity.ScreenShotFiles)).OrderByDescending<RecordAVFile, DateTime>((Func<RecordAVFile, DateTime>) (f => f.CreateTime)))
+            {
+              // A screenshot without Duration gets its pixel size, for example "1920*1080". Opening
+              // the image reads the file, and a failure there aborts the whole save.
+              string str = recordAvFile.Duration;
+              if (str == null)
+              {
+                using (Bitmap bitmap = new Bitmap(recordAvFile.FullPath))
+                  str = bitmap.Width.ToString() + "*" + bitmap.Height.ToString();
+              }
+              content1.Add((object) new XElement((XName) "Item", (object) new XAttribute((XName) "File", (object) recordAvFile.FullPath), (object) new XAttribute((XName) "Size", (object) recordAvFile.Size), (object) new XAttribute((XName) "Duration", (object) str)));
+            }
             XDocument content2 = new XDocument(new XDeclaration("1.0", "utf-8", "yes"), new object[0]);
             content2.Add((object) content1);
             content2.Save(RecordAVFileList.screenshotFilePath);
