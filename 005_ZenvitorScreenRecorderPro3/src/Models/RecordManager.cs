@@ -399,7 +399,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                     TrialSaveFileDialogHelper.Show(ViewModelLocator.Instance.Main);
                 });
             }
-            CheckStopResult(CurRecord.RecOptions.OutputFile);
+            CheckStopResult(CurRecord != null ? CurRecord.RecOptions.OutputFile : outputFile);
             // Cancelled stops, and stops with IsSaveFile cleared, add no file to the list.
             // IsSaveFile is then reset to true for the next stop.
             if (stopType != enumRecStopType.Cancel && IsSaveFile)
