@@ -111,6 +111,33 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
         }
 
         [Fact]
+        public void StatusChangeOfALoadedTaskRefreshesTheTaskList()
+        {
+            // The schedule dialog re-reads the list's status on TaskListStatusChanged.
+            string file = Path.Combine(AppSettings.UserAppDataDir, "ScheduleTasks.xml");
+            Directory.CreateDirectory(AppSettings.UserAppDataDir);
+            string saved = File.Exists(file) ? File.ReadAllText(file) : null;
+            int raised = 0;
+            System.Action onChanged = () => raised++;
+            try
+            {
+                ScheduleTaskIO.SaveTaskListToXml(new List<ScheduleTask>
+                {
+                    new ScheduleTask { Name = "Later", StartTime = DateTime.Now.AddHours(1), Duration = 60 },
+                });
+                ScheduleTaskManager.LoadTasks();
+                ScheduleTaskManager.TaskListStatusChanged += onChanged;
+                ScheduleTaskManager.TaskListArray.Single().Suspend();
+                Assert.Equal(1, raised);
+            }
+            finally
+            {
+                ScheduleTaskManager.TaskListStatusChanged -= onChanged;
+                if (saved == null) File.Delete(file); else File.WriteAllText(file, saved);
+            }
+        }
+
+        [Fact]
         public void CopyDataTakesEverySetting()
         {
             var task = new ScheduleTask

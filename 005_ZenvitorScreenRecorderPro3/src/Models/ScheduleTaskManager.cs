@@ -170,8 +170,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             {
                 task.Stop(ScheduleTask.TaskStopReason.Deleted);
             }
-            // This removal runs outside taskListMutexObj, unlike the lookup above.
-            taskList.Remove(task);
+            // This removal runs under taskListMutexObj, like the lookup above.
+            lock (taskListMutexObj)
+            {
+                taskList.Remove(task);
+            }
 
             log.DebugFormat("Task removed, {0}.", taskName);
 
@@ -321,13 +324,15 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             try
             {
                 // Stops the recording once the recorder's own elapsed time reaches duration; the
-                // timer is then disposed, but the field still holds it, so a later call to
-                // RunTrailCutTasks will not create a new one.
+                // timer is then disposed and the field cleared, so a later call to
+                // RunTrailCutTasks creates a new one.
                 if (UIRecOptions.Instance.RecTime >= duration)
                 {
                     //结束录制
                     UIRecOptions.Instance.StopRecCommand.Execute(null);
                     trailCutTimer?.Dispose();
+                    trailCutTimer = null;
+                    return;
                 }
             }
             catch { }
@@ -584,6 +589,9 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                         foreach (var task in dic.Values)
                         {
                             taskList.Add(task);
+
+                            // 监听任务属性
+                            task.PropertyChanged += OnTaskPropertyChanged;
                         }
                     }
                 }
