@@ -2783,7 +2783,10 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
                     if (RecordWebcamEnabled)
                     {
-                        ViewModelLocator.Instance.CameraPreview.CameraPreviewDialogWindow.Topmost = false;
+                        if (ViewModelLocator.Instance.CameraPreview.CameraPreviewDialogWindow != null)
+                        {
+                            ViewModelLocator.Instance.CameraPreview.CameraPreviewDialogWindow.Topmost = false;
+                        }
                         RecordWebcamEnabled = false;
                     }
                     if (IsShowTeleprompter)//显示提词器
