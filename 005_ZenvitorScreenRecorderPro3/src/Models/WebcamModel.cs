@@ -147,8 +147,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 return;
 
             // Seeds the resolution index on first start: it matches the device's chosen property
-            // by Index, else picks the first property. With an empty property list, the else
-            // branch throws IndexOutOfRange outside the try.
+            // by Index, else picks the first property. With an empty property list, the index
+            // stays unset until the device reports ready.
             if (SelectedPropertyIndex < 0)
             {
                 if (device.SelectedProperty != null)
@@ -162,7 +162,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                         }
                     }
                 }
-                else
+                else if (device.DeviceProperties.Length > 0)
                 {
                     device.SelectedProperty = device.DeviceProperties[0];
                     SelectedPropertyIndex = 0;
