@@ -74,13 +74,15 @@ namespace Zenvitor.ScreenRecorderPro3.Recording.Edit {
         }
 
         public override void HandleDrawingMouseUp(Point pt) {
-            // Bounds are taken from the latest sub-path only.
-            double minX = 0.0, minY = 0.0, maxX = 0.0, maxY = 0.0;
-            foreach (var v in LastestPoints) {
-                minX = v.X < minX ? v.X : minX;
-                maxX = v.X > maxX ? v.X : maxX;
-                minY = v.Y < minY ? v.Y : minY;
-                maxY = v.Y > maxY ? v.Y : maxY;
+            // Bounds are taken from all sub-paths.
+            double minX = double.MaxValue, minY = double.MaxValue, maxX = double.MinValue, maxY = double.MinValue;
+            foreach (var path in pathPoints) {
+                foreach (var v in path) {
+                    minX = v.X < minX ? v.X : minX;
+                    maxX = v.X > maxX ? v.X : maxX;
+                    minY = v.Y < minY ? v.Y : minY;
+                    maxY = v.Y > maxY ? v.Y : maxY;
+                }
             }
             Left = minX;
             Top = minY;
