@@ -91,9 +91,12 @@ namespace Zenvitor.ScreenRecorderPro3.Recording.Edit
         public override void Draw()
         {
             var tb = inputWindow.TextBox;
-            // With empty text, the visual keeps whatever it last rendered.
+            // With empty text, the visual is cleared.
             if (string.IsNullOrEmpty(tb.Text))
             {
+                using (Visual.RenderOpen())
+                {
+                }
                 return;
             }
             // Any exception is swallowed, so a failed render never reaches the caller.
@@ -173,8 +176,8 @@ namespace Zenvitor.ScreenRecorderPro3.Recording.Edit
                 this.Top += dy;
                 // The input window follows the element in screen coordinates.
                 Point newRect = Parent.PointToScreen(new Point(this.Left, this.Top));
-                inputWindow.Left = newRect.X;
-                inputWindow.Top = newRect.Y;
+                inputWindow.Left = CoordinateHelper.ToDeviceIndependent(newRect.X);
+                inputWindow.Top = CoordinateHelper.ToDeviceIndependent(newRect.Y);
             }
         }
 
