@@ -347,12 +347,12 @@ namespace Zenvitor.ScreenRecorderPro3.Recording
 
             // Region should intersect with screen bounds or it will cause Rec exceptions
             Rectangle visibleBounds = ScreenHelper.GetAllScreenBounds();
-            // Rectangle is a struct. Intersect on the property result changes only a copy, so
-            // RecordRect itself is left unchanged here.
+            // Rectangle is a struct, so the intersection is computed and assigned back to
+            // RecordRect.
             if (!visibleBounds.Contains(RecOptions.RecordRect))
             {
                 log.WarnFormat("Screen bounds not contains rec rect: {0}, {1}.", visibleBounds.ToString(), RecOptions.RecordRect.ToString());
-                RecOptions.RecordRect.Intersect(visibleBounds);
+                RecOptions.RecordRect = Rectangle.Intersect(RecOptions.RecordRect, visibleBounds);
                 log.InfoFormat("Corped rec rect: {0}.", RecOptions.RecordRect.ToString());
             }
             // A zero-sized region cannot be recorded, so the call gives up before any window is
