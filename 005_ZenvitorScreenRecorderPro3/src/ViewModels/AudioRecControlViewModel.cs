@@ -159,13 +159,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         break;
                 }
                 
-                // Runs before RecordAudioEnabled is assigned below, so SubmitAudioEnabledBehavior
-                // sees the old value. While recording, choosing "None" after audio was on passes
-                // the previous input, not "None".
-                if (enabled != UIRecOptions.RecordAudioEnabled)
-                {
-                    SubmitAudioEnabledBehavior();
-                }
+                bool audioEnabledChanged = enabled != UIRecOptions.RecordAudioEnabled;
                 
                 // "None" only turns audio off. The last real input stays selected, so turning
                 // audio back on restores it.
@@ -175,6 +169,13 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     AudioDescription = Localization.Localization.Get(selected);
                 }
                 UIRecOptions.RecordAudioEnabled = enabled;
+                
+                // Runs after RecordAudioEnabled and SelectedAudioInput are assigned, so
+                // SubmitAudioEnabledBehavior sees the new values.
+                if (audioEnabledChanged)
+                {
+                    SubmitAudioEnabledBehavior();
+                }
             }
         }
         
