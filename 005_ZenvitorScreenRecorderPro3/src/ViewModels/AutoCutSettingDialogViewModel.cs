@@ -103,6 +103,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             else if (AppSettings.AutoCutRecord == 2 && AppSettings.AutoCutFileSize != 0)
             {
                 AutoCutVideo = true;
+                IsDependOnTime = false;
                 IsDependOnFileSize = true;
                 RecorderCutFileSize = AppSettings.AutoCutFileSize;
             }
