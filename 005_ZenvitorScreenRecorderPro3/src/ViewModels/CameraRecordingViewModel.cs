@@ -234,13 +234,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     // Subscribed before the stop command runs, so the handler is in place when the
                     // stop is reported. It deletes the output only for a webcam stop while the
                     // recording type is Camera.
-                    Rec.onStopped += (string sessionID, enumRecStopType stopType, string outputFile) =>
-                    {
-                        if (stopType == enumRecStopType.WebCam && RecordManager.RecordingType == RecordType.Camera)
-                        {
-                            Helpers.FileDirectoryHelper.TryDelFile(outputFile);
-                        }
-                    };
+                    Rec.onStopped -= OnRecStoppedDeleteOutput;
+                    Rec.onStopped += OnRecStoppedDeleteOutput;
 
                     // Cleared before stopping, so the stopped recording is not kept.
                     RecordManager.IsSaveFile = false;
@@ -267,7 +262,10 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             WebcamModel.Instance.SelectedDeviceNewFrame -= OnWebcamModelSelectedDeviceNewFrame;
             WebcamModel.Instance.StopWebcamDevicePreview(WebcamModel.Instance.SelectedWebCamDevice, this);
             SelectedWebcamIndex = cacheSelectedWebcamIndex;
-            UIRecOptions.Instance.SelectedWebCamDevice.SelectedProperty = cacheSelectedProperty;
+            if (UIRecOptions.Instance.SelectedWebCamDevice != null)
+            {
+                UIRecOptions.Instance.SelectedWebCamDevice.SelectedProperty = cacheSelectedProperty;
+            }
             WebcamModel.Instance.SelectedPropertyIndex = cacheSelectedPropertyIndex;
             IsLefRightFlip = cacheIsLefRightFlip;
             // Setting the label raises OnPropertyChanged, which writes the matching raw input back
@@ -433,13 +431,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 MessageBoxResult result = MessageBoxDialogHelper.Show(this, string.Format("{0}\n{1}", Localization.Localization.Get("SureStopRecording"), Localization.Localization.Get("RecordingWillNotSave")), Localization.Localization.Get("Confirm"), MessageBoxButton.YesNo, MessageBoxImage.Question);
                 if (result == MessageBoxResult.Yes)
                 {
-                    Rec.onStopped += (string sessionID, enumRecStopType stopType, string outputFile) =>
-                    {
-                        if (stopType == enumRecStopType.WebCam && RecordManager.RecordingType == RecordType.Camera)
-                        {
-                            Helpers.FileDirectoryHelper.TryDelFile(outputFile);
-                        }
-                    };
+                    Rec.onStopped -= OnRecStoppedDeleteOutput;
+                    Rec.onStopped += OnRecStoppedDeleteOutput;
                     RecordManager.IsSaveFile = false;
                     UIRecOptions.StopRecCommand.Execute(null);
                 }
@@ -451,6 +444,15 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 }
             }
             this.OnAfterClose();
+        }
+
+        private void OnRecStoppedDeleteOutput(string sessionID, enumRecStopType stopType, string outputFile)
+        {
+            Rec.onStopped -= OnRecStoppedDeleteOutput;
+            if (stopType == enumRecStopType.WebCam && RecordManager.RecordingType == RecordType.Camera)
+            {
+                Helpers.FileDirectoryHelper.TryDelFile(outputFile);
+            }
         }
 
         public void AudioInitialize()
