@@ -114,8 +114,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             else
             {
                 // The handler is attached only when the model is not ready yet, so bindings
-                // re-read NeedUpdateAudio once initialization ends. NeedUpdateAudio itself is not
-                // set true on that path.
+                // re-read NeedUpdateAudio once initialization ends. NeedUpdateAudio is set true
+                // there.
                 RecordModel.InitializeDone += OnRecordModelInitializeDone;
             }
             
@@ -161,6 +161,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         
         private void OnRecordModelInitializeDone()
         {
+            NeedUpdateAudio = true;
             RaisePropertyChanged("NeedUpdateAudio");
             RaisePropertyChanged("NeedUpdateWebcam");
         }
@@ -288,13 +289,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         break;
                 }
                 
-                // Checked before RecordAudioEnabled changes, so the behavior call sees the old
-                // state. While recording, switching to "None" sends the previous input, not
-                // "None".
-                if (enabled != UIRecOptions.RecordAudioEnabled)
-                {
-                    SubmitAudioEnabledBehavior();
-                }
+                // Checked before RecordAudioEnabled changes; the behavior call runs after the
+                // change, so it sees the new state.
+                bool audioEnabledChanged = enabled != UIRecOptions.RecordAudioEnabled;
                 
                 // "None" disables audio but keeps the last real input selected for later
                 // re-enabling.
@@ -304,6 +301,10 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     AudioDescription = Localization.Localization.Get(selected);
                 }
                 UIRecOptions.RecordAudioEnabled = enabled;
+                if (audioEnabledChanged)
+                {
+                    SubmitAudioEnabledBehavior();
+                }
             }
         }
 
