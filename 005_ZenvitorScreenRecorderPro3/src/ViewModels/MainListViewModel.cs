@@ -269,9 +269,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             RecordAVFile targetFile = (selectedItems != null && selectedItems.Count > 0) ?
                 selectedItems[0] as RecordAVFile : null;
 
-            // targetFile is null when nothing is selected, so this dereference throws on an empty
-            // or non-file selection.
-            UIRecOptions.Instance.VideoEditingCommand?.Execute(targetFile.FullPath);
+            // targetFile is null when nothing is selected, so an empty or non-file selection
+            // does nothing.
+            if (targetFile != null)
+            {
+                UIRecOptions.Instance.VideoEditingCommand?.Execute(targetFile.FullPath);
+            }
         }
 
         #region 上传录制文件
