@@ -516,16 +516,16 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         }
 
         /// <summary>
-        /// AudioInputs is offset by one from the shown list (the +1 here and i - 1 below), which
-        /// assumes "None" is its first entry and that no other entries were filtered out.
+        /// The index is into ValidAudioInputs, the shown list, here and below.
         /// </summary>
         enumAudioInput GetSelectedAudioInput()
         {
-            var index = this.SelectedAudioInputIndex + 1;
+            var index = this.SelectedAudioInputIndex;
+            var inputs = ValidAudioInputs;
 
-            if (index < RecordModel.AudioInputs.Length && index >= 0)
+            if (index < inputs.Length && index >= 0)
             {
-                switch (RecordModel.AudioInputs[index])
+                switch (inputs[index])
                 {
                     case "System":
                         return enumAudioInput.SystemAudio;
@@ -550,15 +550,17 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         /// </summary>
         int GetSelectedAudioInputIndex(enumAudioInput input)
         {
-            for (int i = 0; i < RecordModel.AudioInputs.Length; i++)
+            var inputs = ValidAudioInputs;
+
+            for (int i = 0; i < inputs.Length; i++)
             {
-                var name = RecordModel.AudioInputs[i];
+                var name = inputs[i];
 
                 if ((name == "System" && input == enumAudioInput.SystemAudio)
                     || (name == "Microphone" && input == enumAudioInput.Microphone)
                     || (name == "Both" && input == enumAudioInput.Both))
                 {
-                    return i - 1;
+                    return i;
                 }
             }
 
