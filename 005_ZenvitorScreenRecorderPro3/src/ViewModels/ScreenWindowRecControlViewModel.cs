@@ -608,11 +608,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     break;
             }
 
-            // Called before RecordAudioEnabled changes, so the method below reads the old value.
-            if (enable != UIRecOptions.RecordAudioEnabled)
-            {
-                SubmitAudioEnabledBehavior();
-            }
+            // Compared before RecordAudioEnabled changes; the method below runs after, so it reads
+            // the new value.
+            bool audioEnabledChanged = enable != UIRecOptions.RecordAudioEnabled;
 
             if (s != "None")
             {
@@ -621,6 +619,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
 
             UIRecOptions.RecordAudioEnabled = enable;
+
+            if (audioEnabledChanged)
+            {
+                SubmitAudioEnabledBehavior();
+            }
         }
 
         private void SetAudioOptionsCommandImp()
