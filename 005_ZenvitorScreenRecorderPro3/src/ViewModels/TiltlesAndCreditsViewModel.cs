@@ -451,7 +451,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 FileDirectoryHelper.TryDelFile(EditImageInfo.TailImagePath);
 
             // The selection is persisted only on change. An empty font is then replaced by the
-            // caption font, because the dictionary lookups below throw if the key is absent.
+            // caption font, which is also used when the name is not among the installed families.
             if (!FontSetComboxSelectValue.Equals(AppSettings.Font))
             {
                 AppSettings.Font = FontSetComboxSelectValue;
@@ -462,8 +462,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 AppSettings.Font = System.Drawing.SystemFonts.CaptionFont.FontFamily.Name;
                 AppSettings.SaveConfig();
             }
-            EditImageInfo.HeadFontFamily = this.FontSetDic[AppSettings.Font];
-            EditImageInfo.TailFontFamily = this.FontSetDic[AppSettings.Font];
+            System.Drawing.FontFamily selectedFontFamily;
+            if (!this.FontSetDic.TryGetValue(AppSettings.Font, out selectedFontFamily))
+                selectedFontFamily = System.Drawing.SystemFonts.CaptionFont.FontFamily;
+            EditImageInfo.HeadFontFamily = selectedFontFamily;
+            EditImageInfo.TailFontFamily = selectedFontFamily;
             return base.OnOK();
         }
     }
