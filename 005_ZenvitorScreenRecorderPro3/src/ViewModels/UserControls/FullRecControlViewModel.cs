@@ -127,6 +127,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels.UserControls
                 SelectedIndex = 1;
                 SelectedRecOption = MoreRecOptions[0];
             }
+            else if (region == SupportedRegionMode.Window)
+            {
+                // Index 2 is the window tab, matching the mapping in InitOptions.
+                SelectedIndex = 2;
+                SelectedRecOption = MoreRecOptions[1];
+            }
             else
             {
                 // Setting index 0 also runs FullScreenRecordCommand through the SelectedIndex
@@ -196,7 +202,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels.UserControls
             set
             {
                 Set(ref selectedSoundInputOption, value);
-                if (SelectedSoundOutputOption != null)
+                if (SelectedSoundInputOption != null)
                 {
                     // The chosen device id is saved to settings before ChangeAudio, which persists
                     // the config.
