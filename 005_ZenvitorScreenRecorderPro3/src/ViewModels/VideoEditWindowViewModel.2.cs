@@ -1485,6 +1485,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         RecordAVFileList.Add(recordAVFile, false, 0);
                         IsAllChecked = true;
                     }
+                    if (infoPtr != IntPtr.Zero)
+                        WXMediaInfoLib.WXMediaInfoDestroy(infoPtr);
 
                 }
                 catch (Exception e)
@@ -2098,7 +2100,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         {
             IList ilist = param as IList;
             RecordAVFile recordAVFile = ilist != null && ilist.Count > 0 ? ilist[0] as RecordAVFile : null;
-            UIRecOptions.Instance.VideoEditingCommand?.Execute(recordAVFile.FullPath);
+            if (recordAVFile != null)
+                UIRecOptions.Instance.VideoEditingCommand?.Execute(recordAVFile.FullPath);
         }
 
         private void ReturnCommandImpl()
