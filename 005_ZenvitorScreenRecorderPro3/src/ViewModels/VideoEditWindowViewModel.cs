@@ -1008,6 +1008,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             // A new duration resets the selection to the whole file.
             if (e.PropertyName == "Duration")
             {
+                SelectionStart = 0;
                 SelectionEnd = Duration;
                 CutDuration = Duration;
             }
