@@ -166,7 +166,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
             // The repaired file is only accepted once the editor list actually contains it. Only
             // then are the broken source and its list entry deleted.
-            var hasExisted = VideoEditWindowHelper.instance.RecFileList.Any(o => o.FullPath == newFilePath);
+            var hasExisted = VideoEditWindowHelper.instance?.RecFileList.Any(o => o.FullPath == newFilePath) == true;
             if (hasExisted)
             {
                 FileDirectoryHelper.TryDelFile(this.file.FileRenewName);
