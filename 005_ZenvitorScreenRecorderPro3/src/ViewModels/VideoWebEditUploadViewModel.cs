@@ -152,7 +152,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             else
             {
                 //判断数量是否足够
-                if (accountInfo.QuantityInfo.Used > accountInfo.QuantityInfo.Total)
+                if (accountInfo.QuantityInfo.Used >= accountInfo.QuantityInfo.Total)
                 {
                     return AccountService.QuateCheckResult.QuantityNotEnough;
                 }
