@@ -369,7 +369,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
         }
         /// <summary>
-        /// Any running tests are stopped before saving, and the mic handle is then cleared.
+        /// Any running tests are stopped before saving, and their handles are then cleared.
         /// </summary>
         protected override bool OnOK()
         {
@@ -382,6 +382,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             if (AudioSystemFile != IntPtr.Zero)
             {
                 WXMediaInfoLib.WXAudioFilePlayerStop(AudioSystemFile);
+                AudioSystemFile = IntPtr.Zero;
             }
             MessageBoxResult ret = MessageBoxResult.None;
             // Turning on stronger capture needs a restart. The dialog stays open unless the
