@@ -618,9 +618,13 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             }
             else if (e.PropertyName == "CameraFrame")
             {
-                // The preview is hidden while there is no camera frame. The view model's camera
-                // frame is read on the preview thread.
-                previewCtrl.Visibility = VM?.CameraFrame != null ? Visibility.Visible : Visibility.Hidden;
+                // The preview is hidden while there is no camera frame. The visibility is applied
+                // on the preview thread.
+                bool hasCameraFrame = VM?.CameraFrame != null;
+                Dispatcher.FromThread(previewThread)?.Invoke(new System.Action(() =>
+                {
+                    previewCtrl.Visibility = hasCameraFrame ? Visibility.Visible : Visibility.Hidden;
+                }));
             }
             else if (e.PropertyName == "IsVisible")
             {
@@ -634,7 +638,10 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             else if (e.PropertyName == "PreviewShape")
             {
                 //改变预览形状
-                UpdateImageSizeByFrame(UIRecOptions.Instance.SelectedWebCamDevice.SelectedProperty.FrameSize.Width, UIRecOptions.Instance.SelectedWebCamDevice.SelectedProperty.FrameSize.Height);
+                if (UIRecOptions.Instance.SelectedWebCamDevice != null)
+                {
+                    UpdateImageSizeByFrame(UIRecOptions.Instance.SelectedWebCamDevice.SelectedProperty.FrameSize.Width, UIRecOptions.Instance.SelectedWebCamDevice.SelectedProperty.FrameSize.Height);
+                }
             }
         }
 
@@ -1118,7 +1125,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
                 case (int)MouseMoveType.TopRight:
                 case (int)MouseMoveType.RightVertical:
-                    x = originalBounds.Left < 0 ? 0 : originalBounds.Left;
+                    x = originalBounds.Left;
                     w = pt.X > mdsb.Right ? (mdsb.Right - x) : (pt.X - x < minWidth) ? minWidth : (pt.X - x);
                     h = GetSizeLength(false, w, ratio);
 
@@ -1156,8 +1163,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     }
                     break;
                 case (int)MouseMoveType.BottomHorizental:
-                    x = originalBounds.Left < 0 ? 0 : originalBounds.Left;
-                    y = originalBounds.Top < 0 ? 0 : originalBounds.Top;
+                    x = originalBounds.Left;
+                    y = originalBounds.Top;
                     h = pt.Y > mdsb.Bottom ? (mdsb.Bottom - y) : (pt.Y < y + minHeight) ? (minHeight) : (pt.Y - y);
                     w = GetSizeLength(true, h, ratio);
                     if (x + w >= mdsb.Right)
@@ -1238,9 +1245,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             float ratio = (float)originalBounds.Width / (float)originalBounds.Height;
             //圆心
             System.Windows.Point YuanXin = new System.Windows.Point(originalBounds.X + originalBounds.Width / 2d, originalBounds.Y + originalBounds.Width / 2d);
-            // r measures to the edges of mdsb with 0 as the left and top, so it assumes mdsb
-            // starts at the origin.
-            double r = new[] { YuanXin.X, YuanXin.Y, mdsb.Width - YuanXin.X, mdsb.Height - YuanXin.Y }.Min();
+            // r measures to each edge of mdsb.
+            double r = new[] { YuanXin.X - mdsb.Left, YuanXin.Y - mdsb.Top, mdsb.Right - YuanXin.X, mdsb.Bottom - YuanXin.Y }.Min();
             double aa = 0;
             double radius = 0;
             double newr = 0;
@@ -1297,7 +1303,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     break;
 
                 case (int)MouseMoveType.RightVertical:
-                    x = originalBounds.Left < 0 ? 0 : originalBounds.Left;
+                    x = originalBounds.Left;
                     w = pt.X > mdsb.Right ? (mdsb.Right - x) : (pt.X - x < minWidth) ? minWidth : (pt.X - x);
                     h = w / ratio;
 
@@ -1327,8 +1333,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     w = h = (float)(newr * 2);
                     break;
                 case (int)MouseMoveType.BottomHorizental:
-                    x = originalBounds.Left < 0 ? 0 : originalBounds.Left;
-                    y = originalBounds.Top < 0 ? 0 : originalBounds.Top;
+                    x = originalBounds.Left;
+                    y = originalBounds.Top;
                     h = pt.Y > mdsb.Bottom ? (mdsb.Bottom - y) : (pt.Y < y + minHeight) ? (minHeight) : (pt.Y - y);
                     w = h * ratio;
                     if (x + w >= mdsb.Right)
