@@ -108,6 +108,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     dvm.Clear();
                 }
 
+                Dispatcher.FromThread(cameraThread)?.BeginInvokeShutdown(DispatcherPriority.Normal);
+
                 writableBitmap = null;
             }
         }
@@ -499,6 +501,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             using (var stream = new MemoryStream())
             {
                 imgBitmap.Save(stream, ImageFormat.Png);
+                stream.Position = 0;
 
                 image.BeginInit();
                 image.StreamSource = stream;
