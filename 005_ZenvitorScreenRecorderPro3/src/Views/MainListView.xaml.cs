@@ -205,11 +205,15 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             if (App.IsWPS && row != null && row.DataContext != null)
             {
                 RecordAVFile file = row.DataContext as RecordAVFile;
-                // The check is a substring test on ".gif", not an extension comparison. Nothing
-                // here sets the edit item visible again once it is collapsed.
+                // The check is a substring test on ".gif", not an extension comparison. Any other
+                // row shows the edit item again.
                 if (file != null && file.FileProperties == enumFilePropertity.RealTimeFiles && file.FileName.Contains(".gif"))
                 {
                     miRecEdit.Visibility = Visibility.Collapsed;
+                }
+                else
+                {
+                    miRecEdit.Visibility = Visibility.Visible;
                 }
             }
         }
