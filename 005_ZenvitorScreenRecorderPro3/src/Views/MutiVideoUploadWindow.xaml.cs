@@ -32,7 +32,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         protected override async void OnContentRendered(EventArgs e)
         {
             base.OnContentRendered(e);
-            await VM?.UploadStart();
+            if (VM != null)
+                await VM.UploadStart();
         }
 
         /// <summary>
