@@ -103,11 +103,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                         Interval = new TimeSpan(0, 0, 0, 0, 20)
                     };
 
-                    // The lambda captures the hwnd from the first call. The timer is created only
-                    // once, so a later call with a different handle still polls the first window.
+                    // The timer is created only once and reads the current handle on each tick, so
+                    // a later call with a different handle polls the new window.
                     followWindowTimer.Tick += ((sender, args) =>
                     {
-                        SetRecRegion(WindowHelper.GetWindowRect(hwnd));
+                        SetRecRegion(WindowHelper.GetWindowRect(followingWindow));
                     });
                 }
                 followWindowTimer.Start();
@@ -174,6 +174,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         {
             base.OnClosed(e);
             updateZoomRegionTimer?.Stop();
+            followWindowTimer?.Stop();
             vm?.DisposeDelegate();
             UnBindRecEvents();
             log.Debug("Closed.");
@@ -456,6 +457,10 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             {
                 updateZoomRegionTimer?.Stop();
                 UnBindRecEvents();
+                if (!animatingStarted)
+                {
+                    Close();
+                }
                 closeAfterAnimating = true;
                 StopAnimating();
             });
@@ -563,7 +568,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         {
             if (e.PropertyName == nameof(vm.UIRecOptions.Editing))
             {
-                this.SetTransparent(vm.UIRecOptions.Editing);
+                this.SetTransparent(vm.UIRecOptions.Editing || !CanMoveRegion);
             }
             else if (e.PropertyName == nameof(vm.UIRecOptions.IsInWhiteBoard))
             {
