@@ -84,7 +84,10 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 this.VM.UpdateWindowRect += this.OnUpdateWindowRect;
 
                
-                UpdateWindowLocation(this.VM.EditWindow.EditRegion);
+                if (this.VM.EditWindow != null)
+                {
+                    UpdateWindowLocation(this.VM.EditWindow.EditRegion);
+                }
                 this.OnVMRecEditModeChanged();
                 this.UpdateSelectedLineThickness();
 
