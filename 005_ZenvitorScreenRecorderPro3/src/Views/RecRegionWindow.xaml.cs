@@ -217,8 +217,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         }
 
         /// <summary>
-        /// Adds WS_POPUP after the first render. It relies on the handle the hook already cached,
-        /// so on the non-Win10 path, where no hook is added, the handle can still be zero here.
+        /// Adds WS_POPUP after the first render. It relies on the handle cached in
+        /// SourceInitialized, which is set on both the Win10 and the non-Win10 path.
         /// </summary>
         protected override void OnContentRendered(EventArgs e)
         {
@@ -490,6 +490,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         private void RecRegionWindow_SourceInitialized(object sender, EventArgs e)
         {
             hwndSource = PresentationSource.FromVisual(sender as Visual) as HwndSource;
+            handle = new WindowInteropHelper(this).Handle;
             if (isWin10)
             {
                 ((HwndSource)PresentationSource.FromVisual(this)).AddHook(nd);
