@@ -143,7 +143,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         {
             // Compares DisplayIndex, so reordering the columns changes which column counts as the
             // name column.
-            if (e.Column.DisplayIndex == taskNameColumn)
+            if (e.Column.DisplayIndex == taskNameColumn && e.EditAction == DataGridEditAction.Commit)
             {
                 if (VM != null)
                 {
