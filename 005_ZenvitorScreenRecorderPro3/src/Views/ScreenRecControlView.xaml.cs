@@ -697,6 +697,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 return;
             }
 
+            foreach (var old in meuCameras.Items.OfType<MenuItemEx>().Where(x => x.Tag is WebCamDevice).ToList())
+                meuCameras.Items.Remove(old);
+            foreach (var old in meuCamerasRecording.Items.OfType<MenuItemEx>().Where(x => x.Tag is WebCamDevice).ToList())
+                meuCamerasRecording.Items.Remove(old);
+
             // Walks the webcams backwards and inserts each at position 0. This keeps the list
             // order and places all webcams ahead of the XAML items, so menu index i is webcam
             // index i.
