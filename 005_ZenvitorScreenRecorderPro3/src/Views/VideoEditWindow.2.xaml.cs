@@ -510,7 +510,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         /// Returns the remove-watermark box as fractions of the canvas, "x,y,width,height". For
         /// example, a 160x90 box at (320,180) on a 640x360 canvas gives "0.5,0.5,0.25,0.25". It
         /// returns an empty string when there is no such box. The numbers are formatted with the
-        /// current culture, unlike the round string in OnGetWatermarkImageCallback.
+        /// invariant culture, like the round string in OnGetWatermarkImageCallback.
         /// </summary>
         private string OnGetRemoveWaterMarkRound()
         {
@@ -524,7 +524,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     double height = wmc.Height / watermarkCanvas.ActualHeight;
                     double x = bound.Left / watermarkCanvas.ActualWidth;
                     double y = bound.Top / watermarkCanvas.ActualHeight;
-                    return $"{x},{y},{width},{height}";
+                    return string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}", x, y, width, height);
                 }
             }
             return "";
@@ -1014,7 +1014,10 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             }
             else if (e.Key == Key.V)
             {
-                PasteWatermarkControl(copiedWatermarkCtrl);
+                if ((Keyboard.Modifiers & ModifierKeys.Control) == ModifierKeys.Control)
+                {
+                    PasteWatermarkControl(copiedWatermarkCtrl);
+                }
             }
             else if (e.Key == Key.Left)
             {
