@@ -163,6 +163,27 @@ namespace Zenvitor.ScreenRecorderPro3.Tests
             Assert.Equal(2, Seconds(converter.DstFile), 0);
         }
 
+        /// <summary>The edit view writes the area with a decimal point in every culture.</summary>
+        [Fact]
+        public void ExportReadsTheRemovedAreaWhereTheDecimalSeparatorIsAComma()
+        {
+            var culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                var converter = new VideoConverter { SrcFile = Recording("logo.mp4", 2, true, "320x240"), DstFile = Path.Combine(dir, "clean.mp4"), EndTime = 2000, VideoWidth = 320, VideoHeight = 240, RemoveRound = "0.75,0.75,0.25,0.25" };
+
+                converter.StartConvert();
+                Wait(converter);
+
+                Assert.Equal(ConvertState.Completed, converter.State);
+            }
+            finally
+            {
+                CultureInfo.CurrentCulture = culture;
+            }
+        }
+
         /// <summary>The main list gives no size: the parts take the first file's.</summary>
         [Fact]
         public void MainListMergeScalesThePartsToTheFirstFilesSize()

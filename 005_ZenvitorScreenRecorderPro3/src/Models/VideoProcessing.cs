@@ -278,8 +278,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             l = t = w = h = 0;
             var parts = (round ?? "").Split(',');
             return parts.Length == 4
-                && double.TryParse(parts[0], out l) && double.TryParse(parts[1], out t)
-                && double.TryParse(parts[2], out w) && double.TryParse(parts[3], out h)
+                && double.TryParse(parts[0], NumberStyles.Float, CultureInfo.InvariantCulture, out l) && double.TryParse(parts[1], NumberStyles.Float, CultureInfo.InvariantCulture, out t)
+                && double.TryParse(parts[2], NumberStyles.Float, CultureInfo.InvariantCulture, out w) && double.TryParse(parts[3], NumberStyles.Float, CultureInfo.InvariantCulture, out h)
                 && w > 0 && h > 0;
         }
     }

@@ -195,6 +195,10 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         protected override void OnClosed(EventArgs e)
         {
             base.OnClosed(e);
+            if (frameThread != null)
+            {
+                Dispatcher.FromThread(frameThread)?.InvokeShutdown();
+            }
             IsClosed = true;
             GC.Collect();
         }
@@ -582,7 +586,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     double height = ((WatermarkControl)watermarkCtrl).Height / watermarkCanvas.ActualHeight;
                     double pl = bounds.Left / watermarkCanvas.ActualWidth;
                     double pt = bounds.Top / watermarkCanvas.ActualHeight;
-                    return string.Format("{0},{1},{2},{3}", pl, pt, width, height);
+                    return string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}", pl, pt, width, height);
                 }
             }
             return "";
@@ -1447,7 +1451,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     MemoryStream ms = new MemoryStream();
                     try
                     {
-                        using (Stream fileStream = System.IO.File.Open((string)e1, System.IO.FileMode.Open))
+                        using (Stream fileStream = System.IO.File.Open((string)e1, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite))
                         {
                             // The whole file is copied into memory, and the orientation is read
                             // from the file stream. The file is then closed, and the bitmap reads
