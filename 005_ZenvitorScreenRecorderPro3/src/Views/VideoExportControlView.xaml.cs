@@ -92,6 +92,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             App.Current.Dispatcher.Invoke(() =>
             {
                 var vm = VM;
+                if (vm == null)
+                    return;
                 switch (e.PropertyName)
                 {
                     case nameof(VM.Progress):
