@@ -118,11 +118,6 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 vm.PropertyChanged -= OnVMPropertyChanged;
                 vm.VideoPlayerVideoDataHandle = (a, c, d) => { };
                 vm.VideoPlayerVideoInitialImageHandler = (a, c, d) => { };
-            }
-            else
-            {
-                // This branch also runs when vm is null, and the lines below dereference vm
-                // unconditionally.
                 vm.FreeAfterStopped = true;
                 vm.StopCommand?.Execute(null);
             }
