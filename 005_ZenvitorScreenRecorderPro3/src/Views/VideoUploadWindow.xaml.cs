@@ -91,7 +91,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
             // Any state other than Minimized, including Normal or Maximized, puts the owner back
             // to its saved state.
-            if (WindowState != WindowState.Minimized)
+            if (WindowState != WindowState.Minimized && Owner != null)
                 Owner.WindowState = ownerBeforeState;
         }
 
