@@ -522,9 +522,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             Canvas.SetLeft(wmc, x);
             Canvas.SetTop(wmc, y);
 
-            // The current ActualWidth is stored, not w, because the layout has not applied the new
-            // Width yet.
-            wmc.StretchSelfBounds = new Rect(x, y, wmc.ActualWidth, h);
+            // The requested w is stored, not the current ActualWidth, because the layout has not
+            // applied the new Width yet.
+            wmc.StretchSelfBounds = new Rect(x, y, w, h);
             wmc.StretchContainerSize = new Size(watermarkCanvas.ActualWidth, watermarkCanvas.ActualHeight);
         }
         #region
