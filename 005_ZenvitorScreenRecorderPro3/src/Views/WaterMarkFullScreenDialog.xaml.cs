@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Threading.Tasks;
 using System.Windows;
@@ -49,6 +50,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
             //monitor esc full screen event
             MainWindow.Instance.EscFullScreen += EscFullScreen;
+            Closed += (s, e) => MainWindow.Instance.EscFullScreen -= EscFullScreen;
         }
 
 
@@ -222,10 +224,10 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     // DPI scale back into canvas units.
                     arrArea = PicWaterMarkHistoryArea.Split(',');
                     WatermarkControlUpdate(wmc,
-                        double.Parse(arrArea[0]) / Helpers.DpiHelper.DpiScaleFactorX,
-                        double.Parse(arrArea[1]) / Helpers.DpiHelper.DpiScaleFactorY,
-                        double.Parse(arrArea[2]) / Helpers.DpiHelper.DpiScaleFactorX,
-                        double.Parse(arrArea[3]) / Helpers.DpiHelper.DpiScaleFactorY);
+                        double.Parse(arrArea[0], CultureInfo.InvariantCulture) / Helpers.DpiHelper.DpiScaleFactorX,
+                        double.Parse(arrArea[1], CultureInfo.InvariantCulture) / Helpers.DpiHelper.DpiScaleFactorY,
+                        double.Parse(arrArea[2], CultureInfo.InvariantCulture) / Helpers.DpiHelper.DpiScaleFactorX,
+                        double.Parse(arrArea[3], CultureInfo.InvariantCulture) / Helpers.DpiHelper.DpiScaleFactorY);
                 }
                 else
                 {
@@ -234,8 +236,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     // the control's current size, so the watermark keeps its relative position
                     // when its text or font changes.
                     WatermarkControlUpdate(wmc,
-                        double.Parse(arrArea[0]) * (FullScreenWidth - wmc.ActualWidth),
-                        double.Parse(arrArea[1]) * (FullScreenHeight - wmc.ActualHeight),
+                        double.Parse(arrArea[0], CultureInfo.InvariantCulture) * (FullScreenWidth - wmc.ActualWidth),
+                        double.Parse(arrArea[1], CultureInfo.InvariantCulture) * (FullScreenHeight - wmc.ActualHeight),
                         wmc.ActualWidth,
                         wmc.ActualHeight);
                 }
@@ -408,7 +410,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
                 // Picture areas are stored as absolute physical pixels "left,top,width,height", so
                 // the DIP values are multiplied by the DPI scale.
-                PicWaterMarkHistoryArea = string.Format("{0},{1},{2},{3}",
+                PicWaterMarkHistoryArea = string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}",
                     rect.Left * Helpers.DpiHelper.DpiScaleFactorX,
                     rect.Top * Helpers.DpiHelper.DpiScaleFactorY,
                     wmc.ActualWidth * Helpers.DpiHelper.DpiScaleFactorX,
@@ -431,7 +433,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 // 1720; Left 860 stores 0.5.
                 var width = rect.Left * Helpers.DpiHelper.DpiScaleFactorX / widthDiff;
                 var height = rect.Top * Helpers.DpiHelper.DpiScaleFactorY / heightDiff;
-                TextWaterMarkHistoryArea = string.Format("{0},{1}", width, height);
+                TextWaterMarkHistoryArea = string.Format(CultureInfo.InvariantCulture, "{0},{1}", width, height);
             }
         }
         #endregion
