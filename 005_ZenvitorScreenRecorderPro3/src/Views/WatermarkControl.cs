@@ -441,10 +441,18 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             {
                 this.tbText.TextDecorations = TextDecorations.Underline;
             }
+            else
+            {
+                this.tbText.TextDecorations = null;
+            }
 
             if (font.Strikeout)
             {
                 this.tbContent.TextDecorations = TextDecorations.Strikethrough;
+            }
+            else
+            {
+                this.tbContent.TextDecorations = null;
             }
         }
 
