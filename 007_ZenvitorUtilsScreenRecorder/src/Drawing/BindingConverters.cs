@@ -176,7 +176,7 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
 
         protected override float Convert(decimal o)
         {
-            return System.Convert.ToInt16(o);
+            return System.Convert.ToSingle(o);
         }
         public static DecimalFloatConverter GetInstance()
         {
