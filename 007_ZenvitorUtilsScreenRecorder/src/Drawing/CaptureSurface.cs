@@ -446,9 +446,9 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
 				int yDelta = currentMousePos.Y - mouseStartPos.Y;
 				if (mouseDownElement.Selected)
 				{
-					if (isSurfaceMoveMadeUndoable && xDelta != 0 && yDelta != 0)
+					if (!isSurfaceMoveMadeUndoable && (xDelta != 0 || yDelta != 0))
 					{
-						isSurfaceMoveMadeUndoable = false;
+						isSurfaceMoveMadeUndoable = true;
 						// Only allow the moving of the element to be made undoable ONCE
 						selectedElements.MakeBoundsChangeUndoable(false);
 					}
