@@ -178,7 +178,7 @@ namespace  Zenvitor.Utils.ScreenRecorder.Drawing
 			} catch(Exception ex) {
                 // On failure, for example an uninstalled family making FontFamily throw, the
                 // previous font stays in place.
-                log.ErrorFormat("Failed to change font, {0}, {1}, {2}, {3}, {4}.",
+                (log ?? LogManager.GetLogger(typeof(TextContainer))).ErrorFormat("Failed to change font, {0}, {1}, {2}, {3}, {4}.",
                     ex.Message, fontFamily, bBold, bItalic, iFontSize);
 			}
 		}
@@ -208,8 +208,8 @@ namespace  Zenvitor.Utils.ScreenRecorder.Drawing
 			base.CloneData(srcObj);
 			TextContainer srcCnt = srcObj as TextContainer;
 			if(srcCnt != null){
-				// The font instance is shared with the source, not copied.
-				font = srcCnt.font;
+				// The font instance is copied from the source, not shared.
+				font = srcCnt.font != null ? (Font)srcCnt.font.Clone() : null;
 			}			
 		}
 	}
