@@ -126,9 +126,10 @@ namespace Zenvitor.Utils.ScreenRecorder
             }
             catch
             {
-                // Assigning through the property reparses the saved path, which restores
+                // Restoring the field and reparsing the saved path restores
                 // directory, name, title and extension together.
-                FullPath = backupPath;
+                this.fullPath = backupPath;
+                SetDirAndName();
             }
         }
 
