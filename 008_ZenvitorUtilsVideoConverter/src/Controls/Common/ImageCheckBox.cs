@@ -393,11 +393,12 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
 
         protected override void RefreshImages()
         {
-            // The base refresh does not return early, so the checked branch below still runs and
-            // overwrites the images with checked-state lookups, which fall back to the base ones
-            // when unchecked.
+            // An unchecked box keeps the images of the base refresh.
             if (!Checked)
+            {
                 base.RefreshImages();
+                return;
+            }
 
             if (Disabled || !Enabled)
             {
