@@ -317,7 +317,9 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
                 c = control;
                 rowspan = GetRowSpan(c);
                 colspan = GetColumnSpan(c);
-                tcp = GetCellPosition(c);
+                tcp = GetPositionFromControl(c);
+                if (tcp.Row < 0 || tcp.Column < 0)
+                    continue;
                 // Inside a spanned area, inner top and left lines are removed, so a control
                 // spanning 2x2 cells shows one box instead of four.
                 for (int i = 0; i < rowspan; i++)
