@@ -82,8 +82,8 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
             switch (m.Msg)
             {
                 // The border is drawn after the native paint so it stays on top; it only happens
-                // with FixedSingle, and the client rectangle is used so the outline fits inside
-                // the window.
+                // with FixedSingle, and the window size is used so the outline covers the native
+                // border.
                 case 0xF: //WM_PAINT
                     if (BorderStyle == BorderStyle.FixedSingle)
                     {
@@ -92,14 +92,13 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
                         {
                             using (var g = Graphics.FromHdc(dc))
                             {
-                                var rtClient = new NativeMethods.RECT();
-                                NativeMethods.GetClientRect(m.HWnd, ref rtClient);
                                 // This pen is created for each paint message and not disposed
                                 // here.
                                 g.DrawRectangle(new Pen(BorderColor),
-                                    new Rectangle(rtClient.Left, rtClient.Top,
-                                        rtClient.Width - 1, rtClient.Height - 1));
+                                    new Rectangle(0, 0,
+                                        Width - 1, Height - 1));
                             }
+                            NativeMethods.ReleaseDC(m.HWnd, dc);
                             m.Result = IntPtr.Zero;
                         }
                     }
