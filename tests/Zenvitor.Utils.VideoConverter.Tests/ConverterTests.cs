@@ -432,6 +432,27 @@ namespace Zenvitor.Utils.VideoConverter.Tests
             }
         }
 
+        [Fact]
+        public void TypedDecimal_IsReadBackInACommaCulture()
+        {
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                using (var box = new UpDownBoxDouble { DecimalPlaces = 1, MaxValue = 1000, Value = 1.5 })
+                {
+                    // A zero typed after the value shown.
+                    box.Controls.OfType<TextBox>().Single().Text += "0";
+
+                    Assert.Equal(1.5, box.Value);
+                }
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
+        }
+
         private class PaintDepthList : ImageListBox
         {
             private int _depth;

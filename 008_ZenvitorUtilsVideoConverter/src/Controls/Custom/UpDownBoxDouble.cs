@@ -20,7 +20,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Custom
         /// </summary>
         protected override string Format(double value)
         {
-            return string.Format(string.Format("{{0:F{0}}}", DecimalPlaces.Clamp(0, 10)), value);
+            return string.Format(CultureInfo.InvariantCulture, string.Format("{{0:F{0}}}", DecimalPlaces.Clamp(0, 10)), value);
         }
 
         protected override double Parse(string text)
