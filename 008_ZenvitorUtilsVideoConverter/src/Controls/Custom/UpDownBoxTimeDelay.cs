@@ -26,7 +26,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Custom
         protected override string Format(long value)
         {
             var ts = TimeSpan.FromMilliseconds(value);
-            return string.Format("{0:F1}", ts.TotalSeconds);
+            return string.Format(CultureInfo.InvariantCulture, "{0:F1}", ts.TotalSeconds);
         }
 
         protected override long Parse(string text)
