@@ -225,6 +225,10 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.Base
                 var rect = ClientRectangle;
                 // The bitmap takes the size of the client rectangle; a zero width or height makes
                 // the Bitmap constructor throw.
+                if (rect.Width <= 0 || rect.Height <= 0)
+                {
+                    return;
+                }
                 var bitmap = new Bitmap(rect.Width, rect.Height, PixelFormat.Format32bppArgb);
                 DrawToBitmap(bitmap, rect);
                 GC.Collect();
@@ -250,6 +254,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.Base
                 // disposed form.
                 _cancelSubscribe.Cancel();
                 _rePaintShadowSubject.OnCompleted();
+                Languages.CurrentLanguageChanged -= OnCurrentLanguageChanged;
 
                 if (components != null)
                 {
@@ -408,7 +413,13 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.Base
             // the form is first shown.
             LoadImages();
             LoadText();
-            Languages.CurrentLanguageChanged += (sender, args) => LoadText();
+            Languages.CurrentLanguageChanged -= OnCurrentLanguageChanged;
+            Languages.CurrentLanguageChanged += OnCurrentLanguageChanged;
+        }
+
+        private void OnCurrentLanguageChanged(object sender, EventArgs args)
+        {
+            LoadText();
         }
 
         protected override void OnLoad(EventArgs e)
