@@ -228,6 +228,12 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.Base
                 
                 Owner.VisibleChanged -= OwnerOnVisibleChanged;
 
+                if (_oldWndProcOwner != IntPtr.Zero && Owner.IsHandleCreated)
+                {
+                    NativeMethods.SetWindowLong(new HandleRef(Owner, Owner.Handle), NativeMethods.WindowLongs.GWL_WNDPROC,
+                        (NativeMethods.WndProc)Marshal.GetDelegateForFunctionPointer(_oldWndProcOwner, typeof(NativeMethods.WndProc)));
+                    _oldWndProcOwner = IntPtr.Zero;
+                }
             }
             
             if (disposing)
