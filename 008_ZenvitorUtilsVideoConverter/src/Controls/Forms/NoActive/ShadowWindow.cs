@@ -480,6 +480,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.NoActive
             // SetWindowPos to real changes. An empty rectangle means this window or the parent
             // form is hidden.
             Observable.Interval(TimeSpan.FromMilliseconds(50))
+                      .ObserveOn(new ControlSchedulerEx(this))
                       .Select(i =>
                           {
                               if (!Visible)
