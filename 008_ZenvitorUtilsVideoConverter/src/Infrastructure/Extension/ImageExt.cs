@@ -136,7 +136,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
             }
 
             var img = new Bitmap(image.Width, image.Height,
-                IndexedPixelFormats.Contains(image.PixelFormat) ? PixelFormat.Format32bppArgb : image.PixelFormat);
+                PixelFormat.Format32bppArgb);
             using (var graphics = Graphics.FromImage(img))
             {
                 graphics.PixelOffsetMode = PixelOffsetMode.Half; // 像素偏移模式，表示消除锯齿
