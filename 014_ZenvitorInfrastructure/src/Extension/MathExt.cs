@@ -138,11 +138,11 @@ namespace Zenvitor.Infrastructure.Extension
         {
             // Reads the high word as a signed 16-bit number, for example 0xFFFF gives -1. This is
             // useful for screen coordinates that can be negative.
-            return checked((short)HiWord(n));
+            return unchecked((short)HiWord(n));
         }
         public static int SignedLoWord(this int n)
         {
-            return checked((short)LoWord(n));
+            return unchecked((short)LoWord(n));
         }
         public static int HiDWord(this IntPtr n)
         {
@@ -225,8 +225,8 @@ namespace Zenvitor.Infrastructure.Extension
         {
             return value1.CompareTo(value2) > 0 ?
                 (value1.CompareTo(value) > 0 &&
-                value.CompareTo(value2) >= 0) : (value2.CompareTo(value) >= 0 &&
-                value.CompareTo(value1) > 0);
+                value.CompareTo(value2) >= 0) : (value2.CompareTo(value) > 0 &&
+                value.CompareTo(value1) >= 0);
         }
         /// <summary>
         /// Excludes the smaller bound and includes the larger one, whichever argument it is.
@@ -236,8 +236,8 @@ namespace Zenvitor.Infrastructure.Extension
         {
             return value1.CompareTo(value2) > 0 ?
                 (value1.CompareTo(value) >= 0 &&
-                value.CompareTo(value2) > 0) : (value2.CompareTo(value) > 0 &&
-                value.CompareTo(value1) >= 0);
+                value.CompareTo(value2) > 0) : (value2.CompareTo(value) >= 0 &&
+                value.CompareTo(value1) > 0);
         }
         /// <summary>
         /// Counts decimal digits with a balanced comparison tree. Zero and every negative value
