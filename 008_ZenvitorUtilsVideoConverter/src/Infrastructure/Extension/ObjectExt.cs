@@ -172,7 +172,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
                                         {
                                         }
                                         return null;
-                                    }).FirstOrDefault();
+                                    }).FirstOrDefault(o => o != null);
                     if (value != null)
                     {
                         return value;
@@ -191,7 +191,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
                                  {
                                  }
                                  return null;
-                             }).FirstOrDefault();
+                             }).FirstOrDefault(o => o != null);
                     if (value != null)
                     {
                         return value;
@@ -230,7 +230,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
         }
         public static string AllToString(this object @object)
         {
-            PropertyInfo[] properties = @object.GetType().GetProperties();
+            PropertyInfo[] properties = @object.GetType().GetProperties().Where(info => info.GetIndexParameters().Length == 0).ToArray();
             FieldInfo[] fields = @object.GetType().GetFields();
             // Names are padded with dots to the longest name plus 24, so the values line up. The
             // lines are then sorted by name, ignoring case.
