@@ -263,9 +263,9 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
         {
             try
             {
-                if (string.IsNullOrEmpty(str)) return Environment.NewLine;
+                if (string.IsNullOrEmpty(str)) return string.Empty;
                 str = str.Trim();
-                if (string.IsNullOrEmpty(str)) return Environment.NewLine;
+                if (string.IsNullOrEmpty(str)) return string.Empty;
                 // Forward slashes become backslashes so that the splitting below sees only one
                 // separator kind.
                 str = str.Replace('/', Path.DirectorySeparatorChar);
@@ -344,10 +344,15 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
 
             for (var i = 0; i < Math.Min(arrSrc.Length, arrDest.Length); i++)
             {
-                // Segments equal at the same index, ignoring case, are blanked on both sides.
+                // Segments equal at the same index, ignoring case, are blanked on both sides, up to
+                // the first that differs.
                 if (string.Equals(arrSrc[i], arrDest[i], StringComparison.OrdinalIgnoreCase))
                 {
                     arrSrc[i] = arrDest[i] = null;
+                }
+                else
+                {
+                    break;
                 }
             }
 
