@@ -66,10 +66,11 @@ namespace Zenvitor.Utils.VideoConverter.Model
                 {
                     return;
                 }
+                var size = Size;
                 _left = value;
                 checked
                 {
-                    _right = Left + Size;
+                    _right = Left + size;
                 }
 
                 OnPropertyChanged(() => Location);
@@ -158,9 +159,9 @@ namespace Zenvitor.Utils.VideoConverter.Model
 
         public int CompareTo(ClipRange other)
         {
-            // Orders by Left, then by Right. The checked cast throws OverflowException when the
-            // difference exceeds the int range, e.g. Left values 3,000,000,000 apart.
-            return checked((int)((_left != other._left) ? (_left - other._left) : (_right - other._right)));
+            // Orders by Left, then by Right. The positions are compared directly, so any
+            // difference within the long range orders correctly.
+            return (_left != other._left) ? _left.CompareTo(other._left) : _right.CompareTo(other._right);
         }
 
         public bool Equals(ClipRange other)
