@@ -234,6 +234,29 @@ namespace Zenvitor.Utils.VideoConverter.Tests
         }
 
         [Fact]
+        public void Merge_Cancelled_KeepsTheConvertedFiles()
+        {
+            var dir = _media.OutputDir();
+            Parameters.CurrentIsMerge = true;
+            using (var owner = new Form())
+            using (var timer = new System.Windows.Forms.Timer { Interval = 10 })
+            {
+                owner.Show();
+                // The merge dialog is cancelled as soon as it shows.
+                timer.Tick += (sender, args) => Application.OpenForms.OfType<Controls.Forms.FormProgress>().ToList().ForEach(dialog => dialog.DialogResult = DialogResult.Cancel);
+                timer.Start();
+                Tuple<Tuple<string, string>[], Tuple<bool?, string>> result = null;
+                Parameters.StartConvertAll(new[] { ConversionTask.Create(_media.A, false), ConversionTask.Create(_media.B, false) }, ownerForMerge: owner).Subscribe(r => result = r);
+                Pump(() => result != null, 120);
+                Pump(() => false, 1);
+
+                Assert.Null(result.Item2.Item1);
+                var temp = Assert.Single(Directory.GetDirectories(dir, "temp_*"));
+                Assert.Equal(2, Directory.GetFiles(temp, "*.avi").Length);
+            }
+        }
+
+        [Fact]
         public void ProfileDropDown_ChoosesTheFormatAndPreset()
         {
             UseProfile("MP4", new ProfileVideo { Codec = "H.264" }, new ProfileAudio { Codec = "AAC" });

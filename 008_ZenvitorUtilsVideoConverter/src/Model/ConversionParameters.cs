@@ -295,13 +295,13 @@ namespace Zenvitor.Utils.VideoConverter.Model
                                                                                                            try
                                                                                                            {
                                                                                                                // Recursive delete only when merging and the merge
-                                                                                                               // did not report failure (true or null). Otherwise
-                                                                                                               // only an already-empty temp folder is removed, so
-                                                                                                               // converted files survive a failed merge or a plain
-                                                                                                               // conversion. The timer retries five times, 400 ms
-                                                                                                               // apart, because files may still be held open just
-                                                                                                               // after conversion ends.
-                                                                                                               Directory.Delete(tempDir, CurrentIsMerge && result.Item2.Item1 != false);
+                                                                                                               // succeeded. Otherwise only an already-empty temp
+                                                                                                               // folder is removed, so converted files survive a
+                                                                                                               // failed or cancelled merge or a plain conversion.
+                                                                                                               // The timer retries five times, 400 ms apart,
+                                                                                                               // because files may still be held open just after
+                                                                                                               // conversion ends.
+                                                                                                               Directory.Delete(tempDir, CurrentIsMerge && result.Item2.Item1 == true);
                                                                                                            }
                                                                                                            catch
                                                                                                            {
