@@ -396,23 +396,9 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms
                                       : ConversionTask == null || task == null
                                             ? picPlayer.Size
                                             : new Size(task.out_reso_w, task.out_reso_h);
-                var mediaBounds = new RectangleF(PointF.Empty, currentSize);
-                RectangleF editBounds;
-                // This must use the same fitting as CurrentItemChanged. Otherwise a round trip
-                // between pixels and fractions would shift the watermark.
-                if (watermark.ReferenceSize.IsEmpty)
-                    editBounds = mediaBounds;
-                else
-                {
-                    var referenceSize = watermark.ReferenceSize;
-                    var scaleX = mediaBounds.Width / referenceSize.Width;
-                    var scaleY = mediaBounds.Height / referenceSize.Height;
-                    editBounds = scaleX < scaleY
-                                     ? new RectangleF(mediaBounds.Left, mediaBounds.Top + (mediaBounds.Height - referenceSize.Height * scaleX) / 2f,
-                                                      mediaBounds.Width, referenceSize.Height * scaleX)
-                                     : new RectangleF(mediaBounds.Left + (mediaBounds.Width - referenceSize.Width * scaleY) / 2f, mediaBounds.Top,
-                                                      referenceSize.Width * scaleY, mediaBounds.Height);
-                }
+                // The reference becomes the current frame below, so CurrentItemChanged fits the
+                // fractions to the whole frame: they are taken of it here too.
+                var editBounds = new RectangleF(PointF.Empty, currentSize);
                 var editRect = new RectangleF(Convert.ToSingle(udWatermarkX.Value),
                                               Convert.ToSingle(udWatermarkY.Value),
                                               Convert.ToSingle(udWatermarkW.Value),
