@@ -412,7 +412,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms
             // The owner chain is walked to its root, so minimizing hides the whole owner stack and
             // not only this dialog.
             Form formMain = Owner;
-            while (formMain.Owner != null)
+            while (formMain != null && formMain.Owner != null)
                 formMain = formMain.Owner;
             if (formMain != null)
                 formMain.WindowState = FormWindowState.Minimized;
