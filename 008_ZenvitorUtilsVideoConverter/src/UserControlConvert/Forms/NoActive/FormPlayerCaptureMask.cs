@@ -558,7 +558,9 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms.NoActive
                 var rcValue = value;
 
                 // size it with the original size
-                var rcOriginalClient = new RectangleF(PointF.Empty, SourceOriginalSize);
+                var rcOriginalClient = SourceOriginalSize.Width == 0 || SourceOriginalSize.Height == 0
+                    ? (RectangleF)rcClient
+                    : new RectangleF(PointF.Empty, SourceOriginalSize);
                 // limit size of rectangle by original size
                 if (rcValue.Width > rcOriginalClient.Width)
                     rcValue = new RectangleF(rcOriginalClient.Left, rcValue.Top, rcOriginalClient.Width, rcValue.Height);
@@ -661,11 +663,11 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms.NoActive
             get { return _rotateFlip; }
             set
             {
+                // The frame is read in source coordinates under the old rotation and written
+                // back under the new one, so it keeps covering the same part of the video.
+                var target = TargetRectangle;
                 if (SetProperty(ref _rotateFlip, value, () => RotateFlip))
                 {
-                    // The frame is read in source coordinates under the old rotation and written
-                    // back under the new one, so it keeps covering the same part of the video.
-                    var target = TargetRectangle;
 
                     // Repainting is suspended so OriginalSize and the frame change together
                     // without an intermediate paint.
