@@ -500,7 +500,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert
             this.tableLayoutPanelEx6.ColumnCount = 2;
             this.tableLayoutPanelEx6.ColumnStyles.Add(new ColumnStyle());
             this.tableLayoutPanelEx6.ColumnStyles.Add(new ColumnStyle(SizeType.Percent, 100F));
-            this.tableLayoutPanelEx6.Controls.Add(this.btnOpenOutput, 1, 0);
+            this.tableLayoutPanelEx6.Controls.Add(this.btnOpenOutput, 0, 1);
             this.tableLayoutPanelEx6.Controls.Add(this.btnSettings, 0, 0);
             this.tableLayoutPanelEx6.Controls.Add(this.chkConvert, 1, 0);
             this.tableLayoutPanelEx6.CursorDefault = null;
