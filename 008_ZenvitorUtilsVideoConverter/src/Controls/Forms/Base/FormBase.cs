@@ -165,8 +165,8 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.Base
         public bool Active
         {
             // Form's non-public Active property is read through reflection; any value other than
-            // true reads as false.
-            get { return (PtrActive.GetValue(this) as bool?) == true; }
+            // true, or a missing property (Mono has none), reads as false.
+            get { return (PtrActive?.GetValue(this) as bool?) == true; }
             set { PtrActive.SetValue(this, value); }
         }
 

@@ -46,12 +46,12 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls.OldStyle
                 if (c != null)
                 {
                     var form = c.FindForm();
-                    if (form != null && form.Focused)
+                    if (form != null)
                     {
                         var baseForm = form as FormBase;
-                        // Only reached when form.Focused is already true, so the FormBase.Active
-                        // check never changes the result.
-                        if ((baseForm != null && baseForm.Active) || form.Focused)
+                        // The form counts as active when FormBase reports it so or when keyboard
+                        // focus is anywhere inside it.
+                        if ((baseForm != null && baseForm.Active) || form.ContainsFocus)
                         {
                             // Focus is not taken from a text box, so typing there is not cut off
                             // by moving the mouse.
