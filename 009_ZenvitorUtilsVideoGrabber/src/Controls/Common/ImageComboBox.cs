@@ -61,6 +61,8 @@ namespace Zenvitor.Utils.VideoGrabber.Controls.Common
                     // SetProperty returns false and the recursion stops.
                     if (_itemsCollection.Count > 0 && SelectedIndex.IsClamp(0, _itemsCollection.Count - 1))
                         SelectedItem = _itemsCollection[SelectedIndex];
+                    else if (_itemsCollection.IndexOf(SelectedItem) != -1)
+                        SelectedItem = default(TItem);
                 }
             }
         }
