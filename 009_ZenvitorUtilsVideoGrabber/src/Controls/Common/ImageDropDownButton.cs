@@ -471,7 +471,7 @@ namespace Zenvitor.Utils.VideoGrabber.Controls.Common
 				if (dropDownButtonImage != null)
 				{
 					SizeF dropDownImageSize = new SizeF(triangleHeight * dropDownButtonImage.Width / dropDownButtonImage.Height, triangleHeight);
-					g.DrawImageUnscaled(dropDownButtonImage, Rectangle.Round(new RectangleF(new PointF(dropDownButtonArea.Left + (dropDownButtonArea.Width - dropDownImageSize.Width) / 2, dropDownButtonArea.Top + (dropDownButtonArea.Height - dropDownImageSize.Height) / 2), dropDownImageSize)));
+					g.DrawImage(dropDownButtonImage, Rectangle.Round(new RectangleF(new PointF(dropDownButtonArea.Left + (dropDownButtonArea.Width - dropDownImageSize.Width) / 2, dropDownButtonArea.Top + (dropDownButtonArea.Height - dropDownImageSize.Height) / 2), dropDownImageSize)));
 				}
 				else
 				{
