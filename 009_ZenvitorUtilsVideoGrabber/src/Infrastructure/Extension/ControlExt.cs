@@ -339,7 +339,10 @@ namespace Zenvitor.Utils.VideoGrabber.Infrastructure.Extension
 
             if (!PaintFrozenDict.ContainsKey(control))
             {
-                PaintFrozenDict.TryAdd(control, 0);
+                if (PaintFrozenDict.TryAdd(control, 0))
+                {
+                    control.Disposed += (sender, e) => { int count; PaintFrozenDict.TryRemove((Control)sender, out count); };
+                }
             }
 
             // Only the first freeze sends WM_SETREDRAW off. A control with no handle or that is
