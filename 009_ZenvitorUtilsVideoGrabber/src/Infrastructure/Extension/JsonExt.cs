@@ -104,10 +104,9 @@ namespace Zenvitor.Utils.VideoGrabber.Infrastructure.Extension
         {
             try
             {
-                // This first attempt ignores the read settings, so the custom date format is used
-                // only when it fails; a null token from empty text throws here and reaches the
-                // fallback.
-                return ToJToken(jsonString).ToObject<T>();
+                // This first attempt reads through the parsed token with the read settings; a null
+                // token from empty text throws here and reaches the fallback.
+                return ToJToken(jsonString).ToObject<T>(JsonSerializer.Create(JsonReadSerializerSettings));
             }
             catch
             {
