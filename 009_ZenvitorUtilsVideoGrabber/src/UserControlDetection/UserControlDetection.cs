@@ -240,7 +240,7 @@ namespace Zenvitor.Utils.VideoGrabber.UserControlDetection
                 browser.LoadHtml(html, url);
                 browser.FrameLoadEnd += (o, e) =>
                 {
-                    page.Visible = true;
+                    BeginInvoke(new Action(() => page.Visible = true));
                 };
             }
         }
