@@ -95,6 +95,7 @@ namespace Zenvitor.WPS
             if (isInit)
             {
                 int res = dcrm_uninit();
+                isInit = false;
                 WPS.WriteLogInfo(string.Format("WpsReport, Uninit:{0}.", res == 0 ? "Success" : "Fail"));
                 log.InfoFormat("WpsReport, Uninit:{0}.", res == 0 ? "Success" : "Fail");
             }
