@@ -67,11 +67,14 @@ namespace Zenvitor.LightEditorPro.Adorners
         }
 
         /// <summary>
-        /// Handlers are attached on every data context change, so a context switched twice
-        /// subscribes the same handler twice.
+        /// Handlers are detached and attached again on every data context change, so a context
+        /// switched twice still subscribes each handler once.
         /// </summary>
         private void dataContextChanged(object sender, DependencyPropertyChangedEventArgs e) {
 
+            this.PreviewMouseLeftButtonDown -= Move_MouseDown;
+            this.MouseMove -= Move_MouseMove;
+            this.MouseUp -= Move_MouseUp;
             this.PreviewMouseLeftButtonDown += Move_MouseDown;
             this.MouseMove += Move_MouseMove;
             this.MouseUp += Move_MouseUp;
@@ -110,6 +113,7 @@ namespace Zenvitor.LightEditorPro.Adorners
                 // together, so the whole change is applied in one step.
                 sourceVM.UniformAdjust(startTrackTime, endTrackTime);
                 sourceVM.SetPreviewAss(false);
+                deltaHorizontal = 0;
             }
             this.ReleaseMouseCapture();
         }
