@@ -80,7 +80,7 @@ namespace Zenvitor.LightEditorPro
             H264Profile = ini.Get("Main", "H264Profile", "High");
             if (!App.IsDll)
             {
-                ini.Write("Main", "ExportSaveDir", ExportSaveDir);
+                ExportSaveDir = ini.Get("Main", "ExportSaveDir", "");
             }
 
             UseSelectDir = ini.Get("Main", "UseSelectDir", false);
