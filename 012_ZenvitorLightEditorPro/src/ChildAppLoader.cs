@@ -100,7 +100,23 @@ namespace Zenvitor.LightEditorPro
 
             //创建子应用实体
             //注意:在子应用实现IAppLoader接口时指定了命名空间和类型名
-            dynamic appInstance = appDomain.CreateInstanceFromAndUnwrap(assemblyPath, extensionName + ".AppExtension");
+            dynamic appInstance;
+            try
+            {
+                appInstance = appDomain.CreateInstanceFromAndUnwrap(assemblyPath, extensionName + ".AppExtension");
+            }
+            catch (Exception ex)
+            {
+                Console.WriteLine(ex.Message);
+                try
+                {
+                    AppDomain.Unload(appDomain);
+                }
+                catch (Exception)
+                {
+                }
+                return;
+            }
             AppItem appItem = new AppItem() { AppDomain = appDomain, Instance = appInstance };
             apps.Add(appItem);
 
