@@ -17,6 +17,9 @@ namespace Zenvitor.LightEditorPro.Controls
             : base(adornedElement)
         {
             _child = child;
+            // A child left on an earlier adorner must be released before this one can take it.
+            var previous = VisualTreeHelper.GetParent(_child) as UIElementAdorner;
+            previous?.RemoveVisualChild(previous._child);
             // Making the child a visual child lets it render and take input. The count and getter
             // below must agree with this single child.
             AddVisualChild(_child);
