@@ -155,17 +155,14 @@ namespace Zenvitor.LightEditorPro.Controls
 
         protected override void OnCellEditEnding(DataGridCellEditEndingEventArgs e)
         {
-            this.Columns[e.Column.DisplayIndex].IsReadOnly = true;
+            e.Column.IsReadOnly = true;
             base.OnCellEditEnding(e);
             isEditing = false;
         }
 
         protected override void OnItemsChanged(NotifyCollectionChangedEventArgs e)
         {
-            if (e.Action != NotifyCollectionChangedAction.Remove)
-            {
-                base.OnItemsChanged(e);
-            }
+            base.OnItemsChanged(e);
 
             if (e.Action == NotifyCollectionChangedAction.Add)
             {
