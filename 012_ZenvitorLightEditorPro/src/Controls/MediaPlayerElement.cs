@@ -166,7 +166,7 @@ namespace Zenvitor.LightEditorPro.Controls
         /// <summary>当媒体打开的时候，设置滑块的最大值</summary>
         private async void Player_MediaOpened(object sender, RoutedEventArgs e)
         {
-            // With AutoPlay on, nothing is done here and the clock keeps playing as begun.
+            // With AutoPlay on, the clock is not paused here and keeps playing as begun.
             if (AutoPlay == false)
             {
                 if (PreLoad)
@@ -180,14 +180,14 @@ namespace Zenvitor.LightEditorPro.Controls
                     playButton.Visibility = Visibility.Visible;
                     IsPlaying = false;
                 }
-                // Speed set before the clock existed is applied here, since OnSpeedChanged skips a
-                // null clock.
-                mediaClock.Controller.SpeedRatio = Speed;
-                // The slider range is in milliseconds, e.g. a 2 min 30 s clip gives a maximum of
-                // 150000.
-                progressSlider.Maximum = mediaClock.NaturalDuration.TimeSpan.TotalMilliseconds;
-                IsProgressing = false;
             }
+            // Speed set before the clock existed is applied here, since OnSpeedChanged skips a
+            // null clock.
+            mediaClock.Controller.SpeedRatio = Speed;
+            // The slider range is in milliseconds, e.g. a 2 min 30 s clip gives a maximum of
+            // 150000.
+            progressSlider.Maximum = mediaClock.NaturalDuration.TimeSpan.TotalMilliseconds;
+            IsProgressing = false;
         }
         
         private void VolumeSlider_Loaded(object sender, RoutedEventArgs e)
@@ -253,6 +253,8 @@ namespace Zenvitor.LightEditorPro.Controls
             // the same clip only toggles play and pause. Without PreLoad, the first click here is
             // what creates the clock.
             ChangeSource();
+            if (mediaClock == null)
+                return;
             // A clock that ran to its end or was stopped cannot simply resume; it has to be begun
             // again from zero. The button state and IsPlaying are then set by
             // MediaClock_CurrentStateInvalidated.
@@ -316,11 +318,10 @@ namespace Zenvitor.LightEditorPro.Controls
             if (!string.IsNullOrEmpty(Source))
             {
                 var currentSource = Source;
-                // The comparison is against the Uri's AbsoluteUri, so Source has to be given in
-                // the same absolute form for repeated calls to reuse the clock instead of
-                // reloading it.
+                // The comparison is against the string the current timeline was created from, so
+                // repeated calls with the same Source reuse the clock instead of reloading it.
                 if (mediaTimeline?.Source?.AbsoluteUri != null
-                    && currentSource.Equals(mediaTimeline?.Source?.AbsoluteUri))
+                    && currentSource.Equals(mediaTimeline?.Source?.OriginalString))
                 {
                     return;
                 }
@@ -611,7 +612,7 @@ namespace Zenvitor.LightEditorPro.Controls
         /// <summary>当前时间改变，设置进度条的值</summary>
         private void MediaClock_CurrentTimeInvalidated(object sender, EventArgs e)
         {
-            if (mediaClock.CurrentTime.HasValue && mediaClock.NaturalDuration.HasTimeSpan)
+            if (!isSliderUpdating && mediaClock.CurrentTime.HasValue && mediaClock.NaturalDuration.HasTimeSpan)
             {
                 // The flag is raised around both assignments so that ProgressSlider_ValueChanged
                 // does not seek the clock back to the value it just reported, which would stutter
