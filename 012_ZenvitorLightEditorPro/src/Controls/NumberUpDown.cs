@@ -194,23 +194,23 @@ namespace Zenvitor.LightEditorPro.Controls
             base.OnApplyTemplate();
             if (incrementButton != null)
             {
-                incrementButton.MouseLeftButtonDown -= IncrementButton_MouseLeftButtonDown;
+                incrementButton.PreviewMouseLeftButtonDown -= IncrementButton_MouseLeftButtonDown;
             }
             incrementButton = GetTemplateChild(PART_IncrementButton) as Button;
 
             if (incrementButton != null)
             {
-                incrementButton.MouseLeftButtonDown += IncrementButton_MouseLeftButtonDown;
+                incrementButton.PreviewMouseLeftButtonDown += IncrementButton_MouseLeftButtonDown;
             }
 
             if (decrementButton != null)
             {
-                decrementButton.MouseLeftButtonDown -= DecrementButton_MouseLeftButtonDown;
+                decrementButton.PreviewMouseLeftButtonDown -= DecrementButton_MouseLeftButtonDown;
             }
             decrementButton = GetTemplateChild(PART_DecrementButton) as Button;
             if (decrementButton != null)
             {
-                decrementButton.MouseLeftButtonDown += DecrementButton_MouseLeftButtonDown;
+                decrementButton.PreviewMouseLeftButtonDown += DecrementButton_MouseLeftButtonDown;
             }
         }
 
