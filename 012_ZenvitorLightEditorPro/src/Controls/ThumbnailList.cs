@@ -1,6 +1,7 @@
 using Zenvitor.Media.Editing;
 using Zenvitor.Media.Editing.Extension;
 using System;
+using System.Collections.Specialized;
 using System.ComponentModel;
 using System.Linq;
 using System.Runtime.CompilerServices;
@@ -67,8 +68,23 @@ namespace Zenvitor.LightEditorPro.Controls
                 this.MediaItem.PropertyChanged += MediaItem_PropertyChanged;
             }
             SetRedraw();
-            this.SizeChanged += (s2, e2) => { SetElementWidth(); };
+            this.SizeChanged += ThumbnailList_SizeChanged;
             RefreshThumbnail();
+        }
+
+        private void ThumbnailList_SizeChanged(object sender, SizeChangedEventArgs e)
+        {
+            SetElementWidth();
+        }
+
+        private void ElementThumbnails_CollectionChanged(object sender, NotifyCollectionChangedEventArgs e)
+        {
+            Invalidate();
+        }
+
+        private void ElementThumbnails_PropertyChanged(object sender, PropertyChangedEventArgs e)
+        {
+            Invalidate();
         }
 
         private void MediaItem_PropertyChanged(object sender, PropertyChangedEventArgs e)
@@ -92,6 +108,13 @@ namespace Zenvitor.LightEditorPro.Controls
         protected override void OnUnloaded(object sender, RoutedEventArgs e)
         {
             base.OnUnloaded(sender, e);
+            this.SizeChanged -= ThumbnailList_SizeChanged;
+            if (this.MediaItem != null)
+            {
+                this.MediaItem.PropertyChanged -= MediaItem_PropertyChanged;
+                MediaItem.ElementThumbnails.CollectionChanged -= ElementThumbnails_CollectionChanged;
+                MediaItem.ElementThumbnails.PropertyChanged -= ElementThumbnails_PropertyChanged;
+            }
         }
 
         /// <summary>
@@ -128,8 +151,8 @@ namespace Zenvitor.LightEditorPro.Controls
             {
                 // Any change to the thumbnail collection or its properties forces a redraw, so
                 // arriving thumbnails appear.
-                MediaItem.ElementThumbnails.CollectionChanged += (sender, e) => { Invalidate(); };
-                MediaItem.ElementThumbnails.PropertyChanged += (sender, e) => { Invalidate(); };
+                MediaItem.ElementThumbnails.CollectionChanged += ElementThumbnails_CollectionChanged;
+                MediaItem.ElementThumbnails.PropertyChanged += ElementThumbnails_PropertyChanged;
             }
         }
         private void SetGenElements()
