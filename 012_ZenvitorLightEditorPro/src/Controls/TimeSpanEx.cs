@@ -140,7 +140,7 @@ namespace Zenvitor.LightEditorPro.Controls
                 }
                 else
                 {
-                    SelectionStart = Text.Length - 1;
+                    SelectionStart = Text.Length;
                 }
             }
         }
