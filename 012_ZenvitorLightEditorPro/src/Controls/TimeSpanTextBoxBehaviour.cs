@@ -1,6 +1,7 @@
 namespace Zenvitor.LightEditorPro.Controls
 {
     using System;
+    using System.Globalization;
     using System.Linq;
     using System.Windows;
     using System.Windows.Controls;
@@ -284,7 +285,7 @@ namespace Zenvitor.LightEditorPro.Controls
                 try
                 {
                     TimeSpan newTimeSpan = TimeSpanParse(Convert.ToString(e.DataObject.GetData(DataFormats.Text)).Trim(),
-                        _timerFormat == TimerFormats.Minutes);
+                        _timerFormat == TimerFormats.Minutes, _timerFormat);
                     if (newTimeSpan > _maxTimeSpan) newTimeSpan = _maxTimeSpan;
                     if (newTimeSpan < _minTimeSpan) newTimeSpan = _minTimeSpan;
                     SetValue(_textBox, newTimeSpan);
@@ -375,7 +376,7 @@ namespace Zenvitor.LightEditorPro.Controls
         {
             // Position 0 is always accepted; elsewhere a digit greater than that position's
             // maximum character is refused.
-            return !(value > _maxCharacterValues[position] && position < _textBox.Text.Length) || position == 0;
+            return !(position < _textBox.Text.Length && value > _maxCharacterValues[position]) || position == 0;
         }
 
         private void ReplaceDigit(int position, char digit, bool normal = false)
@@ -402,13 +403,13 @@ namespace Zenvitor.LightEditorPro.Controls
                 position--;
             }
             prefix += digit.ToString() + postfix;
-            TimeSpan newTimeSpan = TimeSpanParse(prefix, _timerFormat == TimerFormats.Minutes);
+            TimeSpan newTimeSpan = TimeSpanParse(prefix, _timerFormat == TimerFormats.Minutes, _timerFormat);
             // An out-of-range result is replaced by the limit's text, so Text and Value always
             // agree with the clamped value.
             if (newTimeSpan > _maxTimeSpan) prefix = TimeSpanFormat(_maxTimeSpan, _formatString);
             if (newTimeSpan < _minTimeSpan) prefix = TimeSpanFormat(_minTimeSpan, _formatString);
             _textBox.Text = prefix;
-            SetValue(_textBox, TimeSpanParse(prefix, _timerFormat == TimerFormats.Minutes));
+            SetValue(_textBox, TimeSpanParse(prefix, _timerFormat == TimerFormats.Minutes, _timerFormat));
             _textBox.SelectionStart = normal ? position + 1 : position;
             _isBusy = false;
         }
@@ -433,7 +434,7 @@ namespace Zenvitor.LightEditorPro.Controls
             // look-ahead needs two more mask characters, which the trailing spaces in the mask
             // supply; for "hh:mm:ss.ff", the first 'm' gives 10 minutes per step.
             int multi = (_formatString[selectionStart] != _formatString[selectionStart + 1] ? 1 : _formatString[selectionStart] != _formatString[selectionStart + 2] ? 10 : 100) * amount;
-            TimeSpan newTimeSpan = TimeSpanParse(_textBox.Text, _timerFormat == TimerFormats.Minutes);
+            TimeSpan newTimeSpan = TimeSpanParse(_textBox.Text, _timerFormat == TimerFormats.Minutes, _timerFormat);
             switch (_formatString[selectionStart])
             {
                 case 'm':
@@ -587,7 +588,7 @@ namespace Zenvitor.LightEditorPro.Controls
                 int hours = 0;
                 int mins = 0;
                 string[] parts = value.Split(':');
-                double seconds = Double.Parse(parts.Last());
+                double seconds = Double.Parse(parts.Last(), CultureInfo.InvariantCulture);
                 double secondsNotFractioned = Math.Floor(seconds);
                 int milliseconds = Convert.ToInt32((seconds - secondsNotFractioned) * 1000);
                 if (timerFormats == TimerFormats.Frames)
