@@ -44,14 +44,14 @@ namespace Zenvitor.LightEditorPro.Converters
                 switch (p)
                 {
                     case "Left":
-                        // Unchecking Left or Right writes Center back, so clearing a button resets
-                        // the alignment to Center.
-                        return b ? System.Windows.Forms.HorizontalAlignment.Left : System.Windows.Forms.HorizontalAlignment.Center;
+                        // Unchecking a button writes nothing back, so the newly checked button
+                        // alone sets the alignment.
+                        return b ? (object)System.Windows.Forms.HorizontalAlignment.Left : Binding.DoNothing;
                     case "Right":
-                        return b ? System.Windows.Forms.HorizontalAlignment.Right : System.Windows.Forms.HorizontalAlignment.Center;
+                        return b ? (object)System.Windows.Forms.HorizontalAlignment.Right : Binding.DoNothing;
                     case "Center":
-                        // Center is written back whether the button is checked or not.
-                        return System.Windows.Forms.HorizontalAlignment.Center;
+                        // Center is written back only when the button is checked.
+                        return b ? (object)System.Windows.Forms.HorizontalAlignment.Center : Binding.DoNothing;
                     default:
                         return System.Windows.Forms.HorizontalAlignment.Center;
                 }
