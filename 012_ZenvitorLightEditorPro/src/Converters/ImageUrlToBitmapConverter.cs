@@ -17,8 +17,8 @@ namespace Zenvitor.LightEditorPro.Converters
                 string url = (value ?? "").ToString();
                 BitmapImage img = new BitmapImage();
                 img.BeginInit();
-                // With CacheOption None the image loads lazily and keeps no cached copy.
-                img.CacheOption = BitmapCacheOption.None;
+                // With CacheOption OnLoad the image is read fully into memory at load, so the file is not held open.
+                img.CacheOption = BitmapCacheOption.OnLoad;
                 img.CreateOptions = BitmapCreateOptions.IgnoreImageCache;
                 img.UriSource = new Uri(url, UriKind.RelativeOrAbsolute);
                 img.EndInit();
