@@ -27,10 +27,10 @@ namespace Zenvitor.LightEditorPro.Converters
                 double endPoint = (double)values [2];
                 double length = (double)values[3];
 
-                // For example max 10, min 20, endPoint 0 and length 300 give 300 * 10 / 20 + 0 =
+                // For example max 10, min 20, endPoint 0 and length 300 give 300 * (10 - 0) / (20 - 0) =
                 // 150. When min equals endPoint, double division yields Infinity or NaN rather
                 // than throwing.
-                var r = length * max / (min - endPoint) + endPoint;
+                var r = length * (max - endPoint) / (min - endPoint);
                 if (parameter as string == "PlayerProgress")
                 {
                     var offest = 4.0; //拖动按钮宽度的一半
