@@ -469,7 +469,7 @@ namespace Zenvitor.LightEditorPro.DependencyProperties
                 Rect visibleRect = isCropEmpty
                     ? rectToSource
                     : new Rect(rectToSource.Location - (Vector)cropToSource.Location, rectToSource.Size);
-                Rect result = visibleRect.RotateFlipRect(cropToSource.Size, rotateFlip);
+                Rect result = visibleRect.RotateFlipRect(isCropEmpty ? sourceSize : cropToSource.Size, rotateFlip);
                 result.Scale(ratio, ratio);
                 // The offset centres the scaled image, leaving margins on one axis.
                 result.Offset((targetSize.Width - containerSize.Width) / 2, (targetSize.Height - containerSize.Height) / 2);
