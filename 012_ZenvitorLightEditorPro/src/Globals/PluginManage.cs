@@ -100,12 +100,12 @@ namespace Zenvitor.LightEditorPro.Globals
             }
         }
         /// <summary>
-        /// Unlike binding, InnerPlugin is not null-checked here, so this throws if the plugin was
+        /// Like binding, InnerPlugin is null-checked here, so nothing is unbound if the plugin was
         /// never created.
         /// </summary>
         private void UnBindPluginEvents()
         {
-            if (plugin != null)
+            if (plugin != null && plugin.InnerPlugin != null)
             {
                 plugin.InnerPlugin.OnRequesting -= plugin_onRequesting;
                 plugin.InnerPlugin.OnDownloadProgressChanged -= plugin_onDownloadProgressChanged;
