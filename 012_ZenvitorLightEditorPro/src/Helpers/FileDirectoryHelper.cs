@@ -23,7 +23,14 @@ namespace Zenvitor.LightEditorPro.Helpers
 
         public  static string DefaultOutputDirectory 
         {
-            get { return defaultOutputDirectory; }
+            get
+            {
+                if (string.IsNullOrEmpty(defaultOutputDirectory))
+                {
+                    IntializeDefaultOutputDirectory();
+                }
+                return defaultOutputDirectory;
+            }
         }
         public static void TryDelFile(string filePath)
         {
@@ -179,7 +186,7 @@ namespace Zenvitor.LightEditorPro.Helpers
             {
                 try
                 {
-                    return Path.GetFileNameWithoutExtension(fullPath);
+                    return Path.GetExtension(fullPath);
                 }
                 catch
                 {
