@@ -41,7 +41,7 @@ namespace Zenvitor.LightEditorPro.Helpers
         /// handler, which opens the Properties dialog.
         /// </summary>
         private const uint SEE_MASK_INVOKEIDLIST = 12;
-        [DllImport("shell32.dll", CharSet = CharSet.Unicode, CallingConvention = CallingConvention.Cdecl)]
+        [DllImport("shell32.dll", CharSet = CharSet.Unicode, CallingConvention = CallingConvention.StdCall)]
         private static extern bool ShellExecuteEx(ref SHELLEXECUTEINFO lpExecInfo);
 
         public static void ShowFileProperties(string Filename)
