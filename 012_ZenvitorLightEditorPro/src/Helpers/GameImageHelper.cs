@@ -79,10 +79,10 @@ namespace Zenvitor.LightEditorPro.Helpers
 
                 width += 10;
                 width += textSize.Width;
-                // The height only grows when the text is taller than height + 8, so short text
-                // never shrinks it.
-                if (height < textSize.Height - 8)
-                    height = textSize.Height - 8;
+                // The height only grows when the text plus 8 px of margin is taller than height,
+                // so short text never shrinks it.
+                if (height < textSize.Height + 8)
+                    height = textSize.Height + 8;
 
             }
 
