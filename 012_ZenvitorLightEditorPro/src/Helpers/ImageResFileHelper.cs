@@ -134,6 +134,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                     // deleted right after; skipping DeleteObject leaks one GDI object per call.
                     System.Drawing.Bitmap img = new System.Drawing.Bitmap(tmpFilePath);
                     var hBitmap = img.GetHbitmap();
+                    img.Dispose();
                     var souce = Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, System.Windows.Int32Rect.Empty, System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions());
                     DeleteObject(hBitmap);
 
@@ -185,6 +186,8 @@ namespace Zenvitor.LightEditorPro.Helpers
                     // resolution and is not scaled down to 80x56.
                     System.Drawing.Bitmap img = imgB.Clone(imageRect, imgB.PixelFormat);
                     var hBitmap = img.GetHbitmap();
+                    img.Dispose();
+                    imgB.Dispose();
                     var souce = Imaging.CreateBitmapSourceFromHBitmap(hBitmap, IntPtr.Zero, System.Windows.Int32Rect.Empty, System.Windows.Media.Imaging.BitmapSizeOptions.FromEmptyOptions());
                     
                     DeleteObject(hBitmap);
