@@ -40,11 +40,12 @@ namespace Zenvitor.LightEditorPro.Helpers
         {
             get
             {
-                // Updating the count here without clearing the caches makes later calls treat the
-                // old caches as current.
+                // Updating the count here also clears the caches so later calls rebuild them.
                 if (screenCount != Screen.AllScreens.Length)
                 {
                     screenCount = Screen.AllScreens.Length;
+                    screenDevices.Clear();
+                    allScreenBounds = Rectangle.Empty;
                 }
                 return screenCount;
             }
@@ -69,6 +70,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                     screenDevices.Add(GetScreenDeviceName(scn));
                 }
                 screenCount = screenDevices.Count;
+                allScreenBounds = Rectangle.Empty;
             }
 
             return screenDevices.ToArray();
