@@ -49,6 +49,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                 }
                 ConvertProcess.StartInfo.Arguments = arguments;
                 ConvertProcess.Start();
+                ConvertProcess.StandardError.ReadToEnd();
                 ConvertProcess.WaitForExit();
                 return true;
 
