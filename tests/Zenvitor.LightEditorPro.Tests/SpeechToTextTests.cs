@@ -6,6 +6,7 @@ using RecCloud.WebServer;
 using Xunit;
 using Zenvitor.CommUtilities.Services.RecCloud;
 using Zenvitor.CommUtilities.Services.RecCloud.Models;
+using Zenvitor.LightEditorPro.Helpers;
 
 namespace Zenvitor.LightEditorPro.Tests
 {
@@ -64,6 +65,19 @@ namespace Zenvitor.LightEditorPro.Tests
             Assert.Equal(1, summary.state);
             Assert.False(string.IsNullOrEmpty(summary.summary));
             Assert.NotNull(summary.translation);
+        }
+
+        [Fact]
+        public async Task AudioCutShortByACancelIsNotKeptForTheNextRun()
+        {
+            var output = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".wav");
+            var extraction = Task.Run(() => AudioHelper.ExecuteFFmpeg("ffmpeg", "-re -f lavfi -i sine=duration=30 \"" + output + "\" -y", output));
+            for (var i = 0; i < 100 && !(File.Exists(output) && new FileInfo(output).Length > 1024); i++)
+                await Task.Delay(100);
+            AudioHelper.Cancel();
+
+            Assert.False(await extraction);
+            Assert.False(File.Exists(output));
         }
     }
 }

@@ -629,7 +629,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                     FileInfo fileInfo = new FileInfo(outputPath);
                     // Output of 1 KB or less counts as failure and is deleted, so the cache check
                     // in OutputAudio cannot reuse it.
-                    if (fileInfo.Length > 1024)
+                    if (fileInfo.Length > 1024 && !isCancel)
                     {
                         return true;
                     }
