@@ -270,8 +270,9 @@ namespace Zenvitor.LightEditorPro.Models.AIVoiceToTextModel
         }
 
         /// <summary>
-        /// Relies on otherInfo being set when IsDouble is true or origin is unselected; the
-        /// translate type passed is 2 for bilingual and 1 for single.
+        /// Relies on otherInfo being set when IsDouble is true; in single mode nothing is translated
+        /// while neither origin nor a target is selected. The translate type passed is 2 for
+        /// bilingual and 1 for single.
         /// </summary>
         public void StartTranslateCommandImpl(object para)
         {
@@ -282,6 +283,7 @@ namespace Zenvitor.LightEditorPro.Models.AIVoiceToTextModel
             }
             else
             {
+                if (!originInfo.IsSelected && otherInfo == null) return;
                 toLang = originInfo.IsSelected ? originInfo.Key : otherInfo.Key;
             }
 
