@@ -435,6 +435,7 @@ namespace Zenvitor.LightEditorPro.Models.ChatVideoModel
         private void CopyTextToClipboard(string text)
         {
             // Clipboard.SetText throws on null, so a message with no answer cannot be copied.
+            if (text == null) return;
             Clipboard.SetText(text);
         }
 
@@ -465,9 +466,16 @@ namespace Zenvitor.LightEditorPro.Models.ChatVideoModel
             }
             catch (WebServerException ex)
             {
-                // Only WebServerException is handled here. Any other exception passes up to the
-                // caller after FinalizeUI runs.
+                // WebServerException is reported to statistics; other exceptions are handled
+                // below, and FinalizeUI runs in either case.
                 HandleError(aiMessage, ex);
+            }
+            catch (Exception ex)
+            {
+                log.Error(ex.Message);
+                aiMessage.ImgGifVisibility = false;
+                aiMessage.Answer = LangEx.Get("ConvertFail");
+                aiMessage.Errored = true;
             }
             finally
             {
