@@ -54,14 +54,15 @@ namespace Zenvitor.LightEditorPro.Models
                 ConvertProcess.Start();
                 ConvertProcess.BeginErrorReadLine();
 
-                // Returns true whenever the process exits, whatever exit code ffmpeg returns. Only
-                // thrown exceptions give false.
+                // Returns true only when ffmpeg exits with code 0. A non-zero exit code or a
+                // thrown exception gives false.
                 ConvertProcess.WaitForExit();  // 等待进程结束
+                int exitCode = ConvertProcess.ExitCode;
                 ConvertProcess.Close();
                 ConvertProcess.Dispose();
 
                 ConvertProcess = null;
-                return true;
+                return exitCode == 0;
             }
             catch (Exception)
             {
