@@ -254,7 +254,7 @@ namespace Zenvitor.LightEditorPro.Models
                     else
                         res = false;
                 }
-                if (!res)
+                if (!res && FFmpegConvert != null)
                 {
                     log.Info("ffmpeg convert:step 2");
                     res = FFmpegConvert.StartConvert(convertCmdLine1, 0, 100.0 / TimeTotal, ProgressCallBack);
@@ -396,7 +396,7 @@ inputFile, waterMarkInput, imageSize, imageSize, waterMarkFilter, outBitrate, fr
                     else
                         res = false;
                 }
-                if (!res)
+                if (!res && FFmpegConvert != null)
                 {
                     log.Info("ffmpeg convert:step 2");
                     res = FFmpegConvert.StartConvert(convertCmdLine1, 0, 100.0 / TimeTotal, ProgressCallBack);
