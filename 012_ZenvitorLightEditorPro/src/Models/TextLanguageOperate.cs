@@ -107,8 +107,8 @@ namespace Zenvitor.LightEditorPro.Models
         /// <returns></returns>
         public static string SearchVoiceJson(string apiToken, string type = "female", string language = "", string text = "")
         {
-            // None of the parameters are URL-encoded, so text with & or # will break the query.
-            var url = UseEndPoint + voiceSearch + "?gender=" + type + "&language=" + language + "&text=" + text;
+            // Every parameter is URL-encoded so that characters such as & or # stay inside their value.
+            var url = UseEndPoint + voiceSearch + "?gender=" + WebUtility.UrlEncode(type) + "&language=" + WebUtility.UrlEncode(language) + "&text=" + WebUtility.UrlEncode(text);
             string json = string.Empty;
             var httpRes = HttpRequestHelper.HttpGet(url, apiToken);
             if (httpRes != null)
