@@ -212,9 +212,9 @@ namespace Zenvitor.LightEditorPro.Pages
         {
             if (chatListView != null && chatListView.Items.Count > 0)
             {
-                chatListView.ScrollIntoView(chatListView.Items[chatListView.Items.Count - 1]);
                 if (!vm.isLoading)
                 {
+                    chatListView.ScrollIntoView(chatListView.Items[chatListView.Items.Count - 1]);
                     MainScrollViewer.ScrollToEnd();
                 }
             }
@@ -354,10 +354,10 @@ namespace Zenvitor.LightEditorPro.Pages
                     string textFromClipboard = Clipboard.GetText();
 
                     // 获取当前光标位置
-                    int caretIndex = textBox.CaretIndex;
+                    int caretIndex = textBox.SelectionStart;
 
                     // 将剪切板中的文本插入到光标位置
-                    vm.CurrentAIVoiceToTextDetail.UserText = textBox.Text.Insert(caretIndex, textFromClipboard);
+                    vm.CurrentAIVoiceToTextDetail.UserText = textBox.Text.Remove(caretIndex, textBox.SelectionLength).Insert(caretIndex, textFromClipboard);
                     textBox.Text = vm.CurrentAIVoiceToTextDetail.UserText;
 
                     // 移动光标到插入的文本之后，并确保光标位置不超过文本长度
