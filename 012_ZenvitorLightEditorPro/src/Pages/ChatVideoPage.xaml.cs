@@ -249,8 +249,8 @@ namespace Zenvitor.LightEditorPro.Pages
                     // capped at 500, for example caret 490 plus 20 pasted characters gives 500,
                     // not 510.
                     string clipboardText = Clipboard.GetText();
-                    int caretIndex = textBox.CaretIndex;
-                    vm.CurrentChatVideoDetail.UserText = textBox.Text.Insert(caretIndex, clipboardText);
+                    int caretIndex = textBox.SelectionStart;
+                    vm.CurrentChatVideoDetail.UserText = textBox.Text.Remove(caretIndex, textBox.SelectionLength).Insert(caretIndex, clipboardText);
                     textBox.Text = vm.CurrentChatVideoDetail.UserText;
                     textBox.CaretIndex = Math.Min(caretIndex + clipboardText.Length, 500); // 确保光标不超过最大长度
                     e.Handled = true; // 阻止默认行为
