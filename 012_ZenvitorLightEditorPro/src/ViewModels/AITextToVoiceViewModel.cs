@@ -223,7 +223,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             set
             {
                 Set(ref inputText, value);
-                // isManualInput is false during and after a help-write generation, so streamed
+                // isManualInput is false during a help-write generation, so streamed
                 // chunks do not toggle the translate button; the generate command sets it itself.
                 if (isManualInput)
                 {
@@ -510,6 +510,11 @@ namespace Zenvitor.LightEditorPro.ViewModels
             {
                 System.Windows.MessageBox.Show($"An error occurred: {ex.Message}");
             }
+            finally
+            {
+                isManualInput = true;
+                TranslateIsEnabled = !string.IsNullOrEmpty(InputText);
+            }
         }));
 
         private RelayCommand startConversionCommand;
@@ -563,6 +568,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
             catch (Exception ex)
             {
+                AITextToAudioProcess.ProgressCallBack -= AITextToAudioProcess_ProgressCallBack;
+                IsPogressVisibility = System.Windows.Visibility.Collapsed;
+                System.Windows.MessageBox.Show($"An error occurred: {ex.Message}");
             }
         }));
 
@@ -627,6 +635,12 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
             SoundTypeItems = soundTypesResult.categories;
 
+            if (selectedSoundTypeIndex < 0 || selectedSoundTypeIndex >= SoundTypeItems.Count)
+            {
+                selectedSoundTypeIndex = 0;
+                RaisePropertyChanged(nameof(SelectedSoundTypeIndex));
+            }
+
             await UpdateVoiceItems(language);
         }
 
@@ -639,8 +653,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
         {
             var trimmedInputText = GetLimitedInputText();
 
-            // SelectedSoundTypeIndex is kept across language changes and must still be within the
-            // new SoundTypeItems.
+            // SelectedSoundTypeIndex is kept across language changes; UpdateSoundTypesAsync resets
+            // it to 0 when it falls outside the new SoundTypeItems.
             var voicesResult = await AITextToAudioProcess.GetVoicesAsync(
                 SoundTypeItems[SelectedSoundTypeIndex],
                 applang,
