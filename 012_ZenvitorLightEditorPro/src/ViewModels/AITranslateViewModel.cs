@@ -552,9 +552,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     }
                     RefreshRecordsProgressState();
                 }
-                // This reads records.Count even when items was null, so the null check above does
-                // not protect this line. hasMore compares only this page's count with total_count.
-                hasMore = records.Count < result.total_count;
+                // When items is null, hasMore becomes false and paging stops. hasMore compares only
+                // this page's count with total_count.
+                hasMore = records != null && records.Count < result.total_count;
             }
             RecordSelectedCount = TranslateRecords.Count(o => o.IsSelected);
             isLoading = false;
