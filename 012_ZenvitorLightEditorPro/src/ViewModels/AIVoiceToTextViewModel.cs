@@ -171,6 +171,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
         private int historyCurrentPage = 1;
 
+        private int searchVersion = 0;
+
         private bool hasMore = true;
 
         private int closeType = 0;
@@ -942,6 +944,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                         {
                             log.Error("An error occurred in AI voice to text:", e);
                             fileLoad.Close();
+                            dialog?.Close();
                             string message = LangEx.Get("ConvertFail2");
                             var showTry = true;
 
@@ -1056,10 +1059,11 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 isCancel = true;
             };
             dialog.Show();
-            // The progress dialog is already shown at this point, and this early return leaves it
-            // open.
+            // The progress dialog is already shown at this point, so it is closed before this
+            // early return.
             if (string.IsNullOrEmpty(uniqid))
             {
+                dialog.Close();
                 return false;
             }
             string onlyId = uniqid.ToString();
@@ -1104,6 +1108,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
             if (!await ExtractTextSummaryAsync(aiprocess: aiprocess, fileTaskId: FileTskId, fileDuration))
             {
+                dialog.Close();
                 return false;
             }
 
@@ -1368,8 +1373,10 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
         private void ExecuteSearchCommand()
         {
+            searchVersion++;
             historyCurrentPage = 1;
             hasMore = true;
+            IsLoadingData = false;
             HistoryItems.Clear();
             CurrentAIVoiceToTextDetail = new AIVoiceToTextDetail(null);
             LoadHistoryData(true, RecordFilterText);
@@ -1382,6 +1389,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             // new search can load.
             if (IsLoadingData || !hasMore) return;  // 防止重复加载
             IsLoadingData = true;
+            int version = searchVersion;
 
             try
             {
@@ -1390,6 +1398,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     shouldResetScrollPosition = true;
                     string filterText = useRecordFilter ? recordFilterText : "";
                     var result = await allHistory.AllHistoryRequest(Passport.Instance.ApiToken, filterText, historyCurrentPage);
+                    if (version != searchVersion) return;
 
                     if (result.items != null)
                     {
@@ -1430,7 +1439,10 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
             finally
             {
-                IsLoadingData = false;
+                if (version == searchVersion)
+                {
+                    IsLoadingData = false;
+                }
             }
         }
 
