@@ -243,7 +243,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 				index = this.CurrentIndex;
 			}
 			SumCount = HighlightInfos.Count;
-			if (index <= SumCount)
+			if (index >= 1 && index <= SumCount)
 				CurrentIndex = index;
 			else if (SumCount > 0)
 				CurrentIndex = 1;
@@ -328,6 +328,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 		}
 		public void ReplaceAllWord(string replacedText, string newText)
 		{
+			replacedText = replacedText.Trim();
 			if (HighlightInfos != null && HighlightInfos.Count > 0)
 			{
 				// Takes one entry per subtitle, so each line is rewritten only once even when it
@@ -345,7 +346,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 					}
 				}
 				HighlightInfos.Clear();
-				// The search runs with the untrimmed text, and Search trims it itself.
+				// The search runs with the same trimmed text that was replaced.
 				Search(replacedText, 1);
 			}
 		}
