@@ -321,12 +321,12 @@ namespace Zenvitor.LightEditorPro.ViewModels
 				var g = HighlightInfos.GroupBy(o => o.SubtitleInfo).Select(o => o.First()).ToList();
 				foreach (var item in g)
 				{
-					if (item.SubtitleInfo.Text.Contains(replacedText, StringComparison.Ordinal))
+					if (item.SubtitleInfo.Text.Contains(item.HighlightText, StringComparison.Ordinal))
 					{
 						hasChanged = true;
 						// The find text is matched literally, and "$" is escaped so the
 						// replacement text is inserted as written.
-						var res = Regex.Replace(item.SubtitleInfo.Text, Regex.Escape(replacedText), newText.Replace("$", "$$"));
+						var res = Regex.Replace(item.SubtitleInfo.Text, Regex.Escape(item.HighlightText), newText.Replace("$", "$$"));
 						item.SubtitleInfo.Text = res;
 					}
 				}
