@@ -723,11 +723,11 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 Directory.CreateDirectory(dir);
             }
 
-            // An existing icon copy is kept. The source is resolved from the process working
+            // An existing icon copy is kept. The source is resolved from the application base
             // directory.
             if (!File.Exists(lnkPath))
             {
-                string lnk = Path.Combine(Environment.CurrentDirectory, @"data\lightEditor.ico");
+                string lnk = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, @"data\lightEditor.ico");
                 File.Copy(lnk, lnkPath, true);
             }
         }
