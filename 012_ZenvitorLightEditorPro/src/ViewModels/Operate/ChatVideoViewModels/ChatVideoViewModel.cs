@@ -396,7 +396,7 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.ChatVideoViewModels
                 if (processResult.state == 1)
                 {
                     await LoadAllChatVideoDatas();
-                    CurrentChatVideoDetail = this.ChatVideoDatas.FirstOrDefault();
+                    CurrentChatVideoDetail = this.ChatVideoDatas?.FirstOrDefault() ?? CurrentChatVideoDetail ?? new ChatVideoDetail(null);
                     // The hot-issue panel is shown only when the result did not stream back.
                     if (!CurrentChatVideoDetail.ISStreamBack)
                     {
@@ -406,7 +406,7 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.ChatVideoViewModels
                 else
                 {
                     await LoadAllChatVideoDatas();
-                    CurrentChatVideoDetail = this.ChatVideoDatas.FirstOrDefault();
+                    CurrentChatVideoDetail = this.ChatVideoDatas?.FirstOrDefault() ?? CurrentChatVideoDetail ?? new ChatVideoDetail(null);
                     ApiResponse resultData = Newtonsoft.Json.JsonConvert.DeserializeObject<ApiResponse>(processResult.result.ToString());
                     HandleApiResponseStatus(resultData);
                 }
@@ -597,11 +597,12 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.ChatVideoViewModels
             get
             {
                 // A retry runs the full analysis again, using the stored uniqid and title of the
-                // current item.
+                // current item, or those of the last upload when it has no item.
                 return errorRetryCommand ?? new RelayCommand(
                                     async () =>
                                     {
-                                        await HandleProcessResult(this.CurrentChatVideoDetail.ChatVideoItemDetail.uniqid, this.CurrentChatVideoDetail.ChatVideoItemDetail.title);
+                                        var itemDetail = this.CurrentChatVideoDetail?.ChatVideoItemDetail;
+                                        await HandleProcessResult(itemDetail != null ? itemDetail.uniqid : Convert.ToString(uniqid), itemDetail != null ? itemDetail.title : Convert.ToString(Title));
                                     });
             }
         }
