@@ -603,15 +603,26 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
                 {
                     OutputPath = saveFileDialog.FileName;
 
-                    using (var downloadStream = await HttpHelper.Download(args.url))
+                    try
                     {
-                        using (var fileStream = new FileStream(OutputPath, FileMode.Create, FileAccess.Write))
+                        using (var downloadStream = await HttpHelper.Download(args.url))
                         {
-                            downloadStream.CopyTo(fileStream);
+                            using (var fileStream = new FileStream(OutputPath, FileMode.Create, FileAccess.Write))
+                            {
+                                await downloadStream.CopyToAsync(fileStream);
+                            }
                         }
+                        this.WarningPrompt(Zenvitor.CommUtilities.Native.Lang.Get("DownloadSuccessfulTip", false, false));
+                        log.Info("The file has been downloaded to: " + OutputPath);
                     }
-                    this.WarningPrompt(Zenvitor.CommUtilities.Native.Lang.Get("DownloadSuccessfulTip", false, false));
-                    log.Info("The file has been downloaded to: " + OutputPath);
+                    catch (Exception ex)
+                    {
+                        if (ex is WebServerException)
+                        {
+                            BehaviorStatistics.RealTimeSetDataNew(ex.Data);
+                        }
+                        log.Error("download item error", ex);
+                    }
                 }
                 else
                 {
@@ -639,60 +650,80 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
                 {
                     fileLoad = new FileLoadDialog();
                     fileLoad.ShowLoadingDialog(LangEx.Get("Exporting"), false);
-                    var resultData = await AITextToAudioProcess.GetMultipleMatchSpeechResult(task_id: itemData.task_id);
-                    if (resultData.status == 200)
+                    bool loadClosed = false;
+                    try
                     {
-                        CurrentItem = new MultiTextToVoiceItem(resultData.data);
-                        IsStartConversionEnabled = true;
-
-                        if (!string.IsNullOrEmpty(CurrentItem.BackgroundMusic.title))
+                        var resultData = await AITextToAudioProcess.GetMultipleMatchSpeechResult(task_id: itemData.task_id);
+                        if (resultData.status == 200)
                         {
-                            BackgroundMusic tempBackgroundMusic = new BackgroundMusic
-                            {
-                                title = CurrentItem.BackgroundMusic.title,
-                                url = CurrentItem.BackgroundMusic.url,
-                                oss_uri = CurrentItem.BackgroundMusic.url,
-                                SelectedText = CurrentItem.BackgroundMusic.title
-                            };
-                            CurrentItem.Synthesis.background_music = new BackgroundMusicParams()
-                            {
-                                Url = CurrentItem.BackgroundMusic.url,
-                                Volume = CurrentItem.BackgroundMusic.ItemVolume,
-                                Title = CurrentItem.BackgroundMusic.title
-                            };
+                            CurrentItem = new MultiTextToVoiceItem(resultData.data);
+                            IsStartConversionEnabled = true;
 
-                            var matchingItem = BackgroundMusicItems.FirstOrDefault(b => b.title == tempBackgroundMusic.title);
-                            if (matchingItem != null)
+                            if (!string.IsNullOrEmpty(CurrentItem.BackgroundMusic.title))
                             {
-                                SelectedBackgroundMusicItem = matchingItem;
+                                BackgroundMusic tempBackgroundMusic = new BackgroundMusic
+                                {
+                                    title = CurrentItem.BackgroundMusic.title,
+                                    url = CurrentItem.BackgroundMusic.url,
+                                    oss_uri = CurrentItem.BackgroundMusic.url,
+                                    SelectedText = CurrentItem.BackgroundMusic.title
+                                };
+                                CurrentItem.Synthesis.background_music = new BackgroundMusicParams()
+                                {
+                                    Url = CurrentItem.BackgroundMusic.url,
+                                    Volume = CurrentItem.BackgroundMusic.ItemVolume,
+                                    Title = CurrentItem.BackgroundMusic.title
+                                };
+
+                                var matchingItem = BackgroundMusicItems.FirstOrDefault(b => b.title == tempBackgroundMusic.title);
+                                if (matchingItem != null)
+                                {
+                                    SelectedBackgroundMusicItem = matchingItem;
+                                }
+                                else
+                                {
+                                    // The property is cleared first, so assigning a new object fires
+                                    // the change even if it compares equal to the current one.
+                                    SelectedBackgroundMusicItem = null;
+                                    SelectedBackgroundMusicItem = tempBackgroundMusic;
+                                }
                             }
                             else
                             {
-                                // The property is cleared first, so assigning a new object fires
-                                // the change even if it compares equal to the current one.
-                                SelectedBackgroundMusicItem = null;
-                                SelectedBackgroundMusicItem = tempBackgroundMusic;
+                                // When there is no music title, the entry with id 0 is selected.
+                                SelectedBackgroundMusicItem = BackgroundMusicItems.FirstOrDefault(b => b.id == 0);
+                            }
+
+                            fileLoad.Close();
+                            loadClosed = true;
+
+                            TranslationRecordPageVisibility = Visibility.Collapsed;
+                            MultiplayerTonePage = Visibility.Visible;
+
+                            OnContentChanged();
+
+                            if (!string.IsNullOrEmpty(resultData.data.file))
+                            {
+                                TitleName = "reccloud-" + itemData.title;
+                                await HandleSuccessfulConversionAsync(resultData.data);
+
+                                IsPlayerVisibility = Visibility.Visible;
                             }
                         }
-                        else
+                    }
+                    catch (Exception ex)
+                    {
+                        if (ex is WebServerException)
                         {
-                            // When there is no music title, the entry with id 0 is selected.
-                            SelectedBackgroundMusicItem = BackgroundMusicItems.FirstOrDefault(b => b.id == 0);
+                            BehaviorStatistics.RealTimeSetDataNew(ex.Data);
                         }
-
-                        fileLoad.Close();
-
-                        TranslationRecordPageVisibility = Visibility.Collapsed;
-                        MultiplayerTonePage = Visibility.Visible;
-
-                        OnContentChanged();
-
-                        if (!string.IsNullOrEmpty(resultData.data.file))
+                        log.Error("load history item error", ex);
+                    }
+                    finally
+                    {
+                        if (!loadClosed)
                         {
-                            TitleName = "reccloud-" + itemData.title;
-                            await HandleSuccessfulConversionAsync(resultData.data);
-
-                            IsPlayerVisibility = Visibility.Visible;
+                            fileLoad.Close();
                         }
                     }
                 }
