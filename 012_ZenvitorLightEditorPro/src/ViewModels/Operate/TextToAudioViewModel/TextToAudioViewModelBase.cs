@@ -832,7 +832,7 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
                         {
                             BehaviorStatistics.RealTimeSetDataNew(ex.Data);
                         }
-                        throw;
+                        log.Error("Error fetching random story: " + ex.Message);
                     }
                     
                 });
@@ -1048,6 +1048,7 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
                             
                             // Streaming appends to InputText, which was cleared just above. The
                             // handler is removed when a full answer arrives and also in ResetData.
+                            AITextToAudioProcess.OnCharacterReceived -= AITextToAudioProcess_OnCharacterReceived;
                             AITextToAudioProcess.OnCharacterReceived += AITextToAudioProcess_OnCharacterReceived;
                             var langCode = Lang.GetLangCode(AppSettings.Language);
                             UpdateSoundTypesAsync(langCode);
@@ -1700,6 +1701,11 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
                 if (ex is WebServerException webServerException)
                 {
                     BehaviorStatistics.RealTimeSetDataNew(webServerException.Data);
+                }
+                else if (!(ex is OperationCanceledException))
+                {
+                    log.Error("Error during speech conversion: " + ex.Message);
+                    ConvertFailDialog.ShowDialog(LangEx.Get("FailedRenew"), "", LangEx.Get("OK"), false);
                 }
 
                 AITextToAudioProcess.ProgressCallBack -= AITextToAudioProcess_ProgressCallBack;
