@@ -79,6 +79,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void Save()
         {
             AppSettings.ExportSaveDir = ExportDir;
+            AppSettings.ExportType = ExportType;
             var index = languageSelectedIndex;
             // An index out of range, including the initial -1, saves "English".
             AppSettings.Language = index < 0 || index >= LanguageNameItems.Length
