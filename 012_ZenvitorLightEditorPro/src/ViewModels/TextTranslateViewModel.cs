@@ -837,10 +837,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
 					CurrentTargetLang = translateLang;
 				}
 				SegmentStyle = VideoTranslateHelper.SegmentStyle(videoTranslateData.subtitle_styles);
-				// This condition is true for every value, since ScreenHeight cannot equal both 1.0
-				// and 0.0, so Bottom is always rescaled. Example: a stored Bottom of 10 with
-				// ScreenHeight 720 becomes 72.
-				if(ScreenHeight != 1.0 || ScreenHeight != 0.0)
+				// Bottom is rescaled only when ScreenHeight is neither the default 1.0 nor 0.0.
+				// Example: a stored Bottom of 10 with ScreenHeight 720 becomes 72.
+				if(ScreenHeight != 1.0 && ScreenHeight != 0.0)
 				{
 					SegmentStyle.Bottom = Math.Round(SegmentStyle.Bottom / 100.0 * ScreenHeight, 2);
 				}
