@@ -108,6 +108,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void LangSureCommandImpl()
         {
             LangSelectInfo langInfo = IsSelectSingle ? CurrentSingleSelect : CurrentDoubleSelect;
+            if (langInfo == null)
+                return;
             // Bilingual mode with no "origin" track yet: the origin is made first, paired with the
             // chosen language, instead of switching or adding.
             if (!HasOrigin && !IsSelectSingle)
@@ -158,6 +160,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
             // The dialog closes before the import starts, so the import works only from SubtitleVM
             // and langInfo.
+            if ((IsSelectSingle ? CurrentSingleSelect : CurrentDoubleSelect) == null)
+                return;
             CloseCommand.Execute(null);
             LangSelectInfo langInfo = IsSelectSingle ? CurrentSingleSelect : CurrentDoubleSelect;          
             if (!HasOrigin && !IsSelectSingle)
