@@ -192,9 +192,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
             videoItems.ForEach(item =>
             {
                 item.DescriptionBase.SetThumbnail(Path.Combine(App.TempDir, "Cover"));
-                // New items go to the end: with 3 items already present, the first new one gets
-                // TrackLeft 4, and the count rises as each is added.
-                item.TrackLeft = (SourceItems.Count + 1);
+                // New items go to the end: each new one gets one more than the highest TrackLeft
+                // already present, and that highest value rises as each is added.
+                item.TrackLeft = (SourceItems.Count == 0 ? 0 : SourceItems.Max(o => o.TrackLeft)) + 1;
                 SourceItems.Add(item as VideoItem);
             });
             ItemsView.Refresh();
@@ -447,9 +447,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     });
                     ItemsView.Refresh();
                     var playing = PlayerVM?.PlayerServer?.Playing;
-                    // After renumbering, the dragged item's new TrackLeft is passed as the preview
-                    // progress.
-                    SetPreview(playing.Value, DragItem.TrackLeft);
+                    // After renumbering, the current playback progress is passed to the preview.
+                    SetPreview(playing.Value, Progress);
                 }
                 // Drag state is always cleared, even when no move happens.
                 DragFinalItem = null;
