@@ -401,7 +401,12 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
             outPath = SetOutputFilePath(outPath);
             // An empty path from SetOutputFilePath ends the export before anything is written.
-            if (string.IsNullOrEmpty(outPath)) return false;
+            if (string.IsNullOrEmpty(outPath))
+            {
+                ResetPara();
+                PlayerService.Preview(SourceItem, false, 0, 1);
+                return false;
+            }
             Export(new List<VideoItem> { SourceItem }, OutputSize, outPath, Localization.Localization.Get("GIFConvert"), null);
             //重置源素材参数
             ResetPara();
@@ -608,8 +613,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
         /// <summary>
         /// Scales the chosen preset to the video's aspect ratio. A landscape video keeps the preset
         /// width; for example, 1920x1080 with 400 gives 400x225. A square or portrait video uses
-        /// the preset width as its height; for example, 1080x1920 with 280 gives 157.5x280. The
-        /// shown size is clamped to the background on each axis separately.
+        /// the preset width as its height, or the video height for Original; for example,
+        /// 1080x1920 with 280 gives 157.5x280. The shown size is clamped to the background on
+        /// each axis separately.
         /// </summary>
         internal void OnRefreshShowSize()
         {
@@ -631,7 +637,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             else
             {
                 // 高为标准
-                height = SelectedGifSizeInfo.Size.Width;
+                height = SelectedGifSizeInfo.IsOriginal ? SelectedGifSizeInfo.Size.Height : SelectedGifSizeInfo.Size.Width;
                 width = height * rate;
             }
             OutputSize = new Size(width, height);
