@@ -1,10 +1,13 @@
 using System;
+using System.Globalization;
 using System.Linq;
+using System.Threading;
 using GuiLabs.Undo;
 using Xunit;
 using Zenvitor.CommUtilities.Services.RecCloud;
 using Zenvitor.LightEditorPro;
 using Zenvitor.LightEditorPro.Undo;
+using Zenvitor.LightEditorPro.ViewModels;
 
 namespace Zenvitor.LightEditorPro.Tests
 {
@@ -101,6 +104,24 @@ namespace Zenvitor.LightEditorPro.Tests
             manager.Redo();
             Assert.Equal(2, pieces[0]);
             Assert.False(manager.CanRedo);
+        }
+    }
+
+    public class SubtitleStyleTests
+    {
+        [Fact]
+        public void OpacityOfAServiceColourIsReadTheSameUnderADecimalCommaCulture()
+        {
+            var culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                Assert.Equal(127.5, "255,255,255,0.5".ToAssOpacity());
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
         }
     }
 }

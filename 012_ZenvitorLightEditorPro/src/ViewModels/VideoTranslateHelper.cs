@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Threading;
@@ -220,8 +221,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
             if (colors.Length == 4)
             {
                 // Here the fourth part is a 0-1 fraction, not a byte, and is parsed with the
-                // current culture.
-                opacity = double.Parse(colors[3]);
+                // invariant culture.
+                opacity = double.Parse(colors[3], CultureInfo.InvariantCulture);
             }
 
             // Turns fraction f into 255 - f*255: 1 gives 0 and 0.5 gives 127.5. Without a fourth
@@ -242,7 +243,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             var g = brush.Color.G;
             var b = brush.Color.B;
 
-            return $"{r},{g},{b},{opacity}";
+            return $"{r},{g},{b},{opacity.ToString(CultureInfo.InvariantCulture)}";
         }
 
         public static string ConvertAssBrushToString(this Brush brush, double opacity)
