@@ -1500,7 +1500,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
 
             SegmentStyle = VideoTranslateHelper.SegmentStyle(videoTranslateData.subtitle_styles);
-            if (ScreenHeight != 1 || !(ScreenHeight == 0))
+            if (ScreenHeight != 1 && !(ScreenHeight == 0))
             {
                 // Bottom arrives as a percentage of the frame height and is stored in pixels. For
                 // example, 10 on a 720 px frame gives 72.
@@ -1810,7 +1810,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }, cancellationToken);
             if (translateResultData != null)
             {
-                await DownloadAudioWithDeal(translateResultData.result, p =>
+                CurrentPartialAudioItem = await DownloadAudioWithDeal(translateResultData.result, p =>
                 {
                     if (operateProgress != null)
                     {
@@ -2779,7 +2779,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                                 }
                             }
                             EditeOperate.Instance.ExportProgressChanged = p => EditeOperate.Instance.FileProgress.Progress = (int)(40 + 0.6 * p);
-                            isSuccess = await EditeOperate.Instance.Export(videoItems.Cast<VideoTrackBaseItem>().ToList(), new List<AudioItem>() { fullAudioItem }, outSize, outPath, ShowSubtitle ? subtitleInfos : null, token);
+                            isSuccess = await EditeOperate.Instance.Export(videoItems != null ? videoItems.Cast<VideoTrackBaseItem>().ToList() : new List<VideoTrackBaseItem>() { ImageItem }, audioItems, outSize, outPath, ShowSubtitle ? subtitleInfos : null, token);
                             if (dialog.DialogResult != DialogResult.Cancel)
                             {
                                 Application.Current.Dispatcher.Invoke(() => dialog.CloseDialog());
@@ -2790,7 +2790,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     catch (Exception ex)
                     {
                         isContinue = false;
-                        dialog.Close();
+                        Application.Current.Dispatcher.Invoke(() => dialog.Close());
                         IsExporting = false;
                         OutPath = "";
                         IsUpload = false;
@@ -2816,7 +2816,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                                     break;
                             }
                         }
-                        ConvertFailDialog.ShowDialog(message, "", LangEx.Get("OK"), false);
+                        Application.Current.Dispatcher.Invoke(() => ConvertFailDialog.ShowDialog(message, "", LangEx.Get("OK"), false));
                     }
                 });
                 dialog.Text = LangEx.Get("FileExported");
