@@ -564,7 +564,7 @@ namespace Zenvitor.LightEditorPro.Views
                     case 2:// 上边
                         ResizeByY(pt, ref y, ref h);
                         w = h * whRatio;
-                        x = movingStartBounds.Right - this.Width;
+                        x = movingStartBounds.Right - w;
                         if (w < minw || x < 0)
                         {
                             canBindingMove = false;
