@@ -38,6 +38,8 @@ namespace Zenvitor.LightEditorPro.Views
         private void VideoTranslateView_Unloaded(object sender, RoutedEventArgs e)
         {
             Application.Current.MainWindow.PreviewKeyDown -= MainWindow_PreviewKeyDown;
+            this.partAddBorder.DragEnter -= new DragEventHandler(this.Flie_DragEnter);
+            this.partAddBorder.Drop -= new DragEventHandler(this.Flie_Drop);
         }
 
         private void VideoTranslateView_Loaded(object sender, RoutedEventArgs e)
