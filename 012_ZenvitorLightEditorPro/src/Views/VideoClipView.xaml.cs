@@ -94,7 +94,8 @@ namespace Zenvitor.LightEditorPro.Views
             TextBox txtBox = sender as TextBox;
             if (txtBox != null)
             {
-                double val = Convert.ToDouble(txtBox.Text);
+                double val;
+                if (!double.TryParse(txtBox.Text, out val)) return;
                 if (val < 1) val = 1;
                 // The box name decides the axis; any box other than txtCropWidth is treated as
                 // height.
@@ -114,7 +115,8 @@ namespace Zenvitor.LightEditorPro.Views
                 TextBox txtBox = sender as TextBox;
                 if (txtBox != null)
                 {
-                    double val = Convert.ToDouble(txtBox.Text);
+                    double val;
+                    if (!double.TryParse(txtBox.Text, out val)) return;
                     if (val < 1) val = 1;
                     string vType = txtBox.Name == "txtCropWidth" ? "width" : "height";
                     if (vm != null)
