@@ -90,7 +90,7 @@ namespace Zenvitor.LightEditorPro.Views
             //WPS
             WpsBehaviorHelper.VideotoolsPageButton("click", "main", "export");
             // Playback is paused before export starts.
-            if ((vm.PlayerVM?.PlayerServer?.Playing).Value) vm.PlayerVM?.Pause();
+            if ((vm.PlayerVM?.PlayerServer?.Playing) == true) vm.PlayerVM?.Pause();
             // LimitExport gates the export; with App.ShowLuka set, the export target choice is
             // shown instead of running ExportCommand.
             if (vm.LimitExport())
