@@ -87,7 +87,7 @@ namespace Zenvitor.LightEditorPro.Views
             WpsBehaviorHelper.VideotoolsPageButton("click", "main", "export");
 
             // Playback is paused before export starts.
-            if ((vm.PlayerVM?.PlayerServer?.Playing).Value) vm.PlayerVM?.Pause();
+            if ((vm.PlayerVM?.PlayerServer?.Playing) == true) vm.PlayerVM?.Pause();
             var extension = vm?.CurrentFormatResolution?.Extension.ToLower();
             // Audio output extensions that still allow a cloud export when the source is not a
             // VideoItem.
