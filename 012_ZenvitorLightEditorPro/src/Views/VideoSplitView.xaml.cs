@@ -77,7 +77,7 @@ namespace Zenvitor.LightEditorPro.Views
 
         /// <summary>
         /// This can fire before Loaded, so vm is fetched from DataContext if it is still null;
-        /// later lines reach vm.PlayerVM with no null check.
+        /// later lines check vm before reaching vm.PlayerVM.
         /// </summary>
         private void partSlider_ValueChanged(object sender, RoutedPropertyChangedEventArgs<double> e)
         {
@@ -90,7 +90,7 @@ namespace Zenvitor.LightEditorPro.Views
                 vm.RaisePropertyChanged("ProgressWidth");
                 vm.SetCutEnabled();
             }
-            if (vm.PlayerVM.PlayerServer != null)
+            if (vm != null && vm.PlayerVM.PlayerServer != null)
             {
                 if (vm.PlayerVM.PlayerServer.Playing && isAutoFitting)
                 {
@@ -195,7 +195,7 @@ namespace Zenvitor.LightEditorPro.Views
             // on its childrend elements
             e.Handled = true;
             string[] files = (string[])e.Data.GetData(System.Windows.DataFormats.FileDrop);
-            List<string> validPaths = files.ToList().Where(o =>
+            List<string> validPaths = (files ?? new string[0]).ToList().Where(o =>
                 OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
             OnFileDrop(validPaths);
         }
