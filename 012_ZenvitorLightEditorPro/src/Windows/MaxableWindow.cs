@@ -186,6 +186,10 @@ namespace Zenvitor.LightEditorPro.Windows
             {
                 WindowState = WindowState.Maximized;
             }
+            else if (base.WindowState == WindowState.Normal && windowState == WindowState.Minimized)
+            {
+                WindowState = WindowState.Normal;
+            }
         }
 
         private void OnWindowStateChanging(WindowState oldState, WindowState newState)
@@ -268,7 +272,8 @@ namespace Zenvitor.LightEditorPro.Windows
                         this.SetBounds(restoreBounds);
                     }
                     
-                    vm.ResizeBorder = resizeBorder;
+                    if (vm != null)
+                        vm.ResizeBorder = resizeBorder;
                 }
             }
             else
@@ -284,7 +289,8 @@ namespace Zenvitor.LightEditorPro.Windows
                 this.SetBounds(new Rect(rect.Left, rect.Top, rect.Width, rect.Height));
                 this.Visibility = Visibility.Visible;
 
-                vm.ResizeBorder = 10;
+                if (vm != null)
+                    vm.ResizeBorder = 10;
             }
 
             var maximized = windowState == WindowState.Maximized;
