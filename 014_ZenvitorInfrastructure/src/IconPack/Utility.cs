@@ -31,7 +31,7 @@ namespace Zenvitor.Infrastructure.IconPack
 			int structSize = Marshal.SizeOf(typeof(T));
 			byte[] buffer = new byte[structSize];
 			IntPtr memory = Marshal.AllocHGlobal(structSize);
-			Marshal.StructureToPtr(structure, memory, true);
+			Marshal.StructureToPtr(structure, memory, false);
 			Marshal.Copy(memory, buffer, 0, structSize);
 			Marshal.FreeHGlobal(memory);
 			outputStream.Write(buffer, 0, structSize);
