@@ -56,6 +56,9 @@ namespace Zenvitor.Infrastructure.Api
         [DllImport("kernel32.dll", SetLastError = true)]
         public static extern IntPtr LocalFree(IntPtr hMem);
 
+        [DllImport("kernel32.dll")]
+        public static extern int GetCurrentThreadId();
+
         [DllImport("user32.dll", CharSet = CharSet.Unicode, SetLastError = true)]
         public static extern IntPtr FindWindow(string lpClassName, string lpWindowName);
 

@@ -25,7 +25,7 @@ namespace Zenvitor.Infrastructure.Utility
                 // call this method from a catch or filter block to capture the faulting context.
                 var exceptionInfo = new NativeMethods.MinidumpExceptionInfo
                 {
-                    ThreadId = Thread.CurrentThread.ManagedThreadId,
+                    ThreadId = NativeMethods.GetCurrentThreadId(),
                     ExceptionPointers = Marshal.GetExceptionPointers(),
                     ClientPointers = true
                 };
