@@ -771,7 +771,7 @@ namespace Zenvitor.CommUtilities.Services.Helper
                 System.Collections.Generic.List<string> list = new System.Collections.Generic.List<string>();
                 foreach (string key in Params.Keys)
                 {
-                    list.Add(key + "=" + System.Uri.EscapeUriString(Params[key].ToString()));
+                    list.Add(key + "=" + System.Uri.EscapeDataString(Params[key].ToString()));
                 }
 
                 return string.Join("&", list.ToArray());
