@@ -36,7 +36,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         {
             // Hide runs first so IsVisible is false before the window closes.
             Hide();
-            (camPreviewDialogInst as System.Windows.Window)?.Close();
+            camPreviewDialogInst?.Close();
             camPreviewDialogInst = null;
         }
     }
