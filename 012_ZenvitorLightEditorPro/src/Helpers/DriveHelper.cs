@@ -20,7 +20,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                 var driveInfos = DriveInfo.GetDrives();
                 foreach (var driveInfo in driveInfos)
                 {
-                    if (driveInfo.RootDirectory.FullName == rootPath)
+                    if (string.Equals(driveInfo.RootDirectory.FullName, rootPath, StringComparison.OrdinalIgnoreCase))
                     {
                         return driveInfo.AvailableFreeSpace;
                     }
