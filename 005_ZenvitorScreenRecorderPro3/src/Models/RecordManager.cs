@@ -638,6 +638,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                                     BehaviorStatistics.RealTimeSetDataNew("creat_file_success_mainlist", "1");
                                 }
                             }
+                            if (info != IntPtr.Zero)
+                                WXMediaInfoLib.WXMediaInfoDestroy(info);
                             // EncryptionEvent runs on every path, including failure and
                             // exceptions, so the full-length file is always handed on.
                             UIRecOptions.Instance.EncryptionEvent(file, filePicName, true);
