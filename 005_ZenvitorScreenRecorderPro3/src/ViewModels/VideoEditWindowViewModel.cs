@@ -2704,6 +2704,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
                         IsAllChecked = true;
                     }
+                    if (hMediaInfo != IntPtr.Zero)
+                        WXFFMPEG.WXMediaInfoLib.WXMediaInfoDestroy(hMediaInfo);
 
                 }
                 catch (Exception ex)
