@@ -316,6 +316,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         OutFile.CanOperate = true;
                         VideoEditWindowHelper.instance?.AddVideoFile(mergeor.dstFilePath);
                     }
+                    if (handle != IntPtr.Zero)
+                        WXFFMPEG.WXMediaInfoLib.WXMediaInfoDestroy(handle);
                 }
 
                 // As with compression, any state except Completed or Converting closes the dialog
