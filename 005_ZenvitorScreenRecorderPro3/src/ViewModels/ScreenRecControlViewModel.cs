@@ -877,13 +877,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         flag = false;
                         break;
                 }
-                // Called before RecordAudioEnabled is updated, so SubmitAudioEnabledBehavior reads
-                // the previous enabled state. It still reads the newly selected input only if that
-                // input is set first, which it is not here.
-                if (flag != UIRecOptions.RecordAudioEnabled)
-                {
-                    SubmitAudioEnabledBehavior();
-                }
+                // Compared before RecordAudioEnabled is updated; SubmitAudioEnabledBehavior runs
+                // after, so it reads the new enabled state and input.
+                bool audioEnabledChanged = flag != UIRecOptions.RecordAudioEnabled;
                 UIRecOptions.SelectedAudioInput = text;
                 // "None" keeps the last audio description, so the label still names the previous
                 // source.
@@ -892,6 +888,10 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     AudioDescription = Localization.Localization.Get(text);
                 }
                 UIRecOptions.RecordAudioEnabled = flag;
+                if (audioEnabledChanged)
+                {
+                    SubmitAudioEnabledBehavior();
+                }
             }
         }
 
