@@ -268,9 +268,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             this.UIRecOptions.PropertyChanged += this.OnUIRecOptionsChanged;
             this.PropertyChanged += this.OnPropertyChanged;
             AppSettings.PropertyChanged += this.AppSettings_PropertyChanged;
-            // If the record model is already initialized, the flags are set now. Otherwise the
-            // update is raised from InitializeDone. The NeedUpdate flags are never set to true on
-            // that path; only their change notifications are raised.
+            // If the record model is already initialized, the flags are set now. Otherwise they
+            // are set and raised from InitializeDone.
             if (RecordModel.IsInitialized)
             {
                 NeedUpdateAudio = NeedUpdateWebcam = true;
@@ -419,6 +418,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         }
         private void OnRecordModelInitializeDone()
         {
+            NeedUpdateAudio = NeedUpdateWebcam = true;
             RaisePropertyChanged("NeedUpdateAudio");
             RaisePropertyChanged("NeedUpdateWebcam");
         }
