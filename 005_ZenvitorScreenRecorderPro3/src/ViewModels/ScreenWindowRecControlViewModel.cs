@@ -221,7 +221,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             this.PropertyChanged += OnPropertyChanged;
 
             // If the record model is not ready yet, audio state is refreshed later through
-            // InitializeDone. In that case NeedUpdateAudio stays false.
+            // InitializeDone, which sets NeedUpdateAudio.
             if (RecordModel.IsInitialized)
             {
                 NeedUpdateAudio = true;
@@ -372,6 +372,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
         private void OnRecordModelInitializeDone()
         {
+            NeedUpdateAudio = true;
             RaisePropertyChanged(nameof(NeedUpdateAudio));
             RaisePropertyChanged("NeedUpdateWebcam");
         }
