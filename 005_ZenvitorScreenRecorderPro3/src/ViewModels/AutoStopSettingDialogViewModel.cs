@@ -192,6 +192,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             else if (AppSettings.AutoStopRecord == 2)
             {
                 this.IsAutoStopRecording = true;
+                this.IsDependOnTime = false;
                 this.IsDependOnFileSize = true;
                 this.RecorderFileSize = AppSettings.AutoStopFileSize.ToString();
                 this.SelectedCompleteActionIndex = AppSettings.AutoStopCompleteOption;
