@@ -2335,7 +2335,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         {
             IList tempList = param as IList;
             RecordAVFile targetFile = (tempList != null && tempList.Count > 0) ? tempList[0] as RecordAVFile : null;
-            UIRecOptions.Instance.VideoEditingCommand?.Execute(targetFile.FullPath);
+            if (targetFile != null)
+                UIRecOptions.Instance.VideoEditingCommand?.Execute(targetFile.FullPath);
         }
 
         private void ReturnCommandImpl()
