@@ -222,7 +222,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         {
             // The column is compared by DisplayIndex, so if the user reorders columns the rename
             // may be missed or applied to the wrong column.
-            if (e.Column.DisplayIndex == recFileNameColumn)
+            if (e.Column.DisplayIndex == recFileNameColumn && e.EditAction == DataGridEditAction.Commit)
             {
                 this.MainListVM?.RenameRecordAVFile(e.Row.DataContext, (e.EditingElement as TextBox)?.Text);
             }
