@@ -1285,7 +1285,10 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             else if (e.Key == Key.V)
             {
                 // Pasting from the keyboard passes no location, so the copy is centred.
-                PasteWatermarkControl(copiedWatermarkCtrl, null);
+                if ((Keyboard.Modifiers & ModifierKeys.Control) == ModifierKeys.Control)
+                {
+                    PasteWatermarkControl(copiedWatermarkCtrl, null);
+                }
             }
             else if (e.Key == Key.Left)
             {
