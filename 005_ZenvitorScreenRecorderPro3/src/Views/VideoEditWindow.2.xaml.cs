@@ -168,6 +168,10 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         protected override void OnClosed(EventArgs e)
         {
             base.OnClosed(e);
+            if (frameThread != null)
+            {
+                Dispatcher.FromThread(frameThread)?.InvokeShutdown();
+            }
             IsClosed = true;
             GC.Collect();
         }
@@ -1179,7 +1183,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     {
                         // The file is copied into memory so that the image does not depend on the
                         // file once it has been loaded.
-                        using (var fs = File.Open(filePath as string, FileMode.Open))
+                        using (var fs = File.Open(filePath as string, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                         {
                             fs.CopyTo(ms);
                             fs.Position = 0;
