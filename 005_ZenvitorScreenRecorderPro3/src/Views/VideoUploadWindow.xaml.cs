@@ -120,6 +120,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             using (var stream = new MemoryStream())
             {
                 qrImage.Save(stream, ImageFormat.Png);
+                stream.Position = 0;
 
                 var bitmapImage = new System.Windows.Media.Imaging.BitmapImage();
                 bitmapImage.BeginInit();
