@@ -1,6 +1,7 @@
 using Zenvitor.ScreenRecorderPro3.ViewModels;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Media;
@@ -87,7 +88,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     // A picture with a saved area is restored to exactly that rectangle, with no
                     // clamping to the current canvas.
                     historyArea = PicWaterMarkHistoryArea.Split(',');
-                    WatermarkControlUpdate(wmctrl, double.Parse(historyArea[0]), double.Parse(historyArea[1]), double.Parse(historyArea[2]), double.Parse(historyArea[3]));
+                    WatermarkControlUpdate(wmctrl, double.Parse(historyArea[0], CultureInfo.InvariantCulture), double.Parse(historyArea[1], CultureInfo.InvariantCulture), double.Parse(historyArea[2], CultureInfo.InvariantCulture), double.Parse(historyArea[3], CultureInfo.InvariantCulture));
                     return;
                 }
                 else
@@ -98,7 +99,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     // area.
                     if (vm.WaterMarkRadio.Equals(RadioEnum.TextWaterMark) && firstLoad)
                     {
-                        WatermarkControlUpdate(wmctrl, double.Parse(historyArea[0]), double.Parse(historyArea[1]), double.Parse(historyArea[2]), double.Parse(historyArea[3]));
+                        WatermarkControlUpdate(wmctrl, double.Parse(historyArea[0], CultureInfo.InvariantCulture), double.Parse(historyArea[1], CultureInfo.InvariantCulture), double.Parse(historyArea[2], CultureInfo.InvariantCulture), double.Parse(historyArea[3], CultureInfo.InvariantCulture));
                         firstLoad = false;
                         return;
                     }
@@ -108,7 +109,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 // stored position is reused, adjusted below so the control stays on the canvas.
                 double imageWidth = wmctrl.ActualWidth;
                 double imageHeight = wmctrl.ActualHeight;
-                double y = double.Parse(historyArea[1]);
+                double y = double.Parse(historyArea[1], CultureInfo.InvariantCulture);
                 if (wmctrl.StartupSize != null)
                 {
                     imageWidth = wmctrl.StartupSize.Value.Width;
@@ -121,21 +122,21 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 }
                 // The bottom is clamped to the canvas. Example: canvas height 300, control height
                 // 80, stored top 250 gives top 220.
-                if (imageHeight + double.Parse(historyArea[1]) > watermarkCanvas.ActualHeight)
+                if (imageHeight + double.Parse(historyArea[1], CultureInfo.InvariantCulture) > watermarkCanvas.ActualHeight)
                 {
                     y = watermarkCanvas.ActualHeight - imageHeight;
                 }
                 // A wider control is centred on the old area by moving it left half the
                 // difference. Example: stored x 100, width 60, new width 100 gives deviation 20
                 // and x 80.
-                if (imageWidth > double.Parse(historyArea[2]))
+                if (imageWidth > double.Parse(historyArea[2], CultureInfo.InvariantCulture))
                 {
-                    double deviation = (imageWidth - double.Parse(historyArea[2])) / 2;
+                    double deviation = (imageWidth - double.Parse(historyArea[2], CultureInfo.InvariantCulture)) / 2;
                     // If the centred control would still fit on the right it keeps that x, floored
                     // at 0. Otherwise it is pushed flush against the right edge.
-                    if (watermarkCanvas.ActualWidth - double.Parse(historyArea[0]) - double.Parse(historyArea[2]) - deviation > 0)
+                    if (watermarkCanvas.ActualWidth - double.Parse(historyArea[0], CultureInfo.InvariantCulture) - double.Parse(historyArea[2], CultureInfo.InvariantCulture) - deviation > 0)
                     {
-                        double x = double.Parse(historyArea[0]) - deviation > 0 ? double.Parse(historyArea[0]) - deviation : 0;
+                        double x = double.Parse(historyArea[0], CultureInfo.InvariantCulture) - deviation > 0 ? double.Parse(historyArea[0], CultureInfo.InvariantCulture) - deviation : 0;
                         WatermarkControlUpdate(wmctrl, x, y, imageWidth, imageHeight);
                     }
                     else
@@ -148,7 +149,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 {
                     // A narrower or equal control is centred inside the old area. Example: x 100,
                     // width 100, new width 60 gives x 120.
-                    double x = double.Parse(historyArea[0]) + (double.Parse(historyArea[2]) - imageWidth) / 2;
+                    double x = double.Parse(historyArea[0], CultureInfo.InvariantCulture) + (double.Parse(historyArea[2], CultureInfo.InvariantCulture) - imageWidth) / 2;
                     WatermarkControlUpdate(wmctrl, x, y, imageWidth, imageHeight);
                 }
             }
@@ -399,7 +400,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     {
                         WatermarkControl wmctrl = item as WatermarkControl;
                         Rect r = wmctrl.StretchSelfBounds;
-                        HistoryArea = string.Format("{0},{1},{2},{3}", r.Left, r.Top, wmctrl.ActualWidth, wmctrl.ActualHeight);
+                        HistoryArea = string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}", r.Left, r.Top, wmctrl.ActualWidth, wmctrl.ActualHeight);
                     }
 
                     if (vm.WaterMarkRadio.Equals(RadioEnum.PicWaterMark))
@@ -476,7 +477,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     {
                         return;
                     }
-                    PicWaterMarkHistoryArea = string.Format("{0},{1},{2},{3}", r.Left, r.Top, watermark.ActualWidth, watermark.ActualHeight);
+                    PicWaterMarkHistoryArea = string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}", r.Left, r.Top, watermark.ActualWidth, watermark.ActualHeight);
                 }
                 else if (vm.WaterMarkRadio.Equals(RadioEnum.TextWaterMark))
                 {
@@ -484,7 +485,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     {
                         return;
                     }
-                    TextWaterMarkHistoryArea = string.Format("{0},{1},{2},{3}", r.Left, r.Top, watermark.ActualWidth, watermark.ActualHeight);
+                    TextWaterMarkHistoryArea = string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}", r.Left, r.Top, watermark.ActualWidth, watermark.ActualHeight);
                 }
             }
         }
@@ -642,11 +643,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             string[] areaArr = area.Split(',');
             // Scales preview coordinates to screen ones by the screen-to-canvas ratio. Example:
             // screen 1920, canvas 480, x 100 gives 400.
-            double x = RECT.Width / watermarkCanvas.ActualWidth * Convert.ToDouble(areaArr[0]);
-            double y = RECT.Height / watermarkCanvas.ActualHeight * Convert.ToDouble(areaArr[1]);
-            double width = RECT.Width / watermarkCanvas.ActualWidth * Convert.ToDouble(areaArr[2]);
-            double height = RECT.Height / watermarkCanvas.ActualHeight * Convert.ToDouble(areaArr[3]);
-            return string.Format("{0},{1},{2},{3}", x, y, width, height);
+            double x = RECT.Width / watermarkCanvas.ActualWidth * Convert.ToDouble(areaArr[0], CultureInfo.InvariantCulture);
+            double y = RECT.Height / watermarkCanvas.ActualHeight * Convert.ToDouble(areaArr[1], CultureInfo.InvariantCulture);
+            double width = RECT.Width / watermarkCanvas.ActualWidth * Convert.ToDouble(areaArr[2], CultureInfo.InvariantCulture);
+            double height = RECT.Height / watermarkCanvas.ActualHeight * Convert.ToDouble(areaArr[3], CultureInfo.InvariantCulture);
+            return string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}", x, y, width, height);
         }
 
         //计算出canvas的比例用于全屏中显示
@@ -655,14 +656,14 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             string[] areaArr = area.Split(',');
             // The text area becomes the fraction of the free space, left and top, which makes it
             // independent of size. Example: free width 400 and x 100 give 0.25.
-            double x = watermarkCanvas.Width - double.Parse(areaArr[2]);
-            double y = watermarkCanvas.Height - double.Parse(areaArr[3]);
+            double x = watermarkCanvas.Width - double.Parse(areaArr[2], CultureInfo.InvariantCulture);
+            double y = watermarkCanvas.Height - double.Parse(areaArr[3], CultureInfo.InvariantCulture);
 
             // An x of 0 avoids division by zero. y is not guarded, so zero free height yields
             // infinity or NaN.
-            double xScale = x == 0 ? 0 : double.Parse(areaArr[0]) / x;
-            double yScale = double.Parse(areaArr[1]) / y;
-            return string.Format("{0},{1}", xScale, yScale);
+            double xScale = x == 0 ? 0 : double.Parse(areaArr[0], CultureInfo.InvariantCulture) / x;
+            double yScale = double.Parse(areaArr[1], CultureInfo.InvariantCulture) / y;
+            return string.Format(CultureInfo.InvariantCulture, "{0},{1}", xScale, yScale);
         }
 
         private void UpdateArea(string area)
@@ -682,11 +683,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             string[] areaArr = area.Split(',');
             // This is the inverse of CalcCanvasArea and maps screen coordinates back onto the
             // preview canvas.
-            double x = watermarkCanvas.ActualWidth / RECT.Width * Convert.ToDouble(areaArr[0]);
-            double y = watermarkCanvas.ActualHeight / RECT.Height * Convert.ToDouble(areaArr[1]);
-            double width = watermarkCanvas.ActualWidth / RECT.Width * Convert.ToDouble(areaArr[2]);
-            double height = watermarkCanvas.ActualHeight / RECT.Height * Convert.ToDouble(areaArr[3]);
-            PicWaterMarkHistoryArea = string.Format("{0},{1},{2},{3}", x, y, width, height);
+            double x = watermarkCanvas.ActualWidth / RECT.Width * Convert.ToDouble(areaArr[0], CultureInfo.InvariantCulture);
+            double y = watermarkCanvas.ActualHeight / RECT.Height * Convert.ToDouble(areaArr[1], CultureInfo.InvariantCulture);
+            double width = watermarkCanvas.ActualWidth / RECT.Width * Convert.ToDouble(areaArr[2], CultureInfo.InvariantCulture);
+            double height = watermarkCanvas.ActualHeight / RECT.Height * Convert.ToDouble(areaArr[3], CultureInfo.InvariantCulture);
+            PicWaterMarkHistoryArea = string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}", x, y, width, height);
             // The picture control is rebuilt so that its load handler applies the new area.
             WaterMarkChange();
         }
@@ -702,9 +703,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
                 // Turns the stored fractions back into a position inside the free space of the
                 // current canvas.
-                double x = (watermarkCanvas.ActualWidth - imageWidth) * Convert.ToDouble(areaArr[0]);
+                double x = (watermarkCanvas.ActualWidth - imageWidth) * Convert.ToDouble(areaArr[0], CultureInfo.InvariantCulture);
 
-                double y = (watermarkCanvas.ActualHeight - imageHeight) * Convert.ToDouble(areaArr[1]);
+                double y = (watermarkCanvas.ActualHeight - imageHeight) * Convert.ToDouble(areaArr[1], CultureInfo.InvariantCulture);
 
                 WatermarkControlUpdate(wmctrl, x, y, imageWidth, imageHeight);
             }
