@@ -129,6 +129,12 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 vm.EditWindowVM.BoundedWindow.Visibility = Visibility.Visible;
         }
 
+        protected override void OnClosed(EventArgs e)
+        {
+            base.OnClosed(e);
+            Dispatcher.FromThread(frameThread)?.InvokeShutdown();
+        }
+
         protected override void OnMouseMove(MouseEventArgs e)
         {
             base.OnMouseMove(e);
@@ -251,8 +257,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             vts.RootVisual = frameImg;
             notify.Set();
 
-            // Keeps the worker's dispatcher alive; as a background thread it ends with the
-            // process.
+            // Keeps the worker's dispatcher alive until the window closes.
             Dispatcher.Run();
         }
 
