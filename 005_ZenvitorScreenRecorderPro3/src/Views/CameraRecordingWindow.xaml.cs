@@ -156,7 +156,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 spectrumCamera.InitLayout(9, 3);
                 presentationSource.RootVisual = spectrumCamera;
                 // Signalled after RootVisual is set; Dispatcher.Run then keeps this thread alive
-                // to service SetData calls until the process ends.
+                // to service SetData calls until the window closes.
                 notify.Set();
                 Dispatcher.Run();
             }
@@ -207,6 +207,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     }
                     dvm.Clear();
                 }
+
+                Dispatcher.FromThread(cameraThread)?.BeginInvokeShutdown(DispatcherPriority.Normal);
+                Dispatcher.FromThread(spectrumThread)?.BeginInvokeShutdown(DispatcherPriority.Normal);
 
                 writableBitmap = null;
             }
