@@ -83,12 +83,20 @@ namespace Zenvitor.LightEditorPro.Controls
                 CancellerLoaded = new CancellationTokenSource();
             ScrollViewer = this.FindVisualAncestorByType<ScrollViewer>();
             if (ScrollViewer != null)
-                ScrollViewer.ScrollChanged += (s, e2) => { SetDisplayRectValue(); SetDisplayElementRange(); };
+                ScrollViewer.ScrollChanged += ScrollViewer_ScrollChanged;
+        }
+
+        private void ScrollViewer_ScrollChanged(object sender, ScrollChangedEventArgs e)
+        {
+            SetDisplayRectValue();
+            SetDisplayElementRange();
         }
 
         protected virtual void OnUnloaded(object sender, RoutedEventArgs e)
         {
             CancellerLoaded.Cancel();
+            if (ScrollViewer != null)
+                ScrollViewer.ScrollChanged -= ScrollViewer_ScrollChanged;
         }
 
         protected virtual void OnPropertyChanged([CallerMemberName] string propertyName = null)
