@@ -1103,6 +1103,15 @@ namespace Zenvitor.LightEditorPro.Models.AIVoiceToTextModel
                 aiMessage.Answer = "Error: " + ex.Message;
                 HandleError(aiMessage, ex);
             }
+            catch (Exception ex)
+            {
+                log.Error(ex.Message);
+                aiMessage.ImgGifVisibility = false;
+                aiMessage.Answer = LangEx.Get("ConvertFail");
+                aiMessage.Errored = true;
+                ChatDialogueGrid = Visibility.Visible;
+                ISStreamBack = false;
+            }
         }
 
         private void LogChatStatistics(string text)
