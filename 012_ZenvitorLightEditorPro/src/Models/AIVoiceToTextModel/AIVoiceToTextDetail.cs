@@ -1286,6 +1286,7 @@ namespace Zenvitor.LightEditorPro.Models.AIVoiceToTextModel
         }
         private void CopyTextToClipboard(string text)
         {
+            if (text == null) return;
             System.Windows.Clipboard.SetText(text);
         }
 
