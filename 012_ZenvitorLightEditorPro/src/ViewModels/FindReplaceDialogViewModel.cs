@@ -236,7 +236,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 				index = this.CurrentIndex;
 			}
 			SumCount = HighlightInfos.Count;
-			if (index <= SumCount)
+			if (index >= 1 && index <= SumCount)
 				CurrentIndex = index;
 			else if (SumCount > 0)
 				CurrentIndex = 1;
