@@ -1445,7 +1445,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 		public void SetPreview()
         {
             bool? playing = PlayerVM?.PlayerServer?.Playing;
-            SetPreview(playing.Value, Progress);
+            SetPreview(playing ?? false, Progress);
 		}
 
         public void SetPreviewAss(bool calculateSize = true)
