@@ -269,7 +269,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             SourceItems.Clear();
             ItemsView.Refresh();
             var playing = PlayerVM?.PlayerServer?.Playing;
-            SetPreview(playing.Value, 0);
+            SetPreview(playing ?? false, 0);
         }
 
         private void DeleteCommandImpl(object obj)
@@ -279,7 +279,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 SourceItems.Remove(obj as VideoItem);
                 ItemsView.Refresh();
                 var playing = PlayerVM?.PlayerServer?.Playing;
-                SetPreview(playing.Value, 0);
+                SetPreview(playing ?? false, 0);
                 WpsBehaviorHelper.VideotoolsPageButton("click", "main", "delete");
             }
         }
@@ -376,7 +376,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void SetPreview()
         {
             var playing = PlayerVM?.PlayerServer?.Playing;
-            SetPreview(playing.Value, Progress);
+            SetPreview(playing ?? false, Progress);
         }
 
         public void SetPreview(bool playing, double progress)
@@ -448,7 +448,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     ItemsView.Refresh();
                     var playing = PlayerVM?.PlayerServer?.Playing;
                     // After renumbering, the current playback progress is passed to the preview.
-                    SetPreview(playing.Value, Progress);
+                    SetPreview(playing ?? false, Progress);
                 }
                 // Drag state is always cleared, even when no move happens.
                 DragFinalItem = null;
