@@ -285,7 +285,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void SetPreview()
         {
             var playing = PlayerVM?.PlayerServer?.Playing;
-            SetPreview(playing.Value, Progress);
+            SetPreview(playing ?? false, Progress);
         }
 
         public void SetPreview(bool playing, double progress)
