@@ -292,7 +292,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void SetPreview()
         {
             var playing = PlayerVM?.PlayerServer?.Playing;
-            SetPreview(playing.Value, 0);
+            SetPreview(playing ?? false, 0);
         }
         public void SetPreview(bool playing, double progress)
         {
