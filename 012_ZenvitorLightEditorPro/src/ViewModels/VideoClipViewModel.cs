@@ -410,11 +410,10 @@ namespace Zenvitor.LightEditorPro.ViewModels
             WpsBehaviorHelper.VideotoolsPageButton("click", "main", "export");
 
             exportStr = "";
-            // Playing is read through null-conditional operators, but .Value throws when the
-            // player or its server is null. Export and preview therefore require the player to
-            // exist.
+            // Playing is read through null-conditional operators; a missing player or server
+            // counts as not playing.
             var playing = PlayerVM?.PlayerServer?.Playing;
-            if (playing.Value)
+            if (playing == true)
             {
                 PlayerVM?.Pause();
             }
@@ -811,7 +810,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         public void SetPreview()
         {
             var playing = PlayerVM?.PlayerServer?.Playing;
-            SetPreview(playing.Value, Progress);
+            SetPreview(playing ?? false, Progress);
         }
 
         public void SetPreview(bool playing, double progress)
