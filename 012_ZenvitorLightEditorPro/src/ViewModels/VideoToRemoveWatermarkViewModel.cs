@@ -207,9 +207,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
         }
         public void SetPreview()
         {
-            // Value throws when the player or its server is null, so this overload expects a
-            // loaded player; Progress already falls back to 0 in that case.
-            bool playing = (PlayerVM?.PlayerServer?.Playing).Value;
+            // A missing player or server counts as not playing; Progress already falls back to
+            // 0 in that case.
+            bool playing = (PlayerVM?.PlayerServer?.Playing) == true;
             SetPreview(playing, Progress);
         }
         public void SetPreview(bool playing, double progress)
