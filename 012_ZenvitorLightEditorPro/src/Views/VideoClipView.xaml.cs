@@ -183,9 +183,9 @@ namespace Zenvitor.LightEditorPro.Views
             //WPS
             WpsBehaviorHelper.VideotoolsPageButton("click","main","export");
 
-            // Playback is paused before export starts. Playing is read through null-conditionals
-            // and then .Value, so a missing player or server throws here.
-            if ((vm.PlayerVM?.PlayerServer?.Playing).Value) vm.PlayerVM?.Pause();
+            // Playback is paused before export starts. A missing player or server counts as not
+            // playing.
+            if ((vm.PlayerVM?.PlayerServer?.Playing) == true) vm.PlayerVM?.Pause();
             // Nothing is exported unless LimitExport allows it. When App.ShowLuka is set, the user
             // first picks an export target instead of exporting directly.
             if (vm.LimitExport())
