@@ -62,7 +62,7 @@ namespace Zenvitor.LightEditorPro.Views
         private void Flie_Drop(object sender, DragEventArgs e)
         {
             e.Handled = true;
-            var draggedFiles = ((string[])e.Data.GetData(DataFormats.FileDrop)).ToList();
+            var draggedFiles = ((string[])e.Data.GetData(DataFormats.FileDrop) ?? new string[0]).ToList();
             // The extension is lowercased and keeps its leading dot, so entries in VideoFormats
             // must have that form to match.
             List<string> validPaths = draggedFiles.ToList().Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
