@@ -78,7 +78,7 @@ namespace Zenvitor.LightEditorPro.Views
 
             var paths = (string[])e.Data.GetData(DataFormats.FileDrop);
             // Keeps only files whose lower-cased extension is in the video formats list.
-            var validPaths = paths.ToList().Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
+            var validPaths = (paths ?? new string[0]).ToList().Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
 
             OnFileDrop(validPaths);
         }
