@@ -88,7 +88,7 @@ namespace Zenvitor.LightEditorPro.Views
             string[] files = (string[])e.Data.GetData(DataFormats.FileDrop);
 
             // Validate the files adn keep only the valid ones
-            var validPaths = ((string[])files).ToList().Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
+            var validPaths = (files ?? new string[0]).ToList().Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
             OnFileDrop(validPaths);
         }
 
