@@ -231,7 +231,7 @@ namespace Zenvitor.LightEditorPro.Views
             e.Handled = true;
             var files = (string[])e.Data.GetData(System.Windows.DataFormats.FileDrop);
             // Only files whose lower-cased extension is in VideoFormats pass.
-            var validPaths = files.ToList().Where(o => OperateHelper.VideoFormats.Contains(Path.GetExtension(o).ToLower())).ToList();
+            var validPaths = (files ?? new string[0]).ToList().Where(o => OperateHelper.VideoFormats.Contains(Path.GetExtension(o).ToLower())).ToList();
             OnFileDrop(validPaths);
         }
 
