@@ -156,7 +156,7 @@ namespace Zenvitor.LightEditorPro.Views
             var files = (string[])e.Data.GetData(DataFormats.FileDrop);
             // Only files whose lower-cased extension is in OperateHelper.VideoFormats are kept;
             // "Clip.MP4" matches ".mp4".
-            var validPaths = files.ToList().Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
+            var validPaths = (files ?? new string[0]).ToList().Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
             OnFileDrop(validPaths);
         }
 
