@@ -61,7 +61,7 @@ namespace Zenvitor.LightEditorPro.Views
             e.Handled = true;
             var files = (string[])e.Data.GetData(DataFormats.FileDrop);
             // Files are filtered by lower-cased extension against OperateHelper.VideoFormats.
-            var validPaths = files.ToList().Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
+            var validPaths = (files ?? new string[0]).ToList().Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
             OnFileDrop(validPaths);
         }
 
