@@ -294,7 +294,7 @@ namespace Zenvitor.LightEditorPro.Views
             string[] files = (string[])e.Data.GetData(DataFormats.FileDrop);
             // The extension is lowercased before the check, so ".MP4" and ".mp4" are both accepted
             // when VideoFormats holds lowercase entries.
-            List<string> validPaths = files.ToList().Where(o =>
+            List<string> validPaths = (files ?? new string[0]).ToList().Where(o =>
                 OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
             OnFileDrop(validPaths);
         }
