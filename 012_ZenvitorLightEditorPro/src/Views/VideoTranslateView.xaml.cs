@@ -114,7 +114,7 @@ namespace Zenvitor.LightEditorPro.Views
         {
             e.Handled = true;
             string[] paths = (string[])e.Data.GetData(DataFormats.FileDrop);
-            List<string> validPaths = paths.ToList().Where(o => OperateHelper.VideoFormats.Contains(Path.GetExtension(o).ToLower())).ToList();
+            List<string> validPaths = (paths ?? new string[0]).ToList().Where(o => OperateHelper.VideoFormats.Contains(Path.GetExtension(o).ToLower())).ToList();
             OnFileDrop(validPaths);
         }
 
