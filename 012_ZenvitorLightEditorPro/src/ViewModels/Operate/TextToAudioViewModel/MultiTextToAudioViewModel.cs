@@ -50,6 +50,9 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
         /// 历史记录是否有更多
         /// </summary>
         private bool hasMore = true;
+
+        private int searchVersion = 0;
+
         /// <summary>
         /// 是否需要重置滚动位置
         /// </summary>
@@ -1038,8 +1041,10 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
         /// </summary>
         private void ExecuteSearchCommand()
         {
+            searchVersion++;
             historyCurrentPage = 1;
             hasMore = true;
+            IsLoading = false;
             HistoryItems.Clear();
             LoadHistoryData(true, RecordFilterText);
         }
@@ -1050,6 +1055,7 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
             // hasMore and HistoryItems, as ExecuteSearchCommand and ResetData do.
             if (IsLoading || !hasMore) return;  // 防止重复加载
             IsLoading = true;
+            int version = searchVersion;
             try
             {
                 if (hasMore)
@@ -1058,6 +1064,7 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
                     // 使用异步方法获取数据
                     var filterText = useRecordFilter ? recordFilterText : "";
                     HistoryData historyResults = await AITextToAudioProcess.GetMultipleHistoryResult(page: historyCurrentPage, name: filterText);
+                    if (version != searchVersion) return;
 
                     // 过滤和排序异步加载的结果
                     var newItems = historyResults.items
@@ -1093,7 +1100,10 @@ namespace Zenvitor.LightEditorPro.ViewModels.Operate.TextToAudioViewModel
             }
             finally
             {
-                IsLoading = false; // 重置加载标志
+                if (version == searchVersion)
+                {
+                    IsLoading = false; // 重置加载标志
+                }
             }
         }
 
