@@ -470,11 +470,9 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
             int dy = currentMousePos.Y - mouseStartPos.Y;
             if (mouseDownElement.Selected)
             {
-                // The undo step is recorded only when both dx and dy are nonzero. A purely
-                // horizontal or vertical first move skips it.
-                if (isSurfaceMoveMadeUndoable && dx != 0 && dy != 0)
+                if (!isSurfaceMoveMadeUndoable && (dx != 0 || dy != 0))
                 {
-                    isSurfaceMoveMadeUndoable = false;
+                    isSurfaceMoveMadeUndoable = true;
                     selectedElements.MakeBoundsChangeUndoable(false);
                 }
                 selectedElements.MoveBy(dx, dy);
