@@ -15,9 +15,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
 
 		protected override float Convert(decimal o)
 		{
-			// Goes through Int16, so the value is rounded half to even (2.5m gives 2f), and
-			// anything outside -32768..32767 throws.
-			return System.Convert.ToInt16(o);
+			return System.Convert.ToSingle(o);
 		}
 
 		public static DecimalFloatConverter GetInstance()
