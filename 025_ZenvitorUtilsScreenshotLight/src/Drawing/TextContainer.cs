@@ -277,8 +277,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
             TextContainer container = srcObj as TextContainer;
             if (container != null)
             {
-                // The font reference is shared with the source container, not duplicated.
-                font = container.font;
+                font = container.font != null ? (Font)container.font.Clone() : null;
             }
         }
         #endregion
