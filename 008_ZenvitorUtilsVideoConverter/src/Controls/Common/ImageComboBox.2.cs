@@ -63,9 +63,11 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
                 {
                     OnSelectedIndexChanged(DataChangedEventArgs.Create(prevVal, SelectedIndex));
 
-                    // An index of -1 leaves SelectedItem as it was.
+                    // An index of -1 clears an item of the list, but keeps one that is not in it.
                     if (_itemsCollection.Count > 0 && SelectedIndex.IsClamp(0, _itemsCollection.Count - 1))
                         SelectedItem = _itemsCollection[SelectedIndex];
+                    else if (_itemsCollection.IndexOf(SelectedItem) != -1)
+                        SelectedItem = default(TItem);
                 }
             }
         }
