@@ -516,7 +516,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
                     // For example, a 12×8 image with height 6 becomes 9×6, centred in the arrow
                     // strip.
                     SizeF imageSize = new SizeF(triangleHeight * buttonImage.Width / buttonImage.Height, triangleHeight);
-                    g.DrawImageUnscaled(buttonImage, Rectangle.Round(new RectangleF(new PointF(splitRect.Left + (splitRect.Width - imageSize.Width) / 2, splitRect.Top + (splitRect.Height - imageSize.Height) / 2), imageSize)));
+                    g.DrawImage(buttonImage, Rectangle.Round(new RectangleF(new PointF(splitRect.Left + (splitRect.Width - imageSize.Width) / 2, splitRect.Top + (splitRect.Height - imageSize.Height) / 2), imageSize)));
                 }
                 else
                 {
