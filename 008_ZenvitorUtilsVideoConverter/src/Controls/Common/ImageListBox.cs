@@ -71,7 +71,8 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
         protected virtual Color GetBackColor(int state = 0)
         {
             var color = state == -1
-                ? (!DisableBackColor.IsEmpty ? DisableBackColor : Color.FromArgb(128, NormalBackColor))
+                ? (!DisableBackColor.IsEmpty ? DisableBackColor
+                    : NormalBackColor.IsEmpty ? NormalBackColor : Color.FromArgb(128, NormalBackColor))
                 : (state == 2
                     ? (!DownBackColor.IsEmpty ? DownBackColor : HoverBackColor)
                     : (state == 1 ? HoverBackColor : NormalBackColor));
