@@ -396,9 +396,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
         #region Freeze Painting
 
         // save the dictionary of the painting we want to FreezePainting.
-        // NOTE: Because the TKey is type of reference, if the key Control was disposed without removed
-        //          from the dictionary, that address of computer'memory could be occupied for ever.
-        //          it's really a need to Remove it(whether the Value is 0 or not)
+        // NOTE: the TKey is a reference, so a Control is removed when it is disposed (whether the Value is 0 or not).
         private static readonly ConcurrentDictionary<Control, int> PaintFrozenDict = new ConcurrentDictionary<Control, int>();
 
         /// <summary>
@@ -410,8 +408,8 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
         {
             var target = control ?? throw new ArgumentNullException(nameof(control));
             // Ensures an entry exists so the indexer reads below find the key.
-            if(!PaintFrozenDict.ContainsKey(target))
-                PaintFrozenDict.TryAdd(target, 0);
+            if(!PaintFrozenDict.ContainsKey(target) && PaintFrozenDict.TryAdd(target, 0))
+                target.Disposed += (sender, e) => PaintFrozenDict.TryRemove((Control) sender, out _);
 
             // A freeze on a control that has no handle or is hidden is not counted, so it needs no
             // matching unfreeze.
