@@ -57,7 +57,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension {
 
             var ptr = Marshal.AllocHGlobal(size);
             try {
-                Marshal.StructureToPtr(structure, ptr, true);
+                Marshal.StructureToPtr(structure, ptr, false);
                 Marshal.Copy(ptr, bytes, 0, size);
             }
             finally {
