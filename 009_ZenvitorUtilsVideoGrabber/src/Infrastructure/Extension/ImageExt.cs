@@ -108,10 +108,9 @@ namespace Zenvitor.Utils.VideoGrabber.Infrastructure.Extension
                 return null;
             }
 
-            // Keeps the source format unless it is indexed, so an indexed or 16bpp ARGB1555 source
-            // comes back as 32bpp ARGB.
+            // The target is always 32bpp ARGB, so the alpha change also shows on a source without alpha.
             var bitmap = new Bitmap(image.Width, image.Height,
-                IndexedPixelFormats.Contains(image.PixelFormat) ? PixelFormat.Format32bppArgb : image.PixelFormat);
+                PixelFormat.Format32bppArgb);
             using (var graphics = Graphics.FromImage(bitmap))
             {
                 // Half offset lines pixel centres up with the destination, so a 1:1 draw shifts
@@ -120,8 +119,7 @@ namespace Zenvitor.Utils.VideoGrabber.Infrastructure.Extension
 
                 // Only the alpha scale in row 4 differs from identity. For example, alpha 128
                 // multiplies every pixel's alpha by 128/255, about 0.502, so an opaque pixel ends
-                // near 50 percent. A target format without alpha keeps the colours and loses the
-                // change.
+                // near 50 percent.
                 var colorMatrix = new[]
                 {
                     new float[] { 1, 0, 0, 0, 0 },
