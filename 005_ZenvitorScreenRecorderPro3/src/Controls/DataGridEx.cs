@@ -265,7 +265,7 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
         private bool isEditing = false;
         protected override void OnCellEditEnding(DataGridCellEditEndingEventArgs e)
         {
-            Columns[e.Column.DisplayIndex].IsReadOnly = true;
+            e.Column.IsReadOnly = true;
             base.OnCellEditEnding(e);
             isEditing = false;
         }
