@@ -86,7 +86,7 @@ namespace Zenvitor.LightEditorPro.Pages
         {
             e.Handled = true;
             String[] files = (String[])e.Data.GetData(DataFormats.FileDrop);
-            var filePathList = files.ToList();
+            var filePathList = (files ?? new String[0]).ToList();
             // Only files whose lower-cased extension is in OperateHelper.VideoFormats are kept.
             // When several files are dropped, only the first valid one is imported.
             var validPaths = filePathList.Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();

@@ -51,7 +51,7 @@ namespace Zenvitor.LightEditorPro.Pages
             // Only extensions found in OperateHelper.VideoFormats survive, compared in lower case,
             // so a drop of only unsupported files reaches OnFileDrop as an empty list.
             string[] files = (string[])e.Data.GetData(DataFormats.FileDrop);
-            var validPaths = files.ToList()
+            var validPaths = (files ?? new string[0]).ToList()
                 .Where(o => OperateHelper.VideoFormats.Contains(System.IO.Path.GetExtension(o).ToLower())).ToList();
 
             OnFileDrop(validPaths);
