@@ -17,6 +17,7 @@ using System.ComponentModel;
 using System.Diagnostics;
 using System.Drawing;
 using System.Drawing.Imaging;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Media;
@@ -1942,10 +1943,10 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 // record size. For example, "48,27,96,54" on a 1920x1080 region gives left 192,
                 // top 108, width 384 and height 216. Too few fields or non-numeric text throw, and
                 // the method then returns null.
-                double newImageWidth = double.Parse(history[2]) / WatermarkWidth * recordWidthPixel;
-                double newImageHeight = double.Parse(history[3]) / WatermarkHeight * recordHeightPixel;
-                double newLeft = double.Parse(history[0]) / WatermarkWidth * recordWidthPixel;
-                double newTop = double.Parse(history[1]) / WatermarkHeight * recordHeightPixel;
+                double newImageWidth = double.Parse(history[2], CultureInfo.InvariantCulture) / WatermarkWidth * recordWidthPixel;
+                double newImageHeight = double.Parse(history[3], CultureInfo.InvariantCulture) / WatermarkHeight * recordHeightPixel;
+                double newLeft = double.Parse(history[0], CultureInfo.InvariantCulture) / WatermarkWidth * recordWidthPixel;
+                double newTop = double.Parse(history[1], CultureInfo.InvariantCulture) / WatermarkHeight * recordHeightPixel;
                 var bitmap = ImageHelper.GetBitmapImage(AppSettings.WaterMarkPath);
                 DrawingVisual drawingVisual = new DrawingVisual();
                 using (DrawingContext drawingContext = drawingVisual.RenderOpen())
@@ -2040,8 +2041,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
                     // The default position is a plain proportional scale of the preview
                     // coordinates. For example, left 240 on a 960-pixel region becomes 480.
-                    double newLeft = double.Parse(history[0]) / WatermarkWidth * record.RecOptions.RecordRect.Width;
-                    double newTop = double.Parse(history[1]) / WatermarkHeight * record.RecOptions.RecordRect.Height;
+                    double newLeft = double.Parse(history[0], CultureInfo.InvariantCulture) / WatermarkWidth * record.RecOptions.RecordRect.Width;
+                    double newTop = double.Parse(history[1], CultureInfo.InvariantCulture) / WatermarkHeight * record.RecOptions.RecordRect.Height;
                     var targetImage = new Bitmap(1, 1);
                     var temp = Graphics.FromImage(targetImage);
                     SizeF size;
