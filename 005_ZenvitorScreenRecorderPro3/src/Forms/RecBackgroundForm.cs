@@ -616,7 +616,7 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
             {
                 case nameof(vm.UIRecOptions.Editing):
                     {
-                        SetTransparent(vm.UIRecOptions.Editing);
+                        SetTransparent(vm.UIRecOptions.Editing || !CanMoveRegion);
                         break;
                     }
                 case nameof(vm.UIRecOptions.IsInWhiteBoard):
