@@ -627,7 +627,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                 try
                 {
                     System.Windows.Media.Imaging.BitmapImage bitmap = new System.Windows.Media.Imaging.BitmapImage();
-                    using (Stream s = File.Open(path, FileMode.Open))
+                    using (Stream s = File.Open(path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                     {
                         MemoryStream ms = new MemoryStream();
                         s.CopyTo(ms);

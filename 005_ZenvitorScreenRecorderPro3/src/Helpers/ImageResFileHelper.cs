@@ -126,7 +126,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                     var bi = new BitmapImage();
                     // FileMode.Open throws if the file vanished after the File.Exists check; the
                     // catch below turns that into a null return.
-                    using (Stream stream = File.Open(tmpFilePath, FileMode.Open))
+                    using (Stream stream = File.Open(tmpFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                     {
 
                         MemoryStream memstr = new MemoryStream();

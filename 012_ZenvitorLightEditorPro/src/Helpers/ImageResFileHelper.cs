@@ -104,7 +104,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                     BitmapImage bitmapImage = new BitmapImage();
                     // FileMode.Open with default sharing fails if another process still holds the
                     // file open for writing; the exception is logged and null returned.
-                    using (Stream tempStream = System.IO.File.Open(tmpFilePath, FileMode.Open))
+                    using (Stream tempStream = System.IO.File.Open(tmpFilePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite))
                     {
                         MemoryStream memoryStream = new MemoryStream();
                         tempStream.CopyTo(memoryStream);
