@@ -372,9 +372,9 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
         [MethodImpl(MethodImplOptions.Synchronized)]
         public static Image GetScaledImage(this Image image, bool force = false)
         {
-            // Images are assumed to be drawn for 2x, so at exactly 2x scale they pass through
-            // unchanged and at 1x they are shrunk by half. With force set, the image is treated as
-            // drawn for 1x and scaled by the full factor instead.
+            // Unscaled (1x), images pass through unchanged: Images loads its normal set then. When
+            // scaled, the 2x set is scaled by half the factor (unchanged at exactly 2x). With force
+            // set, the image is treated as drawn for 1x and scaled by the full factor instead.
             if (image == null || !force && !ShouldScaleImage) return image;
 
             var factor = force ? 1.0F : 2.0F;
