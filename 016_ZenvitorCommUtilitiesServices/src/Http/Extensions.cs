@@ -16,7 +16,16 @@ namespace Zenvitor.CommUtilities.Services.Http
         {
             var begin = new Func<AsyncCallback, object, IAsyncResult>(request.BeginGetRequestStream);
             var end = new Func<IAsyncResult, Stream>(request.EndGetRequestStream);
-            return AsyncToSyncWithTimeout(begin, end, millisecondsTimeout ?? request.Timeout);
+            try
+            {
+                return AsyncToSyncWithTimeout(begin, end, millisecondsTimeout ?? request.Timeout);
+            }
+            catch (WebException ex)
+            {
+                if (ex.Status == WebExceptionStatus.Timeout)
+                    request.Abort();
+                throw;
+            }
         }
 
         /// <summary>
@@ -29,7 +38,16 @@ namespace Zenvitor.CommUtilities.Services.Http
         {
             var begin = new Func<AsyncCallback, object, IAsyncResult>(request.BeginGetResponse);
             var end = new Func<IAsyncResult, WebResponse>(request.EndGetResponse);
-            return AsyncToSyncWithTimeout(begin, end, millisecondsTimeout ?? request.Timeout);
+            try
+            {
+                return AsyncToSyncWithTimeout(begin, end, millisecondsTimeout ?? request.Timeout);
+            }
+            catch (WebException ex)
+            {
+                if (ex.Status == WebExceptionStatus.Timeout)
+                    request.Abort();
+                throw;
+            }
         }
 
         private static T AsyncToSyncWithTimeout<T>(Func<AsyncCallback, object, IAsyncResult> begin, Func<IAsyncResult, T> end, int millisecondsTimeout)
