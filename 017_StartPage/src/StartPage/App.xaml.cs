@@ -1,3 +1,4 @@
+using System.ComponentModel;
 using System.Diagnostics;
 using System.IO;
 using System.Windows;
@@ -15,14 +16,22 @@ public partial class App : Application
 	public void StarNewMainProcess()
 	{
 		// The "runas" verb needs UseShellExecute to request elevation. The child exe is resolved
-		// against the current directory.
-		Process.Start(new ProcessStartInfo
+		// against the application base directory. A declined prompt ends the launcher, as nothing
+		// else would close its window.
+		try
 		{
-			UseShellExecute = true,
-			Verb = "runas",
-			WorkingDirectory = System.Environment.CurrentDirectory,
-			Arguments = $"StartPage,{Process.GetCurrentProcess().Id}",
-			FileName = Path.Combine(System.Environment.CurrentDirectory, "Zenvitor.ScreenRecorderPro3.exe")
-		});
+			Process.Start(new ProcessStartInfo
+			{
+				UseShellExecute = true,
+				Verb = "runas",
+				WorkingDirectory = System.Environment.CurrentDirectory,
+				Arguments = $"StartPage,{Process.GetCurrentProcess().Id}",
+				FileName = Path.Combine(System.AppContext.BaseDirectory, "Zenvitor.ScreenRecorderPro3.exe")
+			});
+		}
+		catch (Win32Exception)
+		{
+			Shutdown();
+		}
 	}
 }
