@@ -14,8 +14,8 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
 
         internal static async Task<Response> GetUserAccount(string apiToken, string userId)
         {
-            // The user id follows a literal "/:" in the path, e.g. id 42 gives ".../users/:42".
-            string url = AccountUrl + "/:" + userId;
+            // The user id follows "/" in the path, e.g. id 42 gives ".../users/42".
+            string url = AccountUrl + "/" + userId;
             try
             {
                 LogHelper.Log.i("userid:" + userId);

@@ -112,7 +112,7 @@ namespace CloudApiServer
             server.Map("GET", "/videos/play-url", request => videos.TryGetValue(request.Query("uniqid") ?? "", out var video)
                 ? CloudReply.Data(new { video_url = video["url"] }) : CloudReply.Fail(404, "video not found"));
             server.Map("GET", "/videos/(?<uniqid>[^/]+)/exists", request => CloudReply.Data(videos.ContainsKey(request["uniqid"]) ? "1" : "0"));
-            server.Map("GET", "/users/:(?<uid>[^/]*)", request => CloudReply.Fail(401, "not logged in"));
+            server.Map("GET", "/users/(?<uid>[^/]*)", request => CloudReply.Fail(401, "not logged in"));
             server.Map("POST", "/playlists/(?<id>[^/]+)/videos", request =>
             {
                 if (!playlists.TryGetValue(request["id"], out var playlist))
