@@ -237,6 +237,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                             {
                                 { "file_md5", hash }
                             };
+                            completeUploadOss = false;
                             // The MD5 is sent as file_md5 metadata along with the upload.
                             var ossResource = await recCloudOssService.UploadFile(filePath, apiToken, UserId, hash, dict, true);
                             if (ossResource != null)
