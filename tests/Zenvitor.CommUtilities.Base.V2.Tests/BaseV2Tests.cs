@@ -1,6 +1,11 @@
 using System;
+using System.Collections.Concurrent;
 using System.Diagnostics;
+using System.Net;
+using System.Net.Sockets;
+using System.Threading;
 using Xunit;
+using Zenvitor.CommUtilities.Base.V2.Helpers;
 using Zenvitor.CommUtilities.Base.V2.Models;
 using Zenvitor.CommUtilities.Base.V2.Product;
 using Zenvitor.CommUtilities.Base.V2.Unlimited;
@@ -46,6 +51,38 @@ namespace Zenvitor.CommUtilities.Base.V2.Tests
             Assert.True(UnlimitedClient.LaunchedByUnlimited);
             Assert.False(UnlimitedClient.Authorized);
             Assert.Null(UnlimitedClient.AuthorizedUserEmail);
+        }
+
+        /// <summary>
+        /// A listener started on a worker thread (no synchronization context) outlives a client
+        /// that connects and sends nothing, and hands on a message far larger than one segment whole.
+        /// </summary>
+        [Fact]
+        public void EasyTcpListenerOnAWorkerThreadGetsWholeMessages()
+        {
+            var tcp = new EasyTcp();
+            var received = new BlockingCollection<string>();
+            tcp.OnDataReceived += (sender, data) => received.Add(data);
+            var worker = new Thread(() => tcp.StartListen());
+            worker.Start();
+            worker.Join();
+            Assert.True(tcp.IsListening);
+            try
+            {
+                new TcpClient(IPAddress.Loopback.ToString(), tcp.Port).Close();
+                string text = new string('\u00e9', 300000);
+                tcp.SendData(text, IPAddress.Loopback.ToString(), tcp.Port);
+
+                string got = null;
+                while (got != text && received.TryTake(out got, 10000))
+                {
+                }
+                Assert.Equal(text, got);
+            }
+            finally
+            {
+                tcp.StopListen();
+            }
         }
     }
 }

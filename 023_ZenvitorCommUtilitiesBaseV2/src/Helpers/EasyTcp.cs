@@ -2,6 +2,7 @@ using Newtonsoft.Json;
 using System;
 using System.Net;
 using System.Net.Sockets;
+using System.IO;
 using System.Reflection;
 using System.Text;
 using System.Threading;
@@ -56,9 +57,9 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
         public void StartListen(string hostAdress, int hostPort)
         {
             // Captured here and used by DoAccept to post OnDataReceived. When StartListen runs on
-            // a thread with no SynchronizationContext this stays null, and the Post in DoAccept
-            // throws and is logged.
-            m_synchronization_context = SynchronizationContext.Current;
+            // a thread with no SynchronizationContext a default one is used, which posts to the
+            // thread pool.
+            m_synchronization_context = SynchronizationContext.Current ?? new SynchronizationContext();
 
             // Zero or a negative port means pick a free one. Port reports the port actually
             // chosen.
@@ -170,8 +171,8 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
         #region Private Methods
         /// <summary>
         /// Accept callback. It reads one message, posts it to the captured context, then starts the
-        /// next accept. Any exception before the re-arm at the end stops accepting, and it is only
-        /// logged.
+        /// next accept. A read error is logged and the next accept is still started. Any other
+        /// exception before the re-arm at the end stops accepting, and it is only logged.
         /// </summary>
         private void DoAccept(IAsyncResult ar)
         {
@@ -197,38 +198,29 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
                     return;
                 }
 
-                int num = 0;
-
                 try
                 {
-                    // Spins until some bytes are buffered. ReceiveTimeout does not apply to
-                    // polling Available, so a client that connects and sends nothing keeps this
-                    // thread busy.
-                    while (num == 0)
-                    {
-                        num = c.Available;
-                    }
+                    // Reads until the sender closes the connection. ReceiveTimeout bounds each
+                    // read, so a client that connects and sends nothing fails after the timeout.
+                    // The whole message is decoded at once, so no UTF-8 character is split.
+                    MemoryStream received = new MemoryStream();
+                    c.GetStream().CopyTo(received);
 
-                    // Sized from the single Available snapshot, so num - 1 + 1 equals num. For
-                    // example, if 120 of 300 bytes have arrived, only those 120 are read and the
-                    // rest is dropped when the client closes. A multi-byte UTF-8 character split
-                    // at that point decodes to a replacement character.
-                    byte[] buffer = new byte[num - 1 + 1];
-                    c.GetStream().Read(buffer, 0, buffer.Length);
-
-                    sb.Append(Encoding.UTF8.GetString(buffer, 0, buffer.Length));
+                    sb.Append(Encoding.UTF8.GetString(received.ToArray()));
                     c.Close();
                 }
                 catch (TimeoutException ex)
                 {
                     LogHelper.Error(MethodBase.GetCurrentMethod().DeclaringType.FullName, ex.ToString());
                     c.Close();
+                    this.m_listener.BeginAcceptTcpClient(DoAccept, this.m_listener);
                     return;
                 }
                 catch (Exception ex)
                 {
                     LogHelper.Error(MethodBase.GetCurrentMethod().DeclaringType.FullName, ex.ToString());
                     c.Close();
+                    this.m_listener.BeginAcceptTcpClient(DoAccept, this.m_listener);
                     return;
                 }
 
