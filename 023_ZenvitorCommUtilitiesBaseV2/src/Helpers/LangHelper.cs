@@ -103,13 +103,13 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
         /// </summary>
         internal static string GetCorrectLangName(string langName)
         {
-            // These aliases are rewritten before the lookup. "Danish" becomes "Dutch", so
-            // GetCorrectLangName never returns "Danish" even though the list contains it.
+            // These aliases are rewritten before the lookup. "Nederlands" becomes "Dutch", the
+            // same alias that GetLangCode accepts.
             if (langName == "Portuguese")
             {
                 langName = "PortugueseBrazil";
             }
-            if (langName == "Danish")
+            if (langName == "Nederlands")
             {
                 langName = "Dutch";
             }
