@@ -229,8 +229,13 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
         /// <param name="fileName"></param>
         /// <param name="assembly"></param>
         /// <returns></returns>
+        [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
         public static Stream GetResource(string fileName, Assembly assembly = null)
         {
+            if (assembly == null)
+            {
+                assembly = Assembly.GetCallingAssembly();
+            }
             return GetResource(fileName, assembly, null);
         }
 
@@ -593,7 +598,15 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
                 List<string> List = new List<string>();
                 foreach (string key in Params.Keys)
                 {
-                    List.Add(key + "=" + Uri.EscapeUriString(Params[key].ToString()));
+                    string[] values = Params[key] as string[];
+                    if (values == null)
+                    {
+                        values = new string[] { Params[key].ToString() };
+                    }
+                    foreach (string value in values)
+                    {
+                        List.Add(Uri.EscapeDataString(key) + "=" + Uri.EscapeDataString(value));
+                    }
                 }
                 return string.Join("&", List.ToArray());
             }
@@ -733,7 +746,7 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
                 string fragment = uri.Fragment;
                 if (!string.IsNullOrEmpty(fragment))
                 {
-                    fragment = "#" + fragment;
+                    fragment = "#" + fragment.TrimStart('#');
                 }
                 string urlQuery = ParseQueryStringFromDictionary(dict);
                 url = string.Format("{0}?{1}{2}", GetUrlFullAbsolutePath(uri), urlQuery, fragment);
