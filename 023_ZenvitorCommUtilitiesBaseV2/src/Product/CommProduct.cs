@@ -259,7 +259,7 @@ namespace Zenvitor.CommUtilities.Base.V2.Product
             InitProductInfo();
             CommProductInfo commProductInfo = null;
             CommProductInfo commProductInfoEn = null;
-            string appIDKey = appID.ToString();
+            string appIDKey = ((int)appID).ToString();
             Dictionary<string, CommProductInfo> dic = null;
             if (commProductDetailInfosDic.ContainsKey(appIDKey))
             {
