@@ -240,6 +240,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Controls
                 case Utils.Imaging.DrawingModes.CurveArrow:
                     {
                         btnThin.Visible = btnMiddle.Visible = btnThick.Visible = true;
+                        btnSelectOr.Checked = false;
                         seperator2.Visible = true;
                         colorBox.Visible = true;
 
