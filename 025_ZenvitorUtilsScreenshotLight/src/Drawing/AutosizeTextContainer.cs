@@ -91,6 +91,8 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
 
 		[OnDeserialized]
 		void OnDeserialized(StreamingContext context) {
+			txtBoxWindow = new Zenvitor.Utils.ScreenshotLight.WPF.TextInputWindow();
+			txtBox.Text = text;
 			Initialize();
 		}
 
