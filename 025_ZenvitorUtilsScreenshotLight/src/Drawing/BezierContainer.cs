@@ -10,6 +10,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
     /// <summary>
     /// Bezier container for drawing a bezier
     /// </summary>
+    [Serializable]
     internal class BezierContainer : DrawableContainer
     {
         public static readonly int MAX_CLICK_DISTANCE_TOLERANCE = 10;
@@ -61,6 +62,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
         [OnDeserialized]
         void OnDeserialized(StreamingContext context)
         {
+            pts = new[] { Point.Empty, Point.Empty, Point.Empty, Point.Empty };
             InitGrippers();
             DoLayout();
             Initialize();
