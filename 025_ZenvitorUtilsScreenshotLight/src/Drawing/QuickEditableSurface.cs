@@ -69,6 +69,18 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
         /// </summary>
         public Color DirectlyGetFieldValueAsColor(FieldType fieldType)
         {
+            if (this.UndrawnElement == null)
+            {
+                Dictionary<FieldType, object> values;
+                object stored;
+                if (fieldValues.TryGetValue(this.GetPropertiesSharedMode(this.DrawingMode), out values) && values.TryGetValue(fieldType, out stored) && stored is Color)
+                {
+                    return (Color)stored;
+                }
+
+                return Color.Empty;
+            }
+
             var color = this.UndrawnElement.GetFieldValueAsColor(fieldType);
             return color;
         }
