@@ -180,8 +180,8 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 }
             }
 
-            // The selection border is drawn only in export mode, and only while selected.
-            if (Selected && (rm == RenderMode.EXPORT)) {
+            // The selection border is never drawn in export mode, and only while selected.
+            if (Selected && (rm != RenderMode.EXPORT)) {
                 DrawSelectionBorder(graphics, currentRect);
             }
 		}
