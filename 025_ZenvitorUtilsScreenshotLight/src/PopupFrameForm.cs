@@ -248,7 +248,7 @@ namespace Zenvitor.Utils.ScreenshotLight
 
         private bool WmNcHitTest(ref Message m)
         {
-            int lParam = m.LParam.ToInt32();
+            int lParam = unchecked((int) m.LParam.ToInt64());
             Point pt = new Point(LOWORD(lParam), HIWORD(lParam));
             pt = this.PointToClient(pt);
 
