@@ -182,7 +182,7 @@ namespace Zenvitor.Utils.ScreenshotLight
                 {
                     if (i == 0 || i == 3)
                     {
-                        cboPresetSize.Items.Add(new ToolStripSeparator());
+                        cboPresetSize.Items.Add("");
                     }
                     string item = PresetSize[i];
                     Size s = GetPresetRegionSize(item);
