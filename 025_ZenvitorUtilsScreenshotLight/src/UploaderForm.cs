@@ -119,7 +119,7 @@ namespace Zenvitor.Utils.ScreenshotLight
             // Placeholder text counts as empty, as does a caption or password that equals the
             // placeholder.
             var title = txtTitle.Text != Lang.Get("SaySth") ? txtTitle.Text : "";
-            var password = txtPassword.Text != Lang.Get("EnterPassword") ? txtPassword.Text : "";
+            var password = !switchCtrl.IsOn && txtPassword.Text != Lang.Get("EnterPassword") ? txtPassword.Text : "";
             UploadingForm.Upload(_platform, _filePath, title, password);
             DoClose();
         }
