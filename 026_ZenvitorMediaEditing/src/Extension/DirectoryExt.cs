@@ -10,9 +10,9 @@ namespace Zenvitor.Media.Editing.Extension
         {
             if (Directory.Exists(strSrcDir))
             {
-                // The source is deleted even if some files failed to copy, since Copy logs errors
-                // and does not report them.
-                Copy(strSrcDir, strDestDir);
+                // The source is deleted only after every file has been copied; a copy error
+                // is logged and the source is kept.
+                if (!Copy(strSrcDir, strDestDir)) return;
                 try
                 {
                     Directory.Delete(strSrcDir, true);
@@ -24,23 +24,25 @@ namespace Zenvitor.Media.Editing.Extension
             }
         }
 
-        public static void Copy(string strSrcDir, string strDestDir)
+        public static bool Copy(string strSrcDir, string strDestDir)
         {
             try
             {
-                Copy(new DirectoryInfo(strSrcDir), new DirectoryInfo(strDestDir));
+                return Copy(new DirectoryInfo(strSrcDir), new DirectoryInfo(strDestDir));
             }
             catch (Exception exp)
             {
                 Log.Error("DirectoryExt->Copy:" + exp.ToString());
+                return false;
             }
         }
 
-        public static void Copy(this DirectoryInfo diSrcDir, DirectoryInfo diDestDir)
+        public static bool Copy(this DirectoryInfo diSrcDir, DirectoryInfo diDestDir)
         {
+            var copied = true;
             try
             {
-                if (!diSrcDir.Exists) return;
+                if (!diSrcDir.Exists) return true;
 
                 if (!diDestDir.Exists) diDestDir.Create();
 
@@ -50,11 +52,13 @@ namespace Zenvitor.Media.Editing.Extension
             catch (Exception exp)
             {
                 Log.Error("DirectoryExt->Copy:" + exp.ToString());
+                copied = false;
             }
             // Subfolders are copied even when the file copy above failed, because this line sits
             // outside the try. A source that does not exist throws here, which only the string
             // overload's catch absorbs.
-            diSrcDir.EnumerateDirectories().ForEach(info => Copy(info, new DirectoryInfo(Path.Combine(diDestDir.FullName, info.Name))));
+            diSrcDir.EnumerateDirectories().ForEach(info => copied &= Copy(info, new DirectoryInfo(Path.Combine(diDestDir.FullName, info.Name))));
+            return copied;
         }
 
     }
