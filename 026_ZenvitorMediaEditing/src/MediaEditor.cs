@@ -133,7 +133,7 @@ namespace Zenvitor.Media.Editing
 
         internal static void ReverseMedia(string inputPath, string outputPath, float beginTime, float endTime)
         {
-            var script = string.Format("RevertFFVideoSource(\"{0}\", {1}, {2})", inputPath, beginTime, endTime);
+            var script = string.Format(System.Globalization.CultureInfo.InvariantCulture, "RevertFFVideoSource(\"{0}\", {1}, {2})", inputPath, beginTime, endTime);
             // Every call overwrites the same revert.avs in the temp folder. If writing fails,
             // nothing is encoded and no error is reported.
             var path = WriteScript("revert.avs", script);
