@@ -278,7 +278,7 @@ namespace Zenvitor.Media.Editing
 
         public static void InitImport()
 		{
-		    string filterplugindir = "";
+		    string filterplugindir = AppDomain.CurrentDomain.BaseDirectory.TrimEnd('\\');
 
 			string str = $@"
                     LoadPlugin(""{filterplugindir}\avs\plugins\ChangeHUE.dll"")
