@@ -8,13 +8,13 @@ namespace Zenvitor.Media.Editing.Model
     using Zenvitor.Media.Editing.Extension;
 
     /// <summary>
-    /// A still-image clip on the video track. MosaicRects is excluded from JSON and is only created
-    /// by the constructor that takes a description.
+    /// A still-image clip on the video track. MosaicRects is excluded from JSON and starts as an
+    /// empty list.
     /// </summary>
     public class VideoImageItem : VideoTrackBaseItem
     {
         [JsonIgnore]
-        public List<Rect> MosaicRects { get; set; }
+        public List<Rect> MosaicRects { get; set; } = new List<Rect>();
 
         public System.Drawing.RotateFlipType RotateFlip { get; set; } = System.Drawing.RotateFlipType.RotateNoneFlipNone;
 
@@ -172,8 +172,7 @@ namespace Zenvitor.Media.Editing.Model
         {
             RECTF[] mosaicStruct = new RECTF[16];
             Size outputSize = this.PixelSize;
-            // Throws if MosaicRects is null, which is the case after the parameterless
-            // constructor.
+            // Throws if MosaicRects has been set to null.
             if (this.MosaicRects.Count() > 0)
             {
                 var rects = this.MosaicRects.Select(rect => new RECTF
