@@ -1,5 +1,6 @@
 using Zenvitor.Media.Editing.Profiles;
 using System;
+using System.Globalization;
 using System.Linq;
 using System.Windows;
 
@@ -103,9 +104,9 @@ namespace Zenvitor.Media.Editing
                 // match leaves the encoder on its default.
                 var videoCodec = videoProfile != null ? XmlProfiles.Instance.VideoCodecs.FirstOrDefault(info => info.Type == FormatType.Video && string.Equals(info.Name, videoProfile.Codec, StringComparison.OrdinalIgnoreCase)) : null;
                 VideoEncoder = videoCodec?.Value ?? "libx264";
-                // Each profile field is a string parsed with the current culture, so a value such
-                // as "29.97" fails to parse where the decimal separator is a comma.
-                VideoFrameRate = Convert.ToDecimal(videoProfile?.FrameRate ?? "25");
+                // Each profile field is a string; the frame rate is parsed with the invariant culture,
+                // so a value such as "29.97" parses the same under every locale.
+                VideoFrameRate = Convert.ToDecimal(videoProfile?.FrameRate ?? "25", CultureInfo.InvariantCulture);
                 VideoBitRate = Convert.ToInt32(videoProfile?.BitRate ?? "5451");
                 // The frame size is always 1280x720 and is not taken from the profile.
                 VideoFrameSize = new Size(1280, 720);
