@@ -332,10 +332,11 @@ namespace Zenvitor.Media.Editing
 
         private void onRenderTimerElapsed(object sender, ElapsedEventArgs e)
         {
-            if (this.playID != IntPtr.Zero)
+            var pid = this.playID;
+            if (pid != IntPtr.Zero)
             {
-                MediaLib.Play(playID);
-                this.UpdateMediaInfo(playID);
+                MediaLib.Play(pid);
+                this.UpdateMediaInfo(pid);
             }
         }
 
