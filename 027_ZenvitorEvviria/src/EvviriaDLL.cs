@@ -209,9 +209,13 @@ namespace Zenvitor.Evviria
                                     System.Net.WebRequest.Create(Encoding.UTF8.GetString(info.avatar).Trim());
                                 System.Net.WebResponse webres = webreq.GetResponse();
                                 System.IO.Stream stream = webres.GetResponseStream();
-                                // The Bitmap is created from the response stream and then the
-                                // stream is closed; avatar keeps the bitmap.
-                                Bitmap bitmap = new Bitmap(stream);
+                                // The Bitmap is decoded from the response stream and copied, so
+                                // the stream can be closed; avatar keeps the copy.
+                                Bitmap bitmap;
+                                using (Bitmap source = new Bitmap(stream))
+                                {
+                                    bitmap = new Bitmap(source);
+                                }
                                 stream.Close();
                                 userinfo.avatar = bitmap;
                             }
