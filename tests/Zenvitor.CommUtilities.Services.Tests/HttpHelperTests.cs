@@ -1,5 +1,7 @@
 using System;
+using System.IO;
 using System.Net;
+using System.Net.Sockets;
 using System.Threading.Tasks;
 using Xunit;
 using Zenvitor.CommUtilities.Services.Http;
@@ -37,6 +39,38 @@ namespace Zenvitor.CommUtilities.Services.Tests
                 Assert.Equal((HttpStatusCode)0, result.Status);
                 Assert.Null(result.Html);
                 Assert.Equal(WebExceptionStatus.ConnectFailure, Assert.IsType<WebException>(result.Exception).Status);
+            }
+        }
+
+        [Fact]
+        public async Task ARequestThatTimesOutIsAbortedAndFreesItsConnection()
+        {
+            // A server that takes the request and never answers.
+            var listener = new TcpListener(IPAddress.Loopback, 0);
+            listener.Start();
+            try
+            {
+                var request = (HttpWebRequest)WebRequest.Create("http://127.0.0.1:" + ((IPEndPoint)listener.LocalEndpoint).Port + "/");
+                var accepted = listener.AcceptTcpClientAsync();
+
+                Assert.Equal(WebExceptionStatus.Timeout, Assert.Throws<WebException>(() => request.GetResponseWithTimeout(500)).Status);
+                using (var client = await accepted)
+                {
+                    var stream = client.GetStream();
+                    var closed = Task.Run(() =>
+                    {
+                        try
+                        {
+                            while (stream.Read(new byte[4096], 0, 4096) > 0) { }
+                        }
+                        catch (IOException) { }
+                    });
+                    Assert.True(closed == await Task.WhenAny(closed, Task.Delay(5000)), "the timed-out request still holds its connection");
+                }
+            }
+            finally
+            {
+                listener.Stop();
             }
         }
     }
