@@ -58,6 +58,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
             result.ResultStatue = ResultStatue.Faild;
             result.Message = "";
             result.JumpUrl = "";
+            completeUploadOss = false;
 
             // A missing file or no editor type is reported as Success with a plain editor page
             // link, so the caller can still open the site without an uploaded video.
@@ -286,8 +287,8 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
         }
 
         /// <summary>
-        /// Once an upload has completed, later progress reports are forced to 100 percent. The flag
-        /// is never reset, so this applies to every later upload on the same instance.
+        /// Once an upload has completed, its later progress reports are forced to 100 percent. The
+        /// flag is cleared when the next upload starts.
         /// </summary>
         private void OnProgressChanged(object sender, ProgressArgs e)
         {
