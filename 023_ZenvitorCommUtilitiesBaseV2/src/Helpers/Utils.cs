@@ -576,7 +576,7 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
                 List<string> List = new List<string>();
                 foreach (string key in Params)
                 {
-                    List.Add(key + "=" + Uri.EscapeUriString(Params[key]));
+                    List.Add(key + "=" + Uri.EscapeDataString(Params[key]));
                 }
                 return string.Join("&", List.ToArray());
             }
