@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Concurrent;
+using System.Collections.Specialized;
 using System.Diagnostics;
 using System.Net;
 using System.Net.Sockets;
@@ -83,6 +84,18 @@ namespace Zenvitor.CommUtilities.Base.V2.Tests
             {
                 tcp.StopListen();
             }
+        }
+
+        /// <summary>
+        /// The login query is added to a page address whose own query holds an escaped ampersand
+        /// and a repeated key, and whose fragment is kept once.
+        /// </summary>
+        [Fact]
+        public void CombineUrlWithQueryKeepsTheUrlsQueryAndFragment()
+        {
+            string url = Utils.CombineUrlWithQuery("https://www.zenvitor.example/v?t=a%26b&tag=x&tag=y#top",
+                new NameValueCollection { { "uid", "7" }, { "api_token", "k+/=" } });
+            Assert.Equal("https://www.zenvitor.example/v?t=a%26b&tag=x&tag=y&uid=7&api_token=k%2B%2F%3D#top", url);
         }
     }
 }
