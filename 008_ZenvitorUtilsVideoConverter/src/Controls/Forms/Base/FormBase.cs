@@ -766,7 +766,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.Base
                     // top band and y >= 223 the bottom.
                     case NativeMethods.WindowMessages.WM_NCHITTEST:
                         var lp = m.LParam; // screen coordinates
-                        var pClient = PointToClient(new Point(lp.ToInt32()));
+                        var pClient = PointToClient(new Point(unchecked((int)lp.ToInt64())));
                         var state = WindowState;
                         var borderStyle = FormBorderStyle;
                         if (state == FormWindowState.Normal)
