@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
 using System.Linq;
+using Newtonsoft.Json;
 using Xunit;
 using Zenvitor.Infrastructure.Extension;
 using Zenvitor.Media.Editing.Model;
@@ -106,6 +107,15 @@ namespace Zenvitor.Media.Editing.Tests
             }
             var track = new Model.AudioTrack { Items = new List<AudioItem> { Clip(3000000, 0), Clip(4000000, 0), Clip(5000000, 1) } };
             Assert.Equal(7f, track.GetTotalTime());
+        }
+
+        [Fact]
+        public void ImageClip_CopiedThroughJson_BuildsItsMosaicWithNoRegions()
+        {
+            // The split and translation tools copy clips through JSON, which leaves MosaicRects out.
+            var copy = JsonConvert.DeserializeObject<VideoImageItem>("{\"Angle\":90.0}");
+            Assert.Equal(new RECTF[16], copy.BuildMosaicStruct());
+            Assert.Equal(0, copy.BuildMosaicContextStruct().count);
         }
 
         [Fact]
