@@ -597,7 +597,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.Forms
             {
                 try
                 {
-                    return decimal.Compare(Convert.ToDecimal(x), Convert.ToDecimal(y));
+                    return decimal.Compare(Convert.ToDecimal(x, System.Globalization.CultureInfo.InvariantCulture), Convert.ToDecimal(y, System.Globalization.CultureInfo.InvariantCulture));
                 }
                 catch
                 {
