@@ -16,16 +16,7 @@ namespace Zenvitor.CommUtilities.Services.Http
         {
             var begin = new Func<AsyncCallback, object, IAsyncResult>(request.BeginGetRequestStream);
             var end = new Func<IAsyncResult, Stream>(request.EndGetRequestStream);
-            try
-            {
-                return AsyncToSyncWithTimeout(begin, end, millisecondsTimeout ?? request.Timeout);
-            }
-            catch (WebException ex)
-            {
-                if (ex.Status == WebExceptionStatus.Timeout)
-                    request.Abort();
-                throw;
-            }
+            return AsyncToSyncWithTimeout(request, begin, end, millisecondsTimeout ?? request.Timeout);
         }
 
         /// <summary>
@@ -38,23 +29,19 @@ namespace Zenvitor.CommUtilities.Services.Http
         {
             var begin = new Func<AsyncCallback, object, IAsyncResult>(request.BeginGetResponse);
             var end = new Func<IAsyncResult, WebResponse>(request.EndGetResponse);
-            try
-            {
-                return AsyncToSyncWithTimeout(begin, end, millisecondsTimeout ?? request.Timeout);
-            }
-            catch (WebException ex)
-            {
-                if (ex.Status == WebExceptionStatus.Timeout)
-                    request.Abort();
-                throw;
-            }
+            return AsyncToSyncWithTimeout(request, begin, end, millisecondsTimeout ?? request.Timeout);
         }
 
-        private static T AsyncToSyncWithTimeout<T>(Func<AsyncCallback, object, IAsyncResult> begin, Func<IAsyncResult, T> end, int millisecondsTimeout)
+        /// <summary>
+        /// A request that does not finish in time is aborted, so its connection and pending
+        /// response are not held until the request's own timeout.
+        /// </summary>
+        private static T AsyncToSyncWithTimeout<T>(WebRequest request, Func<AsyncCallback, object, IAsyncResult> begin, Func<IAsyncResult, T> end, int millisecondsTimeout)
         {
             var asyncResult = begin(null, null);
             if (!asyncResult.AsyncWaitHandle.WaitOne(millisecondsTimeout))
             {
+                request.Abort();
                 var timeoutException = new TimeoutException();
                 throw new WebException(timeoutException.Message, timeoutException, WebExceptionStatus.Timeout, null);
             }
