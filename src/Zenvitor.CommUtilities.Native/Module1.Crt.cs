@@ -2,7 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 
 /// <summary>
-/// What Module1.14.cs takes from the C runtime of the native half (left out of the build): its
+/// What Module1.CommonSdkApi.cs takes from the C runtime of the native half (left out of the build): its
 /// heap calls, done on the process heap, and the SDK's global state.
 /// </summary>
 internal unsafe partial class Module1
