@@ -260,7 +260,7 @@ internal unsafe partial class Module1
         if (g_bInit)
         {
             Zenvitor.CommUtilities.Native.PromoteInfo promote = Zenvitor.CommUtilities.Native.Passport.Passport.Instance.GetPromoteInfo(refresh, checkVipFirst);
-            if ((object)promote != null)
+            if (promote != null)
             {
                 // The strings come from the HGlobal heap. The caller owns them and must free each
                 // with Marshal.FreeHGlobal or the equivalent.
@@ -304,7 +304,7 @@ internal unsafe partial class Module1
         if (instance != null)
         {
             Zenvitor.CommUtilities.Native.CommNative.CommonLibDispose();
-            delete((void*)instance, 1u);
+            delete(instance, 1u);
         }
         g_instance = null;
         g_OnChangedAccountInfoCallback = null;
