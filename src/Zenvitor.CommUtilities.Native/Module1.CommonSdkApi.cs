@@ -95,7 +95,7 @@ internal unsafe partial class Module1
     /// example, capacity 15 keeps the text inline. The caller owns the copy and frees it with
     /// ReleaseMemory.
     /// </summary>
-    internal static sbyte* DuplicateString(std.r* str)
+    internal static sbyte* DuplicateString(std.basic_string* str)
     {
         // The size excludes the terminator, so one extra byte is allocated for it.
         int length = *(int*)((byte*)str + 16);

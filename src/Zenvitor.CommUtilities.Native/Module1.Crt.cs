@@ -76,7 +76,7 @@ namespace std
     /// A 32-bit std::string: a 16-byte buffer, then the size and the capacity.
     /// </summary>
     [StructLayout(LayoutKind.Sequential, Size = 24)]
-    internal struct r
+    internal struct basic_string
     {
     }
 }
