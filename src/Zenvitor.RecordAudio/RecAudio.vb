@@ -30,12 +30,12 @@ Public Class RecAudio
                 ' Showing and then hiding the form makes Windows Forms create its handles while
                 ' keeping it off screen. The recorder component and the spectrum label are taken
                 ' from it once and then reused.
-                Dim aTemp As New PrivateWindow
-                aTemp.Show()
-                aTemp.Hide()
+                Dim hiddenWindow As New PrivateWindow
+                hiddenWindow.Show()
+                hiddenWindow.Hide()
 
-                LabelSpectrum = aTemp.lblSpectrum
-                _Recorder = aTemp.AudioSoundRecorder1
+                LabelSpectrum = hiddenWindow.lblSpectrum
+                _Recorder = hiddenWindow.AudioSoundRecorder1
             End If
 
             Return _Recorder
