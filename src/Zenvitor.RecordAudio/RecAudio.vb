@@ -320,7 +320,7 @@ Public Class RecAudio
             Dim CoreAudioIndex As Integer = 0
             ' If this query does not set CoreAudioIndex, it stays 0, and the capture whose core
             ' audio index is 0 is marked default.
-            Dim ret2 = Recorder.CoreAudioDevices.DefaultGet(AudioSoundRecorder.enumCoreAudioDataFlows.CaptureDevices, AudioSoundRecorder.enumCoreAudioRoles.Default, CoreAudioIndex)
+            Recorder.CoreAudioDevices.DefaultGet(AudioSoundRecorder.enumCoreAudioDataFlows.CaptureDevices, AudioSoundRecorder.enumCoreAudioRoles.Default, CoreAudioIndex)
 
             Do While (i < nInputCount)
                 Dim devName As String = Recorder.WASAPI.DeviceGetDesc(i, AudioSoundRecorder.enumWasapiDeviceTypes.WASAPI_DEVICE_CAPTURE)
@@ -354,7 +354,7 @@ Public Class RecAudio
             ret = Recorder.WASAPI.DeviceGetCount(AudioSoundRecorder.enumWasapiDeviceTypes.WASAPI_DEVICE_PLAYBACK, outputicount)
 
             Dim OutputCoreAudioIndex As Integer = 0
-            Dim ret3 = Recorder.CoreAudioDevices.DefaultGet(AudioSoundRecorder.enumCoreAudioDataFlows.RenderDevices, AudioSoundRecorder.enumCoreAudioRoles.Default, OutputCoreAudioIndex)
+            Recorder.CoreAudioDevices.DefaultGet(AudioSoundRecorder.enumCoreAudioDataFlows.RenderDevices, AudioSoundRecorder.enumCoreAudioRoles.Default, OutputCoreAudioIndex)
 
             i = 0
             Do While (i < outputicount)
