@@ -261,7 +261,7 @@ internal static class Module1
         // The Win32 handle is read from byte offset 4 of the Mutex block, so the layout of Mutex
         // must keep the handle at that offset. uint.MaxValue is the infinite timeout, so this call
         // blocks until the mutex is owned.
-        uint result = WaitForSingleObject(*(void**)((byte*)mutex + 4), uint.MaxValue);
+        WaitForSingleObject(*(void**)((byte*)mutex + 4), uint.MaxValue);
     }
 
     /// <summary>
