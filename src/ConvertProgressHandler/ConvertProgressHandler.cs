@@ -41,7 +41,7 @@ internal partial class ConvertProgressHandler : IDisposable
             System.Timers.Timer timer = this._timer;
             if (timer != null)
             {
-                ((IDisposable) timer).Dispose();
+                timer.Dispose();
                 this._timer = null;
             }
             this.DisposeNet();
