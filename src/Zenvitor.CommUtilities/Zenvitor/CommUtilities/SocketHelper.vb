@@ -117,12 +117,12 @@ Public Class SocketHelper
                     content = content.Substring(0, content.Length - 5)
                     ' Removing the last 5 characters strips "<EOF>": "hello<EOF>" gives "hello",
                     ' reported as 5 characters. The count is characters, not bytes.
-                    Dim fruit As String = String.Format("Read {0} bytes from socket. " & ControlChars.Lf & " Data : {1}", content.Length, content)
+                    Dim reply As String = String.Format("Read {0} bytes from socket. " & ControlChars.Lf & " Data : {1}", content.Length, content)
                     ' No further receive is started after a complete message, so each connection
                     ' handles one message and one reply.
                     RaiseEvent OnDataReceived(handler, content)
                     ' Reply to the client.
-                    Send(handler, fruit)
+                    Send(handler, reply)
                 Else
                     ' Not all data received. Get more.
                     handler.BeginReceive(state.buffer, 0, StateObject.BufferSize, 0, New AsyncCallback(AddressOf ReadCallback), state)
