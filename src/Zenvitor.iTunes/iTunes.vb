@@ -49,7 +49,7 @@ Public Class iTunes
             ' Success means the library track count rose. The returned status is ignored, so a
             ' file that adds no track gives False.
             Dim trackCountBefore As Integer = iTunes.GetInfo().TrackCount
-            Dim itunesOperationStatus As iTunesLib.IITOperationStatus = iTunesApp.LibraryPlaylist.AddFile(CStr(FileName))
+            iTunesApp.LibraryPlaylist.AddFile(CStr(FileName))
             Dim trackCountAfter As Integer = iTunes.GetInfo().TrackCount
             If trackCountAfter > trackCountBefore Then
                 Return True
