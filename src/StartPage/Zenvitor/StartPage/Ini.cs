@@ -36,7 +36,7 @@ class Ini
 					{
 						num *= 2;
 						stringBuilder = new StringBuilder(num);
-						result = Convert.ToInt32(GetPrivateProfileString(Section, Key, Value, stringBuilder, Convert.ToInt32(stringBuilder.Capacity), FileName));
+						result = GetPrivateProfileString(Section, Key, Value, stringBuilder, stringBuilder.Capacity, FileName);
 					}
 					while (result >= stringBuilder.Capacity - 1);
 					return stringBuilder.ToString();
@@ -56,7 +56,7 @@ class Ini
 		{
 			try
 			{
-				return Convert.ToInt64(WritePrivateProfileString(Section, Key, Value, FileName));
+				return WritePrivateProfileString(Section, Key, Value, FileName);
 			}
 			catch
 			{
