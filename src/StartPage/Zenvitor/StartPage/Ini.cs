@@ -28,14 +28,14 @@ class Ini
 				{
 					int result = 0;
 					StringBuilder stringBuilder = null;
-					int num = 1024;
+					int bufferSize = 1024;
 					// The buffer starts at 2048 chars and doubles each pass (2048, 4096, ...). A
 					// truncated read returns nSize - 1, so a result that reaches Capacity - 1
 					// means the value may be cut and the read is retried.
 					do
 					{
-						num *= 2;
-						stringBuilder = new StringBuilder(num);
+						bufferSize *= 2;
+						stringBuilder = new StringBuilder(bufferSize);
 						result = GetPrivateProfileString(Section, Key, Value, stringBuilder, stringBuilder.Capacity, FileName);
 					}
 					while (result >= stringBuilder.Capacity - 1);
