@@ -32,8 +32,7 @@ namespace Zenvitor.CommUtilities.Services.Media
                 {
                     if (httpResult.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var result = JsonConvert.DeserializeObject<Response>(httpResult.Html);
-                        return result;
+                        return JsonConvert.DeserializeObject<Response>(httpResult.Html);
                     }
                     else
                         throw httpResult.Exception;
@@ -72,8 +71,7 @@ namespace Zenvitor.CommUtilities.Services.Media
                 {
                     if (httpResult.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var result = JsonConvert.DeserializeObject<Response>(httpResult.Html);
-                        return result;
+                        return JsonConvert.DeserializeObject<Response>(httpResult.Html);
                     }
                     else
                         throw httpResult.Exception;
@@ -101,8 +99,7 @@ namespace Zenvitor.CommUtilities.Services.Media
                 {
                     if (httpResult.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var result = JsonConvert.DeserializeObject<Response>(httpResult.Html);
-                        return result;
+                        return JsonConvert.DeserializeObject<Response>(httpResult.Html);
                     }
                     else
                         throw httpResult.Exception;
@@ -131,8 +128,7 @@ namespace Zenvitor.CommUtilities.Services.Media
                 {
                     if (httpResult.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var result = JsonConvert.DeserializeObject<Response>(httpResult.Html);
-                        return result;
+                        return JsonConvert.DeserializeObject<Response>(httpResult.Html);
                     }
                     else
                         throw httpResult.Exception;
@@ -159,8 +155,7 @@ namespace Zenvitor.CommUtilities.Services.Media
                 {
                     if (httpResult.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var result = JsonConvert.DeserializeObject<Response>(httpResult.Html);
-                        return result;
+                        return JsonConvert.DeserializeObject<Response>(httpResult.Html);
                     }
                     else
                         throw httpResult.Exception;

@@ -34,8 +34,7 @@ namespace Zenvitor.CommUtilities.Services.Media
                 {
                     if (httpResult.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var result = JsonConvert.DeserializeObject<Response>(httpResult.Html);
-                        return result;
+                        return JsonConvert.DeserializeObject<Response>(httpResult.Html);
                     }
                     else
                         throw httpResult.Exception;
@@ -63,8 +62,7 @@ namespace Zenvitor.CommUtilities.Services.Media
                 {
                     if (httpResult.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var result = JsonConvert.DeserializeObject<Response>(httpResult.Html);
-                        return result;
+                        return JsonConvert.DeserializeObject<Response>(httpResult.Html);
                     }
                     else
                         throw httpResult.Exception;
