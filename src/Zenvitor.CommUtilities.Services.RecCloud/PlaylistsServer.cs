@@ -37,8 +37,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     if (result.Status == HttpStatusCode.OK)
                     {
                         LogHelper.Log.i("response:" + result.Html);
-                        var createInformation = JsonConvert.DeserializeObject<Response>(result.Html);
-                        return createInformation;
+                        return JsonConvert.DeserializeObject<Response>(result.Html);
                     }
                     else
                     {
@@ -75,8 +74,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     result.PrintExcetption(true, MethodBase.GetCurrentMethod().DeclaringType.Name);
                     if (result.Status == HttpStatusCode.OK)
                     {
-                        var createInformation = JsonConvert.DeserializeObject<Response>(result.Html);
-                        return createInformation;
+                        return JsonConvert.DeserializeObject<Response>(result.Html);
                     }
                     else
                     {

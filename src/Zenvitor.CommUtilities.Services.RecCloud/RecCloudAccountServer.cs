@@ -26,8 +26,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     {
                         // Logs the full response body on success.
                         LogHelper.Log.i("response:" + res.Html);
-                        var ret = JsonConvert.DeserializeObject<Response>(res.Html);
-                        return ret;
+                        return JsonConvert.DeserializeObject<Response>(res.Html);
                     }
                     else
                     {

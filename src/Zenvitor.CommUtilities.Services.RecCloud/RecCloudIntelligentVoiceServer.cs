@@ -33,8 +33,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     result.PrintExcetption(true, MethodBase.GetCurrentMethod().DeclaringType.Name);
                     if (result.Status == HttpStatusCode.OK)
                     {
-                        var information = JsonConvert.DeserializeObject<Response>(result.Html);
-                        return information;
+                        return JsonConvert.DeserializeObject<Response>(result.Html);
                     }
                     return null;
                 }
@@ -67,8 +66,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     result.PrintExcetption(true, MethodBase.GetCurrentMethod().DeclaringType.Name);
                     if (result.Status == HttpStatusCode.OK)
                     {
-                        var information = JsonConvert.DeserializeObject<Response>(result.Html);
-                        return information;
+                        return JsonConvert.DeserializeObject<Response>(result.Html);
                     }
                     return null;
                 }
@@ -92,8 +90,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     result.PrintExcetption(false, MethodBase.GetCurrentMethod().DeclaringType.Name);
                     if (result.Status == HttpStatusCode.OK)
                     {
-                        var information = JsonConvert.DeserializeObject<Response>(result.Html);
-                        return information;
+                        return JsonConvert.DeserializeObject<Response>(result.Html);
                     }
                     return null;
                 }

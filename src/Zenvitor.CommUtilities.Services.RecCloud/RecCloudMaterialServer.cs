@@ -32,8 +32,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     result.PrintExcetption(true, MethodBase.GetCurrentMethod().DeclaringType.Name);
                     if (result.Status == HttpStatusCode.OK)
                     {
-                        var information = JsonConvert.DeserializeObject<Response>(result.Html);
-                        return information;
+                        return JsonConvert.DeserializeObject<Response>(result.Html);
                     }
                     else
                     {
@@ -64,8 +63,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     result.PrintExcetption(true, MethodBase.GetCurrentMethod().DeclaringType.Name);
                     if (result.Status == HttpStatusCode.OK)
                     {
-                        var information = JsonConvert.DeserializeObject<Response>(result.Html);
-                        return information;
+                        return JsonConvert.DeserializeObject<Response>(result.Html);
                     }
                     else
                     {

@@ -73,8 +73,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     var resourceRequest = new RecognitionResourceRequest(ossResource.uri, args.Language);
 
 
-                    var taskId = await CreateTaskByResourceId(resourceRequest);
-                    return taskId;
+                    return await CreateTaskByResourceId(resourceRequest);
                 }
                 else
                 {

@@ -39,8 +39,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     res.PrintExcetption(true, System.Reflection.MethodInfo.GetCurrentMethod().DeclaringType.Name);
                     if (res.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var ret = JsonConvert.DeserializeObject<Response>(res.Html);
-                        return ret;
+                        return JsonConvert.DeserializeObject<Response>(res.Html);
                     }
                     else
                     {

@@ -36,8 +36,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                     if (res.Status == System.Net.HttpStatusCode.OK)
                     {
                         LogHelper.Log.i("response:" + res.Html);
-                        var ret = JsonConvert.DeserializeObject<Response>(res.Html);
-                        return ret;
+                        return JsonConvert.DeserializeObject<Response>(res.Html);
                     }
                     else
                     {
@@ -81,8 +80,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
 
                     if (res.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var ret = JsonConvert.DeserializeObject<Response>(res.Html);
-                        return ret;
+                        return JsonConvert.DeserializeObject<Response>(res.Html);
                     }
                     else
                     {
@@ -122,8 +120,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
 
                     if (res.Status == System.Net.HttpStatusCode.OK)
                     {
-                        var ret = JsonConvert.DeserializeObject<Response>(res.Html);
-                        return ret;
+                        return JsonConvert.DeserializeObject<Response>(res.Html);
                     }
                     else
                     {
