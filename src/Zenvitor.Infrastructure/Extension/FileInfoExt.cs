@@ -26,8 +26,7 @@ namespace Zenvitor.Infrastructure.Extension
                 return null;
             }
             bool notExist;
-            var stream = ReferenceCountingExt.AcquireMapping<string, FileStream>(file.FullName, out notExist, StringComparer.OrdinalIgnoreCase, file.FullName, FileMode.Open, FileAccess.Read, FileShare.Read);
-            return stream;
+            return ReferenceCountingExt.AcquireMapping<string, FileStream>(file.FullName, out notExist, StringComparer.OrdinalIgnoreCase, file.FullName, FileMode.Open, FileAccess.Read, FileShare.Read);
         }
         public static FileStream ReleaseFileLock(this FileInfo file, bool destroy = false)
         {
@@ -36,8 +35,7 @@ namespace Zenvitor.Infrastructure.Extension
             }
             // Key, comparer and trailing arguments mirror AcquireFileLock so the release reaches
             // the same entry.
-            var stream = ReferenceCountingExt.ReleaseMapping<string, FileStream>(file.FullName, destroy, StringComparer.OrdinalIgnoreCase, file.FullName, FileMode.Open, FileAccess.Read, FileShare.Read);
-            return stream;
+            return ReferenceCountingExt.ReleaseMapping<string, FileStream>(file.FullName, destroy, StringComparer.OrdinalIgnoreCase, file.FullName, FileMode.Open, FileAccess.Read, FileShare.Read);
         }
         public static FileStream AcquireFileLock(this string file)
         {
