@@ -107,8 +107,7 @@ namespace Zenvitor.WPS
         /// </summary>
         public static IntPtr CreateEvent()
         {
-            IntPtr obj = dcrm_create_event();
-            return obj;
+            return dcrm_create_event();
         }
 
         public static int InsertValue(IntPtr handle, string key, string value)
