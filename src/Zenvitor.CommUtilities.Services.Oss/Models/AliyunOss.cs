@@ -94,7 +94,7 @@ namespace Zenvitor.CommUtilities.Services.Oss.Models
 
 
 
-                for (int b = 0; b < partCount; b++)
+                for (int partIndex = 0; partIndex < partCount; partIndex++)
                 {
                     if (isCancel)
                     {
@@ -109,7 +109,7 @@ namespace Zenvitor.CommUtilities.Services.Oss.Models
                         Thread.Sleep(500);
                     }
 
-                    long startPos = config.UploadPartSize * b;
+                    long startPos = config.UploadPartSize * partIndex;
                     // The stream is shared across parts, so each part must seek to its own start.
                     stream.Seek(startPos, SeekOrigin.Begin);
                     long curPartSize = config.UploadPartSize < totalBytes - startPos ? config.UploadPartSize : totalBytes - startPos;
@@ -119,7 +119,7 @@ namespace Zenvitor.CommUtilities.Services.Oss.Models
                     uploadPartReq.InputStream = stream;
 
                     uploadPartReq.PartSize = curPartSize;
-                    uploadPartReq.PartNumber = b + 1;
+                    uploadPartReq.PartNumber = partIndex + 1;
                     UploadPartResult uploadPartResult = client.UploadPart(uploadPartReq);
 
                     transferBytes += curPartSize;
