@@ -61,7 +61,7 @@ namespace Zenvitor.CommUtilities.Services.Oss
         /// Number of unused authorizations left in the current batch; the code only refreshes when
         /// it reaches zero or below.
         /// </summary>
-        static int times = 0;
+        static int unusedAuthCount = 0;
         static OssToken lastToken = null;
         static List<string> formatFileNames = null;
         static DateTime lastTokenTime;
@@ -138,7 +138,7 @@ namespace Zenvitor.CommUtilities.Services.Oss
             // Refresh when the batch is used up, or when a token exists and is over 10 minutes
             // old. Each batch entry reuses this call's file name, so later calls in the batch
             // upload under the first caller's name.
-            if (OssServiceBase<ResourceData>.times <= 0 || ((OssServiceBase<ResourceData>.lastToken != null) && (DateTime.Now - OssServiceBase<ResourceData>.lastTokenTime).TotalSeconds > 10 * 60))
+            if (OssServiceBase<ResourceData>.unusedAuthCount <= 0 || ((OssServiceBase<ResourceData>.lastToken != null) && (DateTime.Now - OssServiceBase<ResourceData>.lastTokenTime).TotalSeconds > 10 * 60))
             {
                 OssServiceBase<ResourceData>.formatFileNames = new List<string>();
                 for (int i = 0; i < this.BatchOssAuthCount; i++)
@@ -152,7 +152,7 @@ namespace Zenvitor.CommUtilities.Services.Oss
                     ossToken = OssServiceBase<ResourceData>.lastToken = await this.GetOssToken(OssServiceBase<ResourceData>.formatFileNames, apiToken);
                     if (ossToken != null)
                     {
-                        OssServiceBase<ResourceData>.times = this.BatchOssAuthCount;
+                        OssServiceBase<ResourceData>.unusedAuthCount = this.BatchOssAuthCount;
                     }
 
                 }
@@ -180,9 +180,9 @@ namespace Zenvitor.CommUtilities.Services.Oss
                 dateTime = ossToken.server_time;
 
                 // Falls back to formatting this file's name when the batch list is empty.
-                string formatFileName1 = OssServiceBase<ResourceData>.formatFileNames?.FirstOrDefault() ?? this.FileNmeFormat(Path.GetFileName(localFileName));
+                string formatFileName = OssServiceBase<ResourceData>.formatFileNames?.FirstOrDefault() ?? this.FileNmeFormat(Path.GetFileName(localFileName));
 
-                ossConfig = this.CreateOssConfig(ossToken, formatFileName1, uid, callbackBodyParams);
+                ossConfig = this.CreateOssConfig(ossToken, formatFileName, uid, callbackBodyParams);
 
                 //去掉已经使用掉的授权
                 if (OssServiceBase<ResourceData>.formatFileNames != null && OssServiceBase<ResourceData>.formatFileNames.Count > 0)
@@ -191,7 +191,7 @@ namespace Zenvitor.CommUtilities.Services.Oss
                     OssServiceBase<ResourceData>.formatFileNames.RemoveAt(0);
                 }
 
-                OssServiceBase<ResourceData>.times--;
+                OssServiceBase<ResourceData>.unusedAuthCount--;
             }
             finally
             {
