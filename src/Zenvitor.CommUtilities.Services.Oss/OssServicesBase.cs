@@ -319,9 +319,7 @@ namespace Zenvitor.CommUtilities.Services.Oss
                 callBackBody = this.FormatCallbackBody(token.callback.body, fileName, uid, keyValues);
             }
 
-            OssConfig ossConfig = new OssConfig() { BucketName = token.bucket, CallbackUrl = token.callback?.url, CallbackBody = callBackBody, AccessKeyId = token.credential.access_key_id, AccessKeySecret = token.credential.access_key_secret, Endpoint = token.endpoint, SecurityToken = token.credential.security_token, ObjectName = objectFileName };
-
-            return ossConfig;
+            return new OssConfig() { BucketName = token.bucket, CallbackUrl = token.callback?.url, CallbackBody = callBackBody, AccessKeyId = token.credential.access_key_id, AccessKeySecret = token.credential.access_key_secret, Endpoint = token.endpoint, SecurityToken = token.credential.security_token, ObjectName = objectFileName };
         }
 
 
