@@ -106,9 +106,7 @@ namespace Zenvitor.Evviria
             Byte[] bts = Encoding.Default.GetBytes(utf8);
             Byte[] utf8_bts = Encoding.Convert(Encoding.UTF8, Encoding.Default, bts, 0, bts.Length);
 
-            string strUnicode = Encoding.Default.GetString(utf8_bts, 0, utf8_bts.Length);
-
-            return strUnicode;
+            return Encoding.Default.GetString(utf8_bts, 0, utf8_bts.Length);
         }
 
         private static string ToUTF8(string str)
@@ -116,9 +114,7 @@ namespace Zenvitor.Evviria
             Byte[] bts = Encoding.Default.GetBytes(str);
             Byte[] utf8_bts = Encoding.Convert(Encoding.Default, Encoding.UTF8, bts, 0, bts.Length);
 
-            string strUTF8 = Encoding.Default.GetString(utf8_bts);
-
-            return strUTF8;
+            return Encoding.Default.GetString(utf8_bts);
         }
 
         /// <summary>
