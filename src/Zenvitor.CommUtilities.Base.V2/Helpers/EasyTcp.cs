@@ -127,7 +127,7 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
 
         public void SendData(string txt, string remoteAddress, int remotePort)
         {
-            TcpClient c = new TcpClient();
+            TcpClient client = new TcpClient();
             IPAddress remoteIP = IPAddress.Loopback;
 
             try
@@ -136,23 +136,23 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
                 // TcpClient.Connect.
                 if (IPAddress.TryParse(remoteAddress, out remoteIP))
                 {
-                    c.Connect(remoteIP, remotePort);
+                    client.Connect(remoteIP, remotePort);
                 }
                 else
                 {
-                    c.Connect(remoteAddress, remotePort);
+                    client.Connect(remoteAddress, remotePort);
                 }
 
                 // Read before closing, since the socket gives no remote endpoint once it is
                 // closed.
-                EndPoint endpoint = c.Client.RemoteEndPoint;
+                EndPoint endpoint = client.Client.RemoteEndPoint;
                 byte[] bytes = Encoding.UTF8.GetBytes(txt);
-                c.NoDelay = true;
-                c.GetStream().Write(bytes, 0, bytes.Length);
+                client.NoDelay = true;
+                client.GetStream().Write(bytes, 0, bytes.Length);
                 // Closing the stream ends the message. The receiver treats each connection as one
                 // message.
-                c.GetStream().Close();
-                c.Close();
+                client.GetStream().Close();
+                client.Close();
 
                 // Raised on the sending thread, not through the captured context, and only after a
                 // successful write. A failure is logged and raises nothing.
@@ -179,16 +179,16 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
             try
             {
                 StringBuilder sb = new StringBuilder();
-                TcpClient c = null;
+                TcpClient client = null;
                 EndPoint remoteEndPoint = null;
                 EndPoint locationEndPoint = null;
 
                 try
                 {
-                    c = ((TcpListener)ar.AsyncState).EndAcceptTcpClient(ar);
-                    c.ReceiveTimeout = 5000;
-                    remoteEndPoint = c.Client.RemoteEndPoint;
-                    locationEndPoint = c.Client.LocalEndPoint;
+                    client = ((TcpListener)ar.AsyncState).EndAcceptTcpClient(ar);
+                    client.ReceiveTimeout = 5000;
+                    remoteEndPoint = client.Client.RemoteEndPoint;
+                    locationEndPoint = client.Client.LocalEndPoint;
                 }
                 catch (ObjectDisposedException ex)
                 {
@@ -204,22 +204,22 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
                     // read, so a client that connects and sends nothing fails after the timeout.
                     // The whole message is decoded at once, so no UTF-8 character is split.
                     MemoryStream received = new MemoryStream();
-                    c.GetStream().CopyTo(received);
+                    client.GetStream().CopyTo(received);
 
                     sb.Append(Encoding.UTF8.GetString(received.ToArray()));
-                    c.Close();
+                    client.Close();
                 }
                 catch (TimeoutException ex)
                 {
                     LogHelper.Error(MethodBase.GetCurrentMethod().DeclaringType.FullName, ex.ToString());
-                    c.Close();
+                    client.Close();
                     this.m_listener.BeginAcceptTcpClient(DoAccept, this.m_listener);
                     return;
                 }
                 catch (Exception ex)
                 {
                     LogHelper.Error(MethodBase.GetCurrentMethod().DeclaringType.FullName, ex.ToString());
-                    c.Close();
+                    client.Close();
                     this.m_listener.BeginAcceptTcpClient(DoAccept, this.m_listener);
                     return;
                 }
