@@ -69,14 +69,14 @@ namespace Zenvitor.CommUtilities.Services.Base
                 //check task result
                 var state = 4;
                 ITaskResponse taskResult = null;
-                var filedcount = 0;
+                var failedQueryCount = 0;
                 await Task.Run(async () =>
                 {
                     // Polls while the task is pending (0 or above 1), not cancelled, and there
                     // have been fewer than 6 null replies. The 6 need not be in a row, since the
                     // count never resets. There is no overall time limit while the server keeps
                     // answering.
-                    while ((state > 1 || state == 0) && !isCancel && filedcount < 6)
+                    while ((state > 1 || state == 0) && !isCancel && failedQueryCount < 6)
                     {
                         taskResult = await GetTaskResult(taskId);
                         if (taskResult != null)
@@ -86,7 +86,7 @@ namespace Zenvitor.CommUtilities.Services.Base
                         }
                         else
                         {
-                            LogHelper.Log.i($"Query filed count :{++filedcount}");
+                            LogHelper.Log.i($"Query filed count :{++failedQueryCount}");
                         }
 
                         // This blocks a pool thread for one second between polls, so the first
