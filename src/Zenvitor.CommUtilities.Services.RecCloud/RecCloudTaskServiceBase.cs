@@ -36,7 +36,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
             ResultArgs result;
 
             int state;
-            int filedcount = 0;
+            int failedQueryCount = 0;
 
             isCancel = false;
             message = string.Empty;
@@ -66,7 +66,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                         // Keeps polling while the state is above Completed or equals Waiting. It
                         // stops on cancel or after 6 failed queries, which are counted in total,
                         // not in a row.
-                        while ((state > (int)RecognitionStatueType.Completed || state == (int)RecognitionStatueType.Waiting) && !isCancel && filedcount < 6)
+                        while ((state > (int)RecognitionStatueType.Completed || state == (int)RecognitionStatueType.Waiting) && !isCancel && failedQueryCount < 6)
                         {
                             taskResult = await GetTaskResult(taskId);
 
@@ -77,7 +77,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
                             }
                             else
                             {
-                                LogHelper.Log.i($"Query filed count :{++filedcount}");
+                                LogHelper.Log.i($"Query filed count :{++failedQueryCount}");
                             }
 
                             // Wait one second between polls; Thread.Sleep blocks the pool thread
