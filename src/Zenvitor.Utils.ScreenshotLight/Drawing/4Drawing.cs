@@ -1,2 +1,0 @@
-namespace Zenvitor.Utils.ScreenshotLight.Drawing {
-}
