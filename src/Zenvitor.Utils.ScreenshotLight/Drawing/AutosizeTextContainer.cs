@@ -411,8 +411,8 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
 				// The window is a separate top-level window, so the container position is turned
 				// into screen coordinates and then divided by the DPI factor.
 				var pt = parent.PointToScreen(Location);
-                txtBox.Left = (double)((pt.X + scaledPadding) / DpiProcessor.DpiScaleFactorX);
-                txtBox.Top = (double)((pt.Y + scaledPadding) / DpiProcessor.DpiScaleFactorY);
+                txtBox.Left = (pt.X + scaledPadding) / DpiProcessor.DpiScaleFactorX;
+                txtBox.Top = (pt.Y + scaledPadding) / DpiProcessor.DpiScaleFactorY;
             }
 		}
 	}

@@ -81,8 +81,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 return Color.Empty;
             }
 
-            var color = this.UndrawnElement.GetFieldValueAsColor(fieldType);
-            return color;
+            return this.UndrawnElement.GetFieldValueAsColor(fieldType);
         }
 
         public int DirectlyGetFieldValueAsInt(FieldType fieldType)
