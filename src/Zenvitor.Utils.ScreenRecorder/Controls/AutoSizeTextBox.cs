@@ -92,8 +92,7 @@ namespace Zenvitor.Utils.ScreenRecorder.Controls
         protected void HandleCtrlV()
         {
             var dataObj = Clipboard.GetDataObject();
-            var bGetText = dataObj.GetDataPresent(DataFormats.StringFormat);
-            if (bGetText)
+            if (dataObj.GetDataPresent(DataFormats.StringFormat))
             {
                 string szClipTextData = (string)Clipboard.GetData(DataFormats.StringFormat);
                 if (!string.IsNullOrEmpty(szClipTextData))
