@@ -51,7 +51,7 @@ namespace Zenvitor.Media.Editing
             switch (unit)
             {
                 case MathExt.FormatFileSizeUnit.KB:
-                    dSize = (double)size / (double)1024;
+                    dSize = (double)size / 1024;
                     break;
                 case MathExt.FormatFileSizeUnit.MB:
                     dSize = (double)size / 1024 / 1024;

@@ -379,8 +379,7 @@ namespace Zenvitor.Media.Editing
 			}
 			// A path is returned for every requested second, in the same order, whether it was
 			// cached or just captured. An empty array returns an empty array.
-			var re = seconds.Select(f => System.IO.Path.Combine(dir, string.Format("__{0}.jpg", f))).ToArray();
-			return re;
+			return seconds.Select(f => System.IO.Path.Combine(dir, string.Format("__{0}.jpg", f))).ToArray();
 		}
 
 		[DllImport("MediaLib.dll", CallingConvention = CallingConvention.Cdecl)]

@@ -502,7 +502,7 @@ namespace Zenvitor.Media.Editing
         private void StartPlay(bool? audiodisable, object cover = null)
         {
             string url = this.ToPlayTask.filename;
-            MediaLib.SetVolume(this.playID, (int)Convert.ToInt32(this.Volume).Clamp(0, 100));
+            MediaLib.SetVolume(this.playID, Convert.ToInt32(this.Volume).Clamp(0, 100));
             float initpos = this.ToPlayTask.initPos;
             // A null audiodisable falls back to the constructor choice. Only server id 1 is
             // created with audio by GetInstance.
@@ -511,7 +511,7 @@ namespace Zenvitor.Media.Editing
             {
                 MediaLib.SetRenderCallback(this.playID, this.renderingCallback);
                 // Clamped to 0..100, e.g. 130 becomes 100.
-                MediaLib.SetVolume(this.playID, (int)Convert.ToInt32(this.FrontVolume).Clamp(0, 100));
+                MediaLib.SetVolume(this.playID, Convert.ToInt32(this.FrontVolume).Clamp(0, 100));
                 this.UpdateMediaInfo(this.playID);
                 this.OffsetBottomSlider = this.ToPlayTask.offsetBottomSlider;
             }
