@@ -69,7 +69,7 @@ namespace Zenvitor.Media.Editing
         #region Preview
         public void Preview(List<VideoItem> videoItems, Size size, bool play = false, double initSecond = 0)
         {
-            size = CommonExt.Scale2(size, this.RenderingSize);
+            size = CommonExt.ShrinkToFit(size, this.RenderingSize);
 
             var track = new VideoTrack() { Items = videoItems.Cast<VideoTrackBaseItem>().ToList() };
 
@@ -84,7 +84,7 @@ namespace Zenvitor.Media.Editing
 
         public void Preview(List<VideoTrackBaseItem> videoItems, List<AudioItem> audioItems, Size size, bool play = false, double initSecond = 0)
         {
-            size = CommonExt.Scale2(size, this.RenderingSize);
+            size = CommonExt.ShrinkToFit(size, this.RenderingSize);
 
             var track = new VideoTrack { Items = videoItems };
             var trackAudio = new Model.AudioTrack { Items = audioItems };

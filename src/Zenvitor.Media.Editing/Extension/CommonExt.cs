@@ -26,7 +26,7 @@ namespace Zenvitor.Media.Editing.Extension
         /// <summary>
         /// Shrinks size to fit within max; a size that already fits is kept.
         /// </summary>
-        public static Size Scale2(Size size, Size max)
+        public static Size ShrinkToFit(Size size, Size max)
         {
             if (size.Width <= max.Width && size.Height <= max.Height)
             {

@@ -68,7 +68,7 @@ namespace Zenvitor.Media.Editing.Model
         /// </summary>
         public override TimeLine SetPreview()
         {
-            var size = CommonExt.Scale2(this.PixelSize, EditeOperate.Instance.RenderingSize);
+            var size = CommonExt.ShrinkToFit(this.PixelSize, EditeOperate.Instance.RenderingSize);
             return this.SetClip(this.GenerateTimeLine(PreviewType.Single, size, new TimeLine()), size, false);
         }
 
