@@ -182,7 +182,7 @@ namespace Zenvitor.Utils.ScreenRecorder.BaseForms
         /// <summary>
         /// 更新带透明效果的绘图
         /// </summary>
-        public void UpdateLayeredWindow2(IntPtr hBitmap)
+        public void UpdateLayeredWindowFromHbitmap(IntPtr hBitmap)
         {
             // Takes a ready GDI bitmap handle and deletes it when done, so the caller must not use
             // or delete it afterwards. A zero handle does nothing.
