@@ -139,17 +139,17 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
             }
             else
             {
-                var dicm = new Dictionary<FieldType, object>();
-                var fileds = this.undrawnElement.GetFields();
-                foreach (var item in fileds)
+                var modeValues = new Dictionary<FieldType, object>();
+                var fields = this.undrawnElement.GetFields();
+                foreach (var item in fields)
                 {
                     if (this.undrawnElement.HasFieldValue(item.FieldType))
                     {
-                        dicm.Add(item.FieldType, this.undrawnElement.GetFieldValue(item.FieldType));
+                        modeValues.Add(item.FieldType, this.undrawnElement.GetFieldValue(item.FieldType));
                     }
                 }
 
-                fieldValues.Add(propertiesMode, dicm);
+                fieldValues.Add(propertiesMode, modeValues);
             }
         }
 
