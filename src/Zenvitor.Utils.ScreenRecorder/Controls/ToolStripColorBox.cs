@@ -192,19 +192,19 @@ namespace Zenvitor.Utils.ScreenRecorder.Controls
             colorRects.Add(new Rectangle(startOffset, scaledY, rectSize.Width, rectSize.Height), Color.Black);
             colorRects.Add(new Rectangle(startOffset, offsetY, rectSize.Width, rectSize.Height), Color.White);
             var idx = colorRects.Count;
-            var vlaues = new int[] { 0, 128, 255 };
+            var levels = new int[] { 0, 128, 255 };
 
-            for (int i = 0; i < vlaues.Length; i++) 
+            for (int i = 0; i < levels.Length; i++) 
             {
-                var red = vlaues[i];
+                var red = levels[i];
 
-                for (int j = 0; j < vlaues.Length; j++) 
+                for (int j = 0; j < levels.Length; j++) 
                 {
-                    var green = vlaues[j];
+                    var green = levels[j];
 
-                    for (int k = 0; k < vlaues.Length; k++) 
+                    for (int k = 0; k < levels.Length; k++) 
                     {
-                        var blue = vlaues[k];
+                        var blue = levels[k];
 
                         // 后面几次不用再记录黑白两色了
                         if (red == green && green == blue)
