@@ -398,10 +398,10 @@ namespace Zenvitor.Media.Editing
                 try
                 {
                     // Clamped to the known duration, e.g. Duration 10 and value 12 seeks to 10.
-                    double tmp = value.Clamp(0, this.Duration);
+                    double position = value.Clamp(0, this.Duration);
                     // Skip the next four polls.
                     this.SeekFlag = 4;
-                    MediaLib.Seek(pid, tmp);
+                    MediaLib.Seek(pid, position);
                 }
                 catch (Exception ex)
                 {

@@ -68,8 +68,7 @@ namespace Zenvitor.Media.Editing
             {
                 if (player != null)
                 {
-                    var tmp = new PlayContext(toPlayTask.in_file, toPlayTask.VideoCount, useOutSizeAndParams, !forcePlay, (float)initPos, offsetBottomSlider);
-                    player.SetToPlayTask(tmp, cover);
+                    player.SetToPlayTask(new PlayContext(toPlayTask.in_file, toPlayTask.VideoCount, useOutSizeAndParams, !forcePlay, (float)initPos, offsetBottomSlider), cover);
                 }
             }
         }
@@ -81,8 +80,7 @@ namespace Zenvitor.Media.Editing
             {
                 if (player != null)
                 {
-                    var tmp = player.ToPlayTask;
-                    player.SetToPlayTask(tmp);
+                    player.SetToPlayTask(player.ToPlayTask);
                 }
             }
         }

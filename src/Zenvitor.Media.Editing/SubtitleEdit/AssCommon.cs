@@ -1169,8 +1169,8 @@ namespace Zenvitor.Media.Editing.SubtitleEdit
             try
             {
                 //BGR
-                var cc = (SolidColorBrush)brush;
-                var colorcode = System.Drawing.ColorTranslator.ToHtml(System.Drawing.Color.FromArgb(cc.Color.A, cc.Color.R, cc.Color.G, cc.Color.B));
+                var solidBrush = (SolidColorBrush)brush;
+                var colorcode = System.Drawing.ColorTranslator.ToHtml(System.Drawing.Color.FromArgb(solidBrush.Color.A, solidBrush.Color.R, solidBrush.Color.G, solidBrush.Color.B));
                 string buildColor = "";
                 if (colorcode.Length == 7) //16进制 颜色代码
                 {
