@@ -18,7 +18,7 @@ namespace Zenvitor.LightEditorPro.Adorners
     /// Moves a track item between its neighbours while keeping its width; movement is clamped so it
     /// never overlaps the item on either side.
     /// </summary>
-    class TrackMoveTextGrid2 : Grid
+    class ClampedTrackMoveTextGrid : Grid
     {
 
 
@@ -28,7 +28,7 @@ namespace Zenvitor.LightEditorPro.Adorners
         double oldleft = 0;
         double oldwidth = 0;
         double deltaHorizontal = 0;
-        public TrackMoveTextGrid2() {
+        public ClampedTrackMoveTextGrid() {
             this.DataContextChanged += ResizeThumb_DataContextChanged;
             this.Loaded += TrackResizeThumb_Loaded;
         }
