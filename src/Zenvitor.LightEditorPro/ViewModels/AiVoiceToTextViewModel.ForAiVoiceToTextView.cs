@@ -286,8 +286,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             LoadToast(Localization.Localization.Get("CopySuccess"));
         }
         /// <summary>
-        /// PlayerVM and its PlayerServer must be set; otherwise Value is read on a null bool? and
-        /// throws.
+        /// A missing PlayerVM or PlayerServer counts as not playing.
         /// </summary>
         public void SetPreview()
         {
