@@ -16,63 +16,62 @@ namespace Zenvitor.LightEditorPro.Controls
             // Maximum is recomputed from the width on every render, so Maximum set from outside
             // does not last.
             Maximum = actualSize.Width / EditeOperate.Instance.FrameRate;
-            bool flag = false;
+            bool drawEndLabel = false;
             // The tick count is rounded so the last regular tick stays at least half a step before
             // Maximum, with at least one interval.
-            int num = (int)((Maximum - Minimum - TickFrequency / 2) / TickFrequency);
-            if (num == 0)
+            int tickCount = (int)((Maximum - Minimum - TickFrequency / 2) / TickFrequency);
+            if (tickCount == 0)
             {
-                num = 1;
+                tickCount = 1;
             }
             // Pixels per tick step: with width 600, a span of 60 and TickFrequency 10, each label
             // sits 100 px apart.
-            double num2 = (actualSize.Width * TickFrequency) / ((double)(Maximum - Minimum));
+            double tickSpacing = (actualSize.Width * TickFrequency) / (Maximum - Minimum);
             string str = "";
             FormattedText text = null;
-            double num3 = Maximum - Minimum;
-            double num4 = 0.0;
-            for (int i = 0; i <= num; i++)
+            double tickX = 0.0;
+            for (int i = 0; i <= tickCount; i++)
             {
-                // Because flag is never set, this end-label branch is never taken and every tick
-                // uses the regular branch.
-                if ((i == num) && flag)
+                // Because drawEndLabel is never set, this end-label branch is never taken and every
+                // tick uses the regular branch.
+                if ((i == tickCount) && drawEndLabel)
                 {
                     str = TimeSpan.FromSeconds(Maximum).ToString(@"hh\:mm\:ss");
                     Color color = (Color)ColorConverter.ConvertFromString("#A2AABA");
-                    Brush foreground = (Brush)new SolidColorBrush(color);
+                    Brush foreground = new SolidColorBrush(color);
                     text = new FormattedText(str, CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 10.0, foreground);
-                    num4 = actualSize.Width;
+                    tickX = actualSize.Width;
                     Pen pen = new Pen(foreground, 1.0);
                     if (pen.CanFreeze)
                     {
                         pen.Freeze();
                     }
-                    dc.DrawText(text, new Point((num4 + 3.0), (actualSize.Height - 10.0)));
-                    dc.DrawLine(pen, new Point((num4 + 1.0), 0.0), new Point((num4 + 1.0), actualSize.Height));
+                    dc.DrawText(text, new Point((tickX + 3.0), (actualSize.Height - 10.0)));
+                    dc.DrawLine(pen, new Point((tickX + 1.0), 0.0), new Point((tickX + 1.0), actualSize.Height));
                 }
                 else
                 {
                     str = TimeSpan.FromSeconds(Minimum + TickFrequency * i).ToString(@"hh\:mm\:ss");
 
                     Color color2 = (Color)ColorConverter.ConvertFromString("#A2AABA");
-                    Brush brush2 = (Brush)new SolidColorBrush(color2);
+                    Brush brush2 = new SolidColorBrush(color2);
                     text = new FormattedText(str, CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 10.0, brush2);
-                    num4 = num2 * i;
+                    tickX = tickSpacing * i;
                     Pen pen2 = new Pen(brush2, 1.0);
                     if (pen2.CanFreeze)
                     {
                         pen2.Freeze();
                     }
-                    if (num4 == 0.0)
+                    if (tickX == 0.0)
                     {
-                        dc.DrawText(text, new Point((num4 + 3.0), (actualSize.Height - 10.0)));
-                        dc.DrawLine(pen2, new Point(num4+1.0, 0.0), new Point((num4 + 1.0), actualSize.Height));
+                        dc.DrawText(text, new Point((tickX + 3.0), (actualSize.Height - 10.0)));
+                        dc.DrawLine(pen2, new Point(tickX+1.0, 0.0), new Point((tickX + 1.0), actualSize.Height));
                     }
                     else
                     {
-                        dc.DrawText(text, new Point((num4 + 3.0), (actualSize.Height - 10.0)));
+                        dc.DrawText(text, new Point((tickX + 3.0), (actualSize.Height - 10.0)));
 
-                        dc.DrawLine(pen2, new Point(num4 + 1.0, 0.0), new Point((num4 + 1.0), actualSize.Height));
+                        dc.DrawLine(pen2, new Point(tickX + 1.0, 0.0), new Point((tickX + 1.0), actualSize.Height));
                     }
                 }
             }
