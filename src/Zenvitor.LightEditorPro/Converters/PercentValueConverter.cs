@@ -66,9 +66,7 @@ namespace Zenvitor.LightEditorPro.Converters
             // 0.764 = 318.
             double tmp1 = p > 0.5 ? length * 0.618 : length * p * 1.236;
             double tmp2 = p > 0.5 ? (length * p - length * 0.5) * 0.764 : 0;
-            double r = tmp1 + tmp2;
-
-            return r;
+            return tmp1 + tmp2;
         }
         #endregion
     }

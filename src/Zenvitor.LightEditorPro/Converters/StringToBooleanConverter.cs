@@ -15,9 +15,7 @@ namespace Zenvitor.LightEditorPro.Converters
                 // parameter.
                 string para = System.Convert.ToString(parameter ?? "##");
                 string val = System.Convert.ToString(value ?? "#");
-                var e = para == val;
-
-                return e;
+                return para == val;
             }
             // ReSharper disable once EmptyGeneralCatchClause
             catch

@@ -501,8 +501,7 @@ namespace Zenvitor.LightEditorPro.Helpers
 
         public static string ConbineTwoString(string str1, string str2)
         {
-            string str3 = str1 + " " + str2;
-            return str3;
+            return str1 + " " + str2;
         }
 
 

@@ -804,9 +804,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         }
         protected override async Task<bool> ExportCommandImpl()
         {
-            bool flag = await base.ExportCommandImpl();
-
-            if (!flag)
+            if (!await base.ExportCommandImpl())
             {
                 return false;
             }

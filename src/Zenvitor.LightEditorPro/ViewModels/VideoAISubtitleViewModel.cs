@@ -1137,8 +1137,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             // Playback position is saved before export and restored afterwards, because the export
             // replaces the preview.
             var frontProress = Progress;
-            var os = await base.ExportCommandImpl();
-            if (!os)
+            if (!await base.ExportCommandImpl())
             {
                 return false;
             }
@@ -1169,8 +1168,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         {
             IsChoosingExportFile = false;
             var frontProress = Progress;
-            var os = await base.ExportCloudCommandImpl(obj);
-            if (!os)
+            if (!await base.ExportCloudCommandImpl(obj))
             {
                 return false;
             }

@@ -165,8 +165,7 @@ namespace Zenvitor.LightEditorPro.Models.ChatVideoModel
                 {
                     // The argument must be "True" or "False" (any case); other text makes
                     // Convert.ToBoolean throw, and null gives false.
-                    bool flag = Convert.ToBoolean(args);
-                    IsSelectPolish = flag;
+                    IsSelectPolish = Convert.ToBoolean(args);
                 }));
             }
         }
