@@ -124,7 +124,7 @@ namespace Zenvitor.LightEditorPro.Adorners
                         // before this one, or 0.
                         var pre = SourceItems.Where(p => p.TrackLeft < Segment.TrackLeft)
                           .OrderByDescending(p => p.TrackLeft).FirstOrDefault();
-                        var pLeft = (double)(pre == null ? 0 : pre.TrackLeft + pre.TrackWidth);
+                        var pLeft = pre == null ? 0 : pre.TrackLeft + pre.TrackWidth;
                         // E.g. old left 100 with the previous item ending at 80: a drag of -30 is
                         // cut to -20.
                         if (oldleft + deltaHorizontal < pLeft) {
@@ -146,7 +146,7 @@ namespace Zenvitor.LightEditorPro.Adorners
                         }
                         var nex = SourceItems.Where(p => p.TrackLeft > Segment.TrackLeft)
                             .OrderBy(p => p.TrackLeft).FirstOrDefault();
-                        var pRight = (double)(nex == null ? te : nex.TrackLeft);
+                        var pRight = nex == null ? te : nex.TrackLeft;
                         if (deltaHorizontal > pRight - (oldleft + oldwidth)) {
                             deltaHorizontal = pRight - (oldleft + oldwidth);
 

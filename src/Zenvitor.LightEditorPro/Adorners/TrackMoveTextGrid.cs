@@ -237,11 +237,11 @@ namespace Zenvitor.LightEditorPro.Adorners
                 // side, bounded by 0 and the total width.
                 var previous = le.Where(p => p != cur && p.TrackLeft <= cur.TrackLeft)
                  .OrderByDescending(p => p.TrackLeft).FirstOrDefault();
-                var pLeft = (double)(previous == null ? 0 : previous.TrackLeft + previous.TrackWidth);
+                var pLeft = previous == null ? 0 : previous.TrackLeft + previous.TrackWidth;
 
                 var next = le.Where(p => p != cur && p.TrackLeft >= cur.TrackLeft)
                     .OrderBy(p => p.TrackLeft).FirstOrDefault();
-                var pRight = (double)(next == null ? w : next.TrackLeft);
+                var pRight = next == null ? w : next.TrackLeft;
 
                 if ((pRight - pLeft) > 0) {
                     rects.Add(new Rect(new Point(pLeft, 0), new Size(pRight - pLeft, ch)));

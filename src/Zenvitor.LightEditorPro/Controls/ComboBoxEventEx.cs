@@ -11,7 +11,7 @@ namespace Zenvitor.LightEditorPro.Controls
         /// </summary>
         public static readonly DependencyProperty TipTextProperty =
             DependencyProperty.Register("TipText", typeof(string), typeof(ComboBoxEventEx),
-                new FrameworkPropertyMetadata((string)string.Empty,
+                new FrameworkPropertyMetadata(string.Empty,
                     FrameworkPropertyMetadataOptions.AffectsParentMeasure | FrameworkPropertyMetadataOptions.AffectsRender));
 
         static ComboBoxEventEx()

@@ -173,7 +173,7 @@ namespace Zenvitor.LightEditorPro.Controls
         {
             get
             {
-                return (object)GetValue(CommandParameterProperty);
+                return GetValue(CommandParameterProperty);
             }
 
             set

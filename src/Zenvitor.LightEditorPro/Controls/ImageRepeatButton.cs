@@ -13,7 +13,7 @@ namespace Zenvitor.LightEditorPro.Controls
     {
         public static readonly DependencyProperty IsLightProperty =
             DependencyProperty.Register("IsLight", typeof(bool),
-            typeof(ImageRepeatButton), new FrameworkPropertyMetadata((bool)false, FrameworkPropertyMetadataOptions.AffectsParentMeasure | FrameworkPropertyMetadataOptions.AffectsRender));
+            typeof(ImageRepeatButton), new FrameworkPropertyMetadata(false, FrameworkPropertyMetadataOptions.AffectsParentMeasure | FrameworkPropertyMetadataOptions.AffectsRender));
 
         /// <summary>
         /// The validator admits any value of zero or more; a negative width makes SetValue throw

@@ -24,14 +24,14 @@ namespace Zenvitor.LightEditorPro.Converters
                     if (parameter.ToString() == "M")
                     {
                         //mb
-                        num2 = (double)num / 1024.0 / 1024.0;
+                        num2 = num / 1024.0 / 1024.0;
                         return num2.ToString("#0.00") + parameter.ToString();
                     }
 
                     if (parameter.ToString() == "KB")
                     {
                         //kb
-                        num2 = (double)num / 1024.0;
+                        num2 = num / 1024.0;
                         return num2.ToString("#0.00") + parameter.ToString();
                     }
 

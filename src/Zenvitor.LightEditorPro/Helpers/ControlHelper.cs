@@ -75,8 +75,8 @@ namespace Zenvitor.LightEditorPro.Helpers
                 _inDoubleClick = true;
                 // The rectangle of DoubleClickSize is centred on the first press. For a size of
                 // 4x4 at (100,50) it covers (98,48) to (102,52).
-                _doubleClickArea = new System.Drawing.Rectangle(new DrawingPoint(e.GetPosition(_user).ToDrawingPoint().X - ((int)SystemInformation.DoubleClickSize.Width / 2),
-                                                     e.GetPosition(_user).ToDrawingPoint().Y - ((int)SystemInformation.DoubleClickSize.Height / 2)),
+                _doubleClickArea = new System.Drawing.Rectangle(new DrawingPoint(e.GetPosition(_user).ToDrawingPoint().X - (SystemInformation.DoubleClickSize.Width / 2),
+                                                     e.GetPosition(_user).ToDrawingPoint().Y - (SystemInformation.DoubleClickSize.Height / 2)),
                                                      SystemInformation.DoubleClickSize);
             }
         }

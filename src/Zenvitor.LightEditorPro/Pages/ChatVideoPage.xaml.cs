@@ -274,7 +274,7 @@ namespace Zenvitor.LightEditorPro.Pages
             if (vm.CurrentChatVideoDetail != null && vm.CurrentChatVideoDetail.IsProgressVisibility == Visibility.Visible)
             {
                 var body = (sender as Border).DataContext;
-                if (body != (object)vm.CurrentChatVideoDetail)
+                if (body != vm.CurrentChatVideoDetail)
                 {
                     vm.CurrentChatVideoDetail.MaxSelectionLimitedCommandImp(Lang.Get("RetryWarning"));
                     e.Handled = true;

@@ -725,7 +725,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 					{
                         // The download callback may arrive off the UI thread, so the bound
                         // progress is set through the dispatcher.
-                        System.Windows.Application.Current.Dispatcher.Invoke(() => ConvertProgress.Progress = (int)(27.0 + (double)p * 0.5));
+                        System.Windows.Application.Current.Dispatcher.Invoke(() => ConvertProgress.Progress = (int)(27.0 + p * 0.5));
 					});
 					if(!isSuccess)
 					{
@@ -740,7 +740,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 					ConvertTask.CheckInputMedia(convertTask);
 				}, delegate(int p)
 				{
-					ConvertProgress.Progress = (int)(77.0 + (double)p * 0.15);
+					ConvertProgress.Progress = (int)(77.0 + p * 0.15);
 				}, 500.0);
 				ConvertProgress.Progress = 92;
 				DescriptionVideo descriptionVideo = new DescriptionVideo(filePath);

@@ -394,7 +394,7 @@ namespace Zenvitor.LightEditorPro.Views
             VoicesItem item = (sender as Border).DataContext as VoicesItem;
             if (item != null)
             {
-                vm?.ClickVioceItemCommand?.Execute((object)item);
+                vm?.ClickVioceItemCommand?.Execute(item);
             }
         }
 
