@@ -11,14 +11,14 @@ namespace Zenvitor.LightEditorPro.Converters
         /// </summary>
         public object Convert(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
-            int num = 0;
-            if (int.TryParse(parameter?.ToString(), out num))
+            int threshold = 0;
+            if (int.TryParse(parameter?.ToString(), out threshold))
             {
             }
 
-            if (value is int num2)
+            if (value is int count)
             {
-                return num2 > num;
+                return count > threshold;
             }
 
             return false;

@@ -17,22 +17,22 @@ namespace Zenvitor.LightEditorPro.Converters
             {
                 // Unboxing requires a long; any other type lands in the catch and falls back to
                 // the value's own text.
-                long num = (long)value;
+                long bytes = (long)value;
                 if (parameter != null)
                 {
-                    double num2;
+                    double size;
                     if (parameter.ToString() == "M")
                     {
                         //mb
-                        num2 = num / 1024.0 / 1024.0;
-                        return num2.ToString("#0.00") + parameter.ToString();
+                        size = bytes / 1024.0 / 1024.0;
+                        return size.ToString("#0.00") + parameter.ToString();
                     }
 
                     if (parameter.ToString() == "KB")
                     {
                         //kb
-                        num2 = num / 1024.0;
-                        return num2.ToString("#0.00") + parameter.ToString();
+                        size = bytes / 1024.0;
+                        return size.ToString("#0.00") + parameter.ToString();
                     }
 
                 }
@@ -54,17 +54,17 @@ namespace Zenvitor.LightEditorPro.Converters
         {
             try
             {
-                double num = (double)value;
+                double size = (double)value;
                 if (parameter != null)
                 {
                     if (parameter.ToString() == "M")
                     {
-                        return num * 1024.0 * 1024.0;
+                        return size * 1024.0 * 1024.0;
                     }
 
                     if (parameter.ToString() == "KB")
                     {
-                        return num * 1024.0;
+                        return size * 1024.0;
                     }
                 }
             }

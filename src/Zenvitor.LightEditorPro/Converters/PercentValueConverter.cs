@@ -64,9 +64,9 @@ namespace Zenvitor.LightEditorPro.Converters
             // Track width is fixed at 318. The first half of p fills 61.8% of it, and the second
             // half fills the rest. For example p = 0.5 gives 196.5 and p = 1 gives 196.5 + 159 *
             // 0.764 = 318.
-            double tmp1 = p > 0.5 ? length * 0.618 : length * p * 1.236;
-            double tmp2 = p > 0.5 ? (length * p - length * 0.5) * 0.764 : 0;
-            return tmp1 + tmp2;
+            double firstHalfLength = p > 0.5 ? length * 0.618 : length * p * 1.236;
+            double secondHalfLength = p > 0.5 ? (length * p - length * 0.5) * 0.764 : 0;
+            return firstHalfLength + secondHalfLength;
         }
         #endregion
     }

@@ -421,17 +421,17 @@ namespace Zenvitor.LightEditorPro.Views
                     // Fits as many 448-wide records as the width allows, plus one more if each
                     // would still exceed 500. At 1100 wide: 1060 / 448 floors to 2, 1060 / 2 =
                     // 530, so 3 columns. At 1000 wide: 960 gives 2 at 480, so 2 columns. A width
-                    // below one record makes num 0 and the quotient infinite, which gives 1
+                    // below one record makes columns 0 and the quotient infinite, which gives 1
                     // column.
-                    var num = Math.Floor(actualWidth / recordWidth);
-                    var remainingWidth = actualWidth / num;
+                    var columns = Math.Floor(actualWidth / recordWidth);
+                    var remainingWidth = actualWidth / columns;
                     if (remainingWidth > 500)
                     {
-                        vm.RecordColumns = (int)num + 1;
+                        vm.RecordColumns = (int)columns + 1;
                     }
                     else
                     {
-                        vm.RecordColumns = (int)num;
+                        vm.RecordColumns = (int)columns;
                     }
                 }
             }
