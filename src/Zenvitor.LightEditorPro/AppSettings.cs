@@ -135,7 +135,7 @@ namespace Zenvitor.LightEditorPro
         /// <summary>
         /// Reads only the endpoint switch, for use before the full load.
         /// </summary>
-        public static void LoadConfig2()
+        public static void LoadUseTestEndPoint()
         {
             var ini = new Ini(FileConfig);
             UseTestEndPoint = ini.Get("Main", "UseTestEndPoint", false);

@@ -29,10 +29,10 @@ namespace Zenvitor.LightEditorPro.Controls
             EventLoopScheduler = TaskScheduler.FromCurrentSynchronizationContext();
         }
 
-        private Throttler throttler2;
+        private Throttler thumbnailRequestThrottler;
         public ThumbnailList():base()
         {
-            throttler2 = new Throttler(TimeSpan.FromMilliseconds(50));
+            thumbnailRequestThrottler = new Throttler(TimeSpan.FromMilliseconds(50));
         }
 
         protected override void OnRender(DrawingContext dc)
@@ -164,7 +164,7 @@ namespace Zenvitor.LightEditorPro.Controls
                 {
                     // Requests are throttled to 50 ms, so rapid index changes during scrolling
                     // become fewer thumbnail generations.
-                    throttler2.Throttle(async () =>
+                    thumbnailRequestThrottler.Throttle(async () =>
                     {
                         await MediaItem.RequestGenThumbnails(ElementIndices.Select(index => index.Time).ToArray(), CancellerLoaded.Token);
                     });

@@ -129,7 +129,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                     if (Lang.CurrentLanguageName == "ChineseSimplified" || Lang.CurrentLanguageName == "ChineseTraditional")
                     {
                         //zh语言，语言栏首选中文字体
-                        if (Regex.IsMatch(FontFamilyName2(fontFamily), @"^[\u4e00-\u9fa5]")) //中文[\u4e00-\u9fa5]
+                        if (Regex.IsMatch(LocalizedFontFamilyName(fontFamily), @"^[\u4e00-\u9fa5]")) //中文[\u4e00-\u9fa5]
                         {
                             return 0;
                         }
@@ -141,7 +141,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                     else
                     {
                         //非zh语言，语言栏首选英文字体
-                        if (Regex.IsMatch(FontFamilyName2(fontFamily), @"^[\u4e00-\u9fa5]")) //中文[\u4e00-\u9fa5]
+                        if (Regex.IsMatch(LocalizedFontFamilyName(fontFamily), @"^[\u4e00-\u9fa5]")) //中文[\u4e00-\u9fa5]
                         {
                             return 1;
                         }
@@ -161,7 +161,7 @@ namespace Zenvitor.LightEditorPro.Helpers
         /// </summary>
         /// <param name="fontFamily"></param>
         /// <returns></returns>
-        internal static string FontFamilyName2(FontFamily fontFamily)
+        internal static string LocalizedFontFamilyName(FontFamily fontFamily)
         {
             try
             {

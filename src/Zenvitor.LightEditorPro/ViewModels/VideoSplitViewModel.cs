@@ -624,10 +624,10 @@ namespace Zenvitor.LightEditorPro.ViewModels
             SetPreview(b.Value, Progress);
         }
 
-        public void SetPreview2()
+        public void SetPreviewInBackground()
         {
             var b = PlayerVM?.PlayerServer?.Playing;
-            SetPreview2(b.Value, Progress);
+            SetPreviewInBackground(b.Value, Progress);
         }
         /// <summary>
         /// 播放预览
@@ -659,7 +659,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         /// </summary>
         /// <param name="playing">true:播放 false:暂停</param>
         /// <param name="progress">要播放的时间点 单位秒</param>
-        public void SetPreview2(bool playing, double progress)
+        public void SetPreviewInBackground(bool playing, double progress)
         {
             throttler.Throttle(async () =>
             {
@@ -811,7 +811,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 double endTime = SelectionEndTime.TotalMilliseconds;
                 selectedItem.SetClipTime(startTime, endTime - startTime);
                 TrackHelper.Layout(SourceItems.ToList());
-                SetPreview2();
+                SetPreviewInBackground();
             }
         }
 
