@@ -26,7 +26,7 @@ namespace Zenvitor.LightEditorPro.Undo
         {
             // The previous value is restored afterwards so nested calls keep the outer caller's
             // recording state.
-            bool flag = RecordAction;
+            bool previousRecordAction = RecordAction;
             RecordAction = false;
 
             // Exceptions from the action are swallowed, so the flag is restored even when the
@@ -34,7 +34,7 @@ namespace Zenvitor.LightEditorPro.Undo
             try { action.Invoke(); }
             catch (Exception) { }
 
-            RecordAction = flag;
+            RecordAction = previousRecordAction;
         }
 
         public void RecordActionEx(IAction action)
