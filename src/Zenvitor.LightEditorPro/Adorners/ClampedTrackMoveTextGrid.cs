@@ -24,7 +24,7 @@ namespace Zenvitor.LightEditorPro.Adorners
 
         private decimal frontDuration;
         private bool isResizing;
-        private Transaction temp = null;
+        private Transaction transaction = null;
         double oldleft = 0;
         double oldwidth = 0;
         double deltaHorizontal = 0;
@@ -66,9 +66,9 @@ namespace Zenvitor.LightEditorPro.Adorners
         }
         void Resized() {
             Segment.IsStretch = false;
-            if (temp != null) {
-                temp.Dispose();
-                temp = null;
+            if (transaction != null) {
+                transaction.Dispose();
+                transaction = null;
             }
             IsResizing = false;
             this.ReleaseMouseCapture();

@@ -45,7 +45,7 @@ namespace Zenvitor.LightEditorPro.Adorners
         private ItemsControl sourceList { get; set; }
         private VideoAISubtitleViewModel sourceVM { get; set; }
 
-        private Transaction temp = null;
+        private Transaction transaction = null;
         List<Rect> rects;
         private bool isResizing;
         double deltaHorizontal = 0;
@@ -101,9 +101,9 @@ namespace Zenvitor.LightEditorPro.Adorners
 
         void Resized() {
             Segment.IsStretch = false;
-            if (temp != null) {
-                temp.Dispose();
-                temp = null;
+            if (transaction != null) {
+                transaction.Dispose();
+                transaction = null;
             }
             IsResizing = false;
             // Moves of one unit or less count as a click, so the timing is left alone and the
@@ -203,25 +203,25 @@ namespace Zenvitor.LightEditorPro.Adorners
             if (CanJumpMove) {
                 // The block being dragged is left out, otherwise its own span would split the gap
                 // it sits in.
-                var tmp = le.Where(p => p != cur)
+                var others = le.Where(p => p != cur)
                    .OrderBy(p => p.TrackLeft).ToList();
                 // Running right edge of the last block seen; gaps are measured from here to the
                 // next block's left edge.
-                double temp = 0d;
-                for (int i = 0; i < tmp.Count; i++) {
+                double lastRight = 0d;
+                for (int i = 0; i < others.Count; i++) {
                     try {
                         // Blocks with a negative position or zero width are skipped and do not
                         // advance the running edge.
-                        if (tmp[i].TrackLeft < 0 || tmp[i].TrackWidth == 0)
+                        if (others[i].TrackLeft < 0 || others[i].TrackWidth == 0)
                             continue;
-                        var mg = tmp[i].TrackLeft - temp;
+                        var gap = others[i].TrackLeft - lastRight;
                         // Only gaps at least as wide as the dragged block are kept, e.g. blocks
                         // ending at 50 and starting at 120 leave a gap of 70, usable for a block
                         // up to 70 wide.
-                        if (mg > 0 && mg >= cur.TrackWidth) {
-                            rects.Add(new Rect(new Point(temp, 0), new Size(tmp[i].TrackLeft - temp, ch)));
+                        if (gap > 0 && gap >= cur.TrackWidth) {
+                            rects.Add(new Rect(new Point(lastRight, 0), new Size(others[i].TrackLeft - lastRight, ch)));
                         }
-                        temp = tmp[i].TrackLeft + tmp[i].TrackWidth;
+                        lastRight = others[i].TrackLeft + others[i].TrackWidth;
                     }
                     catch (Exception) {
                         //声音长度或位置错误
@@ -230,7 +230,7 @@ namespace Zenvitor.LightEditorPro.Adorners
                 }
                 // The stretch after the last block up to the total track width is always added,
                 // even if it is narrower than the block.
-                rects.Add(new Rect(new Point(temp, 0), new Size(w - temp, ch)));
+                rects.Add(new Rect(new Point(lastRight, 0), new Size(w - lastRight, ch)));
             }
             else {
                 // Without jumping, the only gap is the one between the nearest neighbours on each

@@ -21,7 +21,7 @@ namespace Zenvitor.LightEditorPro.Adorners
 
         private decimal frontDuration;
         private bool isResizing;
-        private Transaction temp = null;
+        private Transaction transaction = null;
         double oldleft = 0;
         double oldwidth = 0;
         double trackRight = 0;
@@ -72,9 +72,9 @@ namespace Zenvitor.LightEditorPro.Adorners
             // track is refreshed.
             TrackHelper.Layout(SourceItems);
             Segment.IsStretch = false;
-            if (temp != null) {
-                temp.Dispose();
-                temp = null;
+            if (transaction != null) {
+                transaction.Dispose();
+                transaction = null;
             }
             IsResizing = false;
             VM.RefreshTrack(Segment);
