@@ -29,17 +29,17 @@ namespace Zenvitor.LightEditorPro.Adorners
         double oldwidth = 0;
         double deltaHorizontal = 0;
         public ClampedTrackMoveTextGrid() {
-            this.DataContextChanged += ResizeThumb_DataContextChanged;
-            this.Loaded += TrackResizeThumb_Loaded;
+            this.DataContextChanged += ClampedTrackMoveTextGrid_DataContextChanged;
+            this.Loaded += ClampedTrackMoveTextGrid_Loaded;
         }
 
-        private void TrackResizeThumb_Loaded(object sender, RoutedEventArgs e) {
+        private void ClampedTrackMoveTextGrid_Loaded(object sender, RoutedEventArgs e) {
             List = this.FindVisualAncestorByType<ListBox>();
             // Assumes a ListBox ancestor exists; without one this line throws.
             VM = List.DataContext as VideoAISubtitleViewModel;
         }
 
-        private void ResizeThumb_DataContextChanged(object sender, DependencyPropertyChangedEventArgs e) {
+        private void ClampedTrackMoveTextGrid_DataContextChanged(object sender, DependencyPropertyChangedEventArgs e) {
 
             this.PreviewMouseLeftButtonDown += MoveThumb_MouseDown;
             this.MouseMove += MoveThumb_MouseMove;
