@@ -177,7 +177,7 @@ namespace Zenvitor.LightEditorPro.Controls
             // Start_time is divided by 1,000,000 to get seconds, so it is held in microseconds.
             // Element Time uses the same unit.
             var startValue = (MediaItem.InnerClipTime.Start_time / 1000000.0);
-            var durationValue = Convert.ToDouble((MediaItem.Duration * MediaItem.Speed));
+            var durationValue = MediaItem.Duration * MediaItem.Speed;
             var x = new { count = ElementCount, range = ElementRange, start = startValue, duration = durationValue };
             // Nothing is produced for zero elements, an inverted page range or a non-positive
             // duration. ElementIndices then keeps its previous value.
