@@ -198,7 +198,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert
 					// The worker thread marshals every UI update through Invoke; cancellation only
 					// stops further files from being opened, and the file in progress still
 					// finishes.
-					return datas.Where(File.Exists).Where(file => !progress.Cancellation.IsCancellationRequested).Do(file => progress.Invoke((Delegate)new Action(() => progress.Information = Path.GetFileName(file))))
+					return datas.Where(File.Exists).Where(file => !progress.Cancellation.IsCancellationRequested).Do(file => progress.Invoke(new Action(() => progress.Information = Path.GetFileName(file))))
 															   .Select(file =>
 															   {
 																   ConversionTask conversionTask = ConversionTask.Create(file, true);
@@ -210,7 +210,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert
 																   conversionTask.Dispose();
 																   return Tuple.Create<string, ConversionTask>(file, null);
 															   })
-															   .Do((item, index) => progress.Invoke((Delegate)new Action(() => progress.Progress = Convert.ToInt32(10000.0 * (index + 1) / datas.Length))))
+															   .Do((item, index) => progress.Invoke(new Action(() => progress.Progress = Convert.ToInt32(10000.0 * (index + 1) / datas.Length))))
 															   .ToArray();
 				}, new { files, form = formProgress });
 				formProgress.Task = task;

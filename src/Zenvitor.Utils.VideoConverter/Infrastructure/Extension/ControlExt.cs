@@ -531,8 +531,8 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
         {
             // Any result that is not a boxed TextFormatFlags falls back to
             // TextFormatFlags.Default.
-            return (TextFormatFlags) (RuntimeExt.Invoke(InfoCreateTextFormatFlags, button) as Nullable<TextFormatFlags> ??
-                                      TextFormatFlags.Default);
+            return RuntimeExt.Invoke(InfoCreateTextFormatFlags, button) as Nullable<TextFormatFlags> ??
+                   TextFormatFlags.Default;
         }
 
         #endregion Draw Text

@@ -207,7 +207,7 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Extension
         {
             // Stores the property value under the property's own name, so renaming the property
             // changes the serialized key.
-            info.AddValue(propertyExpression.ExtractPropertyName(), (object)propertyExpression.Compile()());
+            info.AddValue(propertyExpression.ExtractPropertyName(), propertyExpression.Compile()());
         }
 
         /// <summary>

@@ -271,7 +271,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.Base
                     break;
             }
 
-            return (IntPtr)NativeMethods.CallWindowProc(_oldWndProcOwner, hWnd, msg, wParam, lParam);
+            return NativeMethods.CallWindowProc(_oldWndProcOwner, hWnd, msg, wParam, lParam);
         }
         private void OwnerOnVisibleChanged(object sender, EventArgs eventArgs)
         {
