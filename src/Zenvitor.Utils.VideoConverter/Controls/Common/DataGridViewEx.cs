@@ -1,6 +1,7 @@
 using System;
 using System.ComponentModel;
 using System.Windows.Forms;
+using Zenvitor.Utils.VideoConverter.Global;
 
 namespace Zenvitor.Utils.VideoConverter.Controls.Common
 {
@@ -56,7 +57,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
 
             // Runs after base so it replaces its hit-test result; -1 is HTTRANSPARENT, which
             // passes mouse input to the window beneath.
-            if (m.Msg == 0x0084/*WM_NCHITTEST*/ && !DesignMode)
+            if (m.Msg == (int)WindowsMessages.NCHITTEST && !DesignMode)
             {
                 if (ExStyleTransparent)
                     m.Result = (IntPtr)(-1);

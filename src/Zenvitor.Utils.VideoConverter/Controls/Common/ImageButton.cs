@@ -12,6 +12,7 @@ using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 using Zenvitor.CustomTypes;
 using Zenvitor.Utils.VideoConverter.Controls.Utils;
+using Zenvitor.Utils.VideoConverter.Global;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Extension;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
 
@@ -425,10 +426,10 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
         {
             base.WndProc(ref m);
 
-            // 0x0084 is WM_NCHITTEST. Answering -1 (HTTRANSPARENT) while Disabled passes mouse
+            // Answering WM_NCHITTEST with -1 (HTTRANSPARENT) while Disabled passes mouse
             // hits to the window underneath, so a disabled button gets no hover or clicks. Design
             // mode is left out so the designer can still select the control.
-            if (m.Msg == 0x0084 && !DesignMode && Disabled)
+            if (m.Msg == (int)WindowsMessages.NCHITTEST && !DesignMode && Disabled)
             {
                 m.Result = new IntPtr(-1);
             }

@@ -174,7 +174,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
             base.WndProc(ref m);
             // Returning -1 from the hit test lets mouse input pass through to the window
             // underneath when the panel is marked transparent.
-            if (m.Msg == 0x0084 /* WM_NCHITTEST */ && !DesignMode && ExStyleTransparent)
+            if (m.Msg == (int)WindowsMessages.NCHITTEST && !DesignMode && ExStyleTransparent)
                 m.Result = (IntPtr) (-1);
         }
 

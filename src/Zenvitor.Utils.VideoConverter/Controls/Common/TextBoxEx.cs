@@ -104,7 +104,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
                     }
                     break;
 
-                case 0x84: //WM_NCHITTEST
+                case (int)WindowsMessages.NCHITTEST:
                     if (!DesignMode && ExStyleTransparent)
                         m.Result = (IntPtr) (-1);
                     break;

@@ -213,7 +213,7 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Forms.NoActive
             base.WndProc(ref m);
 
             // 禁用时鼠标穿透 (WM_NCHITTEST -> HTTRANSPARENT)
-            if (m.Msg == 0x0084 && !Enabled)
+            if (m.Msg == NativeMethods.WindowMessages.WM_NCHITTEST && !Enabled)
             {
                 // HTTRANSPARENT passes mouse input to the window underneath. It must be set after
                 // base.WndProc, which writes its own result. The designer starts the window

@@ -227,10 +227,10 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls.OldStyle
 		{
 			base.WndProc(ref m);
 
-			// Message 132 is WM_NCHITTEST; answering -1 (HTTRANSPARENT) while Disabled makes the
+			// Answering WM_NCHITTEST with -1 (HTTRANSPARENT) while Disabled makes the
 			// control transparent to hit testing, so mouse input goes to whatever window lies
 			// underneath. This is checked after base.WndProc so that it overrides the base result.
-			if (this.Disabled && m.Msg == 132) {
+			if (this.Disabled && m.Msg == (int)WindowsMessages.NCHITTEST) {
 				m.Result = (IntPtr)(-1);
 			}
 		}
