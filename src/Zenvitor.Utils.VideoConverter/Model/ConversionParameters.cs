@@ -285,10 +285,10 @@ namespace Zenvitor.Utils.VideoConverter.Model
                     .ToArray()
                     .Select(results =>
                             {
-                                var flag = new Tuple<bool?, string>(null, null);
+                                var mergeResult = new Tuple<bool?, string>(null, null);
                                 if (CurrentIsMerge)
-                                    flag = MergeFiles(ownerForMerge, results.Select(tuple => Tuple.Create(tuple.Item1, tuple.Item3)).ToArray());
-                                return Tuple.Create(results.Select(tuple => Tuple.Create(tuple.Item1, tuple.Item2)).ToArray(), flag);
+                                    mergeResult = MergeFiles(ownerForMerge, results.Select(tuple => Tuple.Create(tuple.Item1, tuple.Item3)).ToArray());
+                                return Tuple.Create(results.Select(tuple => Tuple.Create(tuple.Item1, tuple.Item2)).ToArray(), mergeResult);
                             })
                     .Do(result => Observable.Interval(TimeSpan.FromMilliseconds(400)).Take(5).Subscribe(i =>
                                                                                                        {
