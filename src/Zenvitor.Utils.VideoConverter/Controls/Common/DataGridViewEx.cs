@@ -31,11 +31,11 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
             get
             {
                 var cp = base.CreateParams;
-                cp.Style |= 0x06000000; // WS_CLIPCHILDREN | WS_CLIPSIBLINGS
+                cp.Style |= (int)(CreateParamStyle.ClipSiblings | CreateParamStyle.ClipChildren);
 
                 // avoid "sign" when DesignMode (avoid bad resize)
                 if (!DesignMode)
-                    cp.ExStyle |= (ExStyleTransparent ? 0x20 : 0); // WS_EX_TRANSPARENT
+                    cp.ExStyle |= (int)(ExStyleTransparent ? CreateParamExStyle.Transparent : 0);
 
                 return cp;
             }

@@ -104,11 +104,11 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
             get
             {
                 CreateParams cp = base.CreateParams;
-                // Same style bits are OR-ed into TextBoxEx; the extended bit 32 is only applied
+                // Same style bits are OR-ed into TextBoxEx; the transparent extended style is only applied
                 // outside the designer and only when ExStyleTransparent is set.
-                cp.Style |= 100663296;
+                cp.Style |= (int)(CreateParamStyle.ClipSiblings | CreateParamStyle.ClipChildren);
                 if (!DesignMode)
-                    cp.ExStyle |= (ExStyleTransparent ? 32 : 0);
+                    cp.ExStyle |= (int)(ExStyleTransparent ? CreateParamExStyle.Transparent : 0);
                 return cp;
             }
         }

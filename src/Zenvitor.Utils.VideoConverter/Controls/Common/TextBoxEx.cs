@@ -59,9 +59,9 @@ namespace Zenvitor.Utils.VideoConverter.Controls.Common
             get
             {
                 CreateParams cp = base.CreateParams;
-                cp.Style |= 100663296;
+                cp.Style |= (int)(CreateParamStyle.ClipSiblings | CreateParamStyle.ClipChildren);
                 if (!DesignMode)
-                    cp.ExStyle |= (ExStyleTransparent ? 32 : 0);
+                    cp.ExStyle |= (int)(ExStyleTransparent ? CreateParamExStyle.Transparent : 0);
                 return cp;
             }
         }

@@ -73,9 +73,9 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls.OldStyle
             get
             {
                 var cp = base.CreateParams;
-                // 0x06000000 sets WS_CLIPCHILDREN and WS_CLIPSIBLINGS, so this panel's painting
-                // skips the areas covered by child and sibling windows.
-                cp.Style |= 0x06000000; // WS_CLIPCHILDREN | WS_CLIPSIBLINGS
+                // Clipping children and siblings makes this panel's painting skip the areas covered
+                // by child and sibling windows.
+                cp.Style |= (int)(CreateParamStyle.ClipSiblings | CreateParamStyle.ClipChildren);
                 return cp;
             }
         }

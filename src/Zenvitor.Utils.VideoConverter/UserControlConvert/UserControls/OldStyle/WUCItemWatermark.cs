@@ -229,7 +229,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls.OldStyle
             get
             {
                 var createParams = base.CreateParams;
-                createParams.Style = createParams.Style | 0x6000000 /* WS_CLIPCHILDREN | WS_CLIPSIBLINGS */;
+                createParams.Style = createParams.Style | (int)(CreateParamStyle.ClipSiblings | CreateParamStyle.ClipChildren);
                 return createParams;
             }
         }
