@@ -79,7 +79,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         if (this.fileProperties == value)
           return;
         this.fileProperties = value;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("FileProperties"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("FileProperties"));
         // Only screenshots load their thumbnail here. Videos get theirs through FilePicName and
         // audio through IsAudio.
         if (this.fileProperties != enumFilePropertity.ScreenShotFiles)
@@ -99,7 +99,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         if (this.size == value)
           return;
         this.size = value;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("Size"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("Size"));
       }
     }
 
@@ -114,7 +114,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         if (!(this.duration != value))
           return;
         this.duration = value;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("Duration"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("Duration"));
       }
     }
 
@@ -129,7 +129,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         if (this.isSelected == value)
           return;
         this.isSelected = value;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("IsSelected"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("IsSelected"));
       }
     }
 
@@ -144,7 +144,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         if (this.isInput == value)
           return;
         this.isInput = value;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("IsInput"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("IsInput"));
       }
     }
 
@@ -159,7 +159,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         if (!(this.inputFileName != value))
           return;
         this.inputFileName = value;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("InputFileName"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("InputFileName"));
       }
     }
 
@@ -205,9 +205,9 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         // fires when the rename fails.
         if (string.IsNullOrEmpty(this.fileTile) || !(this.fileTile != str) || !this.Rename(str))
           return;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("FileTitle"));
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("FileName"));
-        this.Renamed((object) this, EventArgs.Empty);
+        this.PropertyChanged(this, new PropertyChangedEventArgs("FileTitle"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("FileName"));
+        this.Renamed(this, EventArgs.Empty);
       }
     }
 
@@ -230,8 +230,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         if (this.canOperate == value)
           return;
         this.canOperate = value;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("CanOperate"));
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("FileName"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("CanOperate"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("FileName"));
       }
     }
 
@@ -288,7 +288,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       {
         // The extension is compared without regard to case. On a match, every read, including
         // those from FileType and UploadContent, resets the thumbnail on the UI thread.
-        bool flag = ((IEnumerable<string>) RecordModel.AudioFileFormats).Any<string>((Func<string, bool>) (format => string.Compare(format, this.FileExt, true) == 0));
+        bool flag = RecordModel.AudioFileFormats.Any<string>(format => string.Compare(format, this.FileExt, true) == 0);
         if (flag)
           this.SetAudioSource();
         return flag;
@@ -318,7 +318,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         if (!(this.showMoreUrl != value))
           return;
         this.showMoreUrl = value;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("ShowMoreUrl"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("ShowMoreUrl"));
       }
     }
 
@@ -389,7 +389,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       set
       {
         this.fileRenewName = value;
-        this.PropertyChanged((object) this, new PropertyChangedEventArgs("FileRenewName"));
+        this.PropertyChanged(this, new PropertyChangedEventArgs("FileRenewName"));
       }
     }
 
@@ -497,7 +497,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       string fullPath = this.FullPath;
       try
       {
-        string str = string.Format("{0}.{1}", (object) newFileTiltle, (object) this.fileExt);
+        string str = string.Format("{0}.{1}", newFileTiltle, this.fileExt);
         string filepath = System.IO.Path.Combine(this.Directory, str);
         // FileInfo.MoveTo throws when the target exists, so a clashing name is replaced with a
         // free one instead of overwriting.
@@ -521,14 +521,14 @@ namespace Zenvitor.ScreenRecorderPro3.Models
           }
           catch (Exception ex)
           {
-            this.log.ErrorFormat("Error in renaming temp: {0}.", (object) ex.Message);
+            this.log.ErrorFormat("Error in renaming temp: {0}.", ex.Message);
           }
         }
         return true;
       }
       catch (Exception ex)
       {
-        this.log.ErrorFormat("Error while renaming, {0}, {1}, {2}.", (object) this.FullPath, (object) newFileTiltle, (object) ex.Message);
+        this.log.ErrorFormat("Error while renaming, {0}, {1}, {2}.", this.FullPath, newFileTiltle, ex.Message);
         // Restoring the old path makes directory, title and extension match the file on disk
         // again.
         this.FullPath = fullPath;
@@ -545,7 +545,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       string fullPath = this.FullPath;
       try
       {
-        string str = string.Format("{0}.{1}", (object) newFileTiltle, (object) this.fileExt);
+        string str = string.Format("{0}.{1}", newFileTiltle, this.fileExt);
         string filepath = System.IO.Path.Combine(this.Directory, str);
         if (System.IO.File.Exists(filepath))
           filepath = Zenvitor.CommUtilities.Utils.GetNoDuplicateName(filepath);
@@ -555,7 +555,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       }
       catch (Exception ex)
       {
-        this.log.ErrorFormat("Error while renaming, {0}, {1}, {2}.", (object) this.FullPath, (object) newFileTiltle, (object) ex.Message);
+        this.log.ErrorFormat("Error while renaming, {0}, {1}, {2}.", this.FullPath, newFileTiltle, ex.Message);
         this.FullPath = fullPath;
       }
       return false;
@@ -576,7 +576,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         {
           if (string.IsNullOrEmpty(this.FilePicName))
           {
-            this.FilePicSource = new BitmapImage(new Uri(string.Format("pack://application:,,,/Resources/Images/{0}.jpg", (object) "Black")));
+            this.FilePicSource = new BitmapImage(new Uri(string.Format("pack://application:,,,/Resources/Images/{0}.jpg", "Black")));
           }
           else
           {
@@ -611,7 +611,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       // run from here.
       FileDirectoryHelper.GetFileDirAndName(this.FullPath, out this.directory, out this.fileName);
       FileDirectoryHelper.GetFileTitleAndExt(this.FileName, out this.fileTile, out this.fileExt);
-      this.PropertyChanged((object) this, new PropertyChangedEventArgs("FileName"));
+      this.PropertyChanged(this, new PropertyChangedEventArgs("FileName"));
     }
 
     /// <summary>

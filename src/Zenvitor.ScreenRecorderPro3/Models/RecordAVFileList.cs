@@ -186,7 +186,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
     {
       // Returns one past the position of the oldest file created after the given one. If none is
       // newer, IndexOf(null) is -1 and the result is 0; a newer neighbour at index 3 gives 4.
-      RecordAVFile recordAvFile = ((IEnumerable<RecordAVFile>) RecordAVFileList.FileListArray).Where<RecordAVFile>((Func<RecordAVFile, bool>) (o => o.CreateTime > recordAVFile.CreateTime)).OrderBy<RecordAVFile, DateTime>((Func<RecordAVFile, DateTime>) (f => f.CreateTime)).FirstOrDefault<RecordAVFile>();
+      RecordAVFile recordAvFile = RecordAVFileList.FileListArray.Where<RecordAVFile>(o => o.CreateTime > recordAVFile.CreateTime).OrderBy<RecordAVFile, DateTime>(f => f.CreateTime).FirstOrDefault<RecordAVFile>();
       return RecordAVFileList._recFileList.IndexOf(recordAvFile) + 1;
     }
 
@@ -215,7 +215,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
     public static bool AlreadyExist(string filePath)
     {
-      return !string.IsNullOrEmpty(filePath) && ((IEnumerable<RecordAVFile>) RecordAVFileList.FileListArray).Any<RecordAVFile>((Func<RecordAVFile, bool>) (file => filePath == file.FullPath));
+      return !string.IsNullOrEmpty(filePath) && RecordAVFileList.FileListArray.Any<RecordAVFile>(file => filePath == file.FullPath);
     }
 
     /// <summary>
@@ -247,7 +247,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         }
         catch (Exception ex)
         {
-          RecordAVFileList.log.ErrorFormat("Error while loading rec file list, {0}.", (object) ex.Message);
+          RecordAVFileList.log.ErrorFormat("Error while loading rec file list, {0}.", ex.Message);
         }
       }));
     }
@@ -260,7 +260,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         return;
       bool flag = false;
       // The list is built in full before iterating, and every loaded entry is marked CanOperate.
-      using (IEnumerator<RecordAVFile> enumerator = XElement.Load(RecordAVFileList.recordFilePath).Elements().Select((item => new RecordAVFile(item.Attribute((XName) "File")?.Value, item.Attribute((XName) "Size")?.Value, item.Attribute((XName) "Duration")?.Value, item.Attribute((XName) "Bitrate")?.Value, item.Attribute((XName) "Fps")?.Value, item.Attribute((XName) "PicPath")?.Value, item.Attribute((XName) "FileRenewName")?.Value, item.Attribute((XName) "RecPriority")?.Value) { CanOperate = true, ShowMoreUrl = item.Attribute((XName) "ShowMoreUrl")?.Value })).ToList<RecordAVFile>().GetEnumerator())
+      using (IEnumerator<RecordAVFile> enumerator = XElement.Load(RecordAVFileList.recordFilePath).Elements().Select((item => new RecordAVFile(item.Attribute("File")?.Value, item.Attribute("Size")?.Value, item.Attribute("Duration")?.Value, item.Attribute("Bitrate")?.Value, item.Attribute("Fps")?.Value, item.Attribute("PicPath")?.Value, item.Attribute("FileRenewName")?.Value, item.Attribute("RecPriority")?.Value) { CanOperate = true, ShowMoreUrl = item.Attribute("ShowMoreUrl")?.Value })).ToList<RecordAVFile>().GetEnumerator())
       {
         while (enumerator.MoveNext())
         {
@@ -272,7 +272,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
           }
           else
           {
-            RecordAVFileList.log.InfoFormat("Record file not exist: {0}.", (object) (current.FullPath ?? ""));
+            RecordAVFileList.log.InfoFormat("Record file not exist: {0}.", current.FullPath ?? "");
             flag |= isDelete;
           }
         }
@@ -289,7 +289,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       if (!System.IO.File.Exists(RecordAVFileList.screenshotFilePath))
         return;
       bool flag = false;
-      using (IEnumerator<RecordAVFile> enumerator = ((IEnumerable<RecordAVFile>) XElement.Load(RecordAVFileList.screenshotFilePath).Elements().Select((item => new RecordAVFile(item.Attribute((XName) "File")?.Value, item.Attribute((XName) "Size")?.Value, item.Attribute((XName) "Duration")?.Value))).ToList<RecordAVFile>()).GetEnumerator())
+      using (IEnumerator<RecordAVFile> enumerator = XElement.Load(RecordAVFileList.screenshotFilePath).Elements().Select((item => new RecordAVFile(item.Attribute("File")?.Value, item.Attribute("Size")?.Value, item.Attribute("Duration")?.Value))).ToList<RecordAVFile>().GetEnumerator())
       {
         while (enumerator.MoveNext())
         {
@@ -301,7 +301,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
           }
           else
           {
-            RecordAVFileList.log.InfoFormat("Screenshot file not exist: {0}.", (object) (current.FullPath ?? ""));
+            RecordAVFileList.log.InfoFormat("Screenshot file not exist: {0}.", current.FullPath ?? "");
             flag |= isDelete;
           }
         }
@@ -324,17 +324,17 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         {
           lock (RecordAVFileList._recFileListMutex)
           {
-            XElement content1 = new XElement((XName) "Record");
-            foreach (RecordAVFile recordAvFile in ((IEnumerable<RecordAVFile>) RecordAVFileList.FileListArray).Where<RecordAVFile>((Func<RecordAVFile, bool>) (i => i.FileProperties == enumFilePropertity.AVFiles)).OrderByDescending<RecordAVFile, DateTime>((Func<RecordAVFile, DateTime>) (f => f.CreateTime)))
-              content1.Add((object) new XElement((XName) "Item", (object) new XAttribute((XName) "File", (object) recordAvFile.FullPath), (object) new XAttribute((XName) "Size", (object) recordAvFile.Size), (object) new XAttribute((XName) "Duration", (object) recordAvFile.Duration), (object) new XAttribute((XName) "RecPriority", (object) (int) recordAvFile.RecPriority), (object) new XAttribute((XName) "Bitrate", (object) recordAvFile.Bitrate), (object) new XAttribute((XName) "Fps", (object) recordAvFile.Fps), (object) new XAttribute((XName) "PicPath", (object) (recordAvFile.FilePicName ?? "")), (object) new XAttribute((XName) "FileRenewName", (object) (recordAvFile.FileRenewName ?? "")), (object) new XAttribute((XName) "ShowMoreUrl", (object) (recordAvFile.ShowMoreUrl ?? ""))));
+            XElement content1 = new XElement("Record");
+            foreach (RecordAVFile recordAvFile in RecordAVFileList.FileListArray.Where<RecordAVFile>(i => i.FileProperties == enumFilePropertity.AVFiles).OrderByDescending<RecordAVFile, DateTime>(f => f.CreateTime))
+              content1.Add(new XElement("Item", new XAttribute("File", recordAvFile.FullPath), new XAttribute("Size", recordAvFile.Size), new XAttribute("Duration", recordAvFile.Duration), new XAttribute("RecPriority", (int) recordAvFile.RecPriority), new XAttribute("Bitrate", recordAvFile.Bitrate), new XAttribute("Fps", recordAvFile.Fps), new XAttribute("PicPath", recordAvFile.FilePicName ?? ""), new XAttribute("FileRenewName", recordAvFile.FileRenewName ?? ""), new XAttribute("ShowMoreUrl", recordAvFile.ShowMoreUrl ?? "")));
             XDocument content2 = new XDocument(new XDeclaration("1.0", "utf-8", "yes"), new object[0]);
-            content2.Add((object) content1);
+            content2.Add(content1);
             content2.Save(RecordAVFileList.recordFilePath);
           }
         }
         catch (Exception ex)
         {
-          RecordAVFileList.log.ErrorFormat("Error while saving rec file, {0}.", (object) ex.Message);
+          RecordAVFileList.log.ErrorFormat("Error while saving rec file, {0}.", ex.Message);
         }
       }));
     }
@@ -347,8 +347,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         {
           lock (RecordAVFileList._recFileListMutex)
           {
-            XElement content1 = new XElement((XName) "Screenshot");
-            foreach (RecordAVFile recordAvFile in ((IEnumerable<RecordAVFile>) RecordAVFileList.FileListArray).Where<RecordAVFile>((Func<RecordAVFile, bool>) (i => i.FileProperties == enumFilePropertity.ScreenShotFiles)).OrderByDescending<RecordAVFile, DateTime>((Func<RecordAVFile, DateTime>) (f => f.CreateTime)))
+            XElement content1 = new XElement("Screenshot");
+            foreach (RecordAVFile recordAvFile in RecordAVFileList.FileListArray.Where<RecordAVFile>(i => i.FileProperties == enumFilePropertity.ScreenShotFiles).OrderByDescending<RecordAVFile, DateTime>(f => f.CreateTime))
             {
               // A screenshot without Duration gets its pixel size, for example "1920*1080". Opening
               // the image reads the file, and a failure there aborts the whole save.
@@ -358,16 +358,16 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 using (Bitmap bitmap = new Bitmap(recordAvFile.FullPath))
                   str = bitmap.Width.ToString() + "*" + bitmap.Height.ToString();
               }
-              content1.Add((object) new XElement((XName) "Item", (object) new XAttribute((XName) "File", (object) recordAvFile.FullPath), (object) new XAttribute((XName) "Size", (object) recordAvFile.Size), (object) new XAttribute((XName) "Duration", (object) str)));
+              content1.Add(new XElement("Item", new XAttribute("File", recordAvFile.FullPath), new XAttribute("Size", recordAvFile.Size), new XAttribute("Duration", str)));
             }
             XDocument content2 = new XDocument(new XDeclaration("1.0", "utf-8", "yes"), new object[0]);
-            content2.Add((object) content1);
+            content2.Add(content1);
             content2.Save(RecordAVFileList.screenshotFilePath);
           }
         }
         catch (Exception ex)
         {
-          RecordAVFileList.log.ErrorFormat("Error while saving screenshot file, {0}.", (object) ex.Message);
+          RecordAVFileList.log.ErrorFormat("Error while saving screenshot file, {0}.", ex.Message);
         }
       }));
     }
