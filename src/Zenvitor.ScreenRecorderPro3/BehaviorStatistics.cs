@@ -932,8 +932,7 @@ namespace Zenvitor.ScreenRecorderPro3
         {
             UTF8Encoding utf8 = new System.Text.UTF8Encoding();
             Byte[] encodedBytes = utf8.GetBytes(unicodeString);
-            String decodedString = utf8.GetString(encodedBytes);
-            return decodedString;
+            return utf8.GetString(encodedBytes);
         }
 
         public static void RealTimeUpdateBehaviorSimple(Dictionary<string, string> dic)

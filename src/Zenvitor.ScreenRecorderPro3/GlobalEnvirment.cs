@@ -441,8 +441,7 @@ namespace Zenvitor.ScreenRecorderPro3
             // Values longer than size - 1 bytes are cut. readCount counts bytes, not characters,
             // and is decoded with the same encoding.
             var readCount = GetPrivateProfileString(getBytes(section, encodingName), getBytes(key, encodingName), getBytes(def, encodingName), buf, size, IniFilePath);
-            var val = Encoding.GetEncoding(encodingName).GetString(buf, 0, readCount).Trim();
-            return val;
+            return Encoding.GetEncoding(encodingName).GetString(buf, 0, readCount).Trim();
         }
 
         public bool WriteString(string section, string key, string value, string encodingName = "utf-8")

@@ -366,8 +366,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             {
                 // This URI keeps the caller's casing; only the existence check uses the lowercased
                 // form.
-                var bmp = new BitmapImage(new Uri($"pack://application:,,,/Resources/Images/{fileName}.png"));
-                return bmp;
+                return new BitmapImage(new Uri($"pack://application:,,,/Resources/Images/{fileName}.png"));
             }
             catch (Exception e)
             {

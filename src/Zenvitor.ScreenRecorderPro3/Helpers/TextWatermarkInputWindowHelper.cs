@@ -6,8 +6,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers {
     static class TextWatermarkInputWindowHelper {
         public static bool Show(INotifyPropertyChanged ownerViewModel, TextWatermarkInputDialogViewModel twidvm) {
             
-            bool re = ViewModelLocator.DefaultDialogService.ShowDialog<TextWatermarkInputDialog>(ownerViewModel, twidvm) ?? false;
-            return re;
+            return ViewModelLocator.DefaultDialogService.ShowDialog<TextWatermarkInputDialog>(ownerViewModel, twidvm) ?? false;
         }
     }
 }

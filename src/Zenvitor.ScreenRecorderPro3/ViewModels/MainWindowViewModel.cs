@@ -1671,25 +1671,22 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             switch (recordIndex)
             {
                 case 0:  //配置普通录制应有的参数
-                    bool _b = false;
-                    AppSettings.IsRecordGame = _b;
-                    App.IsGame = _b;
+                    AppSettings.IsRecordGame = false;
+                    App.IsGame = false;
                     App.InitGameSetting();
                     AppSettings.OutputVideoFileFormat = AppSettings.NormalStagingFileFormat;
                     AppSettings.RecVideoFrameRate = AppSettings.NormalStagingFrameRate;
                     break;
                 case 3:  //配置游戏录制应有的参数
-                    bool _b1 = true;
-                    AppSettings.IsRecordGame = _b1;
-                    App.IsGame = _b1;
+                    AppSettings.IsRecordGame = true;
+                    App.IsGame = true;
                     App.InitGameSetting();
                     AppSettings.OutputVideoFileFormat = AppSettings.GameStagingFileFormat;
                     AppSettings.RecVideoFrameRate = AppSettings.GameStagingFrameRate;
                     break;
                 default:  //默认为普通录制参数
-                    bool _b2 = false;
-                    AppSettings.IsRecordGame = _b2;
-                    App.IsGame = _b2;
+                    AppSettings.IsRecordGame = false;
+                    App.IsGame = false;
                     App.InitGameSetting();
                     AppSettings.OutputVideoFileFormat = AppSettings.NormalStagingFileFormat;
                     AppSettings.RecVideoFrameRate = AppSettings.NormalStagingFrameRate;

@@ -99,8 +99,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         //调整一下content的位置
         private Rectangle adjustRect(Rectangle rect)
         {
-            Rectangle ret = new Rectangle(rect.X + 2, rect.Y + 2, rect.Width - 4, rect.Height - 4);
-            return ret;
+            return new Rectangle(rect.X + 2, rect.Y + 2, rect.Width - 4, rect.Height - 4);
         }
 
         private void UpdateCountdown()

@@ -51,8 +51,7 @@ namespace Zenvitor.ScreenRecorderPro3.Recording.Edit
             {
                 return null;
             }
-            DrawingVisual drawingVisual = hitResult.VisualHit as DrawingVisual;
-            return drawingVisual;
+            return hitResult.VisualHit as DrawingVisual;
         }
 
         protected override void OnRender(DrawingContext dc)
