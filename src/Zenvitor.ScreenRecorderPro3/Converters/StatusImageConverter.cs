@@ -101,13 +101,13 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
             }
             return Helpers.ImageResFileHelper.GetSvgImage("repeatScheduledTaskPop-normal");
         }
-        private object ConvertAutoStopStatus(object value, int isNormal = 1)
+        private object ConvertAutoStopStatus(object value, int buttonState = 1)
         {
             if ((int)value == 1)
             {
                 return Helpers.ImageResFileHelper.GetSvgImage("Circle_Checked");
             }
-            if (isNormal == 1)
+            if (buttonState == 1)
             {
                 return Helpers.ImageResFileHelper.GetSvgImage("Circle_UnChecked");
             }
@@ -147,16 +147,16 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
         }
 
         /// <summary>
-        /// v2 is the button state: 1 is normal, 2 is hover, and any other value is pressed. Full
+        /// buttonState: 1 is normal, 2 is hover, and any other value is pressed. Full
         /// screen and game modes have their own icons. Every other region mode uses the region
         /// icon.
         /// </summary>
-        private object ConvertMenuScreen(object v1, int v2)
+        private object ConvertMenuScreen(object value, int buttonState)
         {
-            Models.RecordModel.SupportedRegionMode model = (Models.RecordModel.SupportedRegionMode)v1;
+            Models.RecordModel.SupportedRegionMode model = (Models.RecordModel.SupportedRegionMode)value;
             if (model == Models.RecordModel.SupportedRegionMode.Fullscreen)
             {
-                switch (v2)
+                switch (buttonState)
                 {
                     case 2:
                         return Helpers.ImageResFileHelper.GetSvgImage("screenTopMenuHover");
@@ -168,7 +168,7 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
             }
             else if (model == Models.RecordModel.SupportedRegionMode.Game)
             {
-                switch (v2)
+                switch (buttonState)
                 {
                     case 2:
                         return Helpers.ImageResFileHelper.GetSvgImage("listMenuGameHover");
@@ -178,7 +178,7 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
                         return Helpers.ImageResFileHelper.GetSvgImage("listMenuGameDown");
                 }
             }
-            switch (v2)
+            switch (buttonState)
             {
                 case 2:
                     return Helpers.ImageResFileHelper.GetSvgImage("regionTopMenuHover");
@@ -193,12 +193,12 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
         /// Same state numbering as ConvertMenuScreen. "Both" and "Microphone" have their own icons.
         /// Any other string, or null, falls back to the loudspeaker icons.
         /// </summary>
-        private object ConvertMenuAudio(object v1, int v2)
+        private object ConvertMenuAudio(object value, int buttonState)
         {
-            string model =(v1 as string);
+            string model =(value as string);
             if (model == "Both")
             {
-                switch (v2)
+                switch (buttonState)
                 {
                     case 2:
                         return Helpers.ImageResFileHelper.GetSvgImage("audioTopMenuHover");
@@ -210,7 +210,7 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
             }
             else if (model == "Microphone")
             {
-                switch (v2)
+                switch (buttonState)
                 {
                     case 2:
                         return Helpers.ImageResFileHelper.GetSvgImage("microphoneHover-1");
@@ -220,7 +220,7 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
                         return Helpers.ImageResFileHelper.GetSvgImage("microphoneDown-1");
                 }
             }
-            switch (v2)
+            switch (buttonState)
             {
                 case 2:
                     return Helpers.ImageResFileHelper.GetSvgImage("loudspeakHover_1");

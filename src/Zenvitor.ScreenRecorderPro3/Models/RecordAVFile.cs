@@ -288,10 +288,10 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       {
         // The extension is compared without regard to case. On a match, every read, including
         // those from FileType and UploadContent, resets the thumbnail on the UI thread.
-        bool flag = RecordModel.AudioFileFormats.Any<string>(format => string.Compare(format, this.FileExt, true) == 0);
-        if (flag)
+        bool isAudio = RecordModel.AudioFileFormats.Any<string>(format => string.Compare(format, this.FileExt, true) == 0);
+        if (isAudio)
           this.SetAudioSource();
-        return flag;
+        return isAudio;
       }
     }
 

@@ -258,7 +258,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       const bool isDelete = true;
       if (!System.IO.File.Exists(RecordAVFileList.recordFilePath))
         return;
-      bool flag = false;
+      bool anyMissing = false;
       // The list is built in full before iterating, and every loaded entry is marked CanOperate.
       using (IEnumerator<RecordAVFile> enumerator = XElement.Load(RecordAVFileList.recordFilePath).Elements().Select((item => new RecordAVFile(item.Attribute("File")?.Value, item.Attribute("Size")?.Value, item.Attribute("Duration")?.Value, item.Attribute("Bitrate")?.Value, item.Attribute("Fps")?.Value, item.Attribute("PicPath")?.Value, item.Attribute("FileRenewName")?.Value, item.Attribute("RecPriority")?.Value) { CanOperate = true, ShowMoreUrl = item.Attribute("ShowMoreUrl")?.Value })).ToList<RecordAVFile>().GetEnumerator())
       {
@@ -273,12 +273,12 @@ namespace Zenvitor.ScreenRecorderPro3.Models
           else
           {
             RecordAVFileList.log.InfoFormat("Record file not exist: {0}.", current.FullPath ?? "");
-            flag |= isDelete;
+            anyMissing |= isDelete;
           }
         }
       }
       // The list is rewritten only when an entry was dropped.
-      if (!flag)
+      if (!anyMissing)
         return;
       RecordAVFileList.SaveRecordFileList();
     }
@@ -288,7 +288,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       const bool isDelete = true;
       if (!System.IO.File.Exists(RecordAVFileList.screenshotFilePath))
         return;
-      bool flag = false;
+      bool anyMissing = false;
       using (IEnumerator<RecordAVFile> enumerator = XElement.Load(RecordAVFileList.screenshotFilePath).Elements().Select((item => new RecordAVFile(item.Attribute("File")?.Value, item.Attribute("Size")?.Value, item.Attribute("Duration")?.Value))).ToList<RecordAVFile>().GetEnumerator())
       {
         while (enumerator.MoveNext())
@@ -302,11 +302,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
           else
           {
             RecordAVFileList.log.InfoFormat("Screenshot file not exist: {0}.", current.FullPath ?? "");
-            flag |= isDelete;
+            anyMissing |= isDelete;
           }
         }
       }
-      if (!flag)
+      if (!anyMissing)
         return;
       RecordAVFileList.SaveScreenshotFileList();
     }

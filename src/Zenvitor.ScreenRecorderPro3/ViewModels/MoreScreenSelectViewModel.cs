@@ -212,9 +212,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
             else
             {
-                bool flag1 = !screen.IsSelected;
-                bool flag2 = !this.ScreenSelectList.Any<ScreenSelect>(o => !o.IsSelected && o.ScreenDevice != screen.ScreenDevice);
-                this.IsSelectedAll = flag1 && flag2;
+                bool clickedWillBeSelected = !screen.IsSelected;
+                bool othersAllSelected = !this.ScreenSelectList.Any<ScreenSelect>(o => !o.IsSelected && o.ScreenDevice != screen.ScreenDevice);
+                this.IsSelectedAll = clickedWillBeSelected && othersAllSelected;
             }
         }
 

@@ -861,7 +861,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             // Only names listed in AudioInputs are accepted; anything else is ignored.
             if (RecordModel.AudioInputs.Contains(text))
             {
-                bool flag = true;
+                bool audioEnabled = true;
                 switch (text)
                 {
                     case "System":
@@ -874,12 +874,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         WpsBehavior.SubmitWpsBehaviorData(WPSSendEvent.apowerrec_mainpanel, WpsSendKey.sound_drop, "both");
                         break;
                     case "None":
-                        flag = false;
+                        audioEnabled = false;
                         break;
                 }
                 // Compared before RecordAudioEnabled is updated; SubmitAudioEnabledBehavior runs
                 // after, so it reads the new enabled state and input.
-                bool audioEnabledChanged = flag != UIRecOptions.RecordAudioEnabled;
+                bool audioEnabledChanged = audioEnabled != UIRecOptions.RecordAudioEnabled;
                 UIRecOptions.SelectedAudioInput = text;
                 // "None" keeps the last audio description, so the label still names the previous
                 // source.
@@ -887,7 +887,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 {
                     AudioDescription = Localization.Localization.Get(text);
                 }
-                UIRecOptions.RecordAudioEnabled = flag;
+                UIRecOptions.RecordAudioEnabled = audioEnabled;
                 if (audioEnabledChanged)
                 {
                     SubmitAudioEnabledBehavior();

@@ -1048,7 +1048,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 // it.
                 if (SelectedItems.Count > 1 && !SelectedItems.Any((RecordAVFile item) => item.FileProperties != enumFilePropertity.AVFiles || item.IsAudio))
                 {
-                    bool flag = true;
+                    bool canMerge = true;
                     string acodec = SelectedItems[0].Acodec;
                     string vcodec = SelectedItems[0].Vcodec;
                     double fileWidth = SelectedItems[0].FileWidth;
@@ -1056,22 +1056,22 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
                     if (SelectedItems.Any((RecordAVFile o) => o.Acodec != acodec))
                     {
-                        flag = false;
+                        canMerge = false;
                     }
                     if (SelectedItems.Any((RecordAVFile o) => o.Vcodec != vcodec))
                     {
-                        flag = false;
+                        canMerge = false;
                     }
                     if (SelectedItems.Any((RecordAVFile o) => o.FileWidth != fileWidth))
                     {
-                        flag = false;
+                        canMerge = false;
                     }
                     if (SelectedItems.Any((RecordAVFile o) => o.FileHeight != fileHeight))
                     {
-                        flag = false;
+                        canMerge = false;
                     }
 
-                    IsMergeVideoEnabled = flag;
+                    IsMergeVideoEnabled = canMerge;
                 }
                 else
                 {
