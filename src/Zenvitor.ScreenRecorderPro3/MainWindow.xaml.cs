@@ -642,10 +642,10 @@ namespace Zenvitor.ScreenRecorderPro3
 
         private IntPtr WndProc(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled)
         {
-            // 0x4A is WM_COPYDATA. Another process sends the payload as a UTF-16 string, and any
+            // Another process sends the payload as a UTF-16 string, and any
             // message starting with SHOW_MAIN_WINDOW brings this window forward. Other copy-data
             // text is only logged.
-            if (msg == 0x4A)
+            if (msg == Win32.WM_COPYDATA)
             {
                 var copyDataStruct = (CopyDataStruct)Marshal.PtrToStructure(lParam, typeof(CopyDataStruct));
                 var message = Marshal.PtrToStringUni(copyDataStruct.lpData);

@@ -137,9 +137,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         /// 0x00080000 into the requested new style and writes the struct back, so every later style
         /// change keeps that bit.
         /// </summary>
-        IntPtr nd(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled)
+        IntPtr KeepLayeredStyleHook(IntPtr hwnd, int msg, IntPtr wParam, IntPtr lParam, ref bool handled)
         {
-            if (msg == 0x7C && (IntPtr)wParam == (IntPtr)(-20))
+            if (msg == 0x7C && wParam == (IntPtr)User32.GWL_EXSTYLE)
             {
                 var sty = (STYLESTRUCT)Marshal.PtrToStructure(lParam, typeof(STYLESTRUCT));
                 sty.styleNew = sty.styleNew | (0x00080000);
@@ -493,7 +493,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             handle = new WindowInteropHelper(this).Handle;
             if (isWin10)
             {
-                ((HwndSource)PresentationSource.FromVisual(this)).AddHook(nd);
+                ((HwndSource)PresentationSource.FromVisual(this)).AddHook(KeepLayeredStyleHook);
             }
         }
 
