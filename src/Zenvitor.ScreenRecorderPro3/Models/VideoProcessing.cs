@@ -99,12 +99,12 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 Stop();
         }
 
-        protected static string Q(string path)
+        protected static string Quote(string path)
         {
             return "\"" + path + "\"";
         }
 
-        protected static string F(double value)
+        protected static string FormatNumber(double value)
         {
             return value.ToString("0.###", CultureInfo.InvariantCulture);
         }
@@ -118,7 +118,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             var media = Zenvitor.Media.FFMpeg.CommonClass.Analyse(file);
             if (media == null || media.audioList.Count > 0)
                 return "[" + i + ":a]";
-            silence += "anullsrc=r=44100:cl=stereo,atrim=duration=" + F(media.duration / 1e6) + "[s" + i + "];";
+            silence += "anullsrc=r=44100:cl=stereo,atrim=duration=" + FormatNumber(media.duration / 1e6) + "[s" + i + "];";
             return "[s" + i + "]";
         }
     }
@@ -220,23 +220,23 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                     Math.Max(1, Math.Min((int)(w * VideoWidth), VideoWidth - 1 - x)), Math.Max(1, Math.Min((int)(h * VideoHeight), VideoHeight - 1 - y))));
             }
             if (Math.Abs(speed - 1) > 0.001)
-                filters.Add("setpts=PTS/" + F(speed));
+                filters.Add("setpts=PTS/" + FormatNumber(speed));
             string video = string.Join(",", filters);
 
             bool withImages = hasVideo && (File.Exists(HeadImagePath) || File.Exists(TailImagePath));
             string main = withImages ? Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + Path.GetExtension(DstFile)) : DstFile;
-            string args = "-ss " + F(StartTime / 1000.0) + " -t " + F((EndTime - StartTime) / 1000.0) + " -i " + Q(SrcFile);
+            string args = "-ss " + FormatNumber(StartTime / 1000.0) + " -t " + FormatNumber((EndTime - StartTime) / 1000.0) + " -i " + Quote(SrcFile);
             if (watermark != null)
-                args += " -i " + Q(watermark) + " -filter_complex " + Q("[0:v]" + (video.Length > 0 ? video : "null") + "[v];[1:v]scale=" + VideoWidth + ":" + VideoHeight + "[w];[v][w]overlay=0:0");
+                args += " -i " + Quote(watermark) + " -filter_complex " + Quote("[0:v]" + (video.Length > 0 ? video : "null") + "[v];[1:v]scale=" + VideoWidth + ":" + VideoHeight + "[w];[v][w]overlay=0:0");
             else if (video.Length > 0)
-                args += " -vf " + Q(video);
+                args += " -vf " + Quote(video);
             if (Math.Abs(speed - 1) > 0.001)
-                args += " -af " + Q("atempo=" + F(speed));
+                args += " -af " + Quote("atempo=" + FormatNumber(speed));
             if (hasVideo && VideoBitrate > 0)
                 args += " -b:v " + VideoBitrate + "k";
             if (hasVideo && VideoFps > 0)
-                args += " -r " + F(VideoFps);
-            args += " " + Q(main) + " -y";
+                args += " -r " + FormatNumber(VideoFps);
+            args += " " + Quote(main) + " -y";
 
             bool ok = Run(args, seconds, main);
             if (watermark != null)
@@ -257,19 +257,19 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         private string MakeImageClip(string image, string like)
         {
             string clip = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + Path.GetExtension(like));
-            string args = "-loop 1 -t " + ImageSeconds + " -i " + Q(image) + " -f lavfi -t " + ImageSeconds + " -i anullsrc=r=44100:cl=stereo"
-                + " -vf " + Q(string.Format("scale={0}:{1},setsar=1", VideoWidth / 2 * 2, VideoHeight / 2 * 2))
-                + (VideoFps > 0 ? " -r " + F(VideoFps) : "") + " -pix_fmt yuv420p -shortest " + Q(clip) + " -y";
+            string args = "-loop 1 -t " + ImageSeconds + " -i " + Quote(image) + " -f lavfi -t " + ImageSeconds + " -i anullsrc=r=44100:cl=stereo"
+                + " -vf " + Quote(string.Format("scale={0}:{1},setsar=1", VideoWidth / 2 * 2, VideoHeight / 2 * 2))
+                + (VideoFps > 0 ? " -r " + FormatNumber(VideoFps) : "") + " -pix_fmt yuv420p -shortest " + Quote(clip) + " -y";
             return Run(args, ImageSeconds, clip) ? clip : null;
         }
 
         /// <summary>Joins the parts one after another (re-encoded, so their formats may differ a little).</summary>
         internal bool Concat(List<string> parts, string dstFile, double seconds)
         {
-            string inputs = string.Join(" ", parts.Select(p => "-i " + Q(p)));
+            string inputs = string.Join(" ", parts.Select(p => "-i " + Quote(p)));
             string silence = "";
             string streams = string.Concat(parts.Select((p, i) => "[" + i + ":v]" + Sound(p, i, ref silence)));
-            string args = inputs + " -filter_complex " + Q(silence + streams + "concat=n=" + parts.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Q(dstFile) + " -y";
+            string args = inputs + " -filter_complex " + Quote(silence + streams + "concat=n=" + parts.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Quote(dstFile) + " -y";
             return Run(args, seconds, dstFile);
         }
 
@@ -356,9 +356,9 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             if (trialMinutes > 0)
                 seconds = seconds > 0 ? Math.Min(seconds, trialMinutes * 60) : trialMinutes * 60;
             long videoBitrate = (long)(bitrate * rate);
-            string args = "-i " + Q(SrcFile) + (seconds > 0 && (length <= 0 || seconds < length) ? " -t " + seconds : "")
+            string args = "-i " + Quote(SrcFile) + (seconds > 0 && (length <= 0 || seconds < length) ? " -t " + seconds : "")
                 + (videoBitrate > 0 ? " -b:v " + videoBitrate + "k" : " -crf " + (23 + 5 * mode))
-                + " " + Q(dstFile) + " -y";
+                + " " + Quote(dstFile) + " -y";
             log.InfoFormat("Compress {0}, rec mode {1}.", SrcFile, recMode);
             RunAsync(() => Run(args, seconds, dstFile));
         }
@@ -417,11 +417,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         {
             var first = string.IsNullOrEmpty(resolution) ? Zenvitor.Media.FFMpeg.CommonClass.Analyse(files[0]) : null;
             string size = first != null ? first.in_reso_w + ":" + first.in_reso_h : (resolution ?? "").Replace('x', ':');
-            string inputs = string.Join(" ", files.Select(f => "-i " + Q(f)));
+            string inputs = string.Join(" ", files.Select(f => "-i " + Quote(f)));
             string scaled = string.Concat(files.Select((f, i) => "[" + i + ":v]" + (size.Length > 0 ? "scale=" + size + "," : "") + "setsar=1[v" + i + "];"));
             string silence = "";
             string streams = string.Concat(files.Select((f, i) => "[v" + i + "]" + Sound(f, i, ref silence)));
-            string args = inputs + " -filter_complex " + Q(silence + scaled + streams + "concat=n=" + files.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Q(dstFile) + " -y";
+            string args = inputs + " -filter_complex " + Quote(silence + scaled + streams + "concat=n=" + files.Count + ":v=1:a=1[v][a]") + " -map [v] -map [a] " + Quote(dstFile) + " -y";
             return Run(args, seconds, dstFile);
         }
 
