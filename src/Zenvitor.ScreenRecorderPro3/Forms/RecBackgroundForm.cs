@@ -727,12 +727,12 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
             offsetLocation.X = Math.Max(recRegion.Left, Math.Min(offsetLocation.X, recRegion.Right - zoomSize.Width));
             offsetLocation.Y = Math.Max(recRegion.Top, Math.Min(offsetLocation.Y, recRegion.Bottom - zoomSize.Height));
 
-            var temp = new Rectangle(offsetLocation, zoomSize);
+            var newZoomRect = new Rectangle(offsetLocation, zoomSize);
 
             // The recorder and the overlay are updated only when the rect actually changes.
-            if (temp != zoomRect)
+            if (newZoomRect != zoomRect)
             {
-                zoomRect = temp;
+                zoomRect = newZoomRect;
                 ZoomChangeRegion(zoomRect);
                 UpdateWindowShow();
             }

@@ -2044,17 +2044,17 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                     double newLeft = double.Parse(history[0], CultureInfo.InvariantCulture) / WatermarkWidth * record.RecOptions.RecordRect.Width;
                     double newTop = double.Parse(history[1], CultureInfo.InvariantCulture) / WatermarkHeight * record.RecOptions.RecordRect.Height;
                     var targetImage = new Bitmap(1, 1);
-                    var temp = Graphics.FromImage(targetImage);
+                    var measureGraphics = Graphics.FromImage(targetImage);
                     SizeF size;
                     try
                     {
-                        size = temp.MeasureString(AppSettings.WaterMarkText, watermarkConfig.ChosenFont);
+                        size = measureGraphics.MeasureString(AppSettings.WaterMarkText, watermarkConfig.ChosenFont);
                     }
                     catch
                     {
                         // Measuring with the chosen font can throw, so it is retried with the same
                         // size in a fallback family.
-                        size = temp.MeasureString(AppSettings.WaterMarkText, new Font("Microsoft YaHei", (int)watermarkConfig.ChosenFont.Size));
+                        size = measureGraphics.MeasureString(AppSettings.WaterMarkText, new Font("Microsoft YaHei", (int)watermarkConfig.ChosenFont.Size));
                     }
 
                     // For regions wider than the preview, the text position is scaled against the

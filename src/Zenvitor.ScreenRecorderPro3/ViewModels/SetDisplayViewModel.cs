@@ -211,14 +211,14 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
                 for (int i = 0; i < winInfo.Count; i++)
                 {
-                    WindowInfo temp = winInfo[i];
-                    if (UIRecOptions.Instance.DisPlayWindowInt.Contains(temp.Hwnd))
+                    WindowInfo windowInfo = winInfo[i];
+                    if (UIRecOptions.Instance.DisPlayWindowInt.Contains(windowInfo.Hwnd))
                     {
-                        WindowsSource.Add(new WindowDisplay() { Title = temp.Title, ClassName = temp.ClassName, Hwnd = temp.Hwnd, IsSelected = true, IsWow64 = temp.IsWow64 });
+                        WindowsSource.Add(new WindowDisplay() { Title = windowInfo.Title, ClassName = windowInfo.ClassName, Hwnd = windowInfo.Hwnd, IsSelected = true, IsWow64 = windowInfo.IsWow64 });
                     }
                     else
                     {
-                        WindowsSource.Add(new WindowDisplay() { Title = temp.Title, ClassName = temp.ClassName, Hwnd = temp.Hwnd, IsWow64 = temp.IsWow64 });
+                        WindowsSource.Add(new WindowDisplay() { Title = windowInfo.Title, ClassName = windowInfo.ClassName, Hwnd = windowInfo.Hwnd, IsWow64 = windowInfo.IsWow64 });
                     }
                 }
             }

@@ -2574,11 +2574,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         /// </summary>
         public void DeleteFile(List<RecordAVFile> query, bool delFiles = false, RecordAVFile LocateFile = null)
         {
-            var temp = LocateFile == null ? BeginDeleted?.Invoke(query.ToList()) : LocateFile;
+            var fileToLocate = LocateFile == null ? BeginDeleted?.Invoke(query.ToList()) : LocateFile;
 
             RecordAVFileList.Remove(query.ToArray(), delFiles);
 
-            EndDeleted?.Invoke(temp);
+            EndDeleted?.Invoke(fileToLocate);
         }
 
 
