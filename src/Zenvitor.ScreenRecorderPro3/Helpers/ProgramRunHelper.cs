@@ -143,7 +143,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// Per-user registry autostart. An existing value counts as success even if it points to
         /// another path.
         /// </summary>
-        private static bool EnableAutoRun1()
+        private static bool EnableAutoRunByRegistry()
         {
             try
             {
@@ -176,7 +176,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// A logon task is created only in always-admin mode, because the Run key cannot start the
         /// app elevated.
         /// </summary>
-        private static bool EnableAutoRun2()
+        private static bool EnableAutoRunByLogonTask()
         {
             if (!AppSettings.RunAsAdminAlways)
                 return false;
@@ -228,13 +228,13 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// </summary>
         private static bool EnableAutoRun()
         {
-            bool ret1 = EnableAutoRun1();
-            bool ret2 = EnableAutoRun2();
-            isAutoRun = ret1 || ret2;
+            bool byRegistry = EnableAutoRunByRegistry();
+            bool byLogonTask = EnableAutoRunByLogonTask();
+            isAutoRun = byRegistry || byLogonTask;
             return isAutoRun.Value;
         }
 
-        private static bool DisableAutoRun1()
+        private static bool DisableAutoRunByRegistry()
         {
             try
             {
@@ -258,7 +258,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             return false;
         }
 
-        private static bool DisableAutoRun2()
+        private static bool DisableAutoRunByLogonTask()
         {
             using (var taskService = new TaskService())
             {
@@ -284,11 +284,11 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
 
         private static bool DisableAutoRun()
         {
-            bool ret1 = DisableAutoRun1();
-            bool ret2 = DisableAutoRun2();
+            bool byRegistry = DisableAutoRunByRegistry();
+            bool byLogonTask = DisableAutoRunByLogonTask();
             // If either removal fails, auto-run is assumed to still be on.
-            isAutoRun = !(ret1 && ret2);
-            return ret1 && ret2;
+            isAutoRun = !(byRegistry && byLogonTask);
+            return byRegistry && byLogonTask;
         }
 
         /// <summary>
@@ -301,12 +301,12 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             {
                 if (IsAutoRun())
                 {
-                    EnableAutoRun2();
+                    EnableAutoRunByLogonTask();
                 }
             }
             else
             {
-                DisableAutoRun2();
+                DisableAutoRunByLogonTask();
             }
         }
 

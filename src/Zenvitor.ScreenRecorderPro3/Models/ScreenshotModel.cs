@@ -96,7 +96,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         /// While a game recording is running, the recorder takes the screenshot itself. Otherwise
         /// the hotkey use is counted and the screenshot component does the capture.
         /// </summary>
-        public static void Screenshot1()
+        public static void TakeScreenshot()
         {
             if ((RecordType)RecordManager.RecordingType == RecordType.Game && RecordManager.IsRecording)
             {

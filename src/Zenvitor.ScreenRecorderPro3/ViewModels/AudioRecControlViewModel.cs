@@ -294,7 +294,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         /// <summary>
         /// The waveform is fetched at 154 points and then has each neighbouring pair swapped.
         /// </summary>
-        public int[] GetAudioWareData1()
+        public int[] GetAudioWareDataPairSwapped()
         {
             return ChangeValueLocation(GetAudioWareDataForNotRecording(154));
         }

@@ -1049,7 +1049,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             BehaviorStatistics.AddNewCount(RecordManager.EmptySecession, "use_hotkey_recording_times");
             if (RecordManager.IsRecording)
             {
-                ScreenshotModel.Screenshot1();
+                ScreenshotModel.TakeScreenshot();
             }
             else
             {

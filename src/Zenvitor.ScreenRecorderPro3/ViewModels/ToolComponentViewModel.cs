@@ -292,7 +292,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             switch (toolID)
             {
                 case "screenshot":
-                    ScreenshotModel.Screenshot1();
+                    ScreenshotModel.TakeScreenshot();
                     break;
 
                 case "spotlight":

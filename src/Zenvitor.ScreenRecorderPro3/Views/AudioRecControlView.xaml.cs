@@ -349,7 +349,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 try
                 {
                     int[] datas = null;
-                    datas = vm.GetAudioWareData1();
+                    datas = vm.GetAudioWareDataPairSwapped();
 
 
 
