@@ -515,8 +515,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             string path = RecordAVFile.recordFileDataPath + "\\" + fileName + ".data";
             if (System.IO.File.Exists(path))
             {
-              string str2 = RecordAVFile.recordFileDataPath + "\\" + System.IO.Path.GetFileName(filepath) + ".data";
-              new FileInfo(path).MoveTo(str2);
+              string newDataPath = RecordAVFile.recordFileDataPath + "\\" + System.IO.Path.GetFileName(filepath) + ".data";
+              new FileInfo(path).MoveTo(newDataPath);
             }
           }
           catch (Exception ex)

@@ -105,15 +105,15 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
             if (windowInfos != null && windowInfos.Count > 0)
             {
-                List<IntPtr> list1 = windowInfos.Select(i => i.Hwnd).ToList();
-                List<IntPtr> list2 = UIRecOptions.DisPlayWindowInfo.Select(i => i.Hwnd).ToList<IntPtr>();
+                List<IntPtr> currentHandles = windowInfos.Select(i => i.Hwnd).ToList();
+                List<IntPtr> cachedHandles = UIRecOptions.DisPlayWindowInfo.Select(i => i.Hwnd).ToList<IntPtr>();
                  
 
 
                 List<IntPtr> listRemove = new List<IntPtr>();
-                foreach (IntPtr intPtr in list2)
+                foreach (IntPtr intPtr in cachedHandles)
                 {
-                    if (!list1.Contains(intPtr))
+                    if (!currentHandles.Contains(intPtr))
                     {
                         listRemove.Add(intPtr);
                     }
@@ -132,9 +132,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 }
                 listRemove.Clear();
 
-                foreach (IntPtr intPtr in list1)
+                foreach (IntPtr intPtr in currentHandles)
                 {
-                    if (!list2.Contains(intPtr))
+                    if (!cachedHandles.Contains(intPtr))
                     {
                         listRemove.Add(intPtr);
                     }

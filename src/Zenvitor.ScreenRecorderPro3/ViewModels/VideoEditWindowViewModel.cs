@@ -2291,7 +2291,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
             if (list != null && list.Count > 0)
             {
-                List<RecordAVFile> list2 = new List<RecordAVFile>();
+                List<RecordAVFile> filesToMerge = new List<RecordAVFile>();
                 foreach (object item2 in list)
                 {
 
@@ -2299,13 +2299,13 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     // are left out.
                     if (item2 != null && item2 is RecordAVFile && (item2 as RecordAVFile).FileProperties == enumFilePropertity.AVFiles && !(item2 as RecordAVFile).IsAudio)
                     {
-                        list2.Add(item2 as RecordAVFile);
+                        filesToMerge.Add(item2 as RecordAVFile);
                     }
                 }
                 BehaviorStatistics.RealTimeSetDataNew("clicks_of_merge_start_mainlist", "1");
-                BehaviorStatistics.RealTimeSetDataNew("merge_file_count", list2.Count.ToString());
+                BehaviorStatistics.RealTimeSetDataNew("merge_file_count", filesToMerge.Count.ToString());
                 // The target resolution is taken from the open file, for example "1920x1080".
-                VideoMergeDialogHelper.Show(this, list2, $"{VideoInfo.FileWidth}x{VideoInfo.FileHeight}");
+                VideoMergeDialogHelper.Show(this, filesToMerge, $"{VideoInfo.FileWidth}x{VideoInfo.FileHeight}");
             }
         }
 
