@@ -276,7 +276,7 @@ namespace Zenvitor.ScreenRecorderPro3
                         {
                             size = size * 2;
                             temp = new StringBuilder(size);
-                            i = Convert.ToInt32(Ini.GetPrivateProfileString(Section, Key, Value, (StringBuilder)temp, Convert.ToInt32(temp.Capacity), FileName));
+                            i = Convert.ToInt32(Ini.GetPrivateProfileString(Section, Key, Value, temp, Convert.ToInt32(temp.Capacity), FileName));
                         }
                         while (i >= temp.Capacity - 1);
 

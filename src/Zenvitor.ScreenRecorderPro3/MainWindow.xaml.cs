@@ -108,7 +108,7 @@ namespace Zenvitor.ScreenRecorderPro3
             // This reads a private static WPF field through reflection. If it is not found, the
             // field is null and the alignment correction does nothing.
             _menuDropAlignmentField = typeof(SystemParameters).GetField("_menuDropAlignment",
-                BindingFlags.NonPublic | BindingFlags.Static) as FieldInfo;
+                BindingFlags.NonPublic | BindingFlags.Static);
             EnsureStandardPopupAlignment();
             SystemParameters.StaticPropertyChanged +=
                 SystemParameters_StaticPropertyChanged;

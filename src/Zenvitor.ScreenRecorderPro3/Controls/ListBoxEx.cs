@@ -76,7 +76,7 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
             popup.MouseLeftButtonDown += (s, e) =>
             {
                 start = e.GetPosition(null);
-                (popup.Child as UIElement)?.CaptureMouse();
+                popup.Child?.CaptureMouse();
             };
             popup.MouseMove += (s, e) =>
             {
@@ -86,7 +86,7 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
                 popup.HorizontalOffset += now.X - start.X;
                 popup.VerticalOffset += now.Y - start.Y;
             };
-            popup.MouseLeftButtonUp += (s, e) => (popup.Child as UIElement)?.ReleaseMouseCapture();
+            popup.MouseLeftButtonUp += (s, e) => popup.Child?.ReleaseMouseCapture();
         }
     }
 }

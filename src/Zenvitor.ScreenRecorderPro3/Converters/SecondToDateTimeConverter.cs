@@ -13,9 +13,9 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
             try
             {
                 int seconds = System.Convert.ToInt32(value);
-                int hour = (int)(seconds / 3600);
+                int hour = seconds / 3600;
                 seconds -= hour * 3600;
-                int minute = (int)(seconds / 60);
+                int minute = seconds / 60;
                 seconds -= minute * 60;
                 // 86400 seconds or more makes the hour 24 or higher, and this constructor throws.
                 // A negative count also throws. Both cases fall through to midnight.

@@ -810,15 +810,15 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
                 case 3:
                 case 6:
                     x = sr.Left;
-                    w = p.X > mdsb.Right ? mdsb.Right - x : p.X - x < minWidth ? (float)minWidth : p.X - x;
+                    w = p.X > mdsb.Right ? mdsb.Right - x : p.X - x < minWidth ? minWidth : p.X - x;
                     h = w / ratio;
                     y = sr.Bottom - h;
                     break;
                 case 5:
                     w = sr.Width;
                     h = sr.Height;
-                    x = CheckX((int)(sr.Left + p.X - mdp.X), (int)w, mdsb);
-                    y = CheckY((int)(sr.Top + p.Y - mdp.Y), (int)h, mdsb);
+                    x = CheckX(sr.Left + p.X - mdp.X, (int)w, mdsb);
+                    y = CheckY(sr.Top + p.Y - mdp.Y, (int)h, mdsb);
                     break;
                 case 7:
                     x = p.X < mdsb.Left ? mdsb.Left : sr.Right - p.X < minWidth ? sr.Right - minWidth : p.X;

@@ -199,7 +199,7 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
                         // Padded by 20 px horizontally and 10 px vertically and centred on the
                         // circle. The dark box drawn behind it keeps the text readable over the
                         // clear spot.
-                        Rectangle stringRect = new Rectangle(rectangle.Left + (int)((double)(rectangle.Width - width) / 2), rectangle.Top + (int)Convert.ToInt32((double)(rectangle.Height - height) / 2), (int)width, (int)height);
+                        Rectangle stringRect = new Rectangle(rectangle.Left + (int)((double)(rectangle.Width - width) / 2), rectangle.Top + Convert.ToInt32((double)(rectangle.Height - height) / 2), (int)width, (int)height);
 
                         Region regionOut = new Region(stringRect);
                         g.FillRegion(maskBrush, regionOut);

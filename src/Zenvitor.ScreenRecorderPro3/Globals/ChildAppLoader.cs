@@ -72,7 +72,7 @@ namespace Zenvitor.ScreenRecorderPro3.Globals
                 ApplicationBase = applicationBase,
             };
 
-            AppDomain appDomain = AppDomain.CreateDomain(appName, (Evidence)null, setup);
+            AppDomain appDomain = AppDomain.CreateDomain(appName, null, setup);
 
             // The type name comes from the file name, here "Zenvitor.LightEditorPro.AppExtension".
             dynamic app = appDomain.CreateInstanceFromAndUnwrap(path, appName + ".AppExtension");

@@ -228,7 +228,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                                 // The canvas is relatively taller, so the image fills the width
                                 // and is centred vertically. This value is the drawn height:
                                 // 800x600 into 1000x1000 gives 600*1000/800 = 750, offset 125.
-                                float temwidth = (float)imgSrc.Height * ((float)width / (float)(float)imgSrc.Width);
+                                float temwidth = (float)imgSrc.Height * ((float)width / (float)imgSrc.Width);
                                 g.DrawImage(imgSrc, 0, (height - temwidth) / 2, width, temwidth);
                       
                             }

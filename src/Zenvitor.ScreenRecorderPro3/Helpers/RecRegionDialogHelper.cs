@@ -12,7 +12,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         {
             // The ownerViewModel argument is ignored. The window is shown modelessly over the main
             // view model's RecRegin.
-            return ViewModelLocator.DefaultDialogService.Show<RecRegionWindow>((INotifyPropertyChanged)ViewModelLocator.Instance.Main.RecRegin);
+            return ViewModelLocator.DefaultDialogService.Show<RecRegionWindow>(ViewModelLocator.Instance.Main.RecRegin);
         }
     }
 }

@@ -199,7 +199,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         if (recordAvFile.FullPath == filePath)
           return recordAvFile;
       }
-      return (RecordAVFile) null;
+      return null;
     }
 
     public static void UpdateShowMoreUrl(string filePath, string url)

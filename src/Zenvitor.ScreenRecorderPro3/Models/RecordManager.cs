@@ -1861,7 +1861,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                     log.Info("record_cant_completed_after_wait. will restart." + i.ToString());
                    Application.Current.Dispatcher.Invoke(() =>
                 {
-                        if (MessageBoxDialogHelper.Show((INotifyPropertyChanged)ViewModelLocator.Instance.Main, LangEx.Get("RestartWaring"), "", LangEx.Get("RestartNow"), MessageBoxImage.Exclamation)
+                        if (MessageBoxDialogHelper.Show(ViewModelLocator.Instance.Main, LangEx.Get("RestartWaring"), "", LangEx.Get("RestartNow"), MessageBoxImage.Exclamation)
                                 == MessageBoxResult.OK)
                     {
                         BehaviorStatistics.RealTimeSetDataNew("record_cant_completed_restart", "1");

@@ -98,7 +98,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         /// </summary>
         public static void TakeScreenshot()
         {
-            if ((RecordType)RecordManager.RecordingType == RecordType.Game && RecordManager.IsRecording)
+            if (RecordManager.RecordingType == RecordType.Game && RecordManager.IsRecording)
             {
                 RecordManager.TakeRecordingScreenshot();
             }

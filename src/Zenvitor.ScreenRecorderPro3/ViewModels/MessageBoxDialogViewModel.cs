@@ -172,13 +172,13 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         public static MessageBoxResult Show(string messageBoxText)
         {
             // A null owner is resolved to the main view model in the six-argument Show.
-            return MessageBoxDialogHelper.Show((System.ComponentModel.INotifyPropertyChanged)null, messageBoxText, "", MessageBoxButton.OK, MessageBoxImage.Asterisk, MessageBoxResult.Cancel);
+            return MessageBoxDialogHelper.Show(null, messageBoxText, "", MessageBoxButton.OK, MessageBoxImage.Asterisk, MessageBoxResult.Cancel);
         }
 
         [System.Security.SecurityCritical]
         public static MessageBoxResult Show(string messageBoxText, string caption)
         {
-            return MessageBoxDialogHelper.Show((System.ComponentModel.INotifyPropertyChanged)null, messageBoxText, caption, MessageBoxButton.OK, MessageBoxImage.Asterisk, MessageBoxResult.Cancel);
+            return MessageBoxDialogHelper.Show(null, messageBoxText, caption, MessageBoxButton.OK, MessageBoxImage.Asterisk, MessageBoxResult.Cancel);
         }
 
         [System.Security.SecurityCritical]
@@ -190,7 +190,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         [System.Security.SecurityCritical]
         public static MessageBoxResult Show(string messageBoxText, string caption, MessageBoxButton button)
         {
-            return MessageBoxDialogHelper.Show((System.ComponentModel.INotifyPropertyChanged)null, messageBoxText, caption, button, MessageBoxImage.Asterisk, MessageBoxResult.Cancel);
+            return MessageBoxDialogHelper.Show(null, messageBoxText, caption, button, MessageBoxImage.Asterisk, MessageBoxResult.Cancel);
         }
 
         [System.Security.SecurityCritical]
@@ -202,7 +202,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         [System.Security.SecurityCritical]
         public static MessageBoxResult Show(string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon)
         {
-            return MessageBoxDialogHelper.Show((System.ComponentModel.INotifyPropertyChanged)null, messageBoxText, caption, button, icon, MessageBoxResult.Cancel);
+            return MessageBoxDialogHelper.Show(null, messageBoxText, caption, button, icon, MessageBoxResult.Cancel);
         }
 
         [System.Security.SecurityCritical]
@@ -245,7 +245,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         [System.Security.SecurityCritical]
         public static MessageBoxResult Show(string messageBoxText, string caption, MessageBoxButton button, MessageBoxImage icon, MessageBoxResult defaultResult)
         {
-            return MessageBoxDialogHelper.Show((System.ComponentModel.INotifyPropertyChanged)null, messageBoxText, caption, button, icon, defaultResult);
+            return MessageBoxDialogHelper.Show(null, messageBoxText, caption, button, icon, defaultResult);
         }
 
         [System.Security.SecurityCritical]

@@ -140,8 +140,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             //绑定进展回调
             this.upload.UploadingProgressChanged += percent =>
             {
-                // Clamps to 0..100; fractional values are truncated by the int cast.
-                Progress = percent > 100 ? 100 : (percent < 0 ? 0 : (int)percent);
+                // Clamps to 0..100.
+                Progress = percent > 100 ? 100 : (percent < 0 ? 0 : percent);
             };
 
             //绑定结果回调

@@ -65,7 +65,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 new System.Drawing.Font(
                     new System.Drawing.FontFamily(
                         DrawingFonts.GetFontFamilyName()),
-                    (int)(14) /*font单位是磅， 1磅=4/3像素*/));
+                    14 /*font单位是磅， 1磅=4/3像素*/));
             }
             catch
             {
@@ -73,7 +73,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 tbUploadText.Text,
                 new System.Drawing.Font(
                     "Microsoft YaHei",
-                    (int)(14) /*font单位是磅， 1磅=4/3像素*/));
+                    14 /*font单位是磅， 1磅=4/3像素*/));
             }
 
 
@@ -101,7 +101,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 new System.Drawing.Font(
                     new System.Drawing.FontFamily(
                         DrawingFonts.GetFontFamilyName()),
-                    (int)(14) /*font单位是磅， 1磅=4/3像素*/));
+                    14 /*font单位是磅， 1磅=4/3像素*/));
             }
             catch
             {
@@ -109,7 +109,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 tbHDText.Text,
                 new System.Drawing.Font(
                     "Microsoft YaHei",
-                    (int)(14) /*font单位是磅， 1磅=4/3像素*/));
+                    14 /*font单位是磅， 1磅=4/3像素*/));
             }
 
 

@@ -507,10 +507,10 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             var dsb = CoordinateHelper.ToDeviceIndependent(ScreenHelper.DefaultScreen.Bounds);
 
             rightBottomInScreenBounds = new Rectangle(
-                dsb.Right - (int)CoordinateHelper.ToDeviceDependent(4) - screenBounds.Left,
-                dsb.Bottom - (int)CoordinateHelper.ToDeviceDependent(28) - screenBounds.Top,
-                (int)CoordinateHelper.ToDeviceDependent(4),
-                (int)CoordinateHelper.ToDeviceDependent(28));
+                dsb.Right - CoordinateHelper.ToDeviceDependent(4) - screenBounds.Left,
+                dsb.Bottom - CoordinateHelper.ToDeviceDependent(28) - screenBounds.Top,
+                CoordinateHelper.ToDeviceDependent(4),
+                CoordinateHelper.ToDeviceDependent(28));
 
             log.Info("defult Screen:" + dsb.ToString());
             // The first setup plays the grow animation. Any other start places the region at once.

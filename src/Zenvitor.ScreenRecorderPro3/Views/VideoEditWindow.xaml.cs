@@ -579,11 +579,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             foreach (object child in watermarkCanvas.Children)
             {
                 WatermarkControl watermarkCtrl = child as WatermarkControl;
-                if (watermarkCtrl is WatermarkControl && ((WatermarkControl)watermarkCtrl).IsRemoveWaterMark)
+                if (watermarkCtrl is WatermarkControl && watermarkCtrl.IsRemoveWaterMark)
                 {
                     Rect bounds = watermarkCtrl.StretchSelfBounds;
-                    double width = ((WatermarkControl)watermarkCtrl).Width / watermarkCanvas.ActualWidth;
-                    double height = ((WatermarkControl)watermarkCtrl).Height / watermarkCanvas.ActualHeight;
+                    double width = watermarkCtrl.Width / watermarkCanvas.ActualWidth;
+                    double height = watermarkCtrl.Height / watermarkCanvas.ActualHeight;
                     double pl = bounds.Left / watermarkCanvas.ActualWidth;
                     double pt = bounds.Top / watermarkCanvas.ActualHeight;
                     return string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3}", pl, pt, width, height);
