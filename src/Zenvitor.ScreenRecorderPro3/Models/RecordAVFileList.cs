@@ -255,7 +255,6 @@ namespace Zenvitor.ScreenRecorderPro3.Models
     private static void LoadRecordFileList()
     {
       // Any missing file marks the list for rewriting, which drops the stale entries.
-      const bool isDelete = true;
       if (!System.IO.File.Exists(RecordAVFileList.recordFilePath))
         return;
       bool anyMissing = false;
@@ -273,7 +272,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
           else
           {
             RecordAVFileList.log.InfoFormat("Record file not exist: {0}.", current.FullPath ?? "");
-            anyMissing |= isDelete;
+            anyMissing = true;
           }
         }
       }
@@ -285,7 +284,6 @@ namespace Zenvitor.ScreenRecorderPro3.Models
 
     private static void LoadScreenshotFileList()
     {
-      const bool isDelete = true;
       if (!System.IO.File.Exists(RecordAVFileList.screenshotFilePath))
         return;
       bool anyMissing = false;
@@ -302,7 +300,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
           else
           {
             RecordAVFileList.log.InfoFormat("Screenshot file not exist: {0}.", current.FullPath ?? "");
-            anyMissing |= isDelete;
+            anyMissing = true;
           }
         }
       }
