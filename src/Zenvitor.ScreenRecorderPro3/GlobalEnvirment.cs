@@ -266,8 +266,8 @@ namespace Zenvitor.ScreenRecorderPro3
                 {
                     try
                     {
-                        StringBuilder temp = null;
-                        int i = 0;
+                        StringBuilder buffer = null;
+                        int length = 0;
                         int size = 1024;
                         // GetPrivateProfileString returns nSize - 1 when the value was cut short,
                         // so the buffer is doubled until a read fits. The first call uses 2048
@@ -275,12 +275,12 @@ namespace Zenvitor.ScreenRecorderPro3
                         do
                         {
                             size = size * 2;
-                            temp = new StringBuilder(size);
-                            i = Convert.ToInt32(Ini.GetPrivateProfileString(Section, Key, Value, temp, Convert.ToInt32(temp.Capacity), FileName));
+                            buffer = new StringBuilder(size);
+                            length = Ini.GetPrivateProfileString(Section, Key, Value, buffer, buffer.Capacity, FileName);
                         }
-                        while (i >= temp.Capacity - 1);
+                        while (length >= buffer.Capacity - 1);
 
-                        return temp.ToString();
+                        return buffer.ToString();
                     }
                     catch 
                     { }
