@@ -1819,8 +1819,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
                 RecordAVFile targetFile = (tempList != null && tempList.Count > 0) ? tempList[0] as RecordAVFile : null;
 
-                var flag = targetFile.FileProperties == enumFilePropertity.ScreenShotFiles || targetFile.CanOperate;
-                if (targetFile != null && flag && CheckFileExist(targetFile))
+                var canOperate = targetFile.FileProperties == enumFilePropertity.ScreenShotFiles || targetFile.CanOperate;
+                if (targetFile != null && canOperate && CheckFileExist(targetFile))
                 {
                     long bitrate = targetFile.Bitrate == 0 ? VideoInfo.Bitrate : targetFile.Bitrate;
                     float fps = targetFile.Fps == 0 ? VideoInfo.Fps : targetFile.Fps;
@@ -1839,8 +1839,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             IList tempList = param as IList;
             RecordAVFile targetFile = (tempList != null && tempList.Count > 0) ? tempList[0] as RecordAVFile : null;
 
-            var flag = targetFile != null && (targetFile.FileProperties == enumFilePropertity.ScreenShotFiles || targetFile.CanOperate);
-            if (targetFile != null && flag && CheckFileExist(targetFile))
+            var canOperate = targetFile != null && (targetFile.FileProperties == enumFilePropertity.ScreenShotFiles || targetFile.CanOperate);
+            if (targetFile != null && canOperate && CheckFileExist(targetFile))
             {
                 // GIF files are sent to a web page and not opened in the editor.
                 if (targetFile.FileExt.ToLower() == "gif")
@@ -2827,8 +2827,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             // Only screenshots or files with CanOperate may be renamed. The new title must be
             // non-empty and differ from the current one, and the file must still exist. A missing
             // file triggers the remove prompt in CheckFileExist.
-            var flag = recordAVFile.FileProperties == enumFilePropertity.ScreenShotFiles || recordAVFile.CanOperate;
-            if ((recordAVFile != null && !string.IsNullOrEmpty(newFileTitle) && recordAVFile.FileTitle != newFileTitle) && flag && CheckFileExist(recordAVFile))
+            var canOperate = recordAVFile.FileProperties == enumFilePropertity.ScreenShotFiles || recordAVFile.CanOperate;
+            if ((recordAVFile != null && !string.IsNullOrEmpty(newFileTitle) && recordAVFile.FileTitle != newFileTitle) && canOperate && CheckFileExist(recordAVFile))
             {
                 System.Threading.Thread.Sleep(300);
 
