@@ -247,7 +247,7 @@ namespace Zenvitor.LightEditorPro.Controls
             for (int i = 0; i < 360; i += oneSixtith)
             {
                 rgbSpec.Add(ColorUtilities.ConvertHsvToRgb(
-                    (double)i,
+                    i,
                     1.0,
                     1.0));
             }

@@ -46,12 +46,12 @@ namespace Zenvitor.LightEditorPro.Converters
                     case "Left":
                         // Unchecking a button writes nothing back, so the newly checked button
                         // alone sets the alignment.
-                        return b ? (object)System.Windows.Forms.HorizontalAlignment.Left : Binding.DoNothing;
+                        return b ? System.Windows.Forms.HorizontalAlignment.Left : Binding.DoNothing;
                     case "Right":
-                        return b ? (object)System.Windows.Forms.HorizontalAlignment.Right : Binding.DoNothing;
+                        return b ? System.Windows.Forms.HorizontalAlignment.Right : Binding.DoNothing;
                     case "Center":
                         // Center is written back only when the button is checked.
-                        return b ? (object)System.Windows.Forms.HorizontalAlignment.Center : Binding.DoNothing;
+                        return b ? System.Windows.Forms.HorizontalAlignment.Center : Binding.DoNothing;
                     default:
                         return System.Windows.Forms.HorizontalAlignment.Center;
                 }

@@ -37,11 +37,11 @@ namespace Zenvitor.LightEditorPro.Helpers
                 SizeF originTextSize = nouseGraphics.MeasureString(text, f); 
                
                                 
-                float max1 = (float)areaSize.Width / xratio;
+                float max1 = areaSize.Width / xratio;
                 // Divides the usable height by the text's height-to-width ratio to get the widest
                 // text that still fits vertically. For example, a height of 100, a ratio of 1 and
                 // a 14x70 measurement give 100/0.2 = 500.
-                float max2 = (float)areaSize.Height / yratio / (originTextSize.Height / originTextSize.Width);
+                float max2 = areaSize.Height / yratio / (originTextSize.Height / originTextSize.Width);
                 expectWidth = Math.Min(maxWidth, Math.Min(max1, max2));
 
                 return new Font(f.FontFamily, GetNearestFontSize(nouseGraphics, f.FontFamily, expectWidth, text));

@@ -30,7 +30,7 @@ namespace Zenvitor.LightEditorPro.Helpers
             long days = totoalSeconds / ((long)60 * 60 * 24);
             totoalSeconds -= ((long)60 * 60 * 24) * days;
             long hours = totoalSeconds / ((long)60 * 60);
-            long mins = totoalSeconds % ((long)60 * 60) / ((long)60);
+            long mins = totoalSeconds % ((long)60 * 60) / 60;
             long seconds = totoalSeconds - hours * ((long)60 * 60) - mins * 60;
             return string.Format("{0:d2}:{1:d2}:{2:d2}", days * 24 + hours, mins, seconds);
         }
@@ -46,11 +46,11 @@ namespace Zenvitor.LightEditorPro.Helpers
                 return "";
             }
 
-            int days = totoalSeconds / ((int)60 * 60 * 24);
-            totoalSeconds -= ((int)60 * 60 * 24) * days;
-            int hours = totoalSeconds / ((int)60 * 60);
-            int mins = totoalSeconds % ((int)60 * 60) / ((int)60);
-            int seconds = totoalSeconds - hours * ((int)60 * 60) - mins * 60;
+            int days = totoalSeconds / (60 * 60 * 24);
+            totoalSeconds -= (60 * 60 * 24) * days;
+            int hours = totoalSeconds / (60 * 60);
+            int mins = totoalSeconds % (60 * 60) / 60;
+            int seconds = totoalSeconds - hours * (60 * 60) - mins * 60;
 
             return string.Format("{0:d2}:{1:d2}:{2:d2}:{3:d2}", days, hours, mins, seconds);
         }
