@@ -854,7 +854,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             {
                 TrackItem Item = videoItems[0];
                 // Clip_duration is divided by 1,000,000 to get seconds; 90,000,000 becomes 90 s.
-                fileDuration = (double)Item.InnerClipTime.Clip_duration * 1.0 / 1000.0 / 1000.0;
+                fileDuration = Item.InnerClipTime.Clip_duration * 1.0 / 1000.0 / 1000.0;
             }
             else
             {

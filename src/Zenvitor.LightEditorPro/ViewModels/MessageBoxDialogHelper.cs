@@ -95,12 +95,12 @@ namespace Zenvitor.LightEditorPro.ViewModels
             messageBoxDialogViewModel.CaptionText = caption;
             // A null owner falls back to the main view model, so the dialog always has an owner
             // here.
-            bool? nullable = ViewModelLocator.DefaultDialogService.ShowDialog<MessageBoxDialog>((INotifyPropertyChanged)ownerViewModel ?? (INotifyPropertyChanged)ViewModelLocator.Instance.Main, (MvvmDialogs.IModalDialogViewModel)messageBoxDialogViewModel);
+            bool? nullable = ViewModelLocator.DefaultDialogService.ShowDialog<MessageBoxDialog>(ownerViewModel ?? ViewModelLocator.Instance.Main, messageBoxDialogViewModel);
             // A null dialog result (closed without choosing) returns defaultResult, which most
             // overloads set to Cancel.
             if (!nullable.HasValue)
                 return defaultResult;
-            switch (((MessageBoxDialogViewModel)messageBoxDialogViewModel).MessageButton)
+            switch (messageBoxDialogViewModel.MessageButton)
             {
                 case MessageBoxButton.OK:
                     // With OK alone, even pressing OK yields Cancel; callers cannot tell OK from
@@ -134,14 +134,14 @@ namespace Zenvitor.LightEditorPro.ViewModels
             messageBoxDialogViewModel.OKButtonTextCustom = okButtonText;
             // Unlike the public overload, the owner is passed as given, with no main view model
             // fallback.
-            bool? nullable = ViewModelLocator.DefaultDialogService.ShowDialog<MessageBoxDialog>((INotifyPropertyChanged)ownerViewModel , (MvvmDialogs.IModalDialogViewModel)messageBoxDialogViewModel);
+            bool? nullable = ViewModelLocator.DefaultDialogService.ShowDialog<MessageBoxDialog>(ownerViewModel , messageBoxDialogViewModel);
             if (!nullable.HasValue)
                 return defaultResult;
 
             //checkbox返回
             checkBoxResult = messageBoxDialogViewModel.CheckBoxChecked;
 
-            switch (((MessageBoxDialogViewModel)messageBoxDialogViewModel).MessageButton)
+            switch (messageBoxDialogViewModel.MessageButton)
             {
                 case MessageBoxButton.OK:
                 case MessageBoxButton.OKCancel:

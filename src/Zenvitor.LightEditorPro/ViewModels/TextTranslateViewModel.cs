@@ -744,7 +744,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 				}, 500.0);
 				ConvertProgress.Progress = 92;
 				DescriptionVideo descriptionVideo = new DescriptionVideo(filePath);
-				TrackItem trackItem = ((descriptionVideo.MediaType == MediaType.Video) ? ((TrackItem)new VideoItem(descriptionVideo)) : ((TrackItem)new AudioItem(descriptionVideo)));
+				TrackItem trackItem = ((descriptionVideo.MediaType == MediaType.Video) ? new VideoItem(descriptionVideo) : new AudioItem(descriptionVideo));
 				// setDefault is false so the subtitles just loaded are not wiped by the import.
 				ImportFile(trackItem, setDefault: false);
 				ConvertProgress.Progress = 95;
@@ -1116,7 +1116,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 				select JsonExtension.JsonFromString<SubtitleStyle>(File.ReadAllText(file), null, DefaultValueHandling.Ignore)).OrderBy(o => o.Order).ToList();
 			SubtitleStyles.ForEach(delegate(SubtitleStyle style)
 			{
-				style.PicSource = (ImageSource)ImageHelper.GetBitmapImageWithHeight(Path.Combine(dir, style.Thumbnail), 50);
+				style.PicSource = ImageHelper.GetBitmapImageWithHeight(Path.Combine(dir, style.Thumbnail), 50);
 			});
 		}
 

@@ -172,7 +172,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 var height = (int)SourceItem.DescriptionBase.Height;
                 // Duration is divided by 1000, so the dialog receives whole seconds, assuming
                 // duration is in milliseconds.
-                var length = (long)SourceItem.OriginalTask.duration / 1000;
+                var length = SourceItem.OriginalTask.duration / 1000;
                 var viewModel = new CompressParaSettingViewModel();
                 viewModel.InitInfo(framerate, vbitRate, abitRate, OutBitrate, length, $"{width}x{height}",$"{OutWidth}x{OutHight}",OutFormat);
                 bool? result = CompressParaSettingDialogHelper.Show(viewModel);

@@ -645,7 +645,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             recCloudUploader.ProgressChanged = (r, p) =>
             {
                 if (progress != null) progress(r, p);
-                else Application.Current?.Dispatcher.Invoke(() => UploadProgress.Progress = (int)p.ProgressPercentage);
+                else Application.Current?.Dispatcher.Invoke(() => UploadProgress.Progress = p.ProgressPercentage);
             };
             var langCode = Lang.GetLangCode(AppSettings.Language);
             var request = new VideoEditRequest(Title ?? Path.GetFileName(path), langCode == "da" ? "dk" : langCode);

@@ -537,7 +537,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
         private void ContentPresenterOnLoadedImpl(object o)
         {
             var fr = (o as RoutedEventArgs)?.Source as FrameworkElement;
-            var cp = ((fr?.TemplatedParent as ContentPresenter) ?? fr?.FindVisualAncestorByType<ContentPresenter>()) as ContentPresenter;
+            var cp = (fr?.TemplatedParent as ContentPresenter) ?? fr?.FindVisualAncestorByType<ContentPresenter>();
             if (cp != null)
             {
                 // Inside an ItemsControl, the panel orders children by the container's ZIndex.

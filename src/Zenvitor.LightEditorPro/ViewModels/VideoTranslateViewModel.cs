@@ -1494,7 +1494,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             }
             else
             {
-                Volume = (int)videoTranslateData.volume;
+                Volume = videoTranslateData.volume;
                 VoiceName = videoTranslateData.voice;
                 CurrentVoicesItem = VoicesItems.FirstOrDefault(o => o.voice == VoiceName);
             }
@@ -2653,7 +2653,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                         {
                             // A JSON round trip copies the item, so muting it does not mute
                             // SourceItem.
-                            var firstItem = (VideoItem)SourceItem.JsonToString().JsonFromString<VideoItem>();
+                            var firstItem = SourceItem.JsonToString().JsonFromString<VideoItem>();
                             if (exportPara.MergeAudioType == 0)
                             {
                                 firstItem.IsMuted = true;
@@ -2985,9 +2985,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 if (SourceItem is VideoItem)
                 {
                     List<VideoTrackBaseItem> items = new List<VideoTrackBaseItem>();
-                    var currentPartial = (long)currentPartialAudioItem.InnerClipTime.Clip_duration / 1000;
-                    var bgmDuration = (long)bgmAudioItem.InnerClipTime.Clip_duration / 1000;
-                    var sourceDuration = (long)SourceItem.InnerClipTime.Clip_duration / 1000;
+                    var currentPartial = currentPartialAudioItem.InnerClipTime.Clip_duration / 1000;
+                    var bgmDuration = bgmAudioItem.InnerClipTime.Clip_duration / 1000;
+                    var sourceDuration = SourceItem.InnerClipTime.Clip_duration / 1000;
                     // Clamps dubbed and background tracks to the video length. Durations are in
                     // ms.
                     if (currentPartial > sourceDuration)
@@ -2999,7 +2999,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                         bgmAudioItem.SetClipTime(0, sourceDuration);
                     }
 
-                    var firstItem = (VideoItem)SourceItem.JsonToString().JsonFromString<VideoItem>();
+                    var firstItem = SourceItem.JsonToString().JsonFromString<VideoItem>();
                     firstItem.IsMuted = true;
                     items.Add(firstItem);
                     EditeOperate.Instance.Preview(items,

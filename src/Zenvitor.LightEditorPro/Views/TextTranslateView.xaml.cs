@@ -97,7 +97,7 @@ namespace Zenvitor.LightEditorPro.Views
         {
             if (validPaths.Count > 0 && vm != null)
             {
-                ((VideoOperateViewModel)vm).ImportFile(validPaths[0]);
+                vm.ImportFile(validPaths[0]);
             }
             else
             {
