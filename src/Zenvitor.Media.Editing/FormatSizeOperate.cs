@@ -92,7 +92,7 @@ namespace Zenvitor.Media.Editing
             switch (unit)
             {
                 case MathExt.FormatFileSizeUnit.KB:
-                    dSize = size * (long)1024;
+                    dSize = size * 1024;
                     break;
                 case MathExt.FormatFileSizeUnit.MB:
                     dSize = size * 1024 * 1024;

@@ -544,7 +544,7 @@ namespace Zenvitor.Media.Editing.SubtitleEdit
             }
 
             //文字颜色
-            if ((Object)segmentText.Foreground != null)
+            if (segmentText.Foreground != null)
             {
                 // Alpha values below are written as plain hex of an int, where 00 is opaque and FF
                 // is transparent. TextOpacity 128 gives 80.
@@ -944,7 +944,7 @@ namespace Zenvitor.Media.Editing.SubtitleEdit
         internal static string FontFamilyName(this FontFamily fontFamily)
         {
             // A null font falls back to Arial.
-            if ((Object)fontFamily == null) return "Arial";
+            if (fontFamily == null) return "Arial";
 
             try
             {
