@@ -44,12 +44,12 @@ namespace Zenvitor.LightEditorPro.Controls
         {
             base.OnTextChanged(e);
 
-            var tmp = Text;
+            var text = Text;
             var invalidText = InvalidText;
             Task.Run(() =>
             {
                 textBuilder.Clear();
-                textBuilder.Append(tmp);
+                textBuilder.Append(text);
                 var buf = CountOccurrences(textBuilder.ToString(), invalidText);
 
                 try

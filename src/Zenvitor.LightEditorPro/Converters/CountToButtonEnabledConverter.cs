@@ -27,9 +27,9 @@ namespace Zenvitor.LightEditorPro.Converters
         public object ConvertBack(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
             // The count cannot be recovered, so true maps to 1 and false to 0.
-            if (value is bool value2)
+            if (value is bool enabled)
             {
-                return value2 ? 1 : 0;
+                return enabled ? 1 : 0;
             }
 
             return 0;

@@ -44,7 +44,7 @@ namespace Zenvitor.LightEditorPro.Converters.Types
             if (SvgCache.TryGetValue(value, out imgSource) && imgSource != null)
                 return imgSource;
 
-            bool? flag = null; FileInfo info = null;
+            bool? isSvg = null; FileInfo info = null;
             if (value is Uri || !string.IsNullOrEmpty(value as string))
             {
                 var uri = value as Uri ?? new Uri(Convert.ToString(value), UriKind.RelativeOrAbsolute);
@@ -76,10 +76,10 @@ namespace Zenvitor.LightEditorPro.Converters.Types
                     switch (Path.GetExtension(info.FullName)?.ToLowerInvariant())
                     {
                         case ".svg":
-                            flag = true;
+                            isSvg = true;
                             break;
                         case ".xaml":
-                            flag = false;
+                            isSvg = false;
                             break;
                     }
                 }
@@ -88,17 +88,17 @@ namespace Zenvitor.LightEditorPro.Converters.Types
                     switch (Path.GetExtension(uri.LocalPath)?.ToLowerInvariant())
                     {
                         case ".svg":
-                            flag = true;
+                            isSvg = true;
                             break;
                         case ".xaml":
-                            flag = false;
+                            isSvg = false;
                             break;
                     }
                 }
             }
             byte[] content = null;
             var uri2 = value as Uri;
-            if (flag == true)
+            if (isSvg == true)
             {
                 try
                 {
@@ -114,8 +114,8 @@ namespace Zenvitor.LightEditorPro.Converters.Types
                         scrPath = value.ToString().Replace("svg", "png");
                         kind = UriKind.Absolute;
                     }
-                    var tmp = scrPath.Replace("pack://application:,,,/Zenvitor.LightEditorPro;component/", "").ToLower();
-                    if (!string.IsNullOrWhiteSpace(scrPath) && App.PngSourcePaths.Contains(tmp))
+                    var pngSourcePath = scrPath.Replace("pack://application:,,,/Zenvitor.LightEditorPro;component/", "").ToLower();
+                    if (!string.IsNullOrWhiteSpace(scrPath) && App.PngSourcePaths.Contains(pngSourcePath))
                     {
                         try
                         {
@@ -147,7 +147,7 @@ namespace Zenvitor.LightEditorPro.Converters.Types
                 catch
                 {
                 }
-            if (flag == null)
+            if (isSvg == null)
             {
                 if (!_onlySvg)
                     try
@@ -171,7 +171,7 @@ namespace Zenvitor.LightEditorPro.Converters.Types
             }
             else
             {
-                var src = GetSvg(content ?? value, info, flag);
+                var src = GetSvg(content ?? value, info, isSvg);
                 if (src != null)
                 {
                     SvgCache[value] = src;
