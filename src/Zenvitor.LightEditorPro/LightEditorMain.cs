@@ -35,9 +35,9 @@ namespace Zenvitor.LightEditorPro
             // dictionaries alone.
             foreach (var item in theme.MergedDictionaries)
             {
-                var tmp = new ResourceDictionary { Source = item.Source };
-                mergedDic.Add(tmp);
-                Application.Current.Resources.MergedDictionaries.Add(tmp);
+                var dictionaryCopy = new ResourceDictionary { Source = item.Source };
+                mergedDic.Add(dictionaryCopy);
+                Application.Current.Resources.MergedDictionaries.Add(dictionaryCopy);
             }
 
             var window = new MainWindow() { DataContext = viewModel };

@@ -69,17 +69,17 @@ namespace Zenvitor.LightEditorPro.Helpers
         {
             if (parent != null)
             {
-                T temp = null;
+                T typedChild = null;
                 int count = System.Windows.Media.VisualTreeHelper.GetChildrenCount(parent);
                 for (int i = 0; i < count; i++)
                 {
                     // Non-Visual children become null, and the recursion stops at the null parent
                     // check.
                     System.Windows.Media.Visual child = System.Windows.Media.VisualTreeHelper.GetChild(parent, i) as System.Windows.Media.Visual;
-                    temp = child as T;
-                    if (temp != null)
+                    typedChild = child as T;
+                    if (typedChild != null)
                     {
-                        lstT.Add(temp);
+                        lstT.Add(typedChild);
                     }
                     FindVisualChild<T>(child, ref lstT);
                 }

@@ -9,7 +9,7 @@ namespace Zenvitor.LightEditorPro.Helpers
 {
     internal static class JsonExtension
     {
-        public static string JsonToString(this object data, bool flag = true, bool QuoteName = true, Formatting format = Formatting.None, DefaultValueHandling defaultValueHandling = DefaultValueHandling.Ignore, TypeNameHandling TypeNameHandling = TypeNameHandling.All)
+        public static string JsonToString(this object data, bool useJsonSettings = true, bool QuoteName = true, Formatting format = Formatting.None, DefaultValueHandling defaultValueHandling = DefaultValueHandling.Ignore, TypeNameHandling TypeNameHandling = TypeNameHandling.All)
         {
             try
             {
@@ -17,7 +17,7 @@ namespace Zenvitor.LightEditorPro.Helpers
                 {
                     return Serialize(data, null, quoteName: false);
                 }
-                if (flag)
+                if (useJsonSettings)
                 {
                     JsonSerializerSettings jsonSettings = new JsonSerializerSettings
                     {

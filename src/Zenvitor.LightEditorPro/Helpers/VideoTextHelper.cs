@@ -561,8 +561,8 @@ namespace Zenvitor.LightEditorPro.Helpers
             // treated as failed output and made again.
             if (File.Exists(wavOutPath))
             {
-                FileInfo temp = new FileInfo(wavOutPath);
-                if(temp.Length>1024)
+                FileInfo cachedFile = new FileInfo(wavOutPath);
+                if(cachedFile.Length>1024)
                 {
                     return wavOutPath;
                 }
