@@ -105,7 +105,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 PopupSpeakerInfos.Clear();
                 MainVM.SpeakerInfos.ToList().ForEach(info =>
                 {
-                    SpeakerInfo temp = new SpeakerInfo()
+                    SpeakerInfo popupSpeakerInfo = new SpeakerInfo()
                     {
                         Title = info.Title,
                         OrderIndex = 0,
@@ -119,11 +119,11 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     };
                     // Only speakers that no subtitle line uses can be deleted. Removing a speaker
                     // still referenced by subtitles would leave those lines without a voice entry.
-                    if (!speakerNames.Contains(temp.speaker))
+                    if (!speakerNames.Contains(popupSpeakerInfo.speaker))
                     {
-                        temp.CanDelete = true;
+                        popupSpeakerInfo.CanDelete = true;
                     }
-                    PopupSpeakerInfos.Add(temp);
+                    PopupSpeakerInfos.Add(popupSpeakerInfo);
                 });
                 SpeakerInfo firstSpeaker = null;
                 if (speaker != "")
@@ -230,8 +230,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
                         // speakers never set hasChanged, because no audio depends on them yet.
                         if (!info.CanDelete)
                         {
-                            SpeakerInfo temp = frontSpeakerInfos.FirstOrDefault(o => o.speaker == info.speaker);
-                            if (!(info?.voice == temp?.voice && info?.Volume == temp?.Volume))
+                            SpeakerInfo frontSpeakerInfo = frontSpeakerInfos.FirstOrDefault(o => o.speaker == info.speaker);
+                            if (!(info?.voice == frontSpeakerInfo?.voice && info?.Volume == frontSpeakerInfo?.Volume))
                             {
                                 hasChanged = true;
                             }

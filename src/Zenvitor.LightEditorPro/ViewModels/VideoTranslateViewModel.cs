@@ -3008,8 +3008,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 }
                 else
                 {
-                    var list3 = new List<AudioItem>() { currentPartialAudioItem, bgmAudioItem };
-                    EditeOperate.Instance.Preview(new List<VideoTrackBaseItem>() { ImageItem }, list3, SourceSize, playing, progress);
+                    EditeOperate.Instance.Preview(new List<VideoTrackBaseItem>() { ImageItem },
+                        new List<AudioItem>() { currentPartialAudioItem, bgmAudioItem },
+                        SourceSize, playing, progress);
                 }
             }
             // An audio source with a start position is sought again 700 ms later, 0.1 s further
@@ -3017,13 +3018,13 @@ namespace Zenvitor.LightEditorPro.ViewModels
             if (SourceItem is AudioItem && progress != 0)
             {
                 //设置进度后的连续调用（创建sdl两次要求触发，这里加个延迟再触发一次）
-                var temp = progress;
+                var seekProgress = progress;
                 Task.Run(() =>
                 {
                     System.Threading.Thread.Sleep(700);
                     Application.Current.Dispatcher.BeginInvoke(new Action(() =>
                     {
-                        SeekTo(temp + 0.1);
+                        SeekTo(seekProgress + 0.1);
                     }));
                 });
             }
