@@ -25,7 +25,7 @@ namespace Zenvitor.LightEditorPro.Views
     public partial class TextTranslateView : UserControl
     {
         TextTranslateViewModel vm;
-        SubtitleInfo temSubtitleInfo;
+        SubtitleInfo hoveredSubtitleInfo;
         VoiceSubtitleInfo selectedPopSubtitle = null;
 
         public TextTranslateView()
@@ -158,18 +158,18 @@ namespace Zenvitor.LightEditorPro.Views
         private void txtSubtitle_MouseEnter(object sender, MouseEventArgs e)
         {
             var t = sender as TextBox;
-            temSubtitleInfo = t.DataContext as SubtitleInfo;
+            hoveredSubtitleInfo = t.DataContext as SubtitleInfo;
         }
 
         private void txtInputSubtitle_MouseLeave(object sender, MouseEventArgs e)
         {
-            temSubtitleInfo = null;
+            hoveredSubtitleInfo = null;
         }
 
         private void txtInput_LostFocus(object sender, RoutedEventArgs e)
         {
             var t = sender as TextBox;
-            var temp = t.DataContext as SubtitleInfo;
+            var subtitleInfo = t.DataContext as SubtitleInfo;
             // The delay runs off the UI thread, and the check is marshalled back through the
             // Dispatcher because it touches view-model state and the flags set by TextChanged.
             Task.Run(() =>
@@ -178,11 +178,11 @@ namespace Zenvitor.LightEditorPro.Views
                 Application.Current.Dispatcher.Invoke(() =>
                 {
                     // Runs 100 ms after focus leaves, so a MouseEnter on another text box of the
-                    // same line pair has time to set temSubtitleInfo. Edit state is cleared and
+                    // same line pair has time to set hoveredSubtitleInfo. Edit state is cleared and
                     // pending changes are sent only when the pointer is over nothing, or over a
                     // line that is neither this one nor its paired original or translation. Moving
                     // between the two boxes of one pair therefore keeps the edit session open.
-                    if (temSubtitleInfo == null || temSubtitleInfo == null || (temSubtitleInfo != temp && temSubtitleInfo.OtherSubtitleInfo != temp && temSubtitleInfo != temp.OtherSubtitleInfo))
+                    if (hoveredSubtitleInfo == null || hoveredSubtitleInfo == null || (hoveredSubtitleInfo != subtitleInfo && hoveredSubtitleInfo.OtherSubtitleInfo != subtitleInfo && hoveredSubtitleInfo != subtitleInfo.OtherSubtitleInfo))
                     {
                         vm?.SetEditState(null);
                         vm?.SetPreviewEditState(null);

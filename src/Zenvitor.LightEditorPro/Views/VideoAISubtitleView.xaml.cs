@@ -246,23 +246,23 @@ namespace Zenvitor.LightEditorPro.Views
 
         #endregion
 
-        SubtitleInfo temSubtitleInfo = null;
+        SubtitleInfo hoveredSubtitleInfo = null;
         private bool hasChanged = false;
         /// <summary>
         /// 文本修改保存到缓存
         /// </summary>
         private void txtInput_LostFocus(object sender, RoutedEventArgs e)
         {
-            var temp = (sender as TextBox).DataContext as SubtitleInfo;
+            var subtitleInfo = (sender as TextBox).DataContext as SubtitleInfo;
             // Waits 100 ms so the pointer events that come with the focus change can update
-            // temSubtitleInfo first. The edit is closed and saved only when the pointer is no
+            // hoveredSubtitleInfo first. The edit is closed and saved only when the pointer is no
             // longer over this same subtitle.
             Task.Run(() =>
           {
               System.Threading.Thread.Sleep(100);
               Application.Current.Dispatcher.Invoke(new Action(() =>
               {
-                  if (temSubtitleInfo != temp)
+                  if (hoveredSubtitleInfo != subtitleInfo)
                   {
                           vm?.SetEditState(null);
                           vm?.SaveCurrentSubtitles();
@@ -283,12 +283,12 @@ namespace Zenvitor.LightEditorPro.Views
 
         private void txtSubtitle_MouseEnter(object sender, MouseEventArgs e)
         {
-            temSubtitleInfo = (sender as TextBox).DataContext as SubtitleInfo;
+            hoveredSubtitleInfo = (sender as TextBox).DataContext as SubtitleInfo;
         }
 
         private void txtInputSubtitle_MouseLeave(object sender, MouseEventArgs e)
         {
-            temSubtitleInfo = null;
+            hoveredSubtitleInfo = null;
         }
 
         private void partListStyles_PreviewMouseWheel(object sender, MouseWheelEventArgs e)

@@ -36,7 +36,7 @@ namespace Zenvitor.LightEditorPro.Views
         /// when it leaves. txtInput_LostFocus reads it to tell whether focus moved to another box
         /// of the same line pair.
         /// </summary>
-        private SubtitleInfo temSubtitleInfo = null;
+        private SubtitleInfo hoveredSubtitleInfo = null;
         /// <summary>
         /// Only null-checked and read in this file. While it is null, the popVoiceSet2 open and
         /// close handlers toggle the highlight on partVoiceTypeSetBtn2 instead.
@@ -193,12 +193,12 @@ namespace Zenvitor.LightEditorPro.Views
 
         private void txtSubtitle_MouseEnter(object sender, MouseEventArgs e)
         {
-            temSubtitleInfo = (sender as TextBox).DataContext as SubtitleInfo;
+            hoveredSubtitleInfo = (sender as TextBox).DataContext as SubtitleInfo;
         }
 
         private void txtInputSubtitle_MouseLeave(object sender, MouseEventArgs e)
         {
-            temSubtitleInfo = null;
+            hoveredSubtitleInfo = null;
         }
 
         /// <summary>
@@ -213,13 +213,13 @@ namespace Zenvitor.LightEditorPro.Views
 
         /// <summary>
         /// The 100 ms delay lets a MouseEnter on another box of the same line pair set
-        /// temSubtitleInfo before the check runs. If focus stays within the same
+        /// hoveredSubtitleInfo before the check runs. If focus stays within the same
         /// original/translation pair, edit state is kept and nothing is uploaded.
         /// </summary>
         private void txtInput_LostFocus(object sender, RoutedEventArgs e)
         {
             TextBox textBox = sender as TextBox;
-            SubtitleInfo temp = textBox.DataContext as SubtitleInfo;
+            SubtitleInfo subtitleInfo = textBox.DataContext as SubtitleInfo;
 
             Task.Run(() =>
             {
@@ -228,10 +228,10 @@ namespace Zenvitor.LightEditorPro.Views
                 {
                     // Null means the pointer is not over any subtitle box. Otherwise the hovered
                     // line must be neither this line nor its paired line, in either direction.
-                    if (temSubtitleInfo == null ||
-                        (temSubtitleInfo != temp
-                        && temSubtitleInfo.OtherSubtitleInfo != temp
-                        && temSubtitleInfo != temp.OtherSubtitleInfo))
+                    if (hoveredSubtitleInfo == null ||
+                        (hoveredSubtitleInfo != subtitleInfo
+                        && hoveredSubtitleInfo.OtherSubtitleInfo != subtitleInfo
+                        && hoveredSubtitleInfo != subtitleInfo.OtherSubtitleInfo))
                     {
                         vm?.SetEditState();
                         vm?.SetPreviewEditState();
