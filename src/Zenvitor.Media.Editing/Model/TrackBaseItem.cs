@@ -70,7 +70,7 @@ namespace Zenvitor.Media.Editing.Model
         /// <summary>
         /// The base does nothing. A value of -1 for the optional position marks it as not given.
         /// </summary>
-        public virtual void SetDuration(double trackwidth, double trackRight = -1, bool flag = false)
+        public virtual void SetDuration(double trackwidth, double trackRight = -1, bool fromLeftEdge = false)
         {
 
         }

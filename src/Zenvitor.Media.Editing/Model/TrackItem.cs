@@ -94,15 +94,15 @@ namespace Zenvitor.Media.Editing.Model
         }
 
         /// <summary>
-        /// Resizes the clip in track units. With flag set, the left edge moves and the source point
+        /// Resizes the clip in track units. With fromLeftEdge set, the left edge moves and the source point
         /// at the right edge stays fixed. Otherwise, the right edge moves and cannot pass the end
         /// of the source.
         /// </summary>
-        public override void SetDuration(double trackwidth, double trackRight = -1, bool flag = false)
+        public override void SetDuration(double trackwidth, double trackRight = -1, bool fromLeftEdge = false)
         {
             trackwidth = Math.Min(trackwidth, MaxTrackWidth);
             var startframe = InnerClipTime.Start_time / 1000.0 / 1000.0 * EditeOperate.Instance.FrameRate;
-            if (flag)
+            if (fromLeftEdge)
             {
                 // Example with FrameRate 10: Start_time 3 s gives startframe 30. With TrackWidth
                 // 50, a request of 60 is within the limit of 80, and startframe becomes 20.
