@@ -124,8 +124,7 @@ namespace Zenvitor.LightEditorPro
             // short.
             byte[] retVal = new byte[size];
             var len = GetPrivateProfileString(getBytes(section, encodingName), getBytes(key, encodingName), getBytes(def, encodingName), retVal, size, IniFilePath);
-            var result = Encoding.GetEncoding(encodingName).GetString(retVal, 0, len).Trim();
-            return result;
+            return Encoding.GetEncoding(encodingName).GetString(retVal, 0, len).Trim();
         }
 
         public bool WriteString(string section, string key, string value, string encodingName = "utf-8")

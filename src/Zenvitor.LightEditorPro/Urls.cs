@@ -136,9 +136,7 @@ namespace Zenvitor.LightEditorPro
                 return url;
             }
 
-            var tmp = new System.Uri(url);
-            
-            if(string.IsNullOrEmpty(tmp.Query))
+            if(string.IsNullOrEmpty(new System.Uri(url).Query))
             {
                 return url + "?" + query;
             }

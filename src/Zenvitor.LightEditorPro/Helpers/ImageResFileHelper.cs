@@ -299,8 +299,7 @@ namespace Zenvitor.LightEditorPro.Helpers
             }
             try
             {
-                BitmapImage bi = new BitmapImage(new Uri("pack://application:,,,/Zenvitor.LightEditorPro;component/Resources/Images/" + fileName + ".png"));
-                return bi;
+                return new BitmapImage(new Uri("pack://application:,,,/Zenvitor.LightEditorPro;component/Resources/Images/" + fileName + ".png"));
             }
             catch (Exception ex)
             {

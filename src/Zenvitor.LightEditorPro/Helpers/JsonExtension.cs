@@ -84,8 +84,7 @@ namespace Zenvitor.LightEditorPro.Helpers
 
         public static string StringToJsonFilter(this string str)
         {
-            string newStr = Regex.Replace(str, @"[ \[ \] \^ \-_*×――(^)（^）$%~!@#$…&%￥—+=<>《》!！??？:：•`·、。，；,.;\""‘’“”-]", "");
-            return newStr;
+            return Regex.Replace(str, @"[ \[ \] \^ \-_*×――(^)（^）$%~!@#$…&%￥—+=<>《》!！??？:：•`·、。，；,.;\""‘’“”-]", "");
         }
 
         private sealed class CustomSerializationBinder : DefaultSerializationBinder

@@ -457,9 +457,8 @@ namespace Zenvitor.LightEditorPro.Helpers
             // though strMaxLen is never applied; each detail still becomes a single line.
             int strMaxLen = chinaSrcArr.Contains(language) ? 30 : 60;
 
-            string s256 = detiel.text;
             List<string> srcs = new List<string>();
-            srcs.Add(s256);
+            srcs.Add(detiel.text);
 
             List<SentenfceInfo> sentences = new List<SentenfceInfo>();
             long beginTime = detiel.start;

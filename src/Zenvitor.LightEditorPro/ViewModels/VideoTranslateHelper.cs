@@ -308,8 +308,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 eventFinish = null;
 
                 // A file already at path also counts as success.
-                var result = File.Exists(path);
-                return result;
+                return File.Exists(path);
             });
         }
 

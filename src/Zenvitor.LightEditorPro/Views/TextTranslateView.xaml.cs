@@ -381,8 +381,7 @@ namespace Zenvitor.LightEditorPro.Views
             // translation, the source box measures its own line, and any other box gets no check.
             if (txtBox.Name == "txtTargetEditSubtitle")
             {
-                var s1 = txtBox.DataContext as VoiceSubtitleInfo;
-                s = s1?.OtherSubtitleInfo as VoiceSubtitleInfo;
+                s = (txtBox.DataContext as VoiceSubtitleInfo)?.OtherSubtitleInfo as VoiceSubtitleInfo;
             }
             else if (txtBox.Name == "txtSourceEditSubtitle")
             {
