@@ -187,11 +187,11 @@ namespace Zenvitor.LightEditorPro.Controls
 
             Thumb thumb = track?.Thumb;
 
-            var track1 = GetTemplateChild("PART_Track_Thumb") as Track;
+            var editTrack = GetTemplateChild("PART_Track_Thumb") as Track;
             Thumb editThumb = null;
-            if (track1 != null)
+            if (editTrack != null)
             {
-                editThumb = track1?.Thumb;
+                editThumb = editTrack?.Thumb;
             }
 
             if (thumb != null)

@@ -38,13 +38,13 @@ namespace Zenvitor.LightEditorPro.Controls
         protected override void OnRender(DrawingContext dc)
         {
             base.OnRender(dc);
-            var w = this.ActualHeight;
-            var w1 = ElementWidth;
+            var height = this.ActualHeight;
+            var elementWidth = ElementWidth;
             var index = ElementIndices?.ToArray();
             var elements = MediaItem?.ElementThumbnails;
             // Drawing needs a positive height, at least one visible index and at least one
             // generated thumbnail. Otherwise only the base rendering appears.
-            if (EnabledDisplay && w > 0 && index != null && index.Any() && elements?.Any() == true)
+            if (EnabledDisplay && height > 0 && index != null && index.Any() && elements?.Any() == true)
             {
                 index.ToList().ForEach(items =>
                 {
@@ -55,7 +55,7 @@ namespace Zenvitor.LightEditorPro.Controls
                     {
                         // Each thumbnail sits at ElementWidth × Index, so index 3 with width 64
                         // starts at x = 192. The strip height is used as the image height.
-                        dc.DrawImage(image, new Rect(w1 * items.Index, 0, w1, w));
+                        dc.DrawImage(image, new Rect(elementWidth * items.Index, 0, elementWidth, height));
                     }
                 });
             }

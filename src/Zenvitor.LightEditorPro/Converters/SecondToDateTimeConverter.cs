@@ -12,7 +12,7 @@ namespace Zenvitor.LightEditorPro.Converters
             object value, Type targetType, object parameter,
             System.Globalization.CultureInfo culture)
         {
-            var now1 = DateTime.Now;
+            var today = DateTime.Now;
             try
             {
                 // The value must be a boxed int. For example 3725 gives 01:02:05. Negative values
@@ -23,12 +23,12 @@ namespace Zenvitor.LightEditorPro.Converters
                 second -= hour * 3600;
                 var min = second / 60;
                 second -= min * 60;
-                return new DateTime(now1.Year, now1.Month, now1.Day, hour, min, second);
+                return new DateTime(today.Year, today.Month, today.Day, hour, min, second);
             }
             catch
             {
             }
-            return new DateTime(now1.Year, now1.Month, now1.Day, 0, 0, 0);
+            return new DateTime(today.Year, today.Month, today.Day, 0, 0, 0);
         }
 
         public object ConvertBack(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)
