@@ -656,14 +656,14 @@ namespace Zenvitor.LightEditorPro.ViewModels
             // the video end when no such cue exists. For example, an anchor ending at 5000 ms and
             // a next cue at 5800 ms gives an 800 ms gap, and the new cue becomes 5000-5800. Gaps
             // over MaxSubtitleTime are capped, so a gap of 10 s gives a 4 s cue.
-            var derry = SubtitleList.Where(o => o.BeginTime >= beginTime).OrderBy(o => o.BeginTime).FirstOrDefault();
-            if (derry == null)
+            var nextInfo = SubtitleList.Where(o => o.BeginTime >= beginTime).OrderBy(o => o.BeginTime).FirstOrDefault();
+            if (nextInfo == null)
             {
                 endTime = Convert.ToInt64(TotalDuration * 1000);
             }
             else
             {
-                endTime = derry.BeginTime;
+                endTime = nextInfo.BeginTime;
             }
             var time = endTime - beginTime;
             // A gap under MinSubtitleTime (100 ms) has no room for a cue. The tip's 0.1 is that
@@ -674,34 +674,34 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 CanInsert = true;
                 return;
             }
-            var time1 = Math.Min(time, MaxSubtitleTime);
+            var duration = Math.Min(time, MaxSubtitleTime);
 
-            var info2 = new SubtitleInfo(beginTime, beginTime + time1, "")
+            var newInfo = new SubtitleInfo(beginTime, beginTime + duration, "")
             {
                 MaxTrackWidth = TotalWidth
             };
             // The cue is added to the current translation, to the displayed list, and to the
             // paired language when double. UniformAdd then skips those languages because an
             // identical span already exists.
-            CurrentTranslate.SubtitleList.Add(info2);
+            CurrentTranslate.SubtitleList.Add(newInfo);
             #region
-            SubtitleList.Add(info2);
+            SubtitleList.Add(newInfo);
             if (CurrentTranslate.IsDouble)
             {
-                var info3 = new SubtitleInfo(beginTime, beginTime + time1, "")
+                var pairedInfo = new SubtitleInfo(beginTime, beginTime + duration, "")
                 {
                     MaxTrackWidth = TotalWidth
                 };
                 var other = TranslateInfos.FirstOrDefault(o => o.Lang == CurrentTranslate.OtherLang);
-                other.SubtitleList.Add(info3);
-                info2.IsDouble = true;
-                info2.OtherSubtitleInfo = info3;
+                other.SubtitleList.Add(pairedInfo);
+                newInfo.IsDouble = true;
+                newInfo.OtherSubtitleInfo = pairedInfo;
             }
             #endregion
-            UniformAdd(beginTime, beginTime + time1);
+            UniformAdd(beginTime, beginTime + duration);
             SubtitleViewRefresh();
-            SetEditState(info2);
-            LocationInfo = info2;
+            SetEditState(newInfo);
+            LocationInfo = newInfo;
             RaisePropertyChanged("LocationInfo");
             // The delay gives the timeline time to create the new item's TextBox before it is
             // sought to and focused. The UI work is sent back to the dispatcher because it runs on
@@ -711,8 +711,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 Thread.Sleep(600);
                 Application.Current.Dispatcher.Invoke(() =>
                 {
-                    PlayCommand.Execute(info2);
-                    var textBox = info2.InputTextBox as TextBox;
+                    PlayCommand.Execute(newInfo);
+                    var textBox = newInfo.InputTextBox as TextBox;
                     if (textBox != null)
                     {
                         textBox.Focus();

@@ -1156,8 +1156,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
         private void DistinguishCommandImpl(object obj)
         {
             // A null parameter counts as checked.
-            var checked1 = Convert.ToBoolean(obj ?? true);
-            if (checked1)
+            var isChecked = Convert.ToBoolean(obj ?? true);
+            if (isChecked)
             {
                 if (HasSource)
                 {
@@ -1169,11 +1169,11 @@ namespace Zenvitor.LightEditorPro.ViewModels
                         return;
                     }
                 }
-                HasSpeakerSelected = checked1;
+                HasSpeakerSelected = isChecked;
             }
             else
             {
-                HasSpeakerSelected = checked1;
+                HasSpeakerSelected = isChecked;
             }
             TranslateEquity.RefreshEquity(TaskId ?? "", SpeakerIdentification);
         }
