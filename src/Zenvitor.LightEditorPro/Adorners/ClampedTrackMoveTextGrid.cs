@@ -115,7 +115,7 @@ namespace Zenvitor.LightEditorPro.Adorners
                     var pos = e.GetPosition(List);
                     deltaHorizontal = Math.Round(pos.X - MdPoint.X, 2);
 
-                    var te = VM.TotalWidth;
+                    var totalWidth = VM.TotalWidth;
 
                     var previousleft = Segment.TrackLeft;
 
@@ -146,7 +146,7 @@ namespace Zenvitor.LightEditorPro.Adorners
                         }
                         var nex = SourceItems.Where(p => p.TrackLeft > Segment.TrackLeft)
                             .OrderBy(p => p.TrackLeft).FirstOrDefault();
-                        var pRight = nex == null ? te : nex.TrackLeft;
+                        var pRight = nex == null ? totalWidth : nex.TrackLeft;
                         if (deltaHorizontal > pRight - (oldleft + oldwidth)) {
                             deltaHorizontal = pRight - (oldleft + oldwidth);
 

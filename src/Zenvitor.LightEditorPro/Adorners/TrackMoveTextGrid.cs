@@ -194,16 +194,16 @@ namespace Zenvitor.LightEditorPro.Adorners
             }
             // Every gap gets the fixed track height of 20, the same height as the dragged
             // rectangle, so containment depends only on horizontal extent.
-            var ch = 20d;
+            var trackHeight = 20d;
             //临时移动位置不计算在条件内
             var cur = this.Segment;
-            var le = this.sourceItems;
-            var w = sourceVM.TotalWidth;
+            var items = this.sourceItems;
+            var totalWidth = sourceVM.TotalWidth;
 
             if (CanJumpMove) {
                 // The block being dragged is left out, otherwise its own span would split the gap
                 // it sits in.
-                var others = le.Where(p => p != cur)
+                var others = items.Where(p => p != cur)
                    .OrderBy(p => p.TrackLeft).ToList();
                 // Running right edge of the last block seen; gaps are measured from here to the
                 // next block's left edge.
@@ -219,7 +219,7 @@ namespace Zenvitor.LightEditorPro.Adorners
                         // ending at 50 and starting at 120 leave a gap of 70, usable for a block
                         // up to 70 wide.
                         if (gap > 0 && gap >= cur.TrackWidth) {
-                            rects.Add(new Rect(new Point(lastRight, 0), new Size(others[i].TrackLeft - lastRight, ch)));
+                            rects.Add(new Rect(new Point(lastRight, 0), new Size(others[i].TrackLeft - lastRight, trackHeight)));
                         }
                         lastRight = others[i].TrackLeft + others[i].TrackWidth;
                     }
@@ -230,21 +230,21 @@ namespace Zenvitor.LightEditorPro.Adorners
                 }
                 // The stretch after the last block up to the total track width is always added,
                 // even if it is narrower than the block.
-                rects.Add(new Rect(new Point(lastRight, 0), new Size(w - lastRight, ch)));
+                rects.Add(new Rect(new Point(lastRight, 0), new Size(totalWidth - lastRight, trackHeight)));
             }
             else {
                 // Without jumping, the only gap is the one between the nearest neighbours on each
                 // side, bounded by 0 and the total width.
-                var previous = le.Where(p => p != cur && p.TrackLeft <= cur.TrackLeft)
+                var previous = items.Where(p => p != cur && p.TrackLeft <= cur.TrackLeft)
                  .OrderByDescending(p => p.TrackLeft).FirstOrDefault();
                 var pLeft = previous == null ? 0 : previous.TrackLeft + previous.TrackWidth;
 
-                var next = le.Where(p => p != cur && p.TrackLeft >= cur.TrackLeft)
+                var next = items.Where(p => p != cur && p.TrackLeft >= cur.TrackLeft)
                     .OrderBy(p => p.TrackLeft).FirstOrDefault();
-                var pRight = next == null ? w : next.TrackLeft;
+                var pRight = next == null ? totalWidth : next.TrackLeft;
 
                 if ((pRight - pLeft) > 0) {
-                    rects.Add(new Rect(new Point(pLeft, 0), new Size(pRight - pLeft, ch)));
+                    rects.Add(new Rect(new Point(pLeft, 0), new Size(pRight - pLeft, trackHeight)));
                 }
             }
         }
