@@ -182,13 +182,13 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
             // Drawing is in client coordinates. The form extends past the region by the gripper
             // sizes, so with region X = 100 and a gripper width of 6 the form Left is 94 and the
             // border is drawn at x = 6. In fullscreen the offset is (0, 0).
-            var temp = RecRegion;
+            var region = RecRegion;
             using (var g = Graphics.FromImage(bitmap))
             {
                 g.Clear(Color.Transparent);
 
                 // This local, not the drawRegion field, is what gets drawn.
-                var drawRegion = temp;
+                var drawRegion = region;
                 //solid rectangle
 
                 drawRegion.Offset(-this.Left, -this.Top);

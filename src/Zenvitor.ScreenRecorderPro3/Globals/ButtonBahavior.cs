@@ -32,11 +32,11 @@ namespace Zenvitor.ScreenRecorderPro3.Globals
                     imageButton.ImageHeight = 16;
                     imageButton.Margin = new Thickness(0, 0, 5, 1);
                     var ToolTipEx = new Localization.LangTextExtension("Account");
-                    var temp = new ToolTip();
-                    temp.SetBinding(ToolTip.ContentProperty, ToolTipEx);
+                    var toolTip = new ToolTip();
+                    toolTip.SetBinding(ToolTip.ContentProperty, ToolTipEx);
                     var style = (Style)Application.Current.Resources["ToolTipStyleGray"];
-                    temp.Style = style;
-                    imageButton.ToolTip = temp;
+                    toolTip.Style = style;
+                    imageButton.ToolTip = toolTip;
                 }
                 else
                 {
@@ -49,11 +49,11 @@ namespace Zenvitor.ScreenRecorderPro3.Globals
                     imageButton.ImageHeight = 25;
                     imageButton.Margin = new Thickness(0, 0, 15, 1);
                     var ToolTipEx = new Localization.LangTextExtension("Activate") ;
-                    var temp = new ToolTip();
-                    temp.SetBinding(ToolTip.ContentProperty, ToolTipEx);
+                    var toolTip = new ToolTip();
+                    toolTip.SetBinding(ToolTip.ContentProperty, ToolTipEx);
                     var style = (Style)Application.Current.Resources["ToolTipStyleGray"];
-                    temp.Style = style;
-                    imageButton.ToolTip = temp;
+                    toolTip.Style = style;
+                    imageButton.ToolTip = toolTip;
                 }
             }
         }

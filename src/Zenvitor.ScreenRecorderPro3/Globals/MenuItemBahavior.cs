@@ -18,28 +18,28 @@ namespace Zenvitor.ScreenRecorderPro3.Globals
         {
             if (sender is Controls.MenuItemEx)
             {
-                var temp = (sender as Controls.MenuItemEx);
-                switch (temp.Tag.ToString())
+                var menuItem = (sender as Controls.MenuItemEx);
+                switch (menuItem.Tag.ToString())
                 {
                     case "Help":
                         if (App.IsEaseUS)
                         {
-                            temp.ImageWidth = 16;
-                            temp.ImageHeight = 16;
-                            temp.HoverImage = Helpers.ImageResFileHelper.GetSvgImage("menu-hover");
-                            temp.NormalImage = Helpers.ImageResFileHelper.GetSvgImage("menu-normal");
-                            temp.PressedImage = Helpers.ImageResFileHelper.GetSvgImage("menu-down");
+                            menuItem.ImageWidth = 16;
+                            menuItem.ImageHeight = 16;
+                            menuItem.HoverImage = Helpers.ImageResFileHelper.GetSvgImage("menu-hover");
+                            menuItem.NormalImage = Helpers.ImageResFileHelper.GetSvgImage("menu-normal");
+                            menuItem.PressedImage = Helpers.ImageResFileHelper.GetSvgImage("menu-down");
                             var ToolTipEx = new Localization.LangTextExtension("Help");
                             var toolTip = new ToolTip();
                             toolTip.SetBinding(ToolTip.ContentProperty, ToolTipEx);
                             var style = (Style)Application.Current.Resources["ToolTipStyleGray"];
                             toolTip.Style = style;
-                            temp.ToolTip = toolTip;
+                            menuItem.ToolTip = toolTip;
                         }
                         break;
                     case "More":
                         var LangMore = (new Localization.LangTextExtension("More"));
-                        temp.SetBinding(MenuItem.HeaderProperty, LangMore);
+                        menuItem.SetBinding(MenuItem.HeaderProperty, LangMore);
                         break;
                 }
             }

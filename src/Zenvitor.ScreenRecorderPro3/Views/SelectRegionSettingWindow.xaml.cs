@@ -322,13 +322,13 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 {
                     // The old region is saved so a locked ratio uses the previous proportions. For
                     // 1280x720 with width typed as 1920, height becomes 1920*720/1280 = 1080.
-                    var temp = this.SelectedRegion;
+                    var oldRegion = this.SelectedRegion;
                     SetRegionWidth(width);
                     if (IsLockedRatio)
                     {
                         // Uses the width after clamping, so the ratio still holds when the typed
                         // width was cut to fit the screen. Integer division rounds down.
-                        SetRegionHeight(this.SelectedRegion.Width * temp.Height / temp.Width);
+                        SetRegionHeight(this.SelectedRegion.Width * oldRegion.Height / oldRegion.Width);
                     }
                 }
             }
@@ -344,11 +344,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             {
                 if (height > 0)
                 {
-                    var temp = this.SelectedRegion;
+                    var oldRegion = this.SelectedRegion;
                     SetRegionHeight(height);
                     if (IsLockedRatio)
                     {
-                        SetRegionWidth(this.SelectedRegion.Height * temp.Width / temp.Height);
+                        SetRegionWidth(this.SelectedRegion.Height * oldRegion.Width / oldRegion.Height);
                     }
                 }
             }

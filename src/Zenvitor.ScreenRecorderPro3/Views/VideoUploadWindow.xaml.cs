@@ -138,7 +138,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         {
             try
             {
-                var temp = qrcodeImage.Source;
+                var qrcodeSource = qrcodeImage.Source;
                 // Make a DrawingVisual to make a screen
                 // representation of the Visual.
                 var dVisual = new System.Windows.Media.DrawingVisual();
@@ -146,12 +146,12 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 using (var dc = dVisual.RenderOpen())
                 {
                     // Make a rectangle the size of the Visual.
-                    dc.DrawImage(temp, new Rect(0, 0, temp.Width, temp.Height));
+                    dc.DrawImage(qrcodeSource, new Rect(0, 0, qrcodeSource.Width, qrcodeSource.Height));
                 }
 
                 // At 96 DPI one device-independent unit is one pixel, so the bitmap matches the
                 // image size; fractional sizes are truncated.
-                var target = new System.Windows.Media.Imaging.RenderTargetBitmap((int)temp.Width, (int)temp.Height,
+                var target = new System.Windows.Media.Imaging.RenderTargetBitmap((int)qrcodeSource.Width, (int)qrcodeSource.Height,
                                                                                   96, 96, System.Windows.Media.PixelFormats.Default);
                 target.Render(dVisual);
 

@@ -33,7 +33,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
         private bool isMouseDown = false;
         bool cancel = false;
         Point mouseDownPosion = new Point(0, 0);
-        Rect tempRect = new Rect(0, 0, 0, 0);
+        Rect selectionRect = new Rect(0, 0, 0, 0);
         Rect desktopRect = new Rect(0, 0, 0, 0);
         RecRegionSelectViewModel vm = null;
         WindowDetails desktop;
@@ -127,7 +127,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
 
             // The chosen area goes to the view model, relative to the overlay origin as
             // ConvertRegionRect expects.
-            vm.RegionRect = new Rectangle((int)tempRect.X, (int)tempRect.Y, (int)tempRect.Width, (int)tempRect.Height);
+            vm.RegionRect = new Rectangle((int)selectionRect.X, (int)selectionRect.Y, (int)selectionRect.Width, (int)selectionRect.Height);
             vm.OKCommand?.Execute(null);
             vm.CloseCommand?.Execute(null);
         }
@@ -161,11 +161,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
 
             if (isMouseDown)
             {
-                tempRect.Location = new Point(Math.Min(mouseDownPosion.X, location.X), Math.Min(mouseDownPosion.Y, location.Y));
-                tempRect.Width = Math.Abs(location.X - mouseDownPosion.X);
-                tempRect.Height = Math.Abs(location.Y - mouseDownPosion.Y);
+                selectionRect.Location = new Point(Math.Min(mouseDownPosion.X, location.X), Math.Min(mouseDownPosion.Y, location.Y));
+                selectionRect.Width = Math.Abs(location.X - mouseDownPosion.X);
+                selectionRect.Height = Math.Abs(location.Y - mouseDownPosion.Y);
 
-                rect.Rect = tempRect;
+                rect.Rect = selectionRect;
                 // The four gray panels mask everything outside the selection; each size is clamped
                 // at 0 so it never goes negative near the edges.
                 leftGrayRect.Width = Math.Max(rect.Rect.Left, 0);
@@ -181,46 +181,46 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
             }
             else if (vm?.WinDetails != null)
             {
-                List<WindowDetails> temp = vm?.WinDetails;
-                WindowDetails tempWin = null;
+                List<WindowDetails> winDetails = vm?.WinDetails;
+                WindowDetails hitWindow = null;
                 try
                 {
                     // Window hit-testing uses device pixels, so the window-relative point is
                     // shifted to screen coordinates and then scaled.
                     double x = (location.X + desktopRect.X).ToDeviceDependent();
                     double y = (location.Y + desktopRect.Y).ToDeviceDependent();
-                    foreach (WindowDetails wd in temp)
+                    foreach (WindowDetails wd in winDetails)
                     {
                         if (wd.Contains(x, y))
                         {
                             WindowDetails wdd = wd.FindChildUnderPoint(x, y, true);
                             // The first window containing the point is taken. A match whose child
                             // is at least as large in both dimensions as an earlier candidate is
-                            // skipped, but tempWin is only set right before the break, so this
+                            // skipped, but hitWindow is only set right before the break, so this
                             // branch is reached only if that changes.
-                            if (tempWin != null && (wdd.WindowRect.Width >= tempWin.WindowRect.Width && wdd.WindowRect.Height >= tempWin.WindowRect.Height))
+                            if (hitWindow != null && (wdd.WindowRect.Width >= hitWindow.WindowRect.Width && wdd.WindowRect.Height >= hitWindow.WindowRect.Height))
                             {
                                 continue;
                             }
                             else
                             {
-                                tempWin = wdd;
+                                hitWindow = wdd;
                                 break;
                             }
                         }
                     }
 
-                    if (tempWin != null)
+                    if (hitWindow != null)
                     {
-                        Console.WriteLine(tempWin.ClassName + "::" + tempWin.Text + "::" + tempWin.Handle.ToString());
-                        var r = tempWin.WindowRect.ToDeviceIndependent();
+                        Console.WriteLine(hitWindow.ClassName + "::" + hitWindow.Text + "::" + hitWindow.Handle.ToString());
+                        var r = hitWindow.WindowRect.ToDeviceIndependent();
                         // The window rectangle is converted to DIPs and made relative to the
                         // overlay origin.
-                        tempRect.Location = new Point(r.Location.X - desktopRect.X, r.Location.Y - desktopRect.Y);
-                        tempRect.Width = r.Size.Width;
-                        tempRect.Height = r.Size.Height;
+                        selectionRect.Location = new Point(r.Location.X - desktopRect.X, r.Location.Y - desktopRect.Y);
+                        selectionRect.Width = r.Size.Width;
+                        selectionRect.Height = r.Size.Height;
 
-                        rect.Rect = tempRect;
+                        rect.Rect = selectionRect;
                         leftGrayRect.Width = Math.Max(rect.Rect.Left, 0);
                         topGrayRect.Height = Math.Max(rect.Rect.Top, 0);
                         rightGrayRect.Width = Math.Max(this.ActualWidth - rect.Rect.Left - rect.Rect.Width, 0);
