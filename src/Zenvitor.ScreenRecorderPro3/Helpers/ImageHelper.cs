@@ -584,13 +584,13 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                     // After turning about the centre the rotated image sits off-origin by half the
                     // width minus height on both axes, and this shift cancels that. For 4000x3000
                     // the shift is (500, 500).
-                    var tempA = (imgsrc.PixelWidth - imgsrc.PixelHeight) / 2;
-                    dc.PushTransform(new System.Windows.Media.TranslateTransform(tempA, tempA));
+                    var shift = (imgsrc.PixelWidth - imgsrc.PixelHeight) / 2;
+                    dc.PushTransform(new System.Windows.Media.TranslateTransform(shift, shift));
                 }
                 else if (orientation == 270)
                 {
-                    var tempA = (-imgsrc.PixelWidth + imgsrc.PixelHeight) / 2;
-                    dc.PushTransform(new System.Windows.Media.TranslateTransform(tempA, tempA));
+                    var shift = (-imgsrc.PixelWidth + imgsrc.PixelHeight) / 2;
+                    dc.PushTransform(new System.Windows.Media.TranslateTransform(shift, shift));
                 }                
                 dc.DrawImage(imgsrc, new Rect(0, 0, imgsrc.PixelWidth, imgsrc.PixelHeight));
                 dc.Close();

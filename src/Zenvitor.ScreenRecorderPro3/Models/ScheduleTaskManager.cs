@@ -530,16 +530,16 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         {
             try
             {
-                var tmpList = new List<ScheduleTask>();
+                var taskListCopy = new List<ScheduleTask>();
 
                 lock (taskListMutexObj)
                 {
-                    tmpList.AddRange(taskList);
+                    taskListCopy.AddRange(taskList);
                 }
 
                 // 序列化
                 // 将可序列化的任务列表序列化为XML格式
-                ScheduleTaskIO.SaveTaskListToXml(tmpList);
+                ScheduleTaskIO.SaveTaskListToXml(taskListCopy);
             }
             catch (Exception e)
             {
@@ -553,15 +553,15 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             try
             {
                 // 反序列化
-                var tmpList = ScheduleTaskIO.ReadTaskListFormXml();
+                var savedTasks = ScheduleTaskIO.ReadTaskListFormXml();
                 
-                if (tmpList != null)
+                if (savedTasks != null)
                 {
                     // While reading, outdated tasks are dropped and only the first of several
                     // tasks with the same name is kept.
                     var dic = new Dictionary<string, ScheduleTask>();
 
-                    foreach (var task in tmpList)
+                    foreach (var task in savedTasks)
                     {
                         // 任务同样检测是否已过期
                         if (task == null) continue;

@@ -41,8 +41,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         /// </summary>
         public SynchronizationContext _synchronizationContext = SynchronizationContext.Current;
         public bool IsShowDialog = true;
-        private int tempHeight = 0;
-        private int tempWidth = 0;
+        private int lastFrameHeight = 0;
+        private int lastFrameWidth = 0;
         public IntPtr ShowingDialogWindow { get; set; }
         public IntPtr Handle { get; set; }
         public override object param { get; set; }
@@ -408,7 +408,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         {
             // A frame whose size differs from the last one is always flagged as a size change. The
             // first frame is flagged too, because the stored size starts at 0x0.
-            if (tempHeight != height || tempWidth != width)
+            if (lastFrameHeight != height || lastFrameWidth != width)
             {
                 sizeChange = true;
             }
@@ -416,8 +416,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             // Width keeps the frame's aspect ratio at the fixed height, e.g. 1280x720 gives 394 *
             // 1280 / 720 ≈ 700.4.
             this.FrameWidth = this.FrameHeight * width / height;
-            tempHeight = height;
-            tempWidth = width;
+            lastFrameHeight = height;
+            lastFrameWidth = width;
             CameraDeviceNewFrameHandler?.Invoke(buff, width, height, sizeChange);
         }
 

@@ -701,7 +701,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         {
             var files = Directory.GetFiles(AppSettings.UserAppDataDir);
             bool hasTmp = false;
-            string tmpPath = "";
+            string originalPath = "";
             string tmpFile = "";
             foreach (var f in files)
             {
@@ -709,14 +709,14 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 {
                     hasTmp = true;
                     tmpFile = f;
-                    tmpPath = File.ReadAllText(f);
-                    log.Info("Find tmp file: " + f + ", orginal path is " + tmpPath);
+                    originalPath = File.ReadAllText(f);
+                    log.Info("Find tmp file: " + f + ", orginal path is " + originalPath);
                     break;
                 }
             }
-            if (hasTmp && !string.IsNullOrEmpty(tmpPath))
+            if (hasTmp && !string.IsNullOrEmpty(originalPath))
             {
-                string tmpRecord = tmpPath + AppSettings.EncryptionExtension;
+                string tmpRecord = originalPath + AppSettings.EncryptionExtension;
                 if (File.Exists(tmpRecord))
                 {
                     log.Info("Find record temp file: " + tmpRecord);
@@ -725,11 +725,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     // On an automatic restart the repair runs without asking the user.
                     if (!App.IsRestart)
                     {
-                        doFix = MessageBoxDialogHelper.Show(Localization.Localization.Get("FileRecoverText") + "\n" + tmpPath, Localization.Localization.Get("FileRenew"), MessageBoxButton.YesNo) == MessageBoxResult.Yes;
+                        doFix = MessageBoxDialogHelper.Show(Localization.Localization.Get("FileRecoverText") + "\n" + originalPath, Localization.Localization.Get("FileRenew"), MessageBoxButton.YesNo) == MessageBoxResult.Yes;
                     }
                     if (doFix || App.IsRestart)
                     {
-                        var brokenFile = new VideoRepair() { BrokenFilePath = tmpRecord, RepairFilePath = tmpPath };
+                        var brokenFile = new VideoRepair() { BrokenFilePath = tmpRecord, RepairFilePath = originalPath };
                         VideoRepairDialogHelper.Show(this, brokenFile);
                         if (brokenFile.Result)
                         {

@@ -433,43 +433,43 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         /// </summary>
         private string GetTaskRestTime(int countDown)
         {
-            var tempTimeString = TimeHelper.SecondToFormattedTimeAddDay(countDown);
-            var tempTimes = tempTimeString.Split(':');
+            var formattedTime = TimeHelper.SecondToFormattedTimeAddDay(countDown);
+            var timeParts = formattedTime.Split(':');
             // Any parse failure or too few parts returns an empty string rather than throwing into
             // the dispatcher callback.
             try
             {
-                if (tempTimes != null)
+                if (timeParts != null)
                 {
-                    if (int.Parse(tempTimes[0]) != 0)
+                    if (int.Parse(timeParts[0]) != 0)
                     {
-                        return (int.Parse(tempTimes[0]) + 1).ToString() + "d";
+                        return (int.Parse(timeParts[0]) + 1).ToString() + "d";
                     }
-                    else if (int.Parse(tempTimes[1]) != 0)
+                    else if (int.Parse(timeParts[1]) != 0)
                     {
-                        string tempStr;
-                        if (int.Parse(tempTimes[1]) != 23)
+                        string restTime;
+                        if (int.Parse(timeParts[1]) != 23)
                         {
-                            tempStr = (int.Parse(tempTimes[1]) + 1).ToString() + "h";
+                            restTime = (int.Parse(timeParts[1]) + 1).ToString() + "h";
                         }
                         else
                         {
-                            tempStr = "1d";
+                            restTime = "1d";
                         }
-                        return tempStr;
+                        return restTime;
                     }
-                    else if (int.Parse(tempTimes[2]) != 0)
+                    else if (int.Parse(timeParts[2]) != 0)
                     {
-                        string tempStr;
-                        if (int.Parse(tempTimes[2]) != 59)
+                        string restTime;
+                        if (int.Parse(timeParts[2]) != 59)
                         {
-                            tempStr = (int.Parse(tempTimes[2]) + 1).ToString() + "min";
+                            restTime = (int.Parse(timeParts[2]) + 1).ToString() + "min";
                         }
                         else
                         {
-                            tempStr = "1h";
+                            restTime = "1h";
                         }
-                        return tempStr;
+                        return restTime;
                     }
                     else
                     {

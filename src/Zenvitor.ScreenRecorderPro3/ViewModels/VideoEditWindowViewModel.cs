@@ -1776,11 +1776,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         {
             BehaviorStatistics.AddNewCount(RecordManager.EmptySecession, "clicks_of_view_mainlist");
 
-            IList tempList = param as IList;
+            IList selectedList = param as IList;
             RecordAVFile targetFile;
 
             if (param as IList != null)    //双击用
-                tempList = param as IList;
+                selectedList = param as IList;
             else
             {
                 // Besides a plain list, a list paired with a string is accepted. An empty list
@@ -1789,10 +1789,10 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 if (listTuple == null || listTuple.Item1 == null || listTuple.Item1.Count == 0)
                     return;
 
-                tempList = listTuple.Item1;
+                selectedList = listTuple.Item1;
             }
 
-            targetFile = (tempList != null && tempList.Count > 0) ? tempList[0] as RecordAVFile : null;
+            targetFile = (selectedList != null && selectedList.Count > 0) ? selectedList[0] as RecordAVFile : null;
 
             if (targetFile != null && !CheckFileExist(targetFile))
                 return;
@@ -1815,9 +1815,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
             try
             {
-                IList tempList = param as IList;
+                IList selectedList = param as IList;
 
-                RecordAVFile targetFile = (tempList != null && tempList.Count > 0) ? tempList[0] as RecordAVFile : null;
+                RecordAVFile targetFile = (selectedList != null && selectedList.Count > 0) ? selectedList[0] as RecordAVFile : null;
 
                 var canOperate = targetFile.FileProperties == enumFilePropertity.ScreenShotFiles || targetFile.CanOperate;
                 if (targetFile != null && canOperate && CheckFileExist(targetFile))
@@ -1836,8 +1836,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
         private void EditRecFileCommandImpl(object param)
         {
-            IList tempList = param as IList;
-            RecordAVFile targetFile = (tempList != null && tempList.Count > 0) ? tempList[0] as RecordAVFile : null;
+            IList selectedList = param as IList;
+            RecordAVFile targetFile = (selectedList != null && selectedList.Count > 0) ? selectedList[0] as RecordAVFile : null;
 
             var canOperate = targetFile != null && (targetFile.FileProperties == enumFilePropertity.ScreenShotFiles || targetFile.CanOperate);
             if (targetFile != null && canOperate && CheckFileExist(targetFile))
@@ -1887,8 +1887,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         {
             BehaviorStatistics.AddNewCount(RecordManager.EmptySecession, "clicks_of_open_folder_mainlist");
 
-            IList tempList = param as IList;
-            RecordAVFile targetFile = (tempList != null && tempList.Count > 0) ? tempList[0] as RecordAVFile : null;
+            IList selectedList = param as IList;
+            RecordAVFile targetFile = (selectedList != null && selectedList.Count > 0) ? selectedList[0] as RecordAVFile : null;
 
             if (targetFile != null)
             {
@@ -1903,8 +1903,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         private async void UploadCommandCommandImpl(object param)
         {
 
-            IList tempList = param as IList;
-            RecordAVFile targetFile = (tempList != null && tempList.Count > 0) ? tempList[0] as RecordAVFile : null;
+            IList selectedList = param as IList;
+            RecordAVFile targetFile = (selectedList != null && selectedList.Count > 0) ? selectedList[0] as RecordAVFile : null;
 
             //如果从窗口拖进文件，只需要上传打开的那个视频
             if (!string.IsNullOrEmpty(FilePath))
@@ -2333,8 +2333,8 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
         private void VideoEditingCommandImpl(object param)
         {
-            IList tempList = param as IList;
-            RecordAVFile targetFile = (tempList != null && tempList.Count > 0) ? tempList[0] as RecordAVFile : null;
+            IList selectedList = param as IList;
+            RecordAVFile targetFile = (selectedList != null && selectedList.Count > 0) ? selectedList[0] as RecordAVFile : null;
             if (targetFile != null)
                 UIRecOptions.Instance.VideoEditingCommand?.Execute(targetFile.FullPath);
         }
@@ -2443,10 +2443,10 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 }
             }
 
-            IList tempList = param as IList;
-            if (tempList != null && tempList.Count > 0)
+            IList selectedList = param as IList;
+            if (selectedList != null && selectedList.Count > 0)
             {
-                RecordAVFile targetFile = tempList[0] as RecordAVFile;
+                RecordAVFile targetFile = selectedList[0] as RecordAVFile;
 
                 VideoRenewControlViewModel vrcvm = new VideoRenewControlViewModel();
                 vrcvm.OwnerWindowVM = this;

@@ -644,12 +644,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         {
             IsUploading = true;
 
-            string tmpLangCode = Lang.GetLangCode(AppSettings.Language);
+            string langCode = Lang.GetLangCode(AppSettings.Language);
             // The upload service expects "dk" instead of "da" for Danish. Every other code passes
             // through unchanged.
-            tmpLangCode = tmpLangCode == "da" ? "dk" : tmpLangCode;
+            langCode = langCode == "da" ? "dk" : langCode;
 
-            var request = new VideoEditRequest(Title, tmpLangCode);
+            var request = new VideoEditRequest(Title, langCode);
             await recCloudUploader.DoUpload(Account.ApiToken, Account.Uid, FilePath, request);
         }
 

@@ -362,8 +362,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                             // Scales a 16-bit sample to percent, for example 16384 gives about 50
                             // and 32767 gives 100. Values above the maximum are clamped to 100;
                             // negative values are not clamped.
-                            var tmpValue = (datas[i] / 32767d) * 100;
-                            uidata[i] = tmpValue > 100 ? 100 : tmpValue;
+                            var percent = (datas[i] / 32767d) * 100;
+                            uidata[i] = percent > 100 ? 100 : percent;
                         }
                         try
                         {

@@ -1200,8 +1200,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             // unchanged.
             if (w > 0 && h > 0)
             {
-                Rectangle tempBounds = new Rectangle((int)x, (int)y, (int)w, (int)h);
-                tempBounds.Intersect(mdsb);
+                Rectangle bounds = new Rectangle((int)x, (int)y, (int)w, (int)h);
+                bounds.Intersect(mdsb);
                 SetWindowSize(x, y, w, h);
             }
         }
@@ -1364,9 +1364,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             {
                 // Unlike the rectangle path, the result is clipped to the screen bounds before it
                 // is applied.
-                Rectangle tempBounds = new Rectangle((int)x, (int)y, (int)w, (int)h);
-                tempBounds.Intersect(mdsb);
-                this.Bounds = tempBounds;
+                Rectangle bounds = new Rectangle((int)x, (int)y, (int)w, (int)h);
+                bounds.Intersect(mdsb);
+                this.Bounds = bounds;
             }
         }
 

@@ -76,16 +76,16 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         private void OnCurAudioVolumeChanged()
         {
             double times = 1f;
-            var tempVolume = dvm.UIRecOptions.CurAudioVolume * times;
+            var volume = dvm.UIRecOptions.CurAudioVolume * times;
             // Ring buffer of the last 10 volume samples; the modulo wraps the write slot while
             // audioVolumeIndex itself keeps counting up.
-            audioVolumes[audioVolumeIndex++ % 10] = tempVolume;
-            double tempVolumeSec = 0;
+            audioVolumes[audioVolumeIndex++ % 10] = volume;
+            double averageVolume = 0;
             // Always divides by 10, so until ten samples have arrived the average is pulled low;
             // e.g. after 2 samples of 0.5 the meter shows 0.1, not 0.5.
             for (int i = 0; i < audioVolumeIndex && i < 10; i++)
             {
-                tempVolumeSec += audioVolumes[i] / 10;
+                averageVolume += audioVolumes[i] / 10;
             }
             // The meter lives on its own dispatcher thread, so the update must be marshalled
             // there; if that thread has no dispatcher yet, the sample is dropped.
@@ -93,7 +93,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             {
                 if (spectrumCamera.IsVisible)
                 {
-                    spectrumCamera.SetData(new double[] { tempVolumeSec, tempVolumeSec, tempVolumeSec });
+                    spectrumCamera.SetData(new double[] { averageVolume, averageVolume, averageVolume });
                 }
             }));
         }

@@ -482,8 +482,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         private bool isZoomState;
         private bool isZoomFrozen;
         private Drawing.Rectangle zoomRect;
-        private Visibility tempRectBackVisibility;
-        private Visibility tempRectDashVisibility;
+        private Visibility savedRectBackVisibility;
+        private Visibility savedRectDashVisibility;
         private DispatcherTimer updateZoomRegionTimer;
         private int zoomTickCount;
         private void OnVMPropertyChanged(object sender, PropertyChangedEventArgs e)
@@ -508,8 +508,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
                         zoomTickCount = 0;
                         updateZoomRegionTimer.Start();
-                        tempRectBackVisibility = rectRecBack.Visibility;
-                        tempRectDashVisibility = rectRecDash.Visibility;
+                        savedRectBackVisibility = rectRecBack.Visibility;
+                        savedRectDashVisibility = rectRecDash.Visibility;
                         rectRecBack.Visibility = Visibility.Visible;
                         rectRecDash.Visibility = Visibility.Hidden;
                         rectRecDots.Visibility = Visibility.Visible;
@@ -530,8 +530,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                         if (updateZoomRegionTimer != null)
                         {
                             updateZoomRegionTimer.Stop();
-                            rectRecBack.Visibility = tempRectBackVisibility;
-                            rectRecDash.Visibility = tempRectDashVisibility;
+                            rectRecBack.Visibility = savedRectBackVisibility;
+                            rectRecDash.Visibility = savedRectDashVisibility;
                             rectRecDots.Visibility = Visibility.Hidden;
                             tbZoomTip.Visibility = Visibility.Collapsed;
                             // Leaving zoom sends the full region back to the recorder.

@@ -116,7 +116,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         {
             foreach (var item in vm.FixedRegionSizes)
             {
-                MenuItemEx tempItem = new MenuItemEx()
+                MenuItemEx sizeItem = new MenuItemEx()
                 {
                     ImageWidth = 10.45,
                     ImageHeight = 14.27,
@@ -124,20 +124,20 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     Tag = item,
                     IconMargin = new Thickness(5, 1, 0, 1)
                 };
-                tempItem.Command = vm.SetFixedSizeCommand;
-                tempItem.CommandParameter = tempItem.Tag;
-                tempItem.CheckedImage = ImageResFileHelper.GetSvgImage("selectedMenu");
+                sizeItem.Command = vm.SetFixedSizeCommand;
+                sizeItem.CommandParameter = sizeItem.Tag;
+                sizeItem.CheckedImage = ImageResFileHelper.GetSvgImage("selectedMenu");
 
                 if (item.IsScreenSize)
                 {
                     // Keeps a handle on the full-screen item so OnLanguageChanged can relabel it
                     // in place.
-                    screenMenuItemEx = tempItem;
+                    screenMenuItemEx = sizeItem;
                 }
-                meuRegions.Items.Add(tempItem);
+                meuRegions.Items.Add(sizeItem);
             }
 
-            MenuItemEx tempItem2 = new MenuItemEx()
+            MenuItemEx customItem = new MenuItemEx()
             {
                 ImageWidth = 10.45,
                 ImageHeight = 14.27,
@@ -146,8 +146,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             };
             // The Custom header is bound through LangTextExtension, so it follows language changes
             // without the menu being rebuilt.
-            tempItem2.SetBinding(HeaderedItemsControl.HeaderProperty, new LangTextExtension("CustomSize"));
-            meuRegions.Items.Add(tempItem2);
+            customItem.SetBinding(HeaderedItemsControl.HeaderProperty, new LangTextExtension("CustomSize"));
+            meuRegions.Items.Add(customItem);
         }
 
         private void SetHistoryMenuItem()
@@ -161,7 +161,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 // mark; location is ignored, so several sizes that are equal would all be checked.
                 if (item.Size.Width == UIRecOptions.Instance.SelectedRegion.Width && item.Size.Height == UIRecOptions.Instance.SelectedRegion.Height)
                 {
-                    MenuItemEx tempItem = new MenuItemEx()
+                    MenuItemEx sizeItem = new MenuItemEx()
                     {
                         ImageWidth = 10.45,
                         ImageHeight = 14.27,
@@ -169,20 +169,20 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                         Tag = item,
                         IconMargin = new Thickness(5, 1, 0, 1)
                     };
-                    tempItem.Command = vm.SetFixedSizeCommand;
-                    tempItem.CommandParameter = tempItem.Tag;
-                    tempItem.CheckedImage = ImageResFileHelper.GetSvgImage("selectedMenu");
+                    sizeItem.Command = vm.SetFixedSizeCommand;
+                    sizeItem.CommandParameter = sizeItem.Tag;
+                    sizeItem.CheckedImage = ImageResFileHelper.GetSvgImage("selectedMenu");
 
                     if (item.IsScreenSize)
                     {
-                        screenMenuItemEx = tempItem;
+                        screenMenuItemEx = sizeItem;
                     }
-                    tempItem.IsChecked = true;
-                    meuRegions.Items.Add(tempItem);
+                    sizeItem.IsChecked = true;
+                    meuRegions.Items.Add(sizeItem);
                 }
                 else
                 {
-                    MenuItemEx tempItem = new MenuItemEx()
+                    MenuItemEx sizeItem = new MenuItemEx()
                     {
                         ImageWidth = 10.45,
                         ImageHeight = 14.27,
@@ -190,29 +190,29 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                         Tag = item,
                         IconMargin = new Thickness(5, 1, 0, 1)
                     };
-                    tempItem.Command = vm.SetFixedSizeCommand;
-                    tempItem.CommandParameter = tempItem.Tag;
-                    tempItem.CheckedImage = ImageResFileHelper.GetSvgImage("selectedMenu");
+                    sizeItem.Command = vm.SetFixedSizeCommand;
+                    sizeItem.CommandParameter = sizeItem.Tag;
+                    sizeItem.CheckedImage = ImageResFileHelper.GetSvgImage("selectedMenu");
 
                     if (item.IsScreenSize)
                     {
-                        screenMenuItemEx = tempItem;
+                        screenMenuItemEx = sizeItem;
                     }
-                    meuRegions.Items.Add(tempItem);
+                    meuRegions.Items.Add(sizeItem);
                 }
                 
 
             }
 
-            MenuItemEx tempItem2 = new MenuItemEx()
+            MenuItemEx customItem = new MenuItemEx()
             {
                 ImageWidth = 10.45,
                 ImageHeight = 14.27,
                 Command = vm.CustomRegionCommand,
                 IconMargin = new Thickness(5, 1, 0, 1)
             };
-            tempItem2.SetBinding(HeaderedItemsControl.HeaderProperty, new LangTextExtension("CustomSize"));
-            meuRegions.Items.Add(tempItem2);
+            customItem.SetBinding(HeaderedItemsControl.HeaderProperty, new LangTextExtension("CustomSize"));
+            meuRegions.Items.Add(customItem);
         }
 
         private void OnButtonShowingDropdown(ImageButton button, ContextMenu menu)
