@@ -92,20 +92,20 @@ namespace Zenvitor.ScreenRecorderPro3
             if (string.IsNullOrEmpty(input))
                 return;
             string args = "";
-            foreach (var str in input.Split('&'))
+            foreach (var pair in input.Split('&'))
             {
                 // Values are taken verbatim after the prefix with no URL decoding, and keys are
                 // matched case-sensitively.
-                if (str.StartsWith("parent=") && string.IsNullOrEmpty(parent))
-                    parent = GetValue(str, 7);
-                else if (str.StartsWith("lang=") && string.IsNullOrEmpty(lang))
-                    lang = GetValue(str, 5);
-                else if (str.StartsWith("channel=") && string.IsNullOrEmpty(channel))
-                    channel = GetValue(str, 8);
-                else if (str.StartsWith("handle=") && string.IsNullOrEmpty(handle))
-                    handle = GetValue(str, 7);
-                else if (str.StartsWith("args=") && string.IsNullOrEmpty(args))
-                    args = GetValue(str, 5);
+                if (pair.StartsWith("parent=") && string.IsNullOrEmpty(parent))
+                    parent = GetValue(pair, 7);
+                else if (pair.StartsWith("lang=") && string.IsNullOrEmpty(lang))
+                    lang = GetValue(pair, 5);
+                else if (pair.StartsWith("channel=") && string.IsNullOrEmpty(channel))
+                    channel = GetValue(pair, 8);
+                else if (pair.StartsWith("handle=") && string.IsNullOrEmpty(handle))
+                    handle = GetValue(pair, 7);
+                else if (pair.StartsWith("args=") && string.IsNullOrEmpty(args))
+                    args = GetValue(pair, 5);
             }
 
             // "args" carries Base64-encoded JSON; malformed JSON makes JObject.Parse throw to the

@@ -256,12 +256,12 @@ namespace Zenvitor.ScreenRecorderPro3
             /// valid call appends one entry, so the list keeps every compression in order,
             /// duplicates included. The list is created on first use and stays null until then.
             /// </summary>
-            public void SetData(string key, int value, long value1, long value2)
+            public void SetData(string key, int value, long sizeBefore, long sizeAfter)
             {
-                if (key == "compress_size" && value1 > 0 && value2 > 0)
+                if (key == "compress_size" && sizeBefore > 0 && sizeAfter > 0)
                 {
                     compress_sizes = compress_sizes ?? new List<compress_size_pair>();
-                    compress_sizes.Add(new compress_size_pair() { compress_mode = value, compress_size_before = value1, compress_size_after = value2 });
+                    compress_sizes.Add(new compress_size_pair() { compress_mode = value, compress_size_before = sizeBefore, compress_size_after = sizeAfter });
                 }
             }
         }

@@ -56,9 +56,9 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
             double all = 318;//进度条总长度
             // Up to the halfway point the fill grows 1.236 times as fast, so 0.5 maps to 0.618 of
             // 318 = 196.5; after that it grows at 0.764, so 1.0 reaches 196.5 + 121.5 = 318.
-            double reslut1 = percent > 0.5 ? all * 0.618 : all * percent * 1.236;
-            double result2 = percent > 0.5 ? ((all * percent - all * 0.5) * 0.764) : 0;
-            return reslut1 + result2;
+            double firstHalf = percent > 0.5 ? all * 0.618 : all * percent * 1.236;
+            double secondHalf = percent > 0.5 ? ((all * percent - all * 0.5) * 0.764) : 0;
+            return firstHalf + secondHalf;
         }
     }
 }

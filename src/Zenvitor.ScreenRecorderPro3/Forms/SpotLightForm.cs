@@ -174,26 +174,26 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
                     }
                     g.DrawEllipse(maskBoardPen, rectangle);
                 }
-                string str = string.Empty;
+                string tipText = string.Empty;
                 if(UIRecOptions.Instance.IsRecording)
                 {
-                    str = showSpotLightTip ? GetZoomTipText() : "";
-                    if (string.IsNullOrEmpty(str) == false)
+                    tipText = showSpotLightTip ? GetZoomTipText() : "";
+                    if (string.IsNullOrEmpty(tipText) == false)
                     {
                         int titleHeight = DpiHelper.GetScaledValue(38, ScaleXY.Y);
                         // A band 38 px high (scaled) directly above the circle, as wide as the
                         // circle.
                         Rectangle stringRect = new System.Drawing.Rectangle(rectangle.Left, rectangle.Top - titleHeight, rectangle.Width, titleHeight);
                         g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias;
-                        g.DrawString(str, DrawingFonts.Font20, Brushes.White, stringRect, StrFormat.HCentered);
+                        g.DrawString(tipText, DrawingFonts.Font20, Brushes.White, stringRect, StrFormat.HCentered);
                     }
                 }
                 else
                 {
-                    str = showSpotLightTip2 ? GetZoomTipText() : "";
-                    if(string.IsNullOrEmpty(str) == false)
+                    tipText = showSpotLightTip2 ? GetZoomTipText() : "";
+                    if(string.IsNullOrEmpty(tipText) == false)
                     {
-                        SizeF measureSize = g.MeasureString(str, DrawingFonts.Font20);
+                        SizeF measureSize = g.MeasureString(tipText, DrawingFonts.Font20);
                         float height = measureSize.Height + 10;
                         float width = measureSize.Width + 20;
                         // Padded by 20 px horizontally and 10 px vertically and centred on the
@@ -205,7 +205,7 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
                         g.FillRegion(maskBrush, regionOut);
 
                         g.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias;
-                        g.DrawString(str, DrawingFonts.Font20, Brushes.White, stringRect, StrFormat.BothCentered);
+                        g.DrawString(tipText, DrawingFonts.Font20, Brushes.White, stringRect, StrFormat.BothCentered);
                     }
                 }
             }

@@ -24,22 +24,22 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             /// </summary>
             public override string ToString()
             {
-                string str = "";
+                string displayText = "";
                 if (!string.IsNullOrEmpty(MainWindowText))
                 {
-                    str = MainWindowText;
+                    displayText = MainWindowText;
                 }
                 else if (!string.IsNullOrEmpty(FileDesc) && !string.IsNullOrWhiteSpace(FileDesc))
                 {
-                    str = FileDesc;
+                    displayText = FileDesc;
                 }
-                if (!string.IsNullOrEmpty(str))
+                if (!string.IsNullOrEmpty(displayText))
                 {
-                    if (str.Length > 60)
+                    if (displayText.Length > 60)
                     {
-                        str = str.Substring(0, 30) + "..." + str.Substring(str.Length - 30, 30);
+                        displayText = displayText.Substring(0, 30) + "..." + displayText.Substring(displayText.Length - 30, 30);
                     }
-                    return str;
+                    return displayText;
                 }
                 return ProcessName;
             }

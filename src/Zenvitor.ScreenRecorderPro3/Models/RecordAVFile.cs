@@ -199,11 +199,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       }
       set
       {
-        string str = FileNameHelper.RemoveErrorChars(value);
+        string cleanTitle = FileNameHelper.RemoveErrorChars(value);
         // The rename happens only if a title already exists, the cleaned title differs and the
         // move succeeds. Before FullPath is set, assigning a title does nothing, and no event
         // fires when the rename fails.
-        if (string.IsNullOrEmpty(this.fileTile) || !(this.fileTile != str) || !this.Rename(str))
+        if (string.IsNullOrEmpty(this.fileTile) || !(this.fileTile != cleanTitle) || !this.Rename(cleanTitle))
           return;
         this.PropertyChanged(this, new PropertyChangedEventArgs("FileTitle"));
         this.PropertyChanged(this, new PropertyChangedEventArgs("FileName"));
@@ -497,8 +497,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       string fullPath = this.FullPath;
       try
       {
-        string str = string.Format("{0}.{1}", newFileTiltle, this.fileExt);
-        string filepath = System.IO.Path.Combine(this.Directory, str);
+        string newFileName = string.Format("{0}.{1}", newFileTiltle, this.fileExt);
+        string filepath = System.IO.Path.Combine(this.Directory, newFileName);
         // FileInfo.MoveTo throws when the target exists, so a clashing name is replaced with a
         // free one instead of overwriting.
         if (System.IO.File.Exists(filepath))
@@ -545,8 +545,8 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       string fullPath = this.FullPath;
       try
       {
-        string str = string.Format("{0}.{1}", newFileTiltle, this.fileExt);
-        string filepath = System.IO.Path.Combine(this.Directory, str);
+        string newFileName = string.Format("{0}.{1}", newFileTiltle, this.fileExt);
+        string filepath = System.IO.Path.Combine(this.Directory, newFileName);
         if (System.IO.File.Exists(filepath))
           filepath = Zenvitor.CommUtilities.Utils.GetNoDuplicateName(filepath);
         new FileInfo(this.FullPath).MoveTo(filepath);

@@ -350,13 +350,13 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             {
               // A screenshot without Duration gets its pixel size, for example "1920*1080". Opening
               // the image reads the file, and a failure there aborts the whole save.
-              string str = recordAvFile.Duration;
-              if (str == null)
+              string duration = recordAvFile.Duration;
+              if (duration == null)
               {
                 using (Bitmap bitmap = new Bitmap(recordAvFile.FullPath))
-                  str = bitmap.Width.ToString() + "*" + bitmap.Height.ToString();
+                  duration = bitmap.Width.ToString() + "*" + bitmap.Height.ToString();
               }
-              content1.Add(new XElement("Item", new XAttribute("File", recordAvFile.FullPath), new XAttribute("Size", recordAvFile.Size), new XAttribute("Duration", str)));
+              content1.Add(new XElement("Item", new XAttribute("File", recordAvFile.FullPath), new XAttribute("Size", recordAvFile.Size), new XAttribute("Duration", duration)));
             }
             XDocument content2 = new XDocument(new XDeclaration("1.0", "utf-8", "yes"), new object[0]);
             content2.Add(content1);

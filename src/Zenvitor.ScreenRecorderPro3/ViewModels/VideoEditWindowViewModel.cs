@@ -2268,11 +2268,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     {
                         // Walks backwards so removals do not shift the indices still to be
                         // visited.
-                        for (int num = RecordAVFileList.FileList.Count - 1; num > -1; num--)
+                        for (int i = RecordAVFileList.FileList.Count - 1; i > -1; i--)
                         {
-                            if (RecordAVFileList.FileList[num] != null && !File.Exists(RecordAVFileList.FileList[num].FullPath))
+                            if (RecordAVFileList.FileList[i] != null && !File.Exists(RecordAVFileList.FileList[i].FullPath))
                             {
-                                RecordAVFileList.RemoveAt(RecordAVFileList.FileList[num], num);
+                                RecordAVFileList.RemoveAt(RecordAVFileList.FileList[i], i);
                             }
                         }
                     }
@@ -2292,14 +2292,14 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             if (list != null && list.Count > 0)
             {
                 List<RecordAVFile> filesToMerge = new List<RecordAVFile>();
-                foreach (object item2 in list)
+                foreach (object item in list)
                 {
 
                     // Only non-audio AV files are merged. Screenshots and audio in the selection
                     // are left out.
-                    if (item2 != null && item2 is RecordAVFile && (item2 as RecordAVFile).FileProperties == enumFilePropertity.AVFiles && !(item2 as RecordAVFile).IsAudio)
+                    if (item != null && item is RecordAVFile && (item as RecordAVFile).FileProperties == enumFilePropertity.AVFiles && !(item as RecordAVFile).IsAudio)
                     {
-                        filesToMerge.Add(item2 as RecordAVFile);
+                        filesToMerge.Add(item as RecordAVFile);
                     }
                 }
                 BehaviorStatistics.RealTimeSetDataNew("clicks_of_merge_start_mainlist", "1");

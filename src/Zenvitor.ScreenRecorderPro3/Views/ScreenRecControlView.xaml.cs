@@ -1023,7 +1023,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             {
                 return;
             }
-            string num = "";
+            string screenNumber = "";
             if (meuScreens.Items.Count > 0)
             {
                 foreach (var x in meuScreens.Items)
@@ -1041,17 +1041,17 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                             // ("ScreenShow" plus i + 1), so the last character is taken as the
                             // number.
                             if (!string.IsNullOrEmpty(n))
-                                num = n.Substring(n.Length - 1);
+                                screenNumber = n.Substring(n.Length - 1);
                         }
                     }
                 }
             }
 
             // With screen devices present, the numbered description is used. If no item is
-            // checked, num stays empty.
+            // checked, screenNumber stays empty.
             if (vm.UIRecOptions.ScreenDevices.Length != 0)
             {
-                DescribeAllScreen = Localization.Localization.Get("DescribeAllScreen2") + num;
+                DescribeAllScreen = Localization.Localization.Get("DescribeAllScreen2") + screenNumber;
             }
             else
             {
