@@ -24,7 +24,7 @@ namespace Zenvitor.ScreenRecorderPro3.Drawing
     }
 
     /// <summary>The cursor of the on-screen drawing board.</summary>
-    static class CustomCursors2
+    static class WpfCustomCursors
     {
         public static readonly System.Windows.Input.Cursor RecEditCross = System.Windows.Input.Cursors.Cross;
     }

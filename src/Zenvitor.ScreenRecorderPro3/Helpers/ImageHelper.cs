@@ -186,7 +186,7 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
         /// horizontally 30 pixels from the top, sized by rectangle; rectangle's X and Y are
         /// ignored. Returns a temp PNG path or null.
         /// </summary>
-        public static string SaveImageToTempFile2(Image image, int width, int height,Image imageMark, Rectangle rectangle)
+        public static string SaveLetterboxedImageToTempFile(Image image, int width, int height,Image imageMark, Rectangle rectangle)
         {
             if (image == null)
             {

@@ -204,12 +204,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     // empty rectangle.
                     if (!RegisterMgr.IsRegistered)
                     {
-                        EditImageInfo.HeadImagePath = ImageHelper.SaveImageToTempFile2(img, (int)EditImageInfo.ImageSize.Width, (int)EditImageInfo.ImageSize.Height,
+                        EditImageInfo.HeadImagePath = ImageHelper.SaveLetterboxedImageToTempFile(img, (int)EditImageInfo.ImageSize.Width, (int)EditImageInfo.ImageSize.Height,
                             AppSettings.Language == "ChineseSimplified" ? Resources.ZHlogoPrint : Resources.logoPrint ,CalcWatermarkImageBounds((AppSettings.Language == "ChineseSimplified" ? Resources.ZHlogoPrint : Resources.logoPrint)));
                     }
                     else
                     {
-                        EditImageInfo.HeadImagePath = ImageHelper.SaveImageToTempFile2(img, (int)EditImageInfo.ImageSize.Width, (int)EditImageInfo.ImageSize.Height,null,Rectangle.Empty);//保存片头
+                        EditImageInfo.HeadImagePath = ImageHelper.SaveLetterboxedImageToTempFile(img, (int)EditImageInfo.ImageSize.Width, (int)EditImageInfo.ImageSize.Height,null,Rectangle.Empty);//保存片头
                     }
 
 
@@ -236,12 +236,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 {
                     if (!RegisterMgr.IsRegistered)
                     {
-                        EditImageInfo.TailImagePath = ImageHelper.SaveImageToTempFile2(img, (int)EditImageInfo.ImageSize.Width, (int)EditImageInfo.ImageSize.Height,
+                        EditImageInfo.TailImagePath = ImageHelper.SaveLetterboxedImageToTempFile(img, (int)EditImageInfo.ImageSize.Width, (int)EditImageInfo.ImageSize.Height,
                            AppSettings.Language == "ChineseSimplified" ? Resources.ZHlogoPrint : Resources.logoPrint, CalcWatermarkImageBounds((AppSettings.Language == "ChineseSimplified" ? Resources.ZHlogoPrint : Resources.logoPrint)));
                     }
                     else
                     {
-                        EditImageInfo.TailImagePath = ImageHelper.SaveImageToTempFile2(img, (int)EditImageInfo.ImageSize.Width, (int)EditImageInfo.ImageSize.Height, null, Rectangle.Empty);
+                        EditImageInfo.TailImagePath = ImageHelper.SaveLetterboxedImageToTempFile(img, (int)EditImageInfo.ImageSize.Width, (int)EditImageInfo.ImageSize.Height, null, Rectangle.Empty);
                     }
 
                     

@@ -669,7 +669,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 			IsHided = this.Width == minWidth;
 		}
 
-		private void MoveRight2()
+		private void MoveRightByMargin()
 		{
 			double offset = 20;
 			double left = rootGrid.Margin.Left;

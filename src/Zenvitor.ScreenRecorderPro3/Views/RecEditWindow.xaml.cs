@@ -569,7 +569,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
         private void UpdateMouseCursor(object sender, EventArgs e)
         {
-            Cursor = EditMode == EditMode.None ? Cursors.Arrow : CustomCursors2.RecEditCross;
+            Cursor = EditMode == EditMode.None ? Cursors.Arrow : WpfCustomCursors.RecEditCross;
             UpdateLayout(); // the cursor did not update immediately
         }
 

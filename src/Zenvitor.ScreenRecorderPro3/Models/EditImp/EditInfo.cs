@@ -111,7 +111,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models.EditImp
 
                 if (img != null)
                 {
-                    HeadImagePath = ImageHelper.SaveImageToTempFile2(img, (int)ImageSize.Width, (int)ImageSize.Height, null, Rectangle.Empty);//图片保存到临时路径
+                    HeadImagePath = ImageHelper.SaveLetterboxedImageToTempFile(img, (int)ImageSize.Width, (int)ImageSize.Height, null, Rectangle.Empty);//图片保存到临时路径
                     if (!string.IsNullOrEmpty(HeadImagePath) == false)
                         return false;
                 }
@@ -125,7 +125,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models.EditImp
 
                 if (img != null)
                 {
-                    TailImagePath = ImageHelper.SaveImageToTempFile2(img, (int)ImageSize.Width, (int)ImageSize.Height, null, Rectangle.Empty);//图片保存到临时路径
+                    TailImagePath = ImageHelper.SaveLetterboxedImageToTempFile(img, (int)ImageSize.Width, (int)ImageSize.Height, null, Rectangle.Empty);//图片保存到临时路径
                     if (!string.IsNullOrEmpty(TailImagePath) == false)
                         return false;
                 }

@@ -145,7 +145,7 @@ namespace Zenvitor.ScreenRecorderPro3.Recording.Edit {
 
             List<Point> controlPoints = new List<Point>();
             for (int k = 0; k < pts.Count; k++) {
-                controlPoints.AddRange(this.Control1(pts, k));
+                controlPoints.AddRange(this.GetControlPoints(pts, k));
             }
 
             for (int i = 1; i < pts.Count; i++) {
@@ -165,7 +165,7 @@ namespace Zenvitor.ScreenRecorderPro3.Recording.Edit {
         /// pulled to 60% of their distance from it. At the ends, the point itself replaces the
         /// missing midpoint.
         /// </summary>
-        public List<Point> Control1(List<Point> list, int n) {
+        public List<Point> GetControlPoints(List<Point> list, int n) {
             List<Point> pts = new List<Point>();
             pts.Add(new Point());
             pts.Add(new Point());
