@@ -170,14 +170,14 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
                     // below Minimum + 1. Example: Minimum 0, Maximum 100, SelectionEnd 40 gives
                     // max 39.
                     double diff = Maximum - Minimum, min = Minimum, max = Math.Max(Minimum + 1, Math.Min(SelectionEnd, Maximum) - 1), old = SelectionStart;
-                    double change1;
+                    double valueChange;
                     if (Orientation == Orientation.Horizontal)
-                        change1 = diff * change.X / track.ActualWidth;
+                        valueChange = diff * change.X / track.ActualWidth;
                     else
-                        change1 = diff * change.Y / track.ActualHeight;
+                        valueChange = diff * change.Y / track.ActualHeight;
                     // The cast to long truncates toward zero, so sub-unit drag steps are lost and
                     // the start snaps to whole values.
-                    SelectionStart = EnsureRange((long)(old + change1), min, max);
+                    SelectionStart = EnsureRange((long)(old + valueChange), min, max);
                     if (ChangeValueToSelectionStart)
                     {
                         Value = SelectionStart;
@@ -198,14 +198,14 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
                         // capped at Maximum - 1. Example: Minimum 0, Maximum 100, SelectionStart
                         // 30 gives min 31.
                         double diff = Maximum - Minimum, min = Math.Min(Math.Max(SelectionStart, Minimum) + 1, Maximum - 1), max = Maximum, old = SelectionEnd;
-                        double change1;
+                        double valueChange;
                         if (Orientation == Orientation.Horizontal)
-                            change1 = diff * change.X / track.ActualWidth;
+                            valueChange = diff * change.X / track.ActualWidth;
                         else
-                            change1 = diff * change.Y / track.ActualHeight;
+                            valueChange = diff * change.Y / track.ActualHeight;
                         // The cast to long truncates toward zero, so the end always lands on whole
                         // values.
-                        SelectionEnd = EnsureRange((long)(old + change1), min, max);
+                        SelectionEnd = EnsureRange((long)(old + valueChange), min, max);
                         if (ChangeValueToSelectionEnd)
                         {
                             Value = SelectionEnd;

@@ -876,13 +876,13 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
                 // The centre uses Width for both axes, which assumes a square window in circle
                 // mode.
-                System.Windows.Point mousedownpt = new System.Windows.Point(bounds.X + bounds.Width / 2d, bounds.Y + bounds.Width / 2d);
+                System.Windows.Point centre = new System.Windows.Point(bounds.X + bounds.Width / 2d, bounds.Y + bounds.Width / 2d);
                 System.Windows.Point curpos = new System.Windows.Point(pt.X + bounds.Left, pt.Y + bounds.Top);
-                double dis = bounds.Width / 2d;
-                double dis2 = Math.Sqrt((mousedownpt.X - curpos.X) * (mousedownpt.X - curpos.X) + (mousedownpt.Y - curpos.Y) * (mousedownpt.Y - curpos.Y));
+                double radius = bounds.Width / 2d;
+                double distanceFromCentre = Math.Sqrt((centre.X - curpos.X) * (centre.X - curpos.X) + (centre.Y - curpos.Y) * (centre.Y - curpos.Y));
                 // True when the point lies no more than borderSize inside the circle's edge.
                 // Points further inside fall through to Center.
-                bool iscrossmove = dis - dis2 <= borderSize;
+                bool iscrossmove = radius - distanceFromCentre <= borderSize;
                 if (twoweiyibian <= pt.X && pt.X <= twoweiyi2bian && twoweiyibian <= pt.Y && pt.Y <= twoweiyi2bian && iscrossmove) return (int)MouseMoveType.TopLeft;
                 if (threeweiyibian <= pt.X && pt.X <= threeweiyi2bian && threeweiyibian <= pt.Y && pt.Y <= threeweiyi2bian && iscrossmove) return (int)MouseMoveType.BottomRight;
                 // This band is widened upward by borderSize, unlike the other three diagonal
@@ -974,11 +974,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 double corssizelen = borderSize;
                 Rectangle bounds = this.Bounds;
 
-                System.Windows.Point mousedownpt = new System.Windows.Point(bounds.X + bounds.Width / 2d, bounds.Y + bounds.Width / 2d);
+                System.Windows.Point centre = new System.Windows.Point(bounds.X + bounds.Width / 2d, bounds.Y + bounds.Width / 2d);
                 System.Windows.Point curpos = new System.Windows.Point(pt.X + bounds.Left, pt.Y + bounds.Top);
-                double dis = bounds.Width / 2d;
-                double dis2 = Math.Sqrt((mousedownpt.X - curpos.X) * (mousedownpt.X - curpos.X) + (mousedownpt.Y - curpos.Y) * (mousedownpt.Y - curpos.Y));
-                bool iscrossmove = dis - dis2 <= borderSize;
+                double radius = bounds.Width / 2d;
+                double distanceFromCentre = Math.Sqrt((centre.X - curpos.X) * (centre.X - curpos.X) + (centre.Y - curpos.Y) * (centre.Y - curpos.Y));
+                bool iscrossmove = radius - distanceFromCentre <= borderSize;
                 if (twoweiyibian <= pt.X && pt.X <= twoweiyi2bian && twoweiyibian <= pt.Y && pt.Y <= twoweiyi2bian && iscrossmove || threeweiyibian <= pt.X && pt.X <= threeweiyi2bian && threeweiyibian <= pt.Y && pt.Y <= threeweiyi2bian && iscrossmove)
                 {
                     this.Cursor = Cursors.SizeNWSE;

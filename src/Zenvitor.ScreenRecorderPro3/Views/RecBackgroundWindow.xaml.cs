@@ -708,7 +708,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 // shifted by the region origin.
                 Drawing.Rectangle newZoomRect = new System.Drawing.Rectangle(new Drawing.Point(zoomDeviceDependRect.Left + RecRegion.Left, zoomDeviceDependRect.Top + RecRegion.Top), zoomDeviceDependRect.Size);
 
-                double d1 = CoordinateHelper.ToDeviceIndependent(1);
+                double onePixel = CoordinateHelper.ToDeviceIndependent(1);
                 double offset = 6;
                 rectRecBack.Width = zoomRect.Width + offset;
                 rectRecBack.Height = zoomRect.Height + offset;
@@ -717,16 +717,16 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 // UpdateBounds), so offsets are measured differently than in the bordered case.
                 if (IsFullscreen)
                 {
-                    leftGrayRect.Width = (zoomRect.X - offset) <= 0 ? 0 : (zoomRect.X - offset + d1);
-                    topGrayRect.Height = (zoomRect.Y - offset) <= 0 ? 0 : (zoomRect.Y - offset + d1);
-                    rightGrayRect.Width = (r.Width - zoomRect.Right - offset) <= 0 ? 0 : (r.Width - zoomRect.Right - offset + d1);
-                    bottomGrayRect.Height = (r.Height - zoomRect.Bottom - offset) <= 0 ? 0 : (r.Height - zoomRect.Bottom - offset + d1);
+                    leftGrayRect.Width = (zoomRect.X - offset) <= 0 ? 0 : (zoomRect.X - offset + onePixel);
+                    topGrayRect.Height = (zoomRect.Y - offset) <= 0 ? 0 : (zoomRect.Y - offset + onePixel);
+                    rightGrayRect.Width = (r.Width - zoomRect.Right - offset) <= 0 ? 0 : (r.Width - zoomRect.Right - offset + onePixel);
+                    bottomGrayRect.Height = (r.Height - zoomRect.Bottom - offset) <= 0 ? 0 : (r.Height - zoomRect.Bottom - offset + onePixel);
                     rectRecBack.Margin = new Thickness(zoomRect.X - offset, zoomRect.Y - offset, 0, 0);
                 }
                 else
                 {
-                    leftGrayRect.Width = (zoomRect.X ) <= 0 ? 0 : (zoomRect.X + d1);
-                    topGrayRect.Height = (zoomRect.Y ) <= 0 ? 0 : (zoomRect.Y + d1);
+                    leftGrayRect.Width = (zoomRect.X ) <= 0 ? 0 : (zoomRect.X + onePixel);
+                    topGrayRect.Height = (zoomRect.Y ) <= 0 ? 0 : (zoomRect.Y + onePixel);
                     rightGrayRect.Width = (r.Width - zoomRect.Right) <= 0 ? 0 : (r.Width - zoomRect.Right + offset);
                     bottomGrayRect.Height = (r.Height - zoomRect.Bottom) <= 0 ? 0 : (r.Height - zoomRect.Bottom + offset);
                 }
