@@ -55,7 +55,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         }
 
         private static readonly ImageSource logo = ImageResFileHelper.GetSvgImage("cameraPopTop");
-        public Dictionary<string, string> AudioInputs1 = new Dictionary<string, string>();
+        public Dictionary<string, string> AudioInputsByLabel = new Dictionary<string, string>();
 
         public UIRecOptions UIRecOptions { get { return UIRecOptions.Instance; } }
 
@@ -270,7 +270,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             IsLefRightFlip = cacheIsLefRightFlip;
             // Setting the label raises OnPropertyChanged, which writes the matching raw input back
             // to UIRecOptions or turns audio off for "None".
-            SelectedAudioInput = AudioInputs1.Where(q => q.Value == cacheSelectedAudioInput).FirstOrDefault().Key;
+            SelectedAudioInput = AudioInputsByLabel.Where(q => q.Value == cacheSelectedAudioInput).FirstOrDefault().Key;
             RecordManager.RecordingType = RecordTypeTemple;
             UIRecOptions.Instance.RecordWebcamEnabled = showCameraPreview;
 
@@ -349,10 +349,10 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     }
                 case "SelectedAudioInput":
                     {
-                        // AudioInputs1 maps a localized label to the raw input name. Choosing
+                        // AudioInputsByLabel maps a localized label to the raw input name. Choosing
                         // "None" (case-insensitive) only disables audio and keeps the previously
                         // selected input.
-                        string device = AudioInputs1[SelectedAudioInput];
+                        string device = AudioInputsByLabel[SelectedAudioInput];
                         if (device.ToUpper() != "None".ToUpper())
                         {
                             this.UIRecOptions.SelectedAudioInput = device;
@@ -465,7 +465,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     {
                         // Localized labels are dictionary keys, so two inputs with the same label
                         // would make Add throw.
-                        AudioInputs1.Add(Zenvitor.ScreenRecorderPro3.Localization.Localization.Get(o), o);
+                        AudioInputsByLabel.Add(Zenvitor.ScreenRecorderPro3.Localization.Localization.Get(o), o);
                         AudioInputs.Add(Zenvitor.ScreenRecorderPro3.Localization.Localization.Get(o));
                     }
                 });
@@ -474,13 +474,13 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 // only if the source list contains it.
                 if (Zenvitor.Utils.Record.RecAudio.AudioInputs.ToList().Any(o => o == "None"))
                 {
-                    AudioInputs1.Add(Zenvitor.ScreenRecorderPro3.Localization.Localization.Get("NotRecordAudio"), "None");
+                    AudioInputsByLabel.Add(Zenvitor.ScreenRecorderPro3.Localization.Localization.Get("NotRecordAudio"), "None");
                     AudioInputs.Add(Zenvitor.ScreenRecorderPro3.Localization.Localization.Get("NotRecordAudio"));
                 }
 
             }
             // Selects the label whose raw value equals the setting cached at construction.
-            SelectedAudioInput = AudioInputs1.Where(q => q.Value == cacheSelectedAudioInput).FirstOrDefault().Key;
+            SelectedAudioInput = AudioInputsByLabel.Where(q => q.Value == cacheSelectedAudioInput).FirstOrDefault().Key;
         }
 
         public void GetCameraPropertyIndex()

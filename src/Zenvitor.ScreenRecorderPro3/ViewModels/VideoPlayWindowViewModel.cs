@@ -76,7 +76,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
         public System.Action<IntPtr, int, int> VideoPlayerVideoDataHandle;
         public System.Action<MemoryStream, int, int> VideoPlayerVideoInitialImageHandler;
-        public System.Action<BitmapImage, int, int> VideoPlayerVideoInitialImageHandler2;
+        public System.Action<BitmapImage, int, int> VideoPlayerVideoInitialBitmapHandler;
 
         public ImageSource VideoFrame
         {
@@ -573,11 +573,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
         protected void OnVideoPlayerVideoInitialImage(BitmapImage ms, int width, int height)
         {
-            if (VideoPlayerVideoInitialImageHandler2 == null)
+            if (VideoPlayerVideoInitialBitmapHandler == null)
             {
                 log.WarnFormat("Error in initial image : VideoPlayerVideoInitialImageHandle is null!");
             }
-            VideoPlayerVideoInitialImageHandler2?.Invoke(ms, width, height);          
+            VideoPlayerVideoInitialBitmapHandler?.Invoke(ms, width, height);          
         }
 
         private void StartCommandImp()

@@ -225,7 +225,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 vm.GetRemoveWaterMarkRound = OnGetRemoveWaterMarkRound;
                 vm.VideoPlayerVideoDataHandle = OnVideoPlayerVideoData;
                 vm.VideoPlayerVideoInitialImageHandler = OnVideoPlayerVideoInitialImage;
-                vm.VideoPlayerVideoInitialImageHandler2 = OnVideoPlayerVideoInitialImage;
+                vm.VideoPlayerVideoInitialBitmapHandler = OnVideoPlayerVideoInitialImage;
                 vm.RenameRefresh += OnRenameRefresh;
                 vm.LocateFile += LocateFile;
                 vm.BeginDeleted += BeginDeleted;
@@ -250,7 +250,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             };
             playBorder2.SizeChanged += (o, se) =>
             {
-                UpdateFrameImageSize2();
+                UpdateFullPlayFrameImageSize();
             };
 
             Task.Factory.StartNew(() =>
@@ -1629,7 +1629,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         /// The full-screen counterpart, sized against playBorder2. It applies only while the editor
         /// panel is hidden.
         /// </summary>
-        private void UpdateFrameImageSize2()
+        private void UpdateFullPlayFrameImageSize()
         {
             if (vm == null || vm.VideoSize.Width == 0 || vm.VideoSize.Height == 0)
             {
@@ -2254,7 +2254,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 // no SizeChanged event fires and the frame has to be re-fitted here.
                 if (frontFullState == WindowState.Maximized)
                 {
-                    UpdateFrameImageSize2();
+                    UpdateFullPlayFrameImageSize();
                 }
                 WindowState = WindowState.Maximized;
                 IsFullPlay = true;

@@ -255,7 +255,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 vm.VideoPlayerVideoInitialImageHandler = OnVideoPlayerVideoInitialImage;
                 // Both overloads are wired up: one for a PNG stream and one for a ready
                 // BitmapImage.
-                vm.VideoPlayerVideoInitialImageHandler2 = OnVideoPlayerVideoInitialImage;
+                vm.VideoPlayerVideoInitialBitmapHandler = OnVideoPlayerVideoInitialImage;
 
                 vm.RenameRefresh += OnRenameRefresh;
                 vm.LocateFile += LocateFile;
@@ -279,7 +279,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             };
             playBorder2.SizeChanged += (o, se) =>
             {
-                UpdateFrameImageSize2();
+                UpdateFullPlayFrameImageSize();
             };
 
             Task.Factory.StartNew(() =>
@@ -1883,7 +1883,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         /// Same fit as UpdateFrameImageSize, but for the full-play border. It applies only while
         /// the editor part is hidden.
         /// </summary>
-        private void UpdateFrameImageSize2()
+        private void UpdateFullPlayFrameImageSize()
         {
             if (vm != null && vm.VideoSize.Width != 0 && vm.VideoSize.Height != 0)
             {
@@ -2492,7 +2492,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 part_editor.Visibility = Visibility.Hidden;
 
                 if (frontFullState == WindowState.Maximized)
-                    UpdateFrameImageSize2();
+                    UpdateFullPlayFrameImageSize();
 
                 WindowState = WindowState.Maximized;
                 IsFullPlay = true;
