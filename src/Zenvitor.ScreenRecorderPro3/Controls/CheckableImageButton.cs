@@ -124,8 +124,7 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
         /// </summary>
         private static bool NonNegativeIntValueValidate(object value)
         {
-            double v = (double)value;
-            return v >= 0;
+            return (double)value >= 0;
         }
     }
 }

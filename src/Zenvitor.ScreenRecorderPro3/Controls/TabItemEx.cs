@@ -134,8 +134,7 @@ namespace Zenvitor.ScreenRecorderPro3.Controls
         {
             // The unboxing cast cannot fail here because both properties are registered as int.
             // Zero is accepted.
-            int i = (int)value;
-            return i >= 0;
+            return (int)value >= 0;
         }
         #endregion
     }

@@ -615,8 +615,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         private void SetFontSizeCommandImp(string param)
         {
             int fontSize = 0;
-            bool ifSuccessParase = Int32.TryParse(param, out fontSize);
-            if (ifSuccessParase)
+            if (Int32.TryParse(param, out fontSize))
             {
                 SelectedFontSize = fontSize;
             }

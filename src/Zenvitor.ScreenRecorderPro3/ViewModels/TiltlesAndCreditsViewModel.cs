@@ -352,8 +352,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 defaultFont = true;
             }
 
-            var image = ImageHelper.CreatTitleAndCreditsImage(screenSize, backImage, EditImageInfo.HeadImageTitleStr, EditImageInfo.HeadImageSubTitleStr, titleFont, subTitleFont, defaultFont);
-            return image;
+            return ImageHelper.CreatTitleAndCreditsImage(screenSize, backImage, EditImageInfo.HeadImageTitleStr, EditImageInfo.HeadImageSubTitleStr, titleFont, subTitleFont, defaultFont);
         }
 
         /// <summary>
@@ -390,8 +389,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 defaultFont = true;
             }
 
-            var image = ImageHelper.CreatTitleAndCreditsImage(screenSize, backImage, EditImageInfo.TailImageTitleStr, EditImageInfo.TailImageSubTitleStr, titleFont, subTitleFont, defaultFont);
-            return image;
+            return ImageHelper.CreatTitleAndCreditsImage(screenSize, backImage, EditImageInfo.TailImageTitleStr, EditImageInfo.TailImageSubTitleStr, titleFont, subTitleFont, defaultFont);
         }
 
         /// <summary>

@@ -488,8 +488,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         private int zoomTickCount;
         private void OnVMPropertyChanged(object sender, PropertyChangedEventArgs e)
         {
-            var name = e.PropertyName;
-            switch (name)
+            switch (e.PropertyName)
             {
                 // Entering zoom saves the border visibilities, shows the dotted border, and starts
                 // tracking the cursor every 40 ms.

@@ -106,8 +106,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
         {
             this.txtCount.Visibility = System.Windows.Visibility.Visible;
             // Never shows 0. The last tick displays "1" before the window closes.
-            int num = cdNum == 0 ? 1 : cdNum;
-            this.txtCount.Text = num.ToString();
+            this.txtCount.Text = (cdNum == 0 ? 1 : cdNum).ToString();
         }
 
         private void OnLoaded(object sender, RoutedEventArgs e)

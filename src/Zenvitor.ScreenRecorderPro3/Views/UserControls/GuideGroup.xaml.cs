@@ -80,15 +80,13 @@ namespace Zenvitor.ScreenRecorderPro3.Views.UserControls
         {
             if (parent != null)
             {
-                T temp = null;
                 int childrens = VisualTreeHelper.GetChildrenCount(parent);
                 for (int i = 0; i < childrens; i++)
                 {
                     Visual vChild = (Visual) VisualTreeHelper.GetChild(parent, i);
                     if (vChild is T)
                     {
-                        temp = vChild as T;
-                        lstT.Add(temp);
+                        lstT.Add(vChild as T);
                     }
                     // Recurses into every child, including ones that already matched, so that
                     // nested elements of type T are collected too.
