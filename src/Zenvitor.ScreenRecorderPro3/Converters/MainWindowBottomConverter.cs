@@ -10,12 +10,12 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
     /// </summary>
     class MainWindowBottomConverter : IValueConverter
     {
-        private static readonly Brush brush1 =
+        private static readonly Brush darkBrush =
             new SolidColorBrush(
                 System.Windows.Media.Color.FromArgb(255, System.Convert.ToByte("22", 16), System.Convert.ToByte("22", 16),
                     System.Convert.ToByte("22", 16)));
 
-        private static readonly Brush brush2 =
+        private static readonly Brush lightBrush =
             new SolidColorBrush(
                 System.Windows.Media.Color.FromArgb(255, System.Convert.ToByte("33", 16), System.Convert.ToByte("33", 16),
                     System.Convert.ToByte("33", 16)));
@@ -24,15 +24,15 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
         {
             try
             {
-                // Visibility.Visible is 0, so a visible element gets the lighter brush2 and Hidden
-                // or Collapsed get brush1.
+                // Visibility.Visible is 0, so a visible element gets lightBrush (#333333) and Hidden
+                // or Collapsed get darkBrush (#222222).
                 if ((byte) (Visibility) value == 0)
                 {
-                    return brush2;
+                    return lightBrush;
                 }
                 else
                 {
-                    return brush1;
+                    return darkBrush;
                 }
             }
             catch
@@ -41,7 +41,7 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
             }
 
             // Non-Visibility input falls back to the same brush as the hidden state.
-            return brush1;
+            return darkBrush;
         }
 
         public object ConvertBack(object value, Type targetType, object parameter, System.Globalization.CultureInfo culture)

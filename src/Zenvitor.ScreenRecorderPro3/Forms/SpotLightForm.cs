@@ -167,10 +167,10 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
                 using (GraphicsPath graphicsPath = new GraphicsPath())
                 {
                     graphicsPath.AddEllipse(rectangle);
-                    using (Region region2 = new Region(this.ClientRectangle))
+                    using (Region maskRegion = new Region(this.ClientRectangle))
                     {
-                        region2.Exclude(graphicsPath);
-                        g.FillRegion(maskBrush, region2);
+                        maskRegion.Exclude(graphicsPath);
+                        g.FillRegion(maskBrush, maskRegion);
                     }
                     g.DrawEllipse(maskBoardPen, rectangle);
                 }
@@ -222,12 +222,12 @@ namespace Zenvitor.ScreenRecorderPro3.Forms
                 {
                     FormBounds = CurRecordRegion;
                     var pt = Control.MousePosition;
-                    Point pt2 = new Point(pt.X - FormBounds.Left, pt.Y - FormBounds.Top);
+                    Point formMousePos = new Point(pt.X - FormBounds.Left, pt.Y - FormBounds.Top);
                     // Acts only when the pointer moved or the target region differs from the
                     // current bounds. An empty region keeps the current bounds.
-                    if (mousePos != pt2 || (!FormBounds.IsEmpty && (FormBounds.Left != Bounds.Left || FormBounds.Top != Bounds.Top || FormBounds.Width != Bounds.Width || FormBounds.Height != Bounds.Height)))
+                    if (mousePos != formMousePos || (!FormBounds.IsEmpty && (FormBounds.Left != Bounds.Left || FormBounds.Top != Bounds.Top || FormBounds.Width != Bounds.Width || FormBounds.Height != Bounds.Height)))
                     {
-                        mousePos = pt2;
+                        mousePos = formMousePos;
                         if (!FormBounds.IsEmpty)
                         {
                             this.Bounds = FormBounds;

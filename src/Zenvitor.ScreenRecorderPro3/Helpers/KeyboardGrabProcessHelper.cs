@@ -70,24 +70,24 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
             {
                 if (System.IO.File.Exists(System.IO.Path.Combine(System.Windows.Forms.Application.StartupPath,KeyboardGrabExe)))
                 {
-                    string para1 = "/ct ";
-                    string para2, para3, para4;
+                    string ctPrefix = "/ct ";
+                    string controllerArg, showTimeArg, regionArg;
 
                     ControllerType t = GetKeyControllerType();
                     // The enum name is passed as text, e.g. "/ct AllKeys", so renaming a member
                     // changes the command line.
-                    para2 = para1 + t.ToString();
-                    string para5 = "/mst ";
+                    controllerArg = ctPrefix + t.ToString();
+                    string mstPrefix = "/mst ";
                     // ShowTime is in seconds and the tool expects milliseconds: 3 becomes "/mst
                     // 3000".
-                    int para6 = AppSettings.ShowTime * 1000;
-                    para3 = para5 + para6.ToString();
+                    int showTimeMs = AppSettings.ShowTime * 1000;
+                    showTimeArg = mstPrefix + showTimeMs.ToString();
 
-                    string para7 = "/ltwhd {0};{1};{2};{3};{4}";
+                    string regionFormat = "/ltwhd {0};{1};{2};{3};{4}";
 
 
 
-                    object[] para8 = {
+                    object[] regionValues = {
                     UIRecOptions.Instance.SelectedRegion.X,
                      UIRecOptions.Instance.SelectedRegion.Y,
                  UIRecOptions.Instance.SelectedRegion.Width,
@@ -97,11 +97,11 @@ namespace Zenvitor.ScreenRecorderPro3.Helpers
                     // Passes the selected region plus the X scale factor, e.g. "/ltwhd
                     // 0;0;1920;1080;1.5". The factor is formatted with the current culture, so the
                     // decimal separator can vary.
-                    para4 = string.Format(para7, para8);
+                    regionArg = string.Format(regionFormat, regionValues);
 
                     ProcessStartInfo proc = new ProcessStartInfo();
                     proc.FileName = System.IO.Path.Combine(System.Windows.Forms.Application.StartupPath,KeyboardGrabExe);
-                    proc.Arguments = para2 + " " + para3 + " " + para4;
+                    proc.Arguments = controllerArg + " " + showTimeArg + " " + regionArg;
                     // Redirecting output requires UseShellExecute to be false. The output must be
                     // read asynchronously or the child process can block once the pipe fills.
                     proc.RedirectStandardOutput = true;

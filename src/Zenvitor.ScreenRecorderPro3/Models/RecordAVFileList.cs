@@ -322,12 +322,12 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         {
           lock (RecordAVFileList._recFileListMutex)
           {
-            XElement content1 = new XElement("Record");
+            XElement root = new XElement("Record");
             foreach (RecordAVFile recordAvFile in RecordAVFileList.FileListArray.Where<RecordAVFile>(i => i.FileProperties == enumFilePropertity.AVFiles).OrderByDescending<RecordAVFile, DateTime>(f => f.CreateTime))
-              content1.Add(new XElement("Item", new XAttribute("File", recordAvFile.FullPath), new XAttribute("Size", recordAvFile.Size), new XAttribute("Duration", recordAvFile.Duration), new XAttribute("RecPriority", (int) recordAvFile.RecPriority), new XAttribute("Bitrate", recordAvFile.Bitrate), new XAttribute("Fps", recordAvFile.Fps), new XAttribute("PicPath", recordAvFile.FilePicName ?? ""), new XAttribute("FileRenewName", recordAvFile.FileRenewName ?? ""), new XAttribute("ShowMoreUrl", recordAvFile.ShowMoreUrl ?? "")));
-            XDocument content2 = new XDocument(new XDeclaration("1.0", "utf-8", "yes"), new object[0]);
-            content2.Add(content1);
-            content2.Save(RecordAVFileList.recordFilePath);
+              root.Add(new XElement("Item", new XAttribute("File", recordAvFile.FullPath), new XAttribute("Size", recordAvFile.Size), new XAttribute("Duration", recordAvFile.Duration), new XAttribute("RecPriority", (int) recordAvFile.RecPriority), new XAttribute("Bitrate", recordAvFile.Bitrate), new XAttribute("Fps", recordAvFile.Fps), new XAttribute("PicPath", recordAvFile.FilePicName ?? ""), new XAttribute("FileRenewName", recordAvFile.FileRenewName ?? ""), new XAttribute("ShowMoreUrl", recordAvFile.ShowMoreUrl ?? "")));
+            XDocument document = new XDocument(new XDeclaration("1.0", "utf-8", "yes"), new object[0]);
+            document.Add(root);
+            document.Save(RecordAVFileList.recordFilePath);
           }
         }
         catch (Exception ex)
@@ -345,7 +345,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
         {
           lock (RecordAVFileList._recFileListMutex)
           {
-            XElement content1 = new XElement("Screenshot");
+            XElement root = new XElement("Screenshot");
             foreach (RecordAVFile recordAvFile in RecordAVFileList.FileListArray.Where<RecordAVFile>(i => i.FileProperties == enumFilePropertity.ScreenShotFiles).OrderByDescending<RecordAVFile, DateTime>(f => f.CreateTime))
             {
               // A screenshot without Duration gets its pixel size, for example "1920*1080". Opening
@@ -356,11 +356,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                 using (Bitmap bitmap = new Bitmap(recordAvFile.FullPath))
                   duration = bitmap.Width.ToString() + "*" + bitmap.Height.ToString();
               }
-              content1.Add(new XElement("Item", new XAttribute("File", recordAvFile.FullPath), new XAttribute("Size", recordAvFile.Size), new XAttribute("Duration", duration)));
+              root.Add(new XElement("Item", new XAttribute("File", recordAvFile.FullPath), new XAttribute("Size", recordAvFile.Size), new XAttribute("Duration", duration)));
             }
-            XDocument content2 = new XDocument(new XDeclaration("1.0", "utf-8", "yes"), new object[0]);
-            content2.Add(content1);
-            content2.Save(RecordAVFileList.screenshotFilePath);
+            XDocument document = new XDocument(new XDeclaration("1.0", "utf-8", "yes"), new object[0]);
+            document.Add(root);
+            document.Save(RecordAVFileList.screenshotFilePath);
           }
         }
         catch (Exception ex)

@@ -183,11 +183,11 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             ani.Duration = new TimeSpan(0, 0, 0, 0, 500);
             ani.RepeatBehavior = new RepeatBehavior(1);
 
-            DiscreteObjectKeyFrame frame1 = new DiscreteObjectKeyFrame(Visibility.Visible, KeyTime.FromTimeSpan(new TimeSpan(0, 0, 0, 0, 100)));
-            DiscreteObjectKeyFrame frame2 = new DiscreteObjectKeyFrame(Visibility.Hidden, KeyTime.FromTimeSpan(new TimeSpan(0, 0, 0, 0, 400)));
+            DiscreteObjectKeyFrame showFrame = new DiscreteObjectKeyFrame(Visibility.Visible, KeyTime.FromTimeSpan(new TimeSpan(0, 0, 0, 0, 100)));
+            DiscreteObjectKeyFrame hideFrame = new DiscreteObjectKeyFrame(Visibility.Hidden, KeyTime.FromTimeSpan(new TimeSpan(0, 0, 0, 0, 400)));
 
-            ani.KeyFrames.Add(frame1);
-            ani.KeyFrames.Add(frame2);
+            ani.KeyFrames.Add(showFrame);
+            ani.KeyFrames.Add(hideFrame);
             blueBorder.BeginAnimation(UIElement.VisibilityProperty, ani);
         }
 

@@ -1448,13 +1448,13 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 miWMImage.IsEnabled = false;
                 // The file is read on a worker thread, and the menu item stays disabled until the
                 // watermark is added or the attempt fails.
-                Task.Factory.StartNew((e1) =>
+                Task.Factory.StartNew((imagePath) =>
                 {
                     int orientationDegree = 0;
                     MemoryStream ms = new MemoryStream();
                     try
                     {
-                        using (Stream fileStream = System.IO.File.Open((string)e1, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite))
+                        using (Stream fileStream = System.IO.File.Open((string)imagePath, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite))
                         {
                             // The whole file is copied into memory, and the orientation is read
                             // from the file stream. The file is then closed, and the bitmap reads
@@ -1468,7 +1468,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     }
                     catch (Exception ex)
                     {
-                        log.ErrorFormat("Error while opening image file: {0}, {1}.", e1, ex.Message);
+                        log.ErrorFormat("Error while opening image file: {0}, {1}.", imagePath, ex.Message);
                         this.Dispatcher.Invoke(() =>
                         { return miWMImage.IsEnabled = true; });
 

@@ -176,8 +176,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
                 // When the selection's top is within the tip's height of the desktop top, the tip
                 // goes inside the selection instead of above it. Example: top 10, tip 30 high, so
                 // the tip's top becomes 11.
-                double v = rect.Rect.Top - desktopRect.Y;
-                tipArea.Margin = new Thickness(rect.Rect.Left, v <= tipArea.ActualHeight ? rect.Rect.Top + 1 : rect.Rect.Top - tipArea.ActualHeight - 1, 0, 0);
+                double spaceAbove = rect.Rect.Top - desktopRect.Y;
+                tipArea.Margin = new Thickness(rect.Rect.Left, spaceAbove <= tipArea.ActualHeight ? rect.Rect.Top + 1 : rect.Rect.Top - tipArea.ActualHeight - 1, 0, 0);
             }
             else if (vm?.WinDetails != null)
             {
@@ -226,8 +226,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views.Recording
                         rightGrayRect.Width = Math.Max(this.ActualWidth - rect.Rect.Left - rect.Rect.Width, 0);
                         bottomGrayRect.Height = Math.Max(this.ActualHeight - rect.Rect.Top - rect.Rect.Height, 0);
 
-                        double w = rect.Rect.Top - desktopRect.Y;
-                        tipArea.Margin = new Thickness(rect.Rect.Left, w <= tipArea.ActualHeight ? rect.Rect.Top + 1 : rect.Rect.Top - tipArea.ActualHeight - 1, 0, 0);
+                        double spaceAbove = rect.Rect.Top - desktopRect.Y;
+                        tipArea.Margin = new Thickness(rect.Rect.Left, spaceAbove <= tipArea.ActualHeight ? rect.Rect.Top + 1 : rect.Rect.Top - tipArea.ActualHeight - 1, 0, 0);
                     }
                 }
 
