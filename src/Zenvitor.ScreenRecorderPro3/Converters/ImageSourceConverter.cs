@@ -17,14 +17,14 @@ namespace Zenvitor.ScreenRecorderPro3.Converters
             {
                 // Only the first dot counts, so "a.b.png" reads extension "b" and falls through to
                 // the empty result.
-                string[] array = img_path.Split('.');
+                string[] parts = img_path.Split('.');
                 // A name without a dot throws here, and the catch turns that into an empty string.
-                switch(array[1])
+                switch(parts[1])
                 {
                     case "svg":
-                        return ImageResFileHelper.GetSvgImage(array[0]);
+                        return ImageResFileHelper.GetSvgImage(parts[0]);
                     case "png":
-                        return ImageResFileHelper.GetPngImage(array[0],true);
+                        return ImageResFileHelper.GetPngImage(parts[0],true);
                 }
             }
             catch (Exception)

@@ -1247,14 +1247,14 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             System.Windows.Point YuanXin = new System.Windows.Point(originalBounds.X + originalBounds.Width / 2d, originalBounds.Y + originalBounds.Width / 2d);
             // r measures to each edge of mdsb.
             double r = new[] { YuanXin.X - mdsb.Left, YuanXin.Y - mdsb.Top, mdsb.Right - YuanXin.X, mdsb.Bottom - YuanXin.Y }.Min();
-            double aa = 0;
+            double distanceFromCentre = 0;
             double radius = 0;
             double newr = 0;
             switch (mouseMovingType)
             {
                 case (int)MouseMoveType.TopLeft:
-                    aa = Math.Sqrt((YuanXin.X - pt.X) * (YuanXin.X - pt.X) + (YuanXin.Y - pt.Y) * (YuanXin.Y - pt.Y));
-                    radius = aa < minWidth ? minWidth : aa;
+                    distanceFromCentre = Math.Sqrt((YuanXin.X - pt.X) * (YuanXin.X - pt.X) + (YuanXin.Y - pt.Y) * (YuanXin.Y - pt.Y));
+                    radius = distanceFromCentre < minWidth ? minWidth : distanceFromCentre;
                     newr = radius < r ? radius : r;
                     x = (float)(YuanXin.X - newr);
                     y = (float)(YuanXin.Y - newr);
@@ -1294,8 +1294,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     break;
 
                 case (int)MouseMoveType.TopRight:
-                    aa = Math.Sqrt((YuanXin.X - pt.X) * (YuanXin.X - pt.X) + (YuanXin.Y - pt.Y) * (YuanXin.Y - pt.Y));
-                    radius = aa < minWidth ? minWidth : aa;
+                    distanceFromCentre = Math.Sqrt((YuanXin.X - pt.X) * (YuanXin.X - pt.X) + (YuanXin.Y - pt.Y) * (YuanXin.Y - pt.Y));
+                    radius = distanceFromCentre < minWidth ? minWidth : distanceFromCentre;
                     newr = radius < r ? radius : r;
                     x = (float)(YuanXin.X - newr);
                     y = (float)(YuanXin.Y - newr);
@@ -1325,8 +1325,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                     y = CheckY(originalBounds.Top + pt.Y - mouseDown.Y, (int)h, mdsb);
                     break;
                 case (int)MouseMoveType.BottomLeft:
-                    aa = Math.Sqrt((YuanXin.X - pt.X) * (YuanXin.X - pt.X) + (YuanXin.Y - pt.Y) * (YuanXin.Y - pt.Y));
-                    radius = aa < minWidth ? minWidth : aa;
+                    distanceFromCentre = Math.Sqrt((YuanXin.X - pt.X) * (YuanXin.X - pt.X) + (YuanXin.Y - pt.Y) * (YuanXin.Y - pt.Y));
+                    radius = distanceFromCentre < minWidth ? minWidth : distanceFromCentre;
                     newr = radius < r ? radius : r;
                     x = (float)(YuanXin.X - newr);
                     y = (float)(YuanXin.Y - newr);
@@ -1347,8 +1347,8 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
                     break;
                 case (int)MouseMoveType.BottomRight:
-                    aa = Math.Sqrt((YuanXin.X - pt.X) * (YuanXin.X - pt.X) + (YuanXin.Y - pt.Y) * (YuanXin.Y - pt.Y));
-                    radius = aa < minWidth ? minWidth : aa;
+                    distanceFromCentre = Math.Sqrt((YuanXin.X - pt.X) * (YuanXin.X - pt.X) + (YuanXin.Y - pt.Y) * (YuanXin.Y - pt.Y));
+                    radius = distanceFromCentre < minWidth ? minWidth : distanceFromCentre;
                     newr = radius < r ? radius : r;
                     x = (float)(YuanXin.X - newr);
                     y = (float)(YuanXin.Y - newr);

@@ -473,15 +473,15 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                 h = screenBounds.Bottom + rectRecDash.Margin.Bottom - t;
             if (l < screenBounds.Left - rectRecDash.Margin.Left)
             {
-                double a = screenBounds.Left - rectRecDash.Margin.Left - l;
+                double overshoot = screenBounds.Left - rectRecDash.Margin.Left - l;
                 l = screenBounds.Left - rectRecDash.Margin.Left;
-                w = w - a;
+                w = w - overshoot;
             }
             if (t < screenBounds.Top - rectRecDash.Margin.Top)
             {
-                double a = screenBounds.Top - rectRecDash.Margin.Top - t;
+                double overshoot = screenBounds.Top - rectRecDash.Margin.Top - t;
                 t = screenBounds.Top - rectRecDash.Margin.Top;
-                h = h - a;
+                h = h - overshoot;
             }
             rectRec.Width = w;
             rectRec.Height = h;

@@ -296,7 +296,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
             {
                 if (vm.picWaterMark == null)
                 {
-                    int o = 0;
+                    int orientation = 0;
                     var ms = new MemoryStream();
 
                     try
@@ -307,7 +307,7 @@ namespace Zenvitor.ScreenRecorderPro3.Views
                             // The position is rewound after the copy so the orientation reader
                             // starts at the beginning of the file.
                             s.Position = 0;
-                            o = Helpers.ImageHelper.GetOrientation(s);
+                            orientation = Helpers.ImageHelper.GetOrientation(s);
                             s.Dispose();
                         }
 
@@ -325,9 +325,9 @@ namespace Zenvitor.ScreenRecorderPro3.Views
 
                     // A positive orientation value means the image is rotated or flipped first, so
                     // the watermark appears upright.
-                    if (o > 0)
+                    if (orientation > 0)
                     {
-                        ms = Helpers.ImageHelper.TransformImage(ms, o) as MemoryStream;
+                        ms = Helpers.ImageHelper.TransformImage(ms, orientation) as MemoryStream;
                     }
 
                     this.Dispatcher.Invoke(new Action(() =>
