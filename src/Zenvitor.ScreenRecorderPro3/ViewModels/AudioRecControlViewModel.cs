@@ -315,12 +315,12 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                     // used alone. The loop assumes both arrays hold at least length items.
                     if (systemAudioWaveData != null && micAudioWaveData != null)
                     {
-                        int[] array = new int[length];
+                        int[] summed = new int[length];
                         for (int i = 0; i < length; i++)
                         {
-                            array[i] = systemAudioWaveData[i] + micAudioWaveData[i];
+                            summed[i] = systemAudioWaveData[i] + micAudioWaveData[i];
                         }
-                        return array;
+                        return summed;
                     }
                     return systemAudioWaveData ?? micAudioWaveData ?? new int[length];
                 case "System":
@@ -336,22 +336,22 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
         {
             if (value != null)
             {
-                int[] array = new int[value.Length];
+                int[] swapped = new int[value.Length];
                 for (int i = 0; i < value.Length; i++)
                 {
                     // Swaps items 0↔1, 2↔3 and so on: [a,b,c,d,e] becomes [b,a,d,c,e]. With an odd
                     // length the last item stays in place.
                     if (i % 2 == 0 && i <= value.Length - 2)
                     {
-                        array[i + 1] = value[i];
-                        array[i] = value[i + 1];
+                        swapped[i + 1] = value[i];
+                        swapped[i] = value[i + 1];
                     }
                     else if (i == value.Length - 1)
                     {
-                        array[i] = value[i];
+                        swapped[i] = value[i];
                     }
                 }
-                return array;
+                return swapped;
             }
             // Null input gives null, not an empty array.
             return null;
