@@ -2317,8 +2317,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
 
             BehaviorStatistics.RealTimeSetDataNew("clicks_of_upload_mainlist", listTuple.Item2 ?? "");
 
-            object obj = listTuple.Item1[0];
-            RecordAVFile recAVFile = obj as RecordAVFile;
+            RecordAVFile recAVFile = listTuple.Item1[0] as RecordAVFile;
             // Audio always uploads over the "FTP" channel without an existence check. Other files
             // must exist and use the channel passed in.
             if (recAVFile != null && recAVFile.IsAudio)
