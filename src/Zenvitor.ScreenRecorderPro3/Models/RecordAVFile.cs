@@ -440,11 +440,11 @@ namespace Zenvitor.ScreenRecorderPro3.Models
       // The name is the first 9 GUID characters (8 hex digits and the dash) followed by a
       // yyyyMMdd_HHmmss stamp, which keeps thumbnail names apart.
       string filePath = Guid.NewGuid().ToString().Substring(0, 9) + DateTime.Now.ToString("yyyyMMdd_HHmmss") + ".jpg";
-      string tempPicDirPath = System.IO.Path.Combine(AppSettings.UserAppDataPath, "videoPic\\");
+      string picDir = System.IO.Path.Combine(AppSettings.UserAppDataPath, "videoPic\\");
       // If the folder cannot be created, no picture is written and FilePicName stays empty.
-      if (FileDirectoryHelper.CreatPath(tempPicDirPath))
+      if (FileDirectoryHelper.CreatPath(picDir))
       {
-        filePath = System.IO.Path.Combine(tempPicDirPath, filePath);
+        filePath = System.IO.Path.Combine(picDir, filePath);
         iPixelFormat = WXMediaInfoLib.WXMediaInfoGetCusPicture(picInfo, filePath, 102);
         this.FilePicName = filePath;
       }

@@ -687,10 +687,10 @@ namespace Zenvitor.ScreenRecorderPro3.Models
                         if (ptr != IntPtr.Zero)
                         {
                             string picPath = DateTime.Now.ToString("yyyyMMdd_HHmmss") + ".jpg";
-                            string tempPath = System.IO.Path.Combine(AppSettings.UserAppDataPath, "videoPic\\");
-                            if (FileDirectoryHelper.CreatPath(tempPath))
+                            string picDir = System.IO.Path.Combine(AppSettings.UserAppDataPath, "videoPic\\");
+                            if (FileDirectoryHelper.CreatPath(picDir))
                             {
-                                picPath = System.IO.Path.Combine(tempPath, picPath);
+                                picPath = System.IO.Path.Combine(picDir, picPath);
                                 error = WXMediaInfoLib.WXMediaInfoGetCusPicture(ptr, picPath, 102);
                                 file.FilePicName = picPath;
                             }
