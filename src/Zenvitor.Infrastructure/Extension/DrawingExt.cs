@@ -545,7 +545,7 @@ namespace Zenvitor.Infrastructure.Extension
 
             // A zero dimension or a non-positive ratio is logged and rejected before any division
             // by aspect_ratio.
-            if (old_size.Width == 0 || old_size.Height == 0 || aspect_ratio <= (double)0)
+            if (old_size.Width == 0 || old_size.Height == 0 || aspect_ratio <= 0)
             {
                 Log.E($"Crop param error:Width={old_size.Width} Height={old_size.Height} aspect_ratio={aspect_ratio}");
                 return -1;

@@ -277,19 +277,19 @@ namespace Zenvitor.Infrastructure.Extension
         /// </summary>
         public static int? Min(int? value1, int? value2)
         {
-            return (value1 == null) ? value2 : ((value2 == null) ? value1 : (int?)Math.Min(value1.Value, value2.Value));
+            return (value1 == null) ? value2 : ((value2 == null) ? value1 : Math.Min(value1.Value, value2.Value));
         }
         public static int? Max(int? value1, int? value2)
         {
-            return (value1 == null) ? value2 : ((value2 == null) ? value1 : (int?)Math.Max(value1.Value, value2.Value));
+            return (value1 == null) ? value2 : ((value2 == null) ? value1 : Math.Max(value1.Value, value2.Value));
         }
         public static double? Min(double? value1, double? value2)
         {
-            return (value1 == null) ? value2 : ((value2 == null) ? value1 : (double?)Math.Min(value1.Value, value2.Value));
+            return (value1 == null) ? value2 : ((value2 == null) ? value1 : Math.Min(value1.Value, value2.Value));
         }
         public static double? Max(double? value1, double? value2)
         {
-            return (value1 == null) ? value2 : ((value2 == null) ? value1 : (double?)Math.Max(value1.Value, value2.Value));
+            return (value1 == null) ? value2 : ((value2 == null) ? value1 : Math.Max(value1.Value, value2.Value));
         }
         /// <summary>
         /// The tolerance is float epsilon (2^-23) scaled by the sum of the magnitudes plus 10. The
