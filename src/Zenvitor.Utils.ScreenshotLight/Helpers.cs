@@ -73,7 +73,7 @@ namespace Zenvitor.Utils.ScreenshotLight
     /// <summary>The resource table that fits the screen's DPI, chosen once.</summary>
     internal static class ResMgr
     {
-        public static readonly IResourceTable Table = DpiProcessor.Scaled ? (IResourceTable)new LargeResourceTable() : new NormalResourceTable();
+        public static readonly IResourceTable Table = DpiProcessor.Scaled ? new LargeResourceTable() : new NormalResourceTable();
     }
 
     /// <summary>How FileNameProcessor names a new file.</summary>

@@ -77,7 +77,7 @@ namespace Zenvitor.Utils.ScreenshotLight
                         ImageCodecInfo codec = ImageCodecInfo.GetImageEncoders().First(c => c.FormatID == ImageFormat.Jpeg.Guid);
                         using (var parameters = new EncoderParameters(1))
                         {
-                            parameters.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.Quality, (long)settings.JPGQuality);
+                            parameters.Param[0] = new EncoderParameter(System.Drawing.Imaging.Encoder.Quality, settings.JPGQuality);
                             image.Save(path, codec, parameters);
                         }
                     }

@@ -76,7 +76,7 @@ namespace Zenvitor.Utils.ScreenshotLight.BaseForms {
             ownerForm = mainFrm;
             // Owner comes from mainFrm, so a null mainFrm leaves the form without an owner, and
             // event binding and the first layout are skipped.
-            Owner = (Form)ownerForm;
+            Owner = ownerForm;
             StartPosition = FormStartPosition.Manual;
 
             if (ownerForm != null) {

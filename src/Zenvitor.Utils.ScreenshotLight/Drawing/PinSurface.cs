@@ -714,7 +714,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
             this.drawingElement.Status = EditStatus.DRAWING;
             this.drawingElement.PropertyChanged += this.ElementPropertyChanged;
             this.drawingElement.HandleMouseDown(this.mouseStartPos.X, this.mouseStartPos.Y);
-            this.AddElement((IDrawableContainer)this.drawingElement, true);
+            this.AddElement(this.drawingElement, true);
             this.SelectElement(this.drawingElement);
         }
 
@@ -727,7 +727,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 !this.drawingElement.DrawOnClick)
             {
                 // Clicked once on the surface, not dragging, e.g. like for the TextContainer
-                this.elements.Remove((IDrawableContainer)this.drawingElement);
+                this.elements.Remove(this.drawingElement);
                 this.drawingElement.Invalidate();
                 this.drawingElement.Dispose();
             }
@@ -737,7 +737,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 // smaller than 5x5 is grown to 25x25.
                 if (!this.drawingElement.InitContent())
                 {
-                    this.elements.Remove((IDrawableContainer)this.drawingElement);
+                    this.elements.Remove(this.drawingElement);
                     this.drawingElement.Invalidate();
                     return;
                 }
