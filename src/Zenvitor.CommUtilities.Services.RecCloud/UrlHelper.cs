@@ -21,8 +21,8 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
             }
             // The url must be absolute or the Uri constructor throws; the query string decides
             // whether to join with '&' or '?'.
-            Uri temp = new Uri(url);
-            if (!string.IsNullOrEmpty(temp.Query))
+            Uri uri = new Uri(url);
+            if (!string.IsNullOrEmpty(uri.Query))
             {
                 //如果原来存在参数
                 return url + "&"+query;
@@ -37,13 +37,13 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
         {
             // The url is parsed before the query is built, so a relative url throws even when the
             // dictionary yields no query.
-            Uri temp = new Uri(url);
+            Uri uri = new Uri(url);
             var query = Utils.ParseQueryStringFromDictionary(param);
             if (string.IsNullOrEmpty(query))
             {
                 return url;
             }
-            if (!string.IsNullOrEmpty(temp.Query))
+            if (!string.IsNullOrEmpty(uri.Query))
             {
                 //如果原来存在参数
                 return url + "&" + query;
