@@ -488,10 +488,10 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 
                 foreach (var item in this.elements)
                 {
-                    var obj = item as AutosizeTextContainer;
-                    if (obj != null)
+                    var textContainer = item as AutosizeTextContainer;
+                    if (textContainer != null)
                     {
-                        obj.MouseHover = false;
+                        textContainer.MouseHover = false;
                     }
                 }
 

@@ -20,20 +20,20 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 // The effect runs on a clone, so the current snapshot stays intact until a result
                 // exists.
                 Image target = ImageOperator.Clone(this.orignialSelImg);
-                Image tmp = ImageOperator.ApplyEffect(target, effect, out offset);
-                if (tmp != null) {
+                Image result = ImageOperator.ApplyEffect(target, effect, out offset);
+                if (result != null) {
                     if (canUndo) {
                         // The memento is recorded before the snapshot and bounds change, so undo
                         // captures the earlier state.
                         this.parent.MakeUndoable(new SelPartImageChangeMemento(this), false);
                     }
-                    this.orignialSelImg = tmp;
+                    this.orignialSelImg = result;
                     // The effect may grow the image, for example with a border. The offset shifts
                     // the position, and the size follows the result.
                     this.Left += offset.X;
                     this.Top += offset.Y;
-                    this.Width = tmp.Width;
-                    this.Height = tmp.Height;
+                    this.Width = result.Width;
+                    this.Height = result.Height;
                     return true;
                 }
             }
@@ -292,15 +292,15 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                     // At other scales, the image is first rendered at its displayed size, so the
                     // crop uses screen coordinates. Nearest-neighbor sampling avoids blending
                     // pixels.
-                    using (Image tmp = ImageOperator.CreateEmptyBitmap(currentWidth, currentHeight, image.PixelFormat, Color.Empty, image.HorizontalResolution, image.VerticalResolution))
+                    using (Image displaySized = ImageOperator.CreateEmptyBitmap(currentWidth, currentHeight, image.PixelFormat, Color.Empty, image.HorizontalResolution, image.VerticalResolution))
                     {
-                        using (Graphics g = Graphics.FromImage(tmp))
+                        using (Graphics g = Graphics.FromImage(displaySized))
                         {
                             g.InterpolationMode = InterpolationMode.NearestNeighbor;
-                            g.DrawImage(image, new Rectangle(0, 0, tmp.Width, tmp.Height));
+                            g.DrawImage(image, new Rectangle(0, 0, displaySized.Width, displaySized.Height));
                         }
 
-                        imageOrig = ImageOperator.CloneArea(tmp, new Rectangle(this.originalRect.Left - this.parent.ImageRectangle.Left, this.originalRect.Top - this.parent.ImageRectangle.Top, this.originalRect.Width, this.originalRect.Height));
+                        imageOrig = ImageOperator.CloneArea(displaySized, new Rectangle(this.originalRect.Left - this.parent.ImageRectangle.Left, this.originalRect.Top - this.parent.ImageRectangle.Top, this.originalRect.Width, this.originalRect.Height));
                         if (imageOrig != null)
                         {
                             this.orignialSelImg = imageOrig;
