@@ -61,10 +61,10 @@ namespace Zenvitor.Utils.VideoGrabber.Controls.Common
             {
                 // Unchecking is refused unless another button in the same group is checked, so a
                 // click cannot leave the group with none checked. In design mode there is no rule.
-                var flag = !Checked ||
+                var canChange = !Checked ||
                            Instances.Keys.Where(radio => radio != this && radio.GroupID == GroupID)
                                     .Any(radio => radio.Checked);
-                return flag && base.OnCheckedChanging(raiseEvents);
+                return canChange && base.OnCheckedChanging(raiseEvents);
             }
             return true;
         }
