@@ -241,8 +241,7 @@ namespace Zenvitor.Utils.VideoGrabber.Infrastructure.Extension
                 // case-sensitively.
                 if (_properties != null)
                 {
-                    var filteredList = list.Where(p => _includeOrExclude ? _properties.Contains(p.PropertyName) : !_properties.Contains(p.PropertyName)).ToList();
-                    return filteredList;
+                    return list.Where(p => _includeOrExclude ? _properties.Contains(p.PropertyName) : !_properties.Contains(p.PropertyName)).ToList();
                 }
                 return list;
             }
