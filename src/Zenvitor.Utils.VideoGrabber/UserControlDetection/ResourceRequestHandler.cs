@@ -131,14 +131,14 @@ namespace Zenvitor.Utils.VideoGrabber.UserControlDetection
                 // This covers both non-vendor hosts and URLs that threw while being parsed.
                 if (!handled)
                 {
-                    var ug = CefConfigs.UserAgent;
+                    var userAgent = CefConfigs.UserAgent;
                     // With an empty or whitespace configured User-Agent, the browser's own header
                     // is left unchanged.
-                    if (!string.IsNullOrWhiteSpace(ug))
+                    if (!string.IsNullOrWhiteSpace(userAgent))
                     {
                         var headers = new NameValueCollection(request.Headers)
                         {
-                            ["User-Agent"] = ug.Trim(),
+                            ["User-Agent"] = userAgent.Trim(),
                         };
                         request.Headers = headers;
                     }

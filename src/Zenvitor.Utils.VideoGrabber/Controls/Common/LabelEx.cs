@@ -184,10 +184,10 @@ namespace Zenvitor.Utils.VideoGrabber.Controls.Common
             RuntimeExt.Invoke(InfoAnimate, this, new object[0]);
             ImageAnimator.UpdateFrames(Image);
             var contentArea = LayoutUtils.DeflateRect(clientRectangle, Padding);
-            var image2 = Image;
-            if (image2 != null)
+            var image = Image;
+            if (image != null)
             {
-                DrawImage(e.Graphics, image2, contentArea,
+                DrawImage(e.Graphics, image, contentArea,
                     RtlTranslateAlignment(ImageAlign));
             }
             if (AutoEllipsis)

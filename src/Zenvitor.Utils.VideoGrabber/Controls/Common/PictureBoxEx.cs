@@ -140,22 +140,22 @@ namespace Zenvitor.Utils.VideoGrabber.Controls.Common
             // thickness.
             if (!BorderColor.IsEmpty && BorderThickness > 0)
             {
-                Rectangle clientRectangle2 = ClientRectangle;
-                Graphics graphics2 = pe.Graphics;
-                graphics2.SmoothingMode = SmoothingMode.AntiAlias;
+                Rectangle clientRectangle = ClientRectangle;
+                Graphics graphics = pe.Graphics;
+                graphics.SmoothingMode = SmoothingMode.AntiAlias;
                 if (DpiEx.Scaled)
                 {
-                    graphics2.PixelOffsetMode = PixelOffsetMode.Half;
+                    graphics.PixelOffsetMode = PixelOffsetMode.Half;
                 }
                 // The pen width is not pre-scaled. ScaleX/ScaleY are passed to the drawing call.
-                using (Pen borderPen2 = new Pen(BorderColor, BorderThickness))
+                using (Pen borderPen = new Pen(BorderColor, BorderThickness))
                 {
-                    GraphicsExt.DrawRoundRectangle(graphics2, new RoundRectangleArgs
+                    GraphicsExt.DrawRoundRectangle(graphics, new RoundRectangleArgs
                     {
-                        Rectangle = clientRectangle2,
+                        Rectangle = clientRectangle,
                         CornerRadius = CornerRadius,
                         DrawBorder = true,
-                        BorderPen = borderPen2,
+                        BorderPen = borderPen,
                         ScaleX = DpiEx.ScaleX,
                         ScaleY = DpiEx.ScaleY
                     });
