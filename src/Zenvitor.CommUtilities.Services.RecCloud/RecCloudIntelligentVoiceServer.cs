@@ -25,10 +25,10 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
         internal async static Task<Response> AudioRecognitionByResource(string apiToken, RecognitionResourceRequest recognitionRequest)
         {
             var url = IntelligentVoiceUrl ?? "";
-            var st = JsonConvert.SerializeObject(recognitionRequest);
+            var json = JsonConvert.SerializeObject(recognitionRequest);
             try
             {
-                using (HttpResult result = await Http.HttpHelper.JsonPost(url, st, HttpHeaderHelper.CreatServiceHeader(apiToken)))
+                using (HttpResult result = await Http.HttpHelper.JsonPost(url, json, HttpHeaderHelper.CreatServiceHeader(apiToken)))
                 {
                     result.PrintExcetption(true, MethodBase.GetCurrentMethod().DeclaringType.Name);
                     if (result.Status == HttpStatusCode.OK)
