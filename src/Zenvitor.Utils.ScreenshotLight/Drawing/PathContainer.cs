@@ -80,8 +80,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
 
         public override bool ClickableAt(int x, int y)
         {
-            Rectangle rect = DrawingBounds;
-            return rect.Contains(x, y);
+            return DrawingBounds.Contains(x, y);
         }
 
         protected void DrawSelectionBorder(Graphics graphics)

@@ -103,8 +103,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 if (this.closeVisible != value)
                 {
                     this.closeVisible = value;
-                    var rect = this.GetCloseButtonRect();
-                    this.Invalidate(rect);
+                    this.Invalidate(this.GetCloseButtonRect());
                 }
             }
         }
@@ -126,8 +125,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 if (this.mouseHoverBtnClose != value)
                 {
                     this.mouseHoverBtnClose = value;
-                    Rectangle rect = this.GetCloseButtonRect();
-                    this.Invalidate(rect);
+                    this.Invalidate(this.GetCloseButtonRect());
                 }
             }
         }
@@ -143,8 +141,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 if (this.mouseDownBtnClose != value)
                 {
                     this.mouseDownBtnClose = value;
-                    Rectangle rect = this.GetCloseButtonRect();
-                    this.Invalidate(rect);
+                    this.Invalidate(this.GetCloseButtonRect());
                 }
             }
         }
@@ -360,8 +357,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
             this.isMouseDown = true;
             if (!Editing)
             {
-                var rect = this.GetCloseButtonRect();
-                this.MouseDownBtnClose = rect.Contains(e.Location);
+                this.MouseDownBtnClose = this.GetCloseButtonRect().Contains(e.Location);
                 return;
             }
             
@@ -440,8 +436,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
             // When not editing, mouse moves only track hover over the close button.
             if (!Editing)
             {
-                var rect = this.GetCloseButtonRect();
-                this.MouseHoverBtnClose = rect.Contains(e.Location);
+                this.MouseHoverBtnClose = this.GetCloseButtonRect().Contains(e.Location);
                 if (!this.isMouseDown)
                 {
                     this.Cursor = Cursors.Default;
@@ -478,8 +473,7 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
                 var autosizeObj = this.elements.ClickableElementAt(e.X, e.Y) as AutosizeTextContainer;
                 if (autosizeObj != null)
                 {
-                    var rect = this.CanvasRectangle;
-                    if (rect.Contains(currentMousePos))
+                    if (this.CanvasRectangle.Contains(currentMousePos))
                     {
                         autosizeObj.OnMouseMove(e);
                         return;
