@@ -83,8 +83,7 @@ namespace  Zenvitor.Utils.ScreenRecorder.Drawing
 		}
 		
 		public override bool ClickableAt(int x, int y){
-			Rectangle r = GuiRectangle.GetGuiRectangle(Left, Top, Width, Height);
-			return r.Contains(x, y);
+			return GuiRectangle.GetGuiRectangle(Left, Top, Width, Height).Contains(x, y);
 		}
 		
 		public override bool HandleMouseDown(int x, int y){

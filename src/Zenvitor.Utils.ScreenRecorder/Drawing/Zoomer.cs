@@ -194,8 +194,7 @@ namespace Zenvitor.Utils.ScreenRecorder.Drawing
         {
             if (ShowSize)
             {
-                var text = sizeToShow;
-                graphics.DrawString(text, Fonts.Font11, sizeTextBrush, textRect, sizeTextFormat);
+                graphics.DrawString(sizeToShow, Fonts.Font11, sizeTextBrush, textRect, sizeTextFormat);
             }
         }
     }
