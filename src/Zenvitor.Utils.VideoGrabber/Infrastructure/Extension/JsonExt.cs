@@ -220,7 +220,7 @@ namespace Zenvitor.Utils.VideoGrabber.Infrastructure.Extension
                                     break;
                                 case MemberTypes.Property:
                                     var propertyInfo = (PropertyInfo)member;
-                                    if (propertyInfo.CanRead && Equals(defaultValueAttribute.Value, ((PropertyInfo)member).GetValue(obj)))
+                                    if (propertyInfo.CanRead && Equals(defaultValueAttribute.Value, propertyInfo.GetValue(obj)))
                                     {
                                         return false;
                                     }
