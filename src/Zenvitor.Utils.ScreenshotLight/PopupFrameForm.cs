@@ -183,13 +183,13 @@ namespace Zenvitor.Utils.ScreenshotLight
 
         private Rectangle GetCloseButtonRect()
         {
-            Size s = DpiProcessor.GetScaledSize(16, 16);
+            Size buttonSize = DpiProcessor.GetScaledSize(16, 16);
             // 8 design pixels from the right edge and vertically centred in the header. At 96 DPI:
             // top = (30 - 16) / 2 = 7.
-            return new Rectangle(Width - DpiProcessor.GetScaledValue(8, ScaleXY.X) - s.Width,
-                                 (HeaderHeight - s.Height)/2,
-                                 s.Width,
-                                 s.Height);
+            return new Rectangle(Width - DpiProcessor.GetScaledValue(8, ScaleXY.X) - buttonSize.Width,
+                                 (HeaderHeight - buttonSize.Height)/2,
+                                 buttonSize.Width,
+                                 buttonSize.Height);
         }
 
         private Rectangle GetTitleRect()

@@ -17,10 +17,10 @@ namespace Zenvitor.Utils.ScreenshotLight.Drawing
 
 		static FreehandContainer()
 		{
-			using (var s = new GraphicsPath())
+			using (var dotPath = new GraphicsPath())
 			{
-				s.AddEllipse(-2, -3, 4, 4);
-				DOT_CAP = new CustomLineCap(s, null);
+				dotPath.AddEllipse(-2, -3, 4, 4);
+				DOT_CAP = new CustomLineCap(dotPath, null);
 			}
 		}
 
