@@ -106,6 +106,7 @@ Class Upload2WebServer
     ''' </summary>
     Public Sub [Stop]() Implements IUploadProvider.Stop
         m_Stopped = True
+        If m_wc Is Nothing Then Return
         m_wc.CancelAsync()
         m_Progress.Status = UploadStatus.Failed
         m_Progress.ErrorCode = ErrCode.ERR_USER_CANCELED
