@@ -51,6 +51,7 @@ Public Class GraphicsHelper
                 low = mid + 1
             End If
         End While
+        sf.Dispose()
 
         ' If no size falls within precision, this returns the last probed size, which may measure
         ' slightly wider or narrower than the target.
