@@ -446,6 +446,7 @@ Public Class Rec
 
             Catch ex As Exception
                 Logger.Log.e(className, methodName, "RecordAudio ->" & ex.ToString)
+                Throw
             End Try
 
 
@@ -530,9 +531,6 @@ Public Class Rec
 
         Try
 
-            RecAudio.Recorder.RecordedSound.FreeMemory()
-            RecAudio.Recorder.Dispose()
-
             If Status = enumRecState.STATE_RECORDING OrElse Status = enumRecState.STATE_PAUSED Then
                 Try
                     If RecAudio.didInit Then
@@ -543,6 +541,9 @@ Public Class Rec
                 End Try
 
             End If
+
+            RecAudio.Recorder.RecordedSound.FreeMemory()
+            RecAudio.Recorder.Dispose()
 
         Catch ex As Exception
             Logger.Log.e(className, methodName, ex.ToString)
@@ -873,7 +874,9 @@ Public Class Rec
             ' tiling draws filled lines with transparent gaps; with the defaults that is 2 px of
             ' line and 1 px of gap.
             Dim backgroundTextureSource = New Bitmap(bandWidth, Options.VisualFeedbackBandLineTopHeight + Options.VisualFeedbackBandLineBottomHeight)
-            Graphics.FromImage(backgroundTextureSource).FillRectangle(bandBackgroundBrush, New Rectangle(0, 0, backgroundTextureSource.Width, Options.VisualFeedbackBandLineTopHeight))
+            Using bgGraphics As Graphics = Graphics.FromImage(backgroundTextureSource)
+                bgGraphics.FillRectangle(bandBackgroundBrush, New Rectangle(0, 0, backgroundTextureSource.Width, Options.VisualFeedbackBandLineTopHeight))
+            End Using
             Dim backgroundTextureBrush = New TextureBrush(backgroundTextureSource, WrapMode.Tile)
 
 
@@ -898,7 +901,9 @@ Public Class Rec
 
             Dim bandBrush = New SolidBrush(Options.VisualFeedbackBandsColor)
             Dim textureSource = New Bitmap(bandWidth, Options.VisualFeedbackBandLineTopHeight + Options.VisualFeedbackBandLineBottomHeight)
-            Graphics.FromImage(textureSource).FillRectangle(bandBrush, New Rectangle(0, 0, textureSource.Width, Options.VisualFeedbackBandLineTopHeight))
+            Using bandGraphics As Graphics = Graphics.FromImage(textureSource)
+                bandGraphics.FillRectangle(bandBrush, New Rectangle(0, 0, textureSource.Width, Options.VisualFeedbackBandLineTopHeight))
+            End Using
             Dim textureBrush = New TextureBrush(textureSource, WrapMode.Tile)
 
 
