@@ -922,6 +922,7 @@ Public Class RecAudio
                     ' Volume is narrowed to Short for this call, and values outside its range
                     ' throw.
                     ret = Recorder.SetInputDeviceChannelVolume(CShort(device.Index), CShort(device.ChannelIndex), CShort(volume))
+                    Return ret = AudioSoundRecorder.enumErrorCodes.OK
                 End If
             Catch ex As Exception
                 Logger.Log.e(className, currentMethod, ex.ToString())
