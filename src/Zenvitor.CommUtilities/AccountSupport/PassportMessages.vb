@@ -53,7 +53,7 @@ Namespace AccountSupport
             Dim accountURL As String = GetAccountUrl(email)
 
             Dim initPage As String = "%2Faccount"
-            Return String.Format("/api.php?act=sendMessage&height=auto&width=auto&initWebpage=2&initPage={1}&email={0}&password={2}", accountURL, initPage, DirectCast(pwd, String).Replace("=", "%3D"))
+            Return String.Format("/api.php?act=sendMessage&height=auto&width=auto&initWebpage=2&initPage={1}&email={0}&page={3}&password={2}", accountURL, initPage, Uri.EscapeDataString(DirectCast(pwd, String)), email)
         End Function
 
         Friend Shared Function FormatWrappedMessage(ByVal product_pcode As Object) As String
