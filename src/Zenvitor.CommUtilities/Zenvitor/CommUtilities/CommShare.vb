@@ -147,7 +147,7 @@ Public Class CommShare
                 ShareItem.ImageScaling = ToolStripItemImageScaling.None
                 ' Japanese and Turkish put the site name first, e.g. "Facebook ortamında paylaş"
                 ' instead of "Share to Facebook".
-                If lang <> "Japanese" AndAlso lang <> "Turkish" Then
+                If lang <> "Japanese" AndAlso lang <> "Turkish" AndAlso lang <> "Türkçe" Then
                     ShareItem.ToolTipText = [String].Format("{0} {1}", getLanguageTextShareTo(lang), data.Name)
                 Else
                     ShareItem.ToolTipText = [String].Format("{1} {0}", getLanguageTextShareTo(lang), data.Name)
