@@ -44,12 +44,16 @@ Public Class IconHelper
 
         ' Icon.FromHandle does not own the handle, so disposing it leaves the handle open for the
         ' DestroyIcon call below.
-        Using ico = Icon.FromHandle(icos(0)), bmpLittle = ico.ToBitmap()
-            bmpLittle.Save(iconPath, ImageFormat.Png)
-        End Using
-
-        '释放
-        DestroyIcon(icos(0))
+        Try
+            Using ico = Icon.FromHandle(icos(0)), bmpLittle = ico.ToBitmap()
+                bmpLittle.Save(iconPath, ImageFormat.Png)
+            End Using
+        Finally
+            '释放
+            For Each h In icos
+                If h <> IntPtr.Zero Then DestroyIcon(h)
+            Next
+        End Try
     End Sub
 End Class
 End Namespace
