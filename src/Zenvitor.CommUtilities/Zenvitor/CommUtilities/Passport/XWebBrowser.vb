@@ -21,7 +21,7 @@ Namespace Zenvitor.CommUtilities.Passport
         Public Sub New(ByVal callback As XBrowserCallback, ByVal container As Form)
             MyBase.New()
             Me.Callback = Nothing
-            Me.ContainerForm = Nothing
+            Me.ContainerForm = container
             AllowWebBrowserDrop = False
             WebBrowserShortcutsEnabled = True
             ScrollBarsEnabled = True
