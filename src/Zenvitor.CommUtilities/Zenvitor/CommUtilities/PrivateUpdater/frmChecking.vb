@@ -4,6 +4,7 @@ Namespace Zenvitor.CommUtilities.PrivateUpdater
 ''' </summary>
 Friend Class frmChecking
     Private Shared m_Window As frmChecking = Nothing
+    Private m_ClosingFromCode As Boolean = False
     Public Shared Property Canceled() As Boolean
 
     ''' <summary>
@@ -23,7 +24,10 @@ Friend Class frmChecking
                 End If
             End If
             Canceled = False
-            m_Window.ShowDialog()
+            Dim window As frmChecking = m_Window
+            window.ShowDialog()
+            If m_Window Is window Then m_Window = Nothing
+            window.Dispose()
         Catch ex As Exception
 
         End Try
@@ -34,6 +38,7 @@ Friend Class frmChecking
             If m_Window IsNot Nothing Then
                 ' Moves the window to y = -32768, off screen, before closing it.
                 m_Window.Top = (Short.MinValue)
+                m_Window.m_ClosingFromCode = True
                 m_Window.Close()
             End If
         Catch ex As Exception
@@ -76,6 +81,12 @@ Friend Class frmChecking
         ' Set before closing so that code resuming after ShowDialog sees it.
         Canceled = True
         CloseWindow()
+    End Sub
+
+    Private Sub frmChecking_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
+        If Not m_ClosingFromCode Then
+            Canceled = True
+        End If
     End Sub
 
     Private Sub frmChecking_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
