@@ -24,14 +24,22 @@ Friend Class frmMessagebox
             m_Window.Dispose()
             m_Window = Nothing
         Catch ex As Exception
-            ' The fallback needs Updater.OwnerWindow. It shows the same version text in a plain
-            ' message box on the owner's UI thread.
+            If m_Window IsNot Nothing Then
+                m_Window.Dispose()
+                m_Window = Nothing
+            End If
+            ' The fallback shows the same version text in a plain message box, on the owner's UI
+            ' thread when Updater.OwnerWindow is set.
             Dim str As String = String.Empty
             str = PrivateLang.GetLang("current_version") & String.Format(" ({0} V{1})", m_UpdateInfo.AppLocalizedName, Utils.GetVer(m_UpdateInfo.InstalledVersion))
-            Updater.OwnerWindow.Invoke(New Action(Sub()
-                                                      MsgBox(str, MsgBoxStyle.Information, PrivateLang.GetLang("software_update"))
-                                                  End Sub
-                                              ))
+            If Updater.OwnerWindow IsNot Nothing Then
+                Updater.OwnerWindow.Invoke(New Action(Sub()
+                                                          MsgBox(str, MsgBoxStyle.Information, PrivateLang.GetLang("software_update"))
+                                                      End Sub
+                                                  ))
+            Else
+                MsgBox(str, MsgBoxStyle.Information, PrivateLang.GetLang("software_update"))
+            End If
         End Try
 
     End Sub
