@@ -20,6 +20,8 @@ Public Class SocketHelper
         Public buffer As Byte() = New Byte(BufferSize) {}
         ' Received data string.
         Public sb As New StringBuilder()
+        ' Keeps the bytes of a UTF-8 character split between two reads.
+        Public decoder As Decoder = Encoding.UTF8.GetDecoder()
     End Class
 
     Public Class AsynchronousServer
@@ -69,6 +71,12 @@ Public Class SocketHelper
                                           End While
                                       End Sub
 
+            AddHandler worker.RunWorkerCompleted, Sub(ss, ee)
+                                                      If ee.Error IsNot Nothing Then
+                                                          RaiseEvent OnDebug(ee.Error.Message)
+                                                      End If
+                                                  End Sub
+
             worker.RunWorkerAsync()
         End Sub
 
@@ -99,12 +107,19 @@ Public Class SocketHelper
             Dim handler As Socket = state.workSocket
 
             ' Read data from the client socket. 
-            Dim bytesRead As Integer = handler.EndReceive(ar)
+            Dim bytesRead As Integer
+            Try
+                bytesRead = handler.EndReceive(ar)
+            Catch ex As SocketException
+                bytesRead = 0
+            End Try
 
             ' A zero byte count means the client closed its side; nothing more is read or replied.
             If bytesRead > 0 Then
                 ' There  might be more data, so store the data received so far.
-                state.sb.Append(Encoding.ASCII.GetString(state.buffer, 0, bytesRead))
+                Dim chars(state.decoder.GetCharCount(state.buffer, 0, bytesRead) - 1) As Char
+                state.decoder.GetChars(state.buffer, 0, bytesRead, chars, 0)
+                state.sb.Append(chars)
 
                 ' Check for end-of-file tag. If it is not there, read 
                 ' more data.
@@ -127,6 +142,9 @@ Public Class SocketHelper
                     ' Not all data received. Get more.
                     handler.BeginReceive(state.buffer, 0, StateObject.BufferSize, 0, New AsyncCallback(AddressOf ReadCallback), state)
                 End If
+            Else
+                handler.Close()
+                RaiseEvent OnClientDisconnected(handler, EventArgs.Empty)
             End If
         End Sub
 
@@ -149,7 +167,8 @@ Public Class SocketHelper
 
             ' Complete sending the data to the remote device.
             Dim bytesSent As Integer = handler.EndSend(ar)
-            allDone.[Set]()
+            handler.Close()
+            RaiseEvent OnClientDisconnected(handler, EventArgs.Empty)
         End Sub
 
     End Class
@@ -183,13 +202,16 @@ Public Class SocketHelper
             m_client = New Socket(AddressFamily.InterNetwork, SocketType.Stream, ProtocolType.Tcp)
 
             ' Connect to the remote endpoint.
+            connectDone.Reset()
             m_client.BeginConnect(remoteEP, New AsyncCallback(AddressOf ConnectCallback), m_client)
             connectDone.WaitOne()
         End Sub
 
         Public Shared Sub Disconnect()
-            If m_client IsNot Nothing AndAlso m_client.Connected Then
-                m_client.Shutdown(SocketShutdown.Both)
+            If m_client IsNot Nothing Then
+                If m_client.Connected Then
+                    m_client.Shutdown(SocketShutdown.Both)
+                End If
                 m_client.Close()
             End If
 
@@ -202,7 +224,12 @@ Public Class SocketHelper
             Dim client As Socket = CType(ar.AsyncState, Socket)
 
             ' Complete the connection.
-            client.EndConnect(ar)
+            Try
+                client.EndConnect(ar)
+            Catch ex As SocketException
+                connectDone.[Set]()
+                Return
+            End Try
             connectDone.[Set]()
 
             ' Handlers run after connectDone is set, so Connect may already have returned.
@@ -224,14 +251,23 @@ Public Class SocketHelper
             Dim state As StateObject = CType(ar.AsyncState, StateObject)
             Dim client As Socket = state.workSocket
 
-            ' Read data from the remote device.
-            Dim bytesRead As Integer = client.EndReceive(ar)
+            ' Read data from the remote device. Disconnect closes the socket under a pending read.
+            Dim bytesRead As Integer
+            Try
+                bytesRead = client.EndReceive(ar)
+            Catch ex As SocketException
+                bytesRead = 0
+            Catch ex As ObjectDisposedException
+                bytesRead = 0
+            End Try
 
             ' Keeps reading until the server closes the connection, so the whole reply is raised
             ' at once.
             If bytesRead > 0 Then
                 ' There might be more data, so store the data received so far.
-                state.sb.Append(Encoding.ASCII.GetString(state.buffer, 0, bytesRead))
+                Dim chars(state.decoder.GetCharCount(state.buffer, 0, bytesRead) - 1) As Char
+                state.decoder.GetChars(state.buffer, 0, bytesRead, chars, 0)
+                state.sb.Append(chars)
 
                 ' Get the rest of the data.
                 client.BeginReceive(state.buffer, 0, StateObject.BufferSize, 0, New AsyncCallback(AddressOf ReceiveCallback), state)
@@ -271,6 +307,9 @@ Public Class SocketHelper
 
             ' Signal that all bytes have been sent.
             sendDone.[Set]()
+
+            ' Read the server's reply.
+            Receive(client)
         End Sub
 
     End Class
