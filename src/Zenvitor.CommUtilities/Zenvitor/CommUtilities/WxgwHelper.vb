@@ -53,7 +53,7 @@ Public Class WxgwHelper
 
         Catch ex As Exception
             Logger.e(String.Format("MwBhBzdfYURqBQknHRFwQF9UZmUuSl84X11RbH1ZAFg+dmsuKiwGL1FXITIdJS8qdl9ae1pyP2YuG2U3XjRXPmx3By1xIVsfG1o5", "***", ex.Message))
-            result = plainText
+            Throw
         End Try
 
         Return result
