@@ -186,11 +186,11 @@ Partial Friend Class frmPassportTrial
                 End If
 
                 SetButtonAppearance(btnLogin, Lang.GetComm("LoginRegister"), enumButtonStyle.Login)
+                ' This uses the Evaluate style, so it comes before btnEvaluate, which then keeps
+                ' CancelButton.
+                SetButtonAppearance(btnActivate, Lang.GetComm("Activate"), enumButtonStyle.Evaluate)
                 SetButtonAppearance(btnEvaluate, Lang.GetComm("Evaluate"), enumButtonStyle.Evaluate)
                 SetButtonAppearance(btnOrder, Lang.GetComm("OrderNow"), enumButtonStyle.Order)
-                ' This uses the Evaluate style, so CancelButton moves from btnEvaluate to
-                ' btnActivate.
-                SetButtonAppearance(btnActivate, Lang.GetComm("Activate"), enumButtonStyle.Evaluate)
                 btnEvaluate.Visible = True
 
                 If Not CommInfo.AppInfo.AppType.StartsWith("ads-") Then
@@ -209,6 +209,8 @@ Partial Friend Class frmPassportTrial
                     Case enumPassportTrialWindowAppearance.Login____Evaluate_Order
                     Case enumPassportTrialWindowAppearance.Login____Activate_Order
                         SetButtonAppearance(btnEvaluate, Lang.GetComm("Activate"), enumButtonStyle.Activate)
+                        ' Escape does not open the activation.
+                        CancelButton = Nothing
                     Case enumPassportTrialWindowAppearance.Login____Order
                         btnEvaluate.Visible = False
                     Case enumPassportTrialWindowAppearance.Activate____Evaluate_Order
@@ -453,11 +455,12 @@ Partial Friend Class frmPassportTrial
 
         Try
             ' The separator runs from x = 20 to the order button's right edge.
-            Dim lblPen As New Pen(Color.FromArgb(229, 234, 237), DpiHelper.GetScaledValue(1, DpiHelper.ScaleXY.Y))
+            Using lblPen As New Pen(Color.FromArgb(229, 234, 237), DpiHelper.GetScaledValue(1, DpiHelper.ScaleXY.Y))
 
-            Dim p1 = New Point(DpiHelper.GetScaledValue(20, DpiHelper.ScaleXY.X), panelLimits.Bottom + DpiHelper.GetScaledValue(30, DpiHelper.ScaleXY.Y))
-            Dim p2 = New Point(btnOrder.Right, p1.Y)
-            e.Graphics.DrawLine(lblPen, p1, p2)
+                Dim p1 = New Point(DpiHelper.GetScaledValue(20, DpiHelper.ScaleXY.X), panelLimits.Bottom + DpiHelper.GetScaledValue(30, DpiHelper.ScaleXY.Y))
+                Dim p2 = New Point(btnOrder.Right, p1.Y)
+                e.Graphics.DrawLine(lblPen, p1, p2)
+            End Using
         Catch ex As Exception
 
         End Try
@@ -467,14 +470,16 @@ Partial Friend Class frmPassportTrial
             Dim userBitmap As Bitmap = Nothing
 
             If Not LaunchedByUnlimited Then
-                Dim tIcon = New Icon(CommInfo.WindowInfo.Icon, m_app_logo_rect.Width, m_app_logo_rect.Height)
-                userBitmap = tIcon.ToBitmap
+                Using tIcon = New Icon(CommInfo.WindowInfo.Icon, m_app_logo_rect.Width, m_app_logo_rect.Height)
+                    userBitmap = tIcon.ToBitmap
+                End Using
 
             Else
                 userBitmap = New Bitmap(ResMgr.Table.UnlimitedLogo, m_app_logo_rect.Width, m_app_logo_rect.Height)
             End If
 
             e.Graphics.DrawImage(userBitmap, m_app_logo_rect)
+            userBitmap.Dispose()
 
         Catch ex As Exception
             ' Any failure building the logo falls back to this image in the same rectangle.
