@@ -73,9 +73,11 @@ Friend Class mLang
                                     ' Looks for a flag with the same base name in the language
                                     ' folder, png before jpg.
                                     .ImageFile = GetCountryImageFile(langName)
-                                    Dim strImg2x As String = Path.Combine(Path.GetDirectoryName(.ImageFile), Path.GetFileNameWithoutExtension(.ImageFile) & "@2x.png")
-                                    If (File.Exists(strImg2x)) Then
-                                        .ImageFile2x = strImg2x
+                                    If .ImageFile IsNot Nothing Then
+                                        Dim strImg2x As String = Path.Combine(Path.GetDirectoryName(.ImageFile), Path.GetFileNameWithoutExtension(.ImageFile) & "@2x.png")
+                                        If (File.Exists(strImg2x)) Then
+                                            .ImageFile2x = strImg2x
+                                        End If
                                     End If
                                     ' With ReadImage off, only the image paths are kept and Image
                                     ' and Image2x stay Nothing.
@@ -112,7 +114,7 @@ Friend Class mLang
     Public Function [Get](Key As String, Optional isAttrib As Boolean = False, Optional ReturnEnglishIfDoesnExist As Boolean = False) As String
         Try
             If Me.m_langInfos IsNot Nothing Then
-                Dim value As String = GetLangVal(Me.m_curLangInfo, Key, isAttrib)
+                Dim value As String = If(Me.m_curLangInfo IsNot Nothing, GetLangVal(Me.m_curLangInfo, Key, isAttrib), String.Empty)
                 ' An empty result, from an error or an empty entry, also triggers the English
                 ' fallback.
                 If String.IsNullOrEmpty(value) Then
@@ -229,9 +231,9 @@ Friend Class mLang
         End Set
     End Property
     Private Sub UpdateCurrentLangInfo()
-        ' Runs when there is no current entry or its name differs. If no entry matches, the
-        ' previous one stays current.
-        If (m_curLangInfo Is Nothing OrElse m_curLangInfo IsNot Nothing _
+        ' Runs, once entries are loaded, when there is no current entry or its name differs. If
+        ' no entry matches, the previous one stays current.
+        If m_langInfos IsNot Nothing AndAlso (m_curLangInfo Is Nothing OrElse m_curLangInfo IsNot Nothing _
 AndAlso m_curLangInfo.LanguageName <> m_curLanguageName) Then
 
             For Each l As LangInfo In m_langInfos
@@ -260,7 +262,9 @@ AndAlso m_curLangInfo.LanguageName <> m_curLanguageName) Then
         Dim img As Image
         If File.Exists(imgPath) Then
             Using fs As FileStream = File.OpenRead(imgPath)
-                img = Image.FromStream(fs)
+                Using streamImage As Image = Image.FromStream(fs)
+                    img = New Bitmap(streamImage)
+                End Using
             End Using
         Else
             img = Nothing
