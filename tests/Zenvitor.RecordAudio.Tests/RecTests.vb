@@ -122,4 +122,23 @@ Public Class RecTests
             AudioSoundRecorder.AudioSoundRecorder.SourceFile = Nothing
         End Try
     End Sub
+
+    <Fact>
+    Public Sub WithoutWasapiTheVolumeIsSetAndAStartWithNoMicrophoneFails()
+        Dim mic As RecAudio.AudioDevice = RecAudio.DefaultRecordingDevice
+        RecAudio.IsSupportWASAPI = False
+        Try
+            Assert.True(RecAudio.VolumeSet(enumAudioDeviceType.Recording, 100, mic))
+
+            ' No microphone chosen and none is the default: nothing can record.
+            mic.IsDefault = False
+            Rec.Options.AudioMicrophoneDevice = Nothing
+            Rec.Options.OutputFile = Path.Combine(Dir, "none.mp3")
+            Assert.Equal(enumErrorCode.ERR_EXCEPTION, Rec.Start())
+            Assert.Equal(enumRecState.STATE_STOPPED, Rec.Status)
+        Finally
+            mic.IsDefault = True
+            RecAudio.IsSupportWASAPI = True
+        End Try
+    End Sub
 End Class
