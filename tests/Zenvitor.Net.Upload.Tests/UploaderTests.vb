@@ -113,4 +113,12 @@ Public Class UploaderTests
         Assert.Equal(UploadStatus.Failed, final.Status)
         Assert.Equal(ErrCode.ERR_USER_CANCELED, final.ErrorCode)
     End Sub
+
+    <Fact>
+    Public Sub AWebServerUploadWithNoUrlFailsAndCanBeStopped()
+        Dim final = Run(New Uploader(Nothing), SupportedWebsite.WebServer, MakeFile(1024), True).Last()
+
+        Assert.Equal(UploadStatus.Failed, final.Status)
+        Assert.Equal(ErrCode.ERR_EXCEPTION, final.ErrorCode)
+    End Sub
 End Class
