@@ -8,6 +8,7 @@ Partial Friend Class UpdateCheckForm
     Private Shared uodf As UpdateCheckForm = Nothing
 
     Private Shared checkingCanceled As Boolean = False
+    Private closingFromCode As Boolean = False
 
     Public Shared Function IsCancelRequested() As Boolean
         Return checkingCanceled
@@ -26,7 +27,9 @@ Partial Friend Class UpdateCheckForm
             SetCancelRequested(False)
 
             If Updater.ModalWindow Then
-                uodf.ShowDialog_()
+                Using form As UpdateCheckForm = uodf
+                    form.ShowDialog_()
+                End Using
             Else
                 uodf.ShowInternal(False)
             End If
@@ -42,6 +45,7 @@ Partial Friend Class UpdateCheckForm
                 uodf.Invoke(Sub()
                                 ' Moves the form off-screen before it closes.
                                 uodf.Top = Short.MinValue
+                                uodf.closingFromCode = True
                                 uodf.Close()
                                 uodf = Nothing
                             End Sub)
@@ -71,6 +75,12 @@ Partial Friend Class UpdateCheckForm
         End If
 
         MyBase.OnLoad(e)
+    End Sub
+
+    Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
+        ' The title bar's close box and Alt+F4 cancel the check as the Cancel button does.
+        If Not closingFromCode Then SetCancelRequested(True)
+        MyBase.OnFormClosing(e)
     End Sub
 
     Protected Overrides Sub OnShown(e As EventArgs)
