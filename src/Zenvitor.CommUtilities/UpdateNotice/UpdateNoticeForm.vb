@@ -22,6 +22,7 @@ Friend Class UpdateNoticeForm
         m_Form.TopMost = Updater.TopMost
         If Updater.ModalWindow Then
             m_Form.ShowModal()
+            m_Form.Dispose()
         Else
             m_Form.ShowDialog(True)
         End If
