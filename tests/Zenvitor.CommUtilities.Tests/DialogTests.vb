@@ -74,4 +74,31 @@ Public Class DialogTests
             Assert.Equal("The update could not be installed." & vbCrLf & "Please visit https://www.zenvitor.com/data-recovery/ to download the latest version of Data Recovery.", form.lblContent.Text)
         End Using
     End Sub
+
+    ''' <summary>
+    ''' Runs close once the modal loop of the dialog shown next runs.
+    ''' </summary>
+    Private Shared Sub CloseLater(close As Action)
+        Dim timer As New Timer() With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   timer.Stop()
+                                   close()
+                               End Sub
+        timer.Start()
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheCheckingDialogByTheCloseBoxCancelsTheCheckAndClosingItFromCodeDoesNot()
+        ' Form.Close is what the title bar's close box and Alt+F4 do.
+        CloseLater(Sub() Application.OpenForms.OfType(Of UpdateChecking.UpdateCheckForm)().Single().Close())
+        UpdateChecking.UpdateCheckForm.ShowUpdateCheck()
+        Assert.True(UpdateChecking.UpdateCheckForm.IsCancelRequested())
+        CloseLater(Sub() UpdateChecking.UpdateCheckForm.CloseCheckingForm())
+        UpdateChecking.UpdateCheckForm.ShowUpdateCheck()
+        Assert.False(UpdateChecking.UpdateCheckForm.IsCancelRequested())
+
+        CloseLater(Sub() Application.OpenForms.OfType(Of PrivateUpdater.frmChecking)().Single().Close())
+        PrivateUpdater.frmChecking.ShowWindow()
+        Assert.True(PrivateUpdater.frmChecking.Canceled)
+    End Sub
 End Class
