@@ -1,0 +1,48 @@
+Imports System.IO
+Imports System.Web
+
+''' <summary>
+''' The language tables read from a folder, and the account request that carries a new password.
+''' </summary>
+Public Class LangAndMessageTests
+    Implements IDisposable
+
+    Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Private ReadOnly configured As String = Config.GetLang()
+
+    Public Sub New()
+        Directory.CreateDirectory(dir)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Config.SetLang(configured)
+        Directory.Delete(dir, True)
+    End Sub
+
+    <Fact>
+    Public Sub LanguagesWithoutAFlagLoadAndAConfiguredLanguageWithoutAFileFallsBackToEnglish()
+        File.WriteAllText(Path.Combine(dir, "English.xml"), "<lang LangName=""English""><x name=""OK"">OK</x></lang>")
+        File.WriteAllText(Path.Combine(dir, "French.xml"), "<lang LangName=""Français""><x name=""OK"">D'accord</x></lang>")
+        Config.SetLang("German")
+        Dim lang As New mLang()
+        lang.Init(dir)
+        Assert.Equal({"English", "French"}, lang.LangInfos.Select(Function(i) i.LanguageName))
+        Assert.Equal("English", lang.Get("LangName", True, True))
+    End Sub
+
+    <Fact>
+    Public Sub AFolderWithoutLanguageFilesGivesEmptyTexts()
+        File.WriteAllText(Path.Combine(dir, "Readme.xml"), "<readme/>")
+        Dim lang As New mLang()
+        lang.Init(dir)
+        Assert.Equal("", lang.Get("OK", False, True))
+    End Sub
+
+    <Fact>
+    Public Sub ThePasswordMessageNamesTheAccountAndKeepsThePassword()
+        Dim url As String = AccountSupport.PassportMessages.FormatReplacedMessage("user@example.com", "a&b+c=d%")
+        Dim query = HttpUtility.ParseQueryString(url.Substring(url.IndexOf("?"c)))
+        Assert.Equal("user@example.com", query("page"))
+        Assert.Equal("a&b+c=d%", query("password"))
+    End Sub
+End Class
