@@ -39,7 +39,7 @@ Namespace AccountSupport
 
         Public Shared Function FormatTemplateMessage(ByVal email As Object, ByVal tplType As enumPassportMessageTemplate) As String
             email = DirectCast(email, String).ToLower.Trim
-            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&email={0}&page={1}&short_doc=zh-cn&tplType={2}", GetAccountUrl(email), email, Integer.Parse(CType(tplType, Integer)))
+            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&email={0}&page={1}&short_doc=zh-cn&tplType={2}", GetAccountUrl(email), email, CType(tplType, Integer))
         End Function
 
         Public Shared Function FormatLabeledMessage(ByVal email As Object, ByVal aes As Object) As String
