@@ -22,6 +22,13 @@ Public Class SocketHelper
         Public sb As New StringBuilder()
         ' Keeps the bytes of a UTF-8 character split between two reads.
         Public decoder As Decoder = Encoding.UTF8.GetDecoder()
+
+        ' Appends the text of the bytes just read to sb.
+        Public Sub AppendReceived(bytesRead As Integer)
+            Dim chars(decoder.GetCharCount(buffer, 0, bytesRead) - 1) As Char
+            decoder.GetChars(buffer, 0, bytesRead, chars, 0)
+            sb.Append(chars)
+        End Sub
     End Class
 
     Public Class AsynchronousServer
@@ -117,9 +124,7 @@ Public Class SocketHelper
             ' A zero byte count means the client closed its side; nothing more is read or replied.
             If bytesRead > 0 Then
                 ' There  might be more data, so store the data received so far.
-                Dim chars(state.decoder.GetCharCount(state.buffer, 0, bytesRead) - 1) As Char
-                state.decoder.GetChars(state.buffer, 0, bytesRead, chars, 0)
-                state.sb.Append(chars)
+                state.AppendReceived(bytesRead)
 
                 ' Check for end-of-file tag. If it is not there, read 
                 ' more data.
@@ -227,10 +232,10 @@ Public Class SocketHelper
             Try
                 client.EndConnect(ar)
             Catch ex As SocketException
-                connectDone.[Set]()
                 Return
+            Finally
+                connectDone.[Set]()
             End Try
-            connectDone.[Set]()
 
             ' Handlers run after connectDone is set, so Connect may already have returned.
             RaiseEvent OnConnected(client, EventArgs.Empty)
@@ -265,9 +270,7 @@ Public Class SocketHelper
             ' at once.
             If bytesRead > 0 Then
                 ' There might be more data, so store the data received so far.
-                Dim chars(state.decoder.GetCharCount(state.buffer, 0, bytesRead) - 1) As Char
-                state.decoder.GetChars(state.buffer, 0, bytesRead, chars, 0)
-                state.sb.Append(chars)
+                state.AppendReceived(bytesRead)
 
                 ' Get the rest of the data.
                 client.BeginReceive(state.buffer, 0, StateObject.BufferSize, 0, New AsyncCallback(AddressOf ReceiveCallback), state)
