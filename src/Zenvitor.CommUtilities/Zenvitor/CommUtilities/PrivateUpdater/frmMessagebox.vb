@@ -20,25 +20,25 @@ Friend Class frmMessagebox
                 End If
             End If
             m_Window.ShowDialog()
-            ' Disposing and clearing the instance means the next call always builds a fresh form.
-            m_Window.Dispose()
-            m_Window = Nothing
         Catch ex As Exception
-            If m_Window IsNot Nothing Then
-                m_Window.Dispose()
-                m_Window = Nothing
-            End If
             ' The fallback shows the same version text in a plain message box, on the owner's UI
             ' thread when Updater.OwnerWindow is set.
             Dim str As String = String.Empty
             str = PrivateLang.GetLang("current_version") & String.Format(" ({0} V{1})", m_UpdateInfo.AppLocalizedName, Utils.GetVer(m_UpdateInfo.InstalledVersion))
+            Dim showMessage As New Action(Sub()
+                                              MsgBox(str, MsgBoxStyle.Information, PrivateLang.GetLang("software_update"))
+                                          End Sub)
             If Updater.OwnerWindow IsNot Nothing Then
-                Updater.OwnerWindow.Invoke(New Action(Sub()
-                                                          MsgBox(str, MsgBoxStyle.Information, PrivateLang.GetLang("software_update"))
-                                                      End Sub
-                                                  ))
+                Updater.OwnerWindow.Invoke(showMessage)
             Else
-                MsgBox(str, MsgBoxStyle.Information, PrivateLang.GetLang("software_update"))
+                showMessage()
+            End If
+        Finally
+            ' Disposing and clearing the instance, also after a failed show, means the next call
+            ' always builds a fresh form.
+            If m_Window IsNot Nothing Then
+                m_Window.Dispose()
+                m_Window = Nothing
             End If
         End Try
 
