@@ -83,6 +83,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             regionEnabled = UIRecOptions.RecordRegionEnabled;
             recRegionMode = (int)UIRecOptions.RegionMode;
 
+            screenDevice = "";
             //如果录制全屏或按设备录制，保存屏幕区域
             if (recRegionMode == 1)
             {
@@ -97,8 +98,6 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             recRegion = string.Format("{0},{1},{2},{3}", region.Left, region.Top, region.Width, region.Height);
 
             RecMainRegion = string.Format("{0},{1},{2},{3}", (int)ViewModelLocator.Instance.Main.WindowLeft, (int)ViewModelLocator.Instance.Main.WindowTop, (int)ViewModelLocator.Instance.Main.WindowWidth, (int)ViewModelLocator.Instance.Main.WindowHeight);
-
-            screenDevice = "";
 
             // Entries are joined with ';' and all-zero rectangles are skipped. (0,0,800,600),
             // (0,0,0,0), (10,20,640,480) give "0,0,800,600;10,20,640,480". A null list keeps the
