@@ -217,6 +217,7 @@ namespace Zenvitor.ScreenRecorderPro3.Models
             if (IsGameOn)
             {
                 SetToGame();
+                IsSettingLastRecord = false;
                 return;
             }
 
