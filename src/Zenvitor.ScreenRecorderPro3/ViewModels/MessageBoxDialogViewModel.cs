@@ -278,10 +278,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             // through the window close button; the caller's defaultResult is returned then.
             if (result != null)
             {
-                // The mapping here differs from the eleven-argument form. With MessageBoxButton.OK
-                // a confirmed dialog returns Yes rather than OK. YesNoCancel never yields Cancel,
-                // because a bool result has no third state.
-                if (dlgViewModel.MessageButton == MessageBoxButton.OKCancel)
+                // As in the eleven-argument form, OK and OKCancel map to OK or Cancel. YesNoCancel
+                // never yields Cancel, because a bool result has no third state.
+                if (dlgViewModel.MessageButton == MessageBoxButton.OK || dlgViewModel.MessageButton == MessageBoxButton.OKCancel)
                 {
                     if (result.Value)
                     {
@@ -292,7 +291,7 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                         return MessageBoxResult.Cancel;
                     }
                 }
-                else if (dlgViewModel.MessageButton == MessageBoxButton.OK || dlgViewModel.MessageButton == MessageBoxButton.YesNo || dlgViewModel.MessageButton == MessageBoxButton.YesNoCancel)
+                else if (dlgViewModel.MessageButton == MessageBoxButton.YesNo || dlgViewModel.MessageButton == MessageBoxButton.YesNoCancel)
                 {
                     if (result.Value)
                     {

@@ -386,11 +386,11 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             }
             MessageBoxResult ret = MessageBoxResult.None;
             // Turning on stronger capture needs a restart. The dialog stays open unless the
-            // message box returns Yes, so SaveAudioDevices is then skipped.
+            // message box returns OK, so SaveAudioDevices is then skipped.
             if (AudioCollectStrongerChk && !AppSettings.AudioCollectStronger)
             {
                ret = MessageBoxDialogHelper.Show(ViewModelLocator.Instance.Main, Localization.Localization.Get("CollectStrongerReStart"), "", MessageBoxButton.OK, MessageBoxImage.Information);
-                if(ret != MessageBoxResult.Yes)
+                if(ret != MessageBoxResult.OK)
                 {
                     return false;
                 }
