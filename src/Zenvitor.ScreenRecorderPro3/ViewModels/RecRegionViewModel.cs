@@ -419,8 +419,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
                 // Pushing to UIRecOptions raises its SelectedRegion change. That is absorbed
                 // because the values now match.
                 UIRecOptions.Instance.SelectedRegion = this.SelectedRegion;
-                this.UpdateShowRect(oldValue, newValue);
             }
+            // The locked-window poll gets here on a pool thread; the frame is moved on the UI thread.
+            Application.Current?.Dispatcher?.Invoke(() => this.UpdateShowRect(oldValue, newValue));
         }
 
         void UpdateShowRect(Rectangle oldValue, Rectangle newValue)
