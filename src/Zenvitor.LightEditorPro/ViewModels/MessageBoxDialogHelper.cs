@@ -103,9 +103,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
             switch (messageBoxDialogViewModel.MessageButton)
             {
                 case MessageBoxButton.OK:
-                    // With OK alone, even pressing OK yields Cancel; callers cannot tell OK from
-                    // dismissal here.
-                    return MessageBoxResult.Cancel;
+                    return !nullable.Value ? MessageBoxResult.Cancel : MessageBoxResult.OK;
                 case MessageBoxButton.OKCancel:
                     return !nullable.Value ? MessageBoxResult.Cancel : MessageBoxResult.OK;
                 case MessageBoxButton.YesNo:
@@ -145,7 +143,6 @@ namespace Zenvitor.LightEditorPro.ViewModels
             {
                 case MessageBoxButton.OK:
                 case MessageBoxButton.OKCancel:
-                    // Here OK alone does map true to OK, unlike the public overload above.
                     return !nullable.Value ? MessageBoxResult.Cancel : MessageBoxResult.OK;
                 case MessageBoxButton.YesNo:
                 case MessageBoxButton.YesNoCancel:
