@@ -156,6 +156,17 @@ namespace Zenvitor.Utils.ScreenRecorder.Tests
         }
 
         [Fact]
+        public void BrushStroke_ReleasedWhereTheLastMoveEnded_TakesTheStrokesBounds()
+        {
+            var brush = new BrushElement();
+            brush.HandleDrawingMouseDown(new Point(40, 50));
+            brush.HandleDrawingMouseMove(new Point(80, 50));
+            brush.HandleDrawingMouseMove(new Point(120, 50));
+            brush.HandleDrawingMouseUp(new Point(120, 50));
+            Assert.Equal(new Rectangle(40, 50, 80, 0), brush.Bounds);
+        }
+
+        [Fact]
         public void FileNames_FollowTheRules()
         {
             Assert.Equal("abc.mp4", FileNameProcessor.RemoveErrorChars("a/b\\c:*?\"<>|,.mp4"));

@@ -56,9 +56,9 @@ namespace Zenvitor.Utils.ScreenRecorder.Recording.Edit
                 pathPoints.Add(new Point(pt.X, pt.Y));
                 myBounds = Rectangle.Round(freehandPath.GetBounds());
             }
+            RecalculatePath();
             Location = myBounds.Location;
             Size = myBounds.Size;
-            RecalculatePath();
         }
 
         /// <summary>
