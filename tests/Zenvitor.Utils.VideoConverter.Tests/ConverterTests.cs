@@ -14,6 +14,7 @@ using Xunit;
 using Zenvitor.Utils.VideoConverter;
 using Zenvitor.Utils.VideoConverter.Controls.Common;
 using Zenvitor.Utils.VideoConverter.Controls.Custom;
+using Zenvitor.Utils.VideoConverter.Infrastructure.Containers;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
 using Zenvitor.Utils.VideoConverter.Model;
 using Zenvitor.Utils.VideoConverter.UserControlConvert;
@@ -516,6 +517,22 @@ namespace Zenvitor.Utils.VideoConverter.Tests
                 new ControlSchedulerEx(control).Schedule(() => ran = true);
 
                 Assert.False(ran);
+            }
+        }
+
+        [Fact]
+        public void SortableList_TakesChangesAfterDeserialization()
+        {
+            var list = new SortableBindingList<string> { "a.mp4" };
+            var formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+            using (var stream = new MemoryStream())
+            {
+                formatter.Serialize(stream, list);
+                stream.Position = 0;
+                var copy = (SortableBindingList<string>)formatter.Deserialize(stream);
+                copy.Add("b.mp4");
+
+                Assert.Equal(new[] { "a.mp4", "b.mp4" }, copy);
             }
         }
 

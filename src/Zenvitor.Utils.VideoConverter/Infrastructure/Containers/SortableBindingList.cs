@@ -2,6 +2,7 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.ComponentModel;
+using System.Runtime.Serialization;
 using System.Threading;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
 using Zenvitor.Utils.VideoConverter.Infrastructure.Interfaces;
@@ -46,6 +47,11 @@ namespace Zenvitor.Utils.VideoConverter.Infrastructure.Containers {
         /// <param name="comparer">Used to compare properties.</param>
         public SortableBindingList(IComparer comparer = null) : this() {
             _comparer = comparer;
+        }
+
+        [OnDeserialized]
+        private void OnDeserialized(StreamingContext context) {
+            SynchronizationContext = System.Threading.SynchronizationContext.Current;
         }
 
         public SynchronizationContext SynchronizationContext {
