@@ -19,6 +19,7 @@ using Zenvitor.Utils.VideoConverter.Infrastructure.Helper;
 using Zenvitor.Utils.VideoConverter.Model;
 using Zenvitor.Utils.VideoConverter.UserControlConvert;
 using Zenvitor.Utils.VideoConverter.UserControlConvert.Forms;
+using Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls.OldStyle;
 using Zenvitor.VideoConverter.Resources;
 using TrackBar = Zenvitor.Utils.VideoConverter.Controls.Custom.TrackBar;
 
@@ -505,6 +506,21 @@ namespace Zenvitor.Utils.VideoConverter.Tests
                 list.Refresh();
 
                 Assert.Equal(1, list.MaxDepth);
+            }
+        }
+
+        [Fact]
+        public void ButtonCheckBox_DisabledAndChecked_ShowsTheDisabledCheckedBackground()
+        {
+            using (var form = new Form())
+            {
+                var box = new WImageCheckBox { Appearance = Appearance.Button, Checked = true, DisableBackColor = Color.Gray, DisableCheckedBackColor = Color.Black, Size = new Size(40, 20) };
+                form.Controls.Add(box);
+                form.Show();
+                box.Disabled = true;
+                box.Size = new Size(60, 20);
+
+                Assert.Same(box.BackgroundDisableCheckedImage, box.BackgroundImage);
             }
         }
 

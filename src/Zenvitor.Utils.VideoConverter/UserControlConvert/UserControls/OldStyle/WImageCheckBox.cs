@@ -546,7 +546,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls.OldStyle
 								} // using graphics
 								checkBox.BackgroundDisableImage = bitmap.Clone() as Image;
 
-								if (checkBox.Disabled && this.Checked) {
+								if (checkBox.Disabled && !this.Checked) {
 									checkBox.BackgroundImage = checkBox.BackgroundDisableImage;
 								}
 							} // using bitmap
@@ -570,7 +570,7 @@ namespace Zenvitor.Utils.VideoConverter.UserControlConvert.UserControls.OldStyle
 								} // using graphics
 								checkBox.BackgroundDisableCheckedImage = bitmap.Clone() as Image;
 
-								if (checkBox.Disabled && !this.Checked) {
+								if (checkBox.Disabled && this.Checked) {
 									checkBox.BackgroundImage = checkBox.BackgroundDisableCheckedImage;
 								}
 							} // using bitmap
