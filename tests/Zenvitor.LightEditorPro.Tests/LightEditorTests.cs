@@ -6,8 +6,10 @@ using GuiLabs.Undo;
 using Xunit;
 using Zenvitor.CommUtilities.Services.RecCloud;
 using Zenvitor.LightEditorPro;
+using Zenvitor.LightEditorPro.Helpers;
 using Zenvitor.LightEditorPro.Undo;
 using Zenvitor.LightEditorPro.ViewModels;
+using Zenvitor.Media.FFMpeg;
 
 namespace Zenvitor.LightEditorPro.Tests
 {
@@ -122,6 +124,19 @@ namespace Zenvitor.LightEditorPro.Tests
             {
                 Thread.CurrentThread.CurrentCulture = culture;
             }
+        }
+    }
+
+    public class JsonCopyTests
+    {
+        [Fact]
+        public void ACopyReadsTheProgramsOwnTypesAndAReplyNamingAnotherTypeIsNotRead()
+        {
+            var task = new ConvertTask("clip.mp4");
+            task.audioList.Add(new Stream_Info { stream_index = 1 });
+            Assert.Equal(1, task.JsonToString().JsonFromString<ConvertTask>().audioList[0].stream_index);
+
+            Assert.Null("{\"status\":200,\"data\":{\"$type\":\"System.Text.StringBuilder, mscorlib\"}}".JsonFromString<Zenvitor.CommUtilities.Native.Http.Response>());
         }
     }
 }

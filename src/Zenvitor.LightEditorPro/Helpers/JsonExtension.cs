@@ -101,7 +101,19 @@ namespace Zenvitor.LightEditorPro.Helpers
                 {
                     return targetType;
                 }
-                return base.BindToType(assemblyName, typeName);
+                targetType = base.BindToType(assemblyName, typeName);
+                // Only the program's own types, lists of them and the FileInfo of a clip (what its
+                // copies and style files name) are read; any other type stops the read.
+                if (IsOwnType(targetType) || targetType == typeof(FileInfo) || (targetType.IsGenericType && targetType.GetGenericTypeDefinition() == typeof(List<>) && IsOwnType(targetType.GetGenericArguments()[0])))
+                {
+                    return targetType;
+                }
+                throw new JsonSerializationException("Type not allowed: " + typeName);
+            }
+
+            private static bool IsOwnType(Type type)
+            {
+                return type.Assembly.GetName().Name.StartsWith("Zenvitor.");
             }
         }
     }
