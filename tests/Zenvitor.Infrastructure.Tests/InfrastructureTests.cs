@@ -65,5 +65,13 @@ namespace Zenvitor.Infrastructure.Tests
             Assert.False(double.NaN.ApproxEquals(0d));
             Assert.False(0.1.ApproxEquals(0.1000001));
         }
+
+        [Fact]
+        public void CropGivesTheCallerTheCentredRegionOfTheRatio()
+        {
+            var rect = new System.Drawing.Rectangle();
+            Assert.Equal(0, rect.Crop(new System.Drawing.Size(1920, 1080), 4.0 / 3));
+            Assert.Equal(new System.Drawing.Rectangle(240, 0, 1440, 1080), rect);
+        }
     }
 }

@@ -538,9 +538,10 @@ namespace Zenvitor.Infrastructure.Extension
 
         /// <summary>
         /// Computes the largest centred region of old_size that has the given width/height ratio,
-        /// with even sizes where rounding applies. Returns -1 on bad input and 0 otherwise.
+        /// with even sizes where rounding applies, and writes it into rect. Returns -1 on bad input
+        /// and 0 otherwise.
         /// </summary>
-        public static int Crop(this Rectangle rect, Size old_size, double aspect_ratio)
+        public static int Crop(ref this Rectangle rect, Size old_size, double aspect_ratio)
         {
 
             // A zero dimension or a non-positive ratio is logged and rejected before any division
