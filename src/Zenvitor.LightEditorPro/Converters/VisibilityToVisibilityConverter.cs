@@ -57,8 +57,8 @@ namespace Zenvitor.LightEditorPro.Converters
                     // Visible unless every value is Visible. An empty array gives Collapsed.
                     return values.Cast<Visibility>().All(item => item == Visibility.Visible) ? Visibility.Collapsed : Visibility.Visible;
                 case "&!V":
-                    // Gives the same result as "|!V".
-                    return values.Cast<Visibility>().All(item => item == Visibility.Visible) ? Visibility.Collapsed : Visibility.Visible;
+                    // Visible only when no value is Visible. An empty array gives Visible.
+                    return values.Cast<Visibility>().Any(item => item == Visibility.Visible) ? Visibility.Collapsed : Visibility.Visible;
                 default:
                     // Visible only when no value is Visible. An empty array gives Visible.
                     foreach (Visibility val in values)
