@@ -230,9 +230,10 @@ namespace Zenvitor.LightEditorPro.ViewModels
             get { return selectedItem; }
             set
             {
-                // The old handler is always detached, and SetSelectionTime runs on every
-                // assignment, even when the same item is assigned again.
-                if (selectedItem != null)
+                // The old handler is detached only when another item is assigned, and
+                // SetSelectionTime runs on every assignment, even when the same item is
+                // assigned again.
+                if (selectedItem != null && value != selectedItem)
                     selectedItem.PropertyChanged -= SelectedItem_PropertyChanged;
                 if (value != selectedItem)
                 {
