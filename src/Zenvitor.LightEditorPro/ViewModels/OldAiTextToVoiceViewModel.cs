@@ -907,9 +907,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
                         string strVoiceTaskQuery = "";
                         Random rnd = new Random();
                         // Poll at most once a second until the task reports 100, which jumps the
-                        // bar to 70 and ends the loop. The bar is capped at 70 for the task phase
-                        // and the download fills 70..100.
-                        while (!isCancel && !String.IsNullOrEmpty(textToAudioTask.task_id) && convertProgress.Progress < 70)
+                        // bar to 70 and ends the loop, or until the user cancels the dialog. The bar
+                        // is capped at 70 for the task phase and the download fills 70..100.
+                        while (!isCancel && !cancel && !String.IsNullOrEmpty(textToAudioTask.task_id) && convertProgress.Progress < 70)
                         {
 
                             strVoiceTaskQuery = TextLanguageOperate.VoiceTaskQuery(VipInfo.ApiToken, taskId);
