@@ -135,10 +135,10 @@ namespace Zenvitor.CommUtilities.Services.Oss
             //并发请求(解决相同文件重复上传)
             OssToken ossToken = null;
             await _mutex.WaitAsync();
-            // Refresh when the batch is used up, or when a token exists and is over 10 minutes
-            // old. Each batch entry reuses this call's file name, so later calls in the batch
-            // upload under the first caller's name.
-            if (OssServiceBase<ResourceData>.unusedAuthCount <= 0 || ((OssServiceBase<ResourceData>.lastToken != null) && (DateTime.Now - OssServiceBase<ResourceData>.lastTokenTime).TotalSeconds > 10 * 60))
+            // Refresh when the batch is used up, when it holds no entry for this file's name, or
+            // when a token exists and is over 10 minutes old. Each batch entry carries the name of
+            // the file that asked for the batch, so only a file of that name may take one.
+            if (OssServiceBase<ResourceData>.unusedAuthCount <= 0 || !OssServiceBase<ResourceData>.formatFileNames.Contains(this.FileNmeFormat(Path.GetFileName(localFileName))) || ((OssServiceBase<ResourceData>.lastToken != null) && (DateTime.Now - OssServiceBase<ResourceData>.lastTokenTime).TotalSeconds > 10 * 60))
             {
                 OssServiceBase<ResourceData>.formatFileNames = new List<string>();
                 for (int i = 0; i < this.BatchOssAuthCount; i++)
@@ -187,8 +187,9 @@ namespace Zenvitor.CommUtilities.Services.Oss
                 //去掉已经使用掉的授权
                 if (OssServiceBase<ResourceData>.formatFileNames != null && OssServiceBase<ResourceData>.formatFileNames.Count > 0)
                 {
-                    // Consumes one authorization so the next caller takes the following name.
-                    OssServiceBase<ResourceData>.formatFileNames.RemoveAt(0);
+                    // Entries of one name share the one object the token holds for it, so using
+                    // that object spends them all: the next file asks for a batch of its own.
+                    OssServiceBase<ResourceData>.formatFileNames.RemoveAll(name => name == formatFileName);
                 }
 
                 OssServiceBase<ResourceData>.unusedAuthCount--;

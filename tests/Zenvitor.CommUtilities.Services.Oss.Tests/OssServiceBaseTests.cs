@@ -61,6 +61,22 @@ namespace Zenvitor.CommUtilities.Services.Oss.Tests
         }
 
         [Fact]
+        public async Task FilesUploadedOnOneBatchOfAuthorizationsKeepTheirOwnObjects()
+        {
+            var first = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".mp4");
+            var second = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".mp4");
+            File.WriteAllText(first, "first video");
+            File.WriteAllText(second, "second video");
+            var service = new PortalOssService { BatchOssAuthCount = 2 };
+
+            var firstResource = await service.UploadFile(first, "token", "42");
+            var secondResource = await service.UploadFile(second, "token", "42");
+
+            Assert.Equal("first video", new WebClient().DownloadString(firstResource.url));
+            Assert.Equal("second video", new WebClient().DownloadString(secondResource.url));
+        }
+
+        [Fact]
         public async Task ARefusedTokenIsReported()
         {
             var file = Path.GetTempFileName();
