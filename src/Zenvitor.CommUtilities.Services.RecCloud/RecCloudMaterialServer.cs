@@ -23,8 +23,8 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
         /// </summary>
         internal async static Task<Response> GetCloudMaterial(string apiToken, int perPage, int page, string typeId = "")
         {
-            // With page 2 and perPage 20 this gives MaterialUrl + "/:?page=2&per_page=20".
-            var url = string.Format("{0}/:?page={1}&per_page={2}", MaterialUrl, page, perPage);
+            // With page 2 and perPage 20 this gives MaterialUrl + "?page=2&per_page=20".
+            var url = string.Format("{0}?page={1}&per_page={2}", MaterialUrl, page, perPage);
             try
             {
                 using (HttpResult result = await Http.HttpHelper.Get(url, HttpHeaderHelper.CreatServiceHeader(apiToken)))

@@ -580,7 +580,7 @@ namespace CloudApiServer
         /// <summary>The name an uploaded file (its cloud id) was given, from the materials list.</summary>
         private string Title(string uniqid)
         {
-            var reply = server.Handle(new CloudRequest("GET", new Uri(server.BaseAddress + "bee-cut/materials/:?per_page=100000"), new NameValueCollection(), new byte[0]));
+            var reply = server.Handle(new CloudRequest("GET", new Uri(server.BaseAddress + "bee-cut/materials?per_page=100000"), new NameValueCollection(), new byte[0]));
             var items = JObject.Parse(Encoding.UTF8.GetString(reply.Body))["data"]?["Items"] ?? new JArray();
             return (string)items.FirstOrDefault(i => (string)i["uniqid"] == uniqid)?["filename"] ?? "";
         }

@@ -152,7 +152,7 @@ namespace CloudApiServer
                 return CloudReply.Data(new { task_id = server.StartTask(() => new { result = MediaRoutes.Recognize(MediaRoutes.Decode(File.ReadAllBytes(path), 1, 16000)) }) });
             });
             server.Map("GET", "/ai/recognition/(?<id>[^/]+)", server.TaskStatus);
-            server.Map("GET", "/bee-cut/materials/:", request =>
+            server.Map("GET", "/bee-cut/materials", request =>
             {
                 int page = int.Parse(request.Query("page") ?? "1"), perPage = int.Parse(request.Query("per_page") ?? "20");
                 return CloudReply.Data(new
