@@ -20,8 +20,7 @@ namespace Zenvitor.CommUtilities.Services.RecCloud
             var userInfo = responseData.user_info;
             UserId = userInfo?.user_id.ToString()??"";
             NickName = userInfo?.nickname;
-            // AvatarUrl is filled from the telephone field as written.
-            AvatarUrl = userInfo?.telephone;
+            AvatarUrl = userInfo?.avatar_url;
             // 会员信息
             var memberInfo = responseData.member_info;
             Type = memberInfo?.type ?? 0;
