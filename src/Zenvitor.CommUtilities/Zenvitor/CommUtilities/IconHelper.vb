@@ -37,6 +37,8 @@ Public Class IconHelper
         Dim count = PrivateExtractIcons(exePath, 0, 0, 0, Nothing, Nothing, 0, 0)
         ' The first call, with no arrays and zero icons requested, only returns how many icons the
         ' file holds. A bound of count - 1 gives count slots, so count 3 yields indices 0 to 2.
+        ' A file without icons, or one that cannot be read, gives 0: there is no icon to save.
+        If count <= 0 Then Return
         Dim icos = New IntPtr(count - 1) {}
         Dim nIcons = New Int32(count - 1) {}
         ' Every icon is extracted, scaled to 256×256, but only the first is used.
