@@ -103,7 +103,6 @@ namespace Zenvitor.LightEditorPro.ViewModels
             switch (messageBoxDialogViewModel.MessageButton)
             {
                 case MessageBoxButton.OK:
-                    return !nullable.Value ? MessageBoxResult.Cancel : MessageBoxResult.OK;
                 case MessageBoxButton.OKCancel:
                     return !nullable.Value ? MessageBoxResult.Cancel : MessageBoxResult.OK;
                 case MessageBoxButton.YesNo:
