@@ -97,5 +97,20 @@ namespace Zenvitor.CommUtilities.Base.V2.Tests
                 new NameValueCollection { { "uid", "7" }, { "api_token", "k+/=" } });
             Assert.Equal("https://www.zenvitor.example/v?t=a%26b&tag=x&tag=y&uid=7&api_token=k%2B%2F%3D#top", url);
         }
+
+        /// <summary>A Taiwanese system starts in Traditional Chinese, a mainland one in Simplified.</summary>
+        [Fact]
+        public void AutoLanguageFollowsTheChineseRegion()
+        {
+            var culture = Thread.CurrentThread.CurrentCulture;
+            try
+            {
+                Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("zh-TW");
+                Assert.Equal("ChineseTraditional", LangHelper.GetAutoLanguage());
+                Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("zh-CN");
+                Assert.Equal("ChineseSimplified", LangHelper.GetAutoLanguage());
+            }
+            finally { Thread.CurrentThread.CurrentCulture = culture; }
+        }
     }
 }

@@ -15,8 +15,9 @@ namespace Zenvitor.CommUtilities.Base.V2.Helpers
             {
                 return "English";
             }
-            // Only the two-letter language part is used, so "pt-BR" maps through "pt".
-            return GetLangName(cultureName.Substring(0, 2));
+            // Only the two-letter language part is used, so "pt-BR" maps through "pt"; Chinese for
+            // Taiwan maps through "tw", the code of Traditional Chinese.
+            return GetLangName(cultureName == "zh-TW" ? "tw" : cultureName.Substring(0, 2));
         }
 
         /// <summary>
