@@ -42,7 +42,15 @@ Public Class LangAndMessageTests
     Public Sub ThePasswordMessageNamesTheAccountAndKeepsThePassword()
         Dim url As String = AccountSupport.PassportMessages.FormatReplacedMessage("user@example.com", "a&b+c=d%")
         Dim query = HttpUtility.ParseQueryString(url.Substring(url.IndexOf("?"c)))
-        Assert.Equal("user@example.com", query("page"))
+        Assert.Equal("user@example.com", query("email"))
         Assert.Equal("a&b+c=d%", query("password"))
+    End Sub
+
+    <Fact>
+    Public Sub TheAccountPageLinkStartsAtTheSiteAndNamesTheAccount()
+        Assert.Equal("http://account.zenvitor.com/web/en/initWebpage?email=user@example.com&initPage=LoginPage",
+                     AccountSupport.PassportMessages.BuildPassportMessage(" User@Example.com", enumPassportAccountInitWebPage.enumLoginPage, Nothing))
+        Dim url As String = AccountSupport.PassportMessages.FormatTemplateMessage("user@example.com", enumPassportMessageTemplate.enumDefault)
+        Assert.Equal("user@example.com", HttpUtility.ParseQueryString(url.Substring(url.IndexOf("?"c)))("email"))
     End Sub
 End Class

@@ -18,7 +18,7 @@ Namespace AccountSupport
 
         Public Shared Function BuildPassportMessage(ByVal email As Object, ByVal initWebpage As enumPassportAccountInitWebPage, ByVal params As Object) As String
             email = DirectCast(email, String).ToLower.Trim
-            Dim initURL As String = String.Format("initWebpage?email={0}&page={1}", GetAccountUrl(email), email)
+            Dim initURL As String = String.Format("{0}initWebpage?email={1}", GetAccountUrl(email), email)
             Dim initPage As String = String.Empty
             Select Case initWebpage
                 Case enumPassportAccountInitWebPage.enumRegisterPage
@@ -39,13 +39,13 @@ Namespace AccountSupport
 
         Public Shared Function FormatTemplateMessage(ByVal email As Object, ByVal tplType As enumPassportMessageTemplate) As String
             email = DirectCast(email, String).ToLower.Trim
-            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&email={0}&page={1}&short_doc=zh-cn&tplType={2}", GetAccountUrl(email), email, CType(tplType, Integer))
+            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&email={1}&page={0}&short_doc=zh-cn&tplType={2}", GetAccountUrl(email), email, CType(tplType, Integer))
         End Function
 
         Public Shared Function FormatLabeledMessage(ByVal email As Object, ByVal aes As Object) As String
             email = DirectCast(email, String).ToLower.Trim
 
-            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&initWebPage=1&initPage=%2Faccount&email={0}&page={1}&short_doc=zh-cn&src={2}", GetAccountUrl(email), email, aes)
+            Return String.Format("/api.php?json=0&act=sendMessage&height=auto&width=auto&initWebPage=1&initPage=%2Faccount&email={1}&page={0}&short_doc=zh-cn&src={2}", GetAccountUrl(email), email, aes)
 
         End Function
 
@@ -53,7 +53,7 @@ Namespace AccountSupport
             Dim accountURL As String = GetAccountUrl(email)
 
             Dim initPage As String = "%2Faccount"
-            Return String.Format("/api.php?act=sendMessage&height=auto&width=auto&initWebpage=2&initPage={1}&email={0}&page={3}&password={2}", accountURL, initPage, Uri.EscapeDataString(DirectCast(pwd, String)), email)
+            Return String.Format("/api.php?act=sendMessage&height=auto&width=auto&initWebpage=2&initPage={1}&email={3}&page={0}&password={2}", accountURL, initPage, Uri.EscapeDataString(DirectCast(pwd, String)), email)
         End Function
 
         Friend Shared Function FormatWrappedMessage(ByVal product_pcode As Object) As String
