@@ -789,8 +789,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 {
                     string str;
                     // The file is read line by line and rebuilt with AppendLine, so every line,
-                    // including the last, ends with a newline. A read error is logged and leaves
-                    // whatever text was read before it.
+                    // including the last, ends with a newline. A read error is logged and shown,
+                    // and the text already in the box stays.
                     while ((str = sReader.ReadLine()) != null)
                         sb.AppendLine(str);
                 }
@@ -798,6 +798,8 @@ namespace Zenvitor.LightEditorPro.ViewModels
             catch (Exception e)
             {
                 log.Error(e);
+                ImportFileFail();
+                return;
             }
 
             ConvertText = sb.ToString();
