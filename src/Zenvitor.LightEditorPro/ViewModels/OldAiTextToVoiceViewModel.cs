@@ -418,7 +418,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
 
             // Male entries are added first and female entries second. Both share Key = language,
             // and IsMan is what tells them apart in the filters.
-            LanguageVoiceData[] languageVoices = JsonConvert.DeserializeObject<LanguageVoiceListData>(jsonStrMale).items;
+            LanguageVoiceData[] languageVoices = JsonConvert.DeserializeObject<LanguageVoiceListData>(jsonStrMale)?.items;
             if (languageVoices != null)
             {
                 //遍历
@@ -468,7 +468,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 }
             }
 
-            languageVoices = JsonConvert.DeserializeObject<LanguageVoiceListData>(jsonStrFemale).items;
+            languageVoices = JsonConvert.DeserializeObject<LanguageVoiceListData>(jsonStrFemale)?.items;
             if (languageVoices != null)
             {
                 //遍历
@@ -679,7 +679,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     text = text.Substring(0, 10);
                 }
                 string str = TextLanguageOperate.SearchVoiceJson(VipInfo.ApiToken, CurrentSource.IsMan ? "male" : "female", CurrentSource.Language, text);
-                VoiceData[] voiceDatas = JsonConvert.DeserializeObject<VoiceListData>(str).items;
+                VoiceData[] voiceDatas = JsonConvert.DeserializeObject<VoiceListData>(str)?.items;
                 if (voiceDatas != null)
                 {
                     VoiceData vData = voiceDatas.FirstOrDefault();
@@ -864,7 +864,7 @@ namespace Zenvitor.LightEditorPro.ViewModels
                     tempText = tempText.Substring(0, 10);
                 }
                 string str = TextLanguageOperate.SearchVoiceJson(VipInfo.ApiToken, CurrentSource.IsMan ? "male" : "female", CurrentSource.Language, tempText);
-                VoiceData[] voiceDatas = JsonConvert.DeserializeObject<VoiceListData>(str).items;
+                VoiceData[] voiceDatas = JsonConvert.DeserializeObject<VoiceListData>(str)?.items;
                 if (voiceDatas != null && voiceDatas.Count() > 0)
                 {
                     VoiceData vData = voiceDatas.FirstOrDefault();
