@@ -356,8 +356,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 case "ConvertText":
                     CanConvert = !string.IsNullOrEmpty(ConvertText.Trim());
                     // ConvertText is never null because ImportDocumentCommandImpl always assigns a
-                    // string. CurrentSource must already be set before this runs.
-                    CanListening = !string.IsNullOrEmpty(ConvertText.Trim()) || (CurrentSource.Key != "source");
+                    // string. Until Init has set CurrentSource there is nothing to preview; setting
+                    // it works CanListening out again.
+                    CanListening = CurrentSource != null && (!string.IsNullOrEmpty(ConvertText.Trim()) || (CurrentSource.Key != "source"));
                     ConvertTextCount = ConvertText.Trim().Count();
                     break;
                 default:
