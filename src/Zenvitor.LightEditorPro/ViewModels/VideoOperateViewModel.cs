@@ -246,9 +246,15 @@ namespace Zenvitor.LightEditorPro.ViewModels
         {
         }
 
+        public override void RaisePropertyChanged([CallerMemberName] string propertyName = null)
+        {
+            base.RaisePropertyChanged(propertyName);
+            PropertyHasChanged(propertyName);
+        }
+
+        /// <summary>A tool's follow-up to a changed property, after the change is raised.</summary>
         public virtual void PropertyHasChanged(string propertyName = null)
         {
-            RaisePropertyChanged(propertyName);
         }
 
         /// <summary>Points a cloud step costs; none unless the tool says.</summary>
