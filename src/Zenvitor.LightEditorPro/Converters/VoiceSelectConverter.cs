@@ -14,12 +14,12 @@ namespace Zenvitor.LightEditorPro.Converters
     {
         public object Convert(object[] values, Type targetType, object parameter, System.Globalization.CultureInfo culture)
         {
-            // values[0] must be non-null, and values[1] must be an ObservableCollection of
-            // VoicesItem, or the following lines throw.
-            string voiceName = values[0].ToString();
+            // Before the name or the voice collection is set, the values are null or unset, and
+            // no item matches.
+            string voiceName = values[0]?.ToString();
             ObservableCollection<VoicesItem> vis = values[1] as ObservableCollection<VoicesItem>;
             // Takes the first item whose voice equals the name exactly, which is case-sensitive.
-            var vi = vis.FirstOrDefault(v => v.voice.Equals(voiceName));
+            var vi = vis?.FirstOrDefault(v => v.voice.Equals(voiceName));
             var p = parameter?.ToString();
             // No match leaves the target value unchanged.
             if (vi == null)
