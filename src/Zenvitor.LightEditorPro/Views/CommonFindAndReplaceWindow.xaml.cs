@@ -21,9 +21,6 @@ namespace Zenvitor.LightEditorPro.Views
             // find a handler at once.
             CommandBindings.Add(new CommandBinding(SystemCommands.CloseWindowCommand, (_, __) => SystemCommands.CloseWindow(this)));
             InitializeComponent();
-            // The window is its own binding source, so the XAML binds directly to the commands
-            // below.
-            DataContext = this;
 
             //命令初始化.
             PreviousCommand = new RelayCommand(() => TextBox.Find(false));
@@ -35,8 +32,8 @@ namespace Zenvitor.LightEditorPro.Views
         }
 
         /// <summary>
-        /// Set only by ShowCommonFindAndReplaceWindow; a window built any other way leaves it null,
-        /// and the commands then throw.
+        /// Set only by ShowCommonFindAndReplaceWindow; a window built any other way leaves it null
+        /// and has no binding source, so its buttons do nothing.
         /// </summary>
         public FindReplaceTextBox TextBox { get; private set; }
 
@@ -59,6 +56,9 @@ namespace Zenvitor.LightEditorPro.Views
             // Owned by the main window, so it stays on top of it and closes with it.
             dialog.Owner = Application.Current.MainWindow;
             dialog.TextBox = findReplaceTextBox;
+            // The window is its own binding source, set once its commands and TextBox are there
+            // (they raise no change), so the XAML binds directly to them.
+            dialog.DataContext = dialog;
             // The modal ShowDialog is run through Dialog.Invoke together with the value 20, and
             // the window is only set up in the lines before it.
             Dialog.Invoke(() =>
