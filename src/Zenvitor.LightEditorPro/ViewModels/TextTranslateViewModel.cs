@@ -747,6 +747,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
 				TrackItem trackItem = ((descriptionVideo.MediaType == MediaType.Video) ? new VideoItem(descriptionVideo) : new AudioItem(descriptionVideo));
 				// setDefault is false so the subtitles just loaded are not wiped by the import.
 				ImportFile(trackItem, setDefault: false);
+				// The style was read before the video gave its height (ScreenHeight), so Bottom is
+				// set now from the service's percentage of it.
+				SegmentStyle.Bottom = Math.Round(VideoTranslateData.subtitle_styles.vertical_position / 100.0 * ScreenHeight, 2);
 				ConvertProgress.Progress = 95;
 				double progress = 0.0;
 				VoiceSubtitleInfo firstItem = SubtitleList.FirstOrDefault();

@@ -1347,6 +1347,9 @@ namespace Zenvitor.LightEditorPro.ViewModels
                 }
                 // setDefault is false so the subtitles and audio loaded above are kept.
                 ImportFile(trackItem, false);
+                // The style was read before the video gave its height (ScreenHeight), so Bottom is
+                // set now from the service's percentage of it.
+                SegmentStyle.Bottom = Math.Round(VideoTranslateData.subtitle_styles.vertical_position / 100.0 * ScreenHeight, 2);
                 ConvertProgress.Progress = 95;
                 double progress = 0;
                 var firstItem = SubtitleList.FirstOrDefault();
