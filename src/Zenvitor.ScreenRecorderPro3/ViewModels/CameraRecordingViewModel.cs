@@ -269,8 +269,9 @@ namespace Zenvitor.ScreenRecorderPro3.ViewModels
             WebcamModel.Instance.SelectedPropertyIndex = cacheSelectedPropertyIndex;
             IsLefRightFlip = cacheIsLefRightFlip;
             // Setting the label raises OnPropertyChanged, which writes the matching raw input back
-            // to UIRecOptions or turns audio off for "None".
-            SelectedAudioInput = AudioInputsByLabel.Where(q => q.Value == cacheSelectedAudioInput).FirstOrDefault().Key;
+            // to UIRecOptions or turns audio off for "None". When the cached input is no longer
+            // listed, the current label stays.
+            SelectedAudioInput = AudioInputsByLabel.Where(q => q.Value == cacheSelectedAudioInput).FirstOrDefault().Key ?? SelectedAudioInput;
             RecordManager.RecordingType = RecordTypeTemple;
             UIRecOptions.Instance.RecordWebcamEnabled = showCameraPreview;
 
