@@ -267,9 +267,9 @@ namespace Zenvitor.ScreenRecorderPro3.Recording.Edit
         {
             if (inputWindow != null && Parent != null)
             {
-                Parent.PointToScreen(new Point(x, y));
+                Point screenPoint = CoordinateHelper.ToDeviceIndependentPoint(Parent.PointToScreen(new Point(x, y)));
                 Rect windowBounds = inputWindow.GetBounds();
-                return windowBounds.Contains(x, y);
+                return windowBounds.Contains(screenPoint);
             }
 
             return false;
